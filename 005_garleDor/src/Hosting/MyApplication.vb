@@ -1,0 +1,9 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace Hosting
+Partial Friend Class MyApplication
+    Inherits Global.Microsoft.VisualBasic.ApplicationServices.ApplicationBase
+End Class
+End Namespace

@@ -1,0 +1,33 @@
+Imports garleDor
+Namespace Global.A
+    Partial Friend Class KC
+        Implements garleDor.Interfaces.IItemGUID
+        Implements IDisposable
+
+        Public Sub New()
+            ' Every instance gets its own new GUID string as its item id.
+            ItemGUID = Guid.NewGuid.ToString
+        End Sub
+
+        Friend Property ItemGUID As String Implements garleDor.Interfaces.IItemGUID.ItemGUID
+
+        Protected Sub Dispose(disposing As Boolean)
+            ' Only the first call clears the references; aco is set afterwards, so later calls to
+            ' Dispose do nothing.
+            If Not aco Then
+                If disposing Then
+                    ControlName = Nothing
+                    DependacyName = Nothing
+                    Convertor = Nothing
+                End If
+            End If
+            aco = True
+        End Sub
+
+        Public Sub Dispose() Implements System.IDisposable.Dispose
+            Dispose(True)
+            ' No finalizer work remains once Dispose has run.
+            GC.SuppressFinalize(Me)
+        End Sub
+    End Class
+End Namespace
