@@ -24,6 +24,11 @@ Public Class SqlCeCommand
         Return New SqlCeParameter
     End Function
 
+    ''' <summary>Readers that the framework's adapters ask for give SQL CE's column types.</summary>
+    Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
+        Return New SqlCeDataReader(ExecuteReader(behavior))
+    End Function
+
     Public Overrides Property CommandText As String
         Get
             Return MyBase.CommandText

@@ -4,6 +4,16 @@
 Public Class SqlCeParameter
     Inherits SqliteParameter
 
+    ''' <summary>A Guid is sent as its text, as garleDor writes GUIDs into its own SQL.</summary>
+    Public Overrides Property Value As Object
+        Get
+            Return MyBase.Value
+        End Get
+        Set(value As Object)
+            MyBase.Value = If(TypeOf value Is Guid, value.ToString(), value)
+        End Set
+    End Property
+
     Public Overrides Property SourceVersion As DataRowVersion = DataRowVersion.Current
 
     ''' <summary>As in ADO.NET, 0 sends the whole value (SQLite's parameter would cut text to 0 characters).</summary>

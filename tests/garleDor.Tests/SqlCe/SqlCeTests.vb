@@ -16,7 +16,7 @@ Public Class SqlCeTests
 
             Using con As New SqlCeConnection(cnn)
                 con.Open()
-                Call New SqlCeCommand("CREATE TABLE [Sentiment] (" & vbLf & "[ItemGUID] [nvarchar] (36) PRIMARY KEY NOT NULL, [Title] [nvarchar] NULL, [Score] [float] NULL" & vbLf & ")", con).ExecuteNonQuery()
+                Call New SqlCeCommand("CREATE TABLE [Sentiment] (" & vbLf & "[ItemGUID] [nvarchar] (36) PRIMARY KEY NOT NULL, [Title] [nvarchar] NULL, [Score] [float] NULL, [Live] [bit] NULL" & vbLf & ")", con).ExecuteNonQuery()
                 Dim insert As New SqlCeCommand("INSERT INTO [Sentiment] ([ItemGUID], [Title], [Score]) VALUES ('a', @title, 1.5)", con)
                 insert.Parameters.AddWithValue("@title", "it's up")
                 insert.ExecuteNonQuery()
@@ -28,13 +28,14 @@ Public Class SqlCeTests
             Dim table As New DataTable
             adapter.Fill(table)
             Assert.Equal("it's up", table.Rows(0)("Title"))
+            Assert.Equal(GetType(Boolean), table.Columns("Live").DataType)
 
             Dim builder As New SqlCeCommandBuilder(adapter)
             adapter.InsertCommand = builder.GetInsertCommand
             adapter.UpdateCommand = builder.GetUpdateCommand
             adapter.DeleteCommand = builder.GetDeleteCommand
             table.Rows(0)("Score") = 2.5
-            table.Rows.Add("b", "new", 3.0)
+            table.Rows.Add("b", "new", 3.0, True)
             adapter.Update(table)
 
             Dim all As New DataTable
