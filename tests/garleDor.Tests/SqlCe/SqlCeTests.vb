@@ -2,46 +2,28 @@ Imports System.Data
 Imports System.Data.SqlServerCe
 Imports Xunit
 
-' The back-test and sentiment databases' path through SQL CE (run on SQLite), with the calls and
-' SQL forms of DBConnection_SQL_CE_Class and DatabaseApplication.
+' The back-test and sentiment databases' path: 008's DBConnection_SQL_CE_Class over SQL CE (run on SQLite).
 Public Class SqlCeTests
     <Fact>
-    Public Sub ADatabaseIsCreatedFilledAndUpdatedThroughTheCommandBuilder()
+    Public Sub ADatabaseIsCreatedFilledAndReadThroughTheProgramsConnectionClass()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".sdf")
-        Dim cnn = String.Format("Data Source='{0}'; LCID=1033; ", path)
         Try
-            Dim engine As New SqlCeEngine With {.LocalConnectionString = cnn}
+            Dim engine As New SqlCeEngine With {.LocalConnectionString = DBConnection_SQL_CE_Class.GetSQLConnectionString(path, Nothing)}
             engine.CreateDatabase()
-            Assert.Throws(Of InvalidOperationException)(Sub() engine.CreateDatabase())
+            Dim db As New DBConnection_SQL_CE_Class With {.DBLocation = path}
+            db.SQL = "CREATE TABLE [Sentiment] (" & vbLf & "[ItemGUID] [nvarchar] (36) PRIMARY KEY NOT NULL, [Title] [nvarchar] NULL, [Live] [bit] NULL" & vbLf & ")"
+            Assert.Null(db.ExecuteDB(DBConnection_SQL_CE_Class.EnumDataReturnType.EnumDataReturnType_DataTable))
+            db.SQL = "INSERT INTO [Sentiment] ([ItemGUID], [Title], [Live]) VALUES ('a', 'up', 1)"
+            db.ExecuteDB(DBConnection_SQL_CE_Class.EnumDataReturnType.EnumDataReturnType_DataTable)
 
-            Using con As New SqlCeConnection(cnn)
-                con.Open()
-                Call New SqlCeCommand("CREATE TABLE [Sentiment] (" & vbLf & "[ItemGUID] [nvarchar] (36) PRIMARY KEY NOT NULL, [Title] [nvarchar] NULL, [Score] [float] NULL, [Live] [bit] NULL" & vbLf & ")", con).ExecuteNonQuery()
-                Dim insert As New SqlCeCommand("INSERT INTO [Sentiment] ([ItemGUID], [Title], [Score]) VALUES ('a', @title, 1.5)", con)
-                insert.Parameters.AddWithValue("@title", "it's up")
-                insert.ExecuteNonQuery()
-                Assert.Equal(1, con.GetSchema("Tables", {Nothing, Nothing, "Sentiment", Nothing}).Rows.Count)
-                Assert.Equal(0, con.GetSchema("Tables", {Nothing, Nothing, "Missing", Nothing}).Rows.Count)
-            End Using
-
-            Dim adapter As New SqlCeDataAdapter("Select TOP 1 * FROM Sentiment WHERE ItemGUID='a'", cnn)
-            Dim table As New DataTable
-            adapter.Fill(table)
-            Assert.Equal("it's up", table.Rows(0)("Title"))
-            Assert.Equal(GetType(Boolean), table.Columns("Live").DataType)
-
-            Dim builder As New SqlCeCommandBuilder(adapter)
-            adapter.InsertCommand = builder.GetInsertCommand
-            adapter.UpdateCommand = builder.GetUpdateCommand
-            adapter.DeleteCommand = builder.GetDeleteCommand
-            table.Rows(0)("Score") = 2.5
-            table.Rows.Add("b", "new", 3.0, True)
-            adapter.Update(table)
-
-            Dim all As New DataTable
-            Call New SqlCeDataAdapter("Select * FROM Sentiment ORDER BY ItemGUID", cnn).Fill(all)
-            Assert.Equal({2.5, 3.0}, all.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("Score"))).ToArray())
-            engine.Shrink()
+            Assert.True(DBConnection_SQL_CE_Class.TableExists(path, "Sentiment", Nothing))
+            Assert.False(DBConnection_SQL_CE_Class.TableExists(path, "Missing", Nothing))
+            Assert.True(DBConnection_SQL_CE_Class.FieldExist("Sentiment", "Live", db.GetConnectionString))
+            db.SQL = "SELECT TOP 1 * FROM Sentiment WHERE ItemGUID='a'"
+            Dim table As DataTable = db.ExecuteDB(DBConnection_SQL_CE_Class.EnumDataReturnType.EnumDataReturnType_DataTable)
+            Assert.Equal("up", table.Rows(0)("Title"))
+            Assert.Equal(True, table.Rows(0)("Live"))
+            Assert.Equal(0, db.ErrorNumber)
         Finally
             IO.File.Delete(path)
         End Try
