@@ -37,6 +37,7 @@ Public Class HttpHelperSync
     Public Function GetStringSync(ByVal URL As Uri, ByVal state As Object, ByVal h As WebHeaderCollection) As DataCompletedEventArgs
         ' The deadline is taken before the request starts, so start-up time counts toward it.
         Dim TimeEnd As Date = Now.AddTicks(TimeOutIn.Ticks)
+        v = Nothing
         w.DownloadStringAsync(URL, state, h)
         While w.IsBusy
             System.Threading.Thread.Sleep(1)
@@ -60,6 +61,7 @@ Public Class HttpHelperSync
     End Function
     Public Function GetStringSyncUsingRequest(ByVal URL As Uri, ByVal state As Object, ByVal h As WebHeaderCollection, ByVal Simple As Boolean) As DataCompletedEventArgs
         Dim TimeEnd As Date = Now.AddTicks(TimeOutIn.Ticks)
+        v = Nothing
         w.DownloadStringAsyncRequest(URL, state, h, Simple)
         While w.IsBusy
             System.Threading.Thread.Sleep(1)
@@ -78,6 +80,7 @@ Public Class HttpHelperSync
     ''' This wait has no deadline. It returns only once IsBusy is false.
     ''' </summary>
     Public Function UploadStringSync(ByVal d As DataPostArguments) As DataCompletedEventArgs
+        v = Nothing
         CType(w, HttpHelper).UploadStringAsync(d)
         While CType(w, HttpHelper).IsBusy
             System.Threading.Thread.Sleep(1)
@@ -88,6 +91,7 @@ Public Class HttpHelperSync
         Return v
     End Function
     Public Function UploadStringSync(ByVal u As Uri, ByVal data As String, ByVal h As WebHeaderCollection) As DataCompletedEventArgs
+        v = Nothing
         CType(w, HttpHelper).UploadStringAsync(u, data, Nothing, h)
         While CType(w, HttpHelper).IsBusy
             System.Threading.Thread.Sleep(1)
