@@ -69,6 +69,7 @@ Public Class IAINetwork
 
    End Sub
    Public Overrides Sub Train(ByVal e As IAINetworkTrainingArgument)
+      If Me.Threader Is Nothing Then Me.Threader = New ComponentModel.BackgroundWorker
       Me.Threader.WorkerReportsProgress = True
       Me.Threader.WorkerSupportsCancellation = True
       Me.Threader.RunWorkerAsync(New Object() {e, network})
@@ -76,7 +77,7 @@ Public Class IAINetwork
 
    Public Overrides Function GetAnswer(ByVal e As IAINetworkAnswerInputArgument) As IAINetworkAnswerResultArgument
       Dim InputArray(e.InputRows(0).Count - 1) As Double
-      Dim OutputArray(e.InputRows(0).Count - 1) As Double
+      Dim OutputArray(network.OutputCount - 1) As Double
 
       For i = 0 To e.InputRows(0).Count - 1
          InputArray(i) = e.InputRows(0)(i)

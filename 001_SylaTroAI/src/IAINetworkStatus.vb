@@ -17,6 +17,7 @@ Public Class IAINetworkStatus
       Ready_Not_Trained
       Ready
       Data_Not_Ready
+      Unknown
    End Enum
 
    Sub New()
