@@ -61,8 +61,7 @@ Partial Public Class MainWindow
     Private ReadOnly Property TradeDeskService() As TradeDeskWS.TradeDeskWSSoapClient
         Get
             If _TradeDeskService Is Nothing Then
-                _TradeDeskService = New TradeDeskWS.TradeDeskWSSoapClient()
-                _TradeDeskService.Endpoint.Address = New System.ServiceModel.EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx?e=" & Now.Ticks, InstallClient.GetHost()))
+                _TradeDeskService = New TradeDeskWS.TradeDeskWSSoapClient(New BasicHttpBinding(), New System.ServiceModel.EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx?e=" & Now.Ticks, InstallClient.GetHost())))
             End If
             Return _TradeDeskService
         End Get

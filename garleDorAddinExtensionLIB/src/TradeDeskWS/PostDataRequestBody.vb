@@ -1,0 +1,14 @@
+Namespace TradeDeskWS
+
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.Runtime.Serialization.DataContractAttribute(Namespace:="http://tempuri.org/")>  _
+    Public Class PostDataRequestBody
+
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=false, Order:=0)>  _
+        Public URL As String
+
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=false, Order:=1)>  _
+        Public DataToPost As String
+    End Class
+End Namespace
