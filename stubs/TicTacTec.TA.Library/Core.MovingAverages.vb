@@ -78,6 +78,7 @@ Namespace TicTacTec.TA.Library
                 Case MAType.Tema : Return 3 * (p - 1)
                 Case MAType.T3 : Return 6 * (p - 1)
                 Case MAType.Kama : Return p
+                Case MAType.Mama : Return MamaWarmUp
                 Case Else : Return -1
             End Select
         End Function
@@ -131,6 +132,7 @@ Namespace TicTacTec.TA.Library
                         r(i) = r(i - 1) + smoothing * (x(i) - r(i - 1))
                     Next
                     Return r
+                Case MAType.Mama : Return MesaAdaptiveAverage(x, first, last)
                 Case Else
                     ' Tillson's T3: three generalized double averages with volume factor 0.7,
                     ' written as six chained exponential averages.
@@ -143,6 +145,46 @@ Namespace TicTacTec.TA.Library
                     Return Combine(last, {-v ^ 3, 3 * v ^ 2 + 3 * v ^ 3, -6 * v ^ 2 - 3 * v - 3 * v ^ 3, 1 + 3 * v + v ^ 3 + 3 * v ^ 2},
                                    e(6), e(5), e(4), e(3))
             End Select
+        End Function
+
+        ''' <summary>Bars MAMA runs before its values are given out, while its cycle measure settles.</summary>
+        Private Const MamaWarmUp As Integer = 32
+
+        ''' <summary>
+        ''' Ehlers' MESA adaptive moving average (fast limit 0.5, slow limit 0.05; the period does not
+        ''' enter): a Hilbert transform of the smoothed price measures the cycle period and phase, and
+        ''' the rate of change of the phase sets the smoothing of an exponential average.
+        ''' </summary>
+        Private Shared Function MesaAdaptiveAverage(x As Double(), first As Integer, last As Integer) As Double()
+            Dim fastLimit = 0.5, slowLimit = 0.05
+            Dim n = last + 1
+            Dim smooth(n) As Double, detrender(n) As Double, q1(n) As Double, i1(n) As Double, i2(n) As Double, q2(n) As Double
+            Dim re(n) As Double, im(n) As Double, period(n) As Double, phase(n) As Double, mama(n) As Double
+            ' A value before the first bar read counts as 0.
+            Dim at = Function(a As Double(), i As Integer) If(i >= first, a(i), 0.0)
+            Dim hilbert = Function(a As Double(), i As Integer) (0.0962 * at(a, i) + 0.5769 * at(a, i - 2) - 0.5769 * at(a, i - 4) - 0.0962 * at(a, i - 6)) * (0.075 * at(period, i - 1) + 0.54)
+            Const degrees = 180 / Math.PI
+            For i = first To last
+                smooth(i) = (4 * x(i) + 3 * at(x, i - 1) + 2 * at(x, i - 2) + at(x, i - 3)) / 10
+                detrender(i) = hilbert(smooth, i)
+                q1(i) = hilbert(detrender, i)
+                i1(i) = at(detrender, i - 3)
+                Dim jI = hilbert(i1, i), jQ = hilbert(q1, i)
+                i2(i) = 0.2 * (i1(i) - jQ) + 0.8 * at(i2, i - 1)
+                q2(i) = 0.2 * (q1(i) + jI) + 0.8 * at(q2, i - 1)
+                re(i) = 0.2 * (i2(i) * at(i2, i - 1) + q2(i) * at(q2, i - 1)) + 0.8 * at(re, i - 1)
+                im(i) = 0.2 * (i2(i) * at(q2, i - 1) - q2(i) * at(i2, i - 1)) + 0.8 * at(im, i - 1)
+                Dim previous = at(period, i - 1)
+                Dim p = previous
+                If im(i) <> 0 AndAlso re(i) <> 0 Then p = 360 / (Math.Atan(im(i) / re(i)) * degrees)
+                p = Math.Max(Math.Min(p, 1.5 * previous), 0.67 * previous)
+                p = Math.Max(Math.Min(p, 50), 6)
+                period(i) = 0.2 * p + 0.8 * previous
+                phase(i) = If(i1(i) <> 0, Math.Atan(q1(i) / i1(i)) * degrees, at(phase, i - 1))
+                Dim alpha = Math.Max(fastLimit / Math.Max(at(phase, i - 1) - phase(i), 1), slowLimit)
+                mama(i) = If(i = first, x(i), alpha * x(i) + (1 - alpha) * mama(i - 1))
+            Next
+            Return mama
         End Function
 
         Private Shared Function SimpleAverage(x As Double(), first As Integer, last As Integer, p As Integer) As Double()
