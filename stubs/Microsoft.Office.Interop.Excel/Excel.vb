@@ -6,9 +6,7 @@
 Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlPlatform
-        xlMacintosh = 1
         xlWindows = 2
-        xlMSDOS = 3
     End Enum
 
     Public Class Application
