@@ -664,7 +664,7 @@ Namespace Abstracts
             ' Only read/write properties of value types, String, Color or Pen are saved and
             ' loaded. Collections and child objects are skipped, which is why these methods are
             ' called shallow.
-            Return m.CanWrite AndAlso m.CanRead AndAlso (m.PropertyType.IsClass = False Or m.PropertyType Is GetType(String) Or m.PropertyType Is GetType(Color) Or m.PropertyType Is GetType(Pen))
+            Return m.CanWrite AndAlso m.CanRead AndAlso (m.PropertyType.IsClass = False Or m.PropertyType Is GetType(String) Or m.PropertyType.FullName = "System.Windows.Media.Color" Or m.PropertyType.FullName = "System.Windows.Media.Pen")
         End Function
 
         Overridable Function Save(o As Object) As XElement

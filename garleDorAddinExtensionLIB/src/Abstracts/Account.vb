@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class Account
+        Inherits AccountBase
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class AccountBase
+        Inherits AccountSuperBase
+
+    End Class
+
+End Namespace

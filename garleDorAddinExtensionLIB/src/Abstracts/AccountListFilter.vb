@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class AccountListFilter
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class AccountPositionRequest
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

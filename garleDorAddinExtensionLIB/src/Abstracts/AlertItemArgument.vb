@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class AlertItemArgument
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,66 @@
+Imports System.ComponentModel
+Imports System.ComponentModel.DataAnnotations
+
+Namespace Abstracts
+
+    ''' <summary>
+    ''' The base of the program's model objects: a GUID that identifies the object in stores,
+    ''' layouts and database tables, the dirty and removal marks the stores act on, the data route
+    ''' it belongs to and the problems found while validating or processing it.
+    ''' </summary>
+    <Serializable()> Public Class BaseAbstract
+        Inherits SuperSubBaseAbstract
+
+        Private _ItemGUID As String = Guid.NewGuid.ToString
+
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property ItemGUID As String
+            Get
+                Return _ItemGUID
+            End Get
+            Set(value As String)
+                _ItemGUID = value
+                NotifyChange("ItemGUID")
+            End Set
+        End Property
+
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Key As String
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property IsDirty As Boolean
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property MarkedForRemoval As Boolean
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property DataSourceRoute As Addin.AddInDataApplication.EnumDataSourceRoute
+
+        <NonSerialized()> Private _Errors As New Errors
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Errors As Errors
+            Get
+                If _Errors Is Nothing Then _Errors = New Errors
+                Return _Errors
+            End Get
+            Set(value As Errors)
+                _Errors = value
+            End Set
+        End Property
+
+        Public Sub MarkIsDirty()
+            IsDirty = True
+        End Sub
+
+        Public Sub MarkForRemoval()
+            MarkedForRemoval = True
+        End Sub
+
+        ''' <summary>Gives this object a new identity, so a copy is not taken for its original.</summary>
+        Public Overridable Sub ReIssueGUID()
+            ItemGUID = Guid.NewGuid.ToString
+        End Sub
+
+        Public Sub RenewGUID()
+            ReIssueGUID()
+        End Sub
+
+        ''' <summary>The table the database keeps objects of this type in: the type's name.</summary>
+        Public Overridable Function GetDatabaseTableName() As String
+            Return Me.GetType.Name
+        End Function
+
+    End Class
+
+End Namespace

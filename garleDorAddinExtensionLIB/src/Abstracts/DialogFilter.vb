@@ -1,0 +1,19 @@
+Namespace Abstracts
+
+    ''' <summary>One file type of an open or save dialog: its pattern (Filter) and its name.</summary>
+    Public Class DialogFilter
+
+        Public Property Filter As String
+        Public Property Description As String
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(Filter As String, Description As String)
+            Me.Filter = Filter
+            Me.Description = Description
+        End Sub
+
+    End Class
+
+End Namespace

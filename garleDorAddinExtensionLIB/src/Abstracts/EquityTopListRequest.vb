@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class EquityTopListRequest
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class IntradayDetails
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class KeyWord
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

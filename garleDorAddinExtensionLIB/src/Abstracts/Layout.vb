@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class Layout
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

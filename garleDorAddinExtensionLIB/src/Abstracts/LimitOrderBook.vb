@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class LimitOrderBook
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class LogEvent
+        Inherits BaseMonitoring
+
+    End Class
+
+End Namespace

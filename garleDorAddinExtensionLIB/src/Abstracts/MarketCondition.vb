@@ -1,0 +1,163 @@
+Namespace Abstracts
+
+    ''' <summary>
+    ''' A node of a condition tree (order conditions, alerts, robots, strategies): either a group
+    ''' of child conditions joined by their Boolean operators, or one test run by an add-in (Addin
+    ''' with its Input) or by code. Children run in Priority order; And, Or and Not results decide
+    ''' the group.
+    ''' </summary>
+    <Serializable()> Public Class MarketCondition
+        Inherits BaseAbstract
+
+        Public Enum EnumConditionTypes
+            PropertyExtension
+            All_Children
+            At_Least_One_Child
+            Signal
+            Folder
+            StrategyLink
+            SignalStrategyCombination
+            SignalPatternCombination
+            Data_Mining
+            ScriptStrategyType
+            AddinStrategy
+            QuoteAbove
+            QuoteBelow
+            TimeNow
+            NewsLastFound
+            RunScript
+            IndicatorTDI
+            IndicatorMACD
+            IndicatorRSI
+            IndicatorStochastic
+            DynamicStrategyTDIBoundries
+            IndicatorDMITrend
+            FXPowerTrend
+            ATRIndicator
+            NumericConditions
+            FormulaConditionType
+            PercentageOfTotalChildrenToMeet
+            Set_Order_DataGrid_Values
+            Manage_Order_WhileRunning
+            Change_Order
+        End Enum
+
+        Public Enum EnumGroupType
+            None
+            [AND]
+            [OR]
+            Group_Any
+            Group_All
+            Condition
+            A_PriceConditions
+            B_PriceConditions
+            C_CancelConditions
+            And_ = [AND]
+            Or_ = [OR]
+        End Enum
+
+        Public Enum EnumConditionGroup
+            Combined
+            CustomActionsGroup
+            GlobalActionsGroup
+            UserStrategyGroup
+        End Enum
+
+        Public Enum EnumActionTypes
+            ShowAlert
+            [Or]
+            OR_ = [Or]
+        End Enum
+
+        Public Enum EnumCodeType
+            None
+            CSharp
+            VisualBasic
+            Formula
+        End Enum
+
+        Public Enum EnumGlobalTypesApply
+            NotSet
+            CheckWhenEnterIdea
+            CheckWhenDoneWithIdea
+        End Enum
+
+        Public Property Title As String
+        Public Property IsEnabled As Boolean = True
+        Public Property ConditionType As EnumConditionTypes
+        Public Property GroupType As EnumGroupType
+        Public Property ConditionGroup As EnumConditionGroup
+        Public Property ActionType As EnumActionTypes
+        Public Property BooleanOperator As CommonShared.EnumBooleanOperatorTypes
+        Public Property GlobalType As EnumGlobalTypesApply
+        Public Property IsGlobal As Boolean
+        Public Property Priority As Integer
+        Public Property Code As String
+        Public Property CodeType As EnumCodeType
+        Public Property StrategyID As String
+        Public Property StrategyLinkLocation As String
+        Public Property PublishStrategyLink As Boolean
+        Public Property LastProcessed As DateTime
+        Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
+        Public Property Quote As Quote
+
+        Public Property Items As New List(Of MarketCondition)
+        Public Property Addin As Addin.AddinClassInfo
+        Public Property Input As Addin.InputBase
+        <NonSerialized()> Private _AddinSolution As Object
+        Public Property AddinSolution As Object
+            Get
+                Return _AddinSolution
+            End Get
+            Set(value As Object)
+                _AddinSolution = value
+            End Set
+        End Property
+
+        Public Sub StampLastProcessed()
+            LastProcessed = Now
+        End Sub
+
+        ''' <summary>Whether this node tests something: an add-in, code, or an enabled child that does.</summary>
+        Public Function HasRealConditions() As Boolean
+            If Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(Code) Then Return True
+            Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled AndAlso c.HasRealConditions)
+        End Function
+
+        ''' <summary>The first node of the tree (this one included) with the given title.</summary>
+        Public Function FindModuleByName(Name As String) As MarketCondition
+            If CommonShared.StringEquals(Title, Name) Then Return Me
+            For Each c In Items
+                Dim f = c.FindModuleByName(Name)
+                If f IsNot Nothing Then Return f
+            Next
+            Return Nothing
+        End Function
+
+        Public Shared Function IsAndType(e As CommonShared.EnumBooleanOperatorTypes) As Boolean
+            Return e = CommonShared.EnumBooleanOperatorTypes.And
+        End Function
+
+        Public Shared Function IsORType(e As CommonShared.EnumBooleanOperatorTypes) As Boolean
+            Return e = CommonShared.EnumBooleanOperatorTypes.Or
+        End Function
+
+        Public Shared Function IsNotType(e As CommonShared.EnumBooleanOperatorTypes) As Boolean
+            Return e = CommonShared.EnumBooleanOperatorTypes.Not
+        End Function
+
+        ''' <summary>
+        ''' Whether a child joined by e still has to run, given the results of its earlier
+        ''' siblings: an Or child is skipped once an Or result is true, an And child once an And
+        ''' result is false; a Not child always runs.
+        ''' </summary>
+        Public Shared Function CanProcessType(e As CommonShared.EnumBooleanOperatorTypes, Results As IEnumerable(Of KeyValuePair(Of CommonShared.EnumBooleanOperatorTypes, Boolean))) As Boolean
+            If Results Is Nothing Then Return True
+            If IsORType(e) Then Return Not Results.Any(Function(r) IsORType(r.Key) AndAlso r.Value)
+            If IsAndType(e) Then Return Not Results.Any(Function(r) IsAndType(r.Key) AndAlso Not r.Value)
+            Return True
+        End Function
+
+    End Class
+
+End Namespace

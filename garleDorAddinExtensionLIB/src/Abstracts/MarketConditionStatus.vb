@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class MarketConditionStatus
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

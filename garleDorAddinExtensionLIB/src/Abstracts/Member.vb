@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class Member
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

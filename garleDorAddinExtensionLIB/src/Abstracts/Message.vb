@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class Message
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OptimizationSetting
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

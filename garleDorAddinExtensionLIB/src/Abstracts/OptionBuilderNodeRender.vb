@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OptionBuilderNodeRender
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OptionChainExpirationDate
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OptionConfiguration
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

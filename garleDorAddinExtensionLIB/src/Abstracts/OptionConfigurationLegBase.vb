@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OptionConfigurationLegBase
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,478 @@
+Namespace Abstracts
+
+    ''' <summary>
+    ''' The fields every order shares (account, symbol and quote, side, price type and prices,
+    ''' quantities, status, term, times, links to its root and parent) and the rules of the order
+    ''' sides: which enter or exit a trade, are short or option sides, and their reverses.
+    ''' </summary>
+    <Serializable()> Public Class OrderBase
+        Inherits OrderBaseSupersub
+
+        ''' <summary>
+        ''' The order's side. Saved files keep these numbers; the other names are aliases of the
+        ''' same value (broker spellings).
+        ''' </summary>
+        Public Enum enumOrderAction
+            None = 0
+            Buy = 1
+            Sell = 2
+            SellShort = 3
+            Buy_to_Cover = 4
+            Buy_Open = 5
+            Sell_Open = 6
+            Buy_Close = 7
+            Sell_Close = 8
+            Sell_to_Cover = 9
+            NoneSet = None
+            [Nothing] = None
+            Order_Default = None
+            sell_short = SellShort
+            SSHR = SellShort
+            BuyToCover = Buy_to_Cover
+            COV = Buy_to_Cover
+            BuyToOpen = Buy_Open
+            BuyToOpen_Option = Buy_Open
+            SellToOpen = Sell_Open
+            SellToOpen_Option = Sell_Open
+            SSEL = Sell_Open
+            BuyToClose = Buy_Close
+            BuyToClose_Option = Buy_Close
+            SBUY = Buy_Close
+            SellToClose = Sell_Close
+            SellToClose_Option = Sell_Close
+            CSEL = Sell_Close
+        End Enum
+
+        Public Enum EnumPriceType
+            Limit
+            Market
+            Invalid
+            [STOP]
+            Stop_Limit
+            Deactivate_Order_Leg
+            onMissedTrade
+            NoType_Disabled
+            Trailing
+            IfTrade_LTrade
+            IfTrade_GTorEqTrade
+            IfTrade_GTrade
+            IfTrade_ETrade
+            IfTrade_LTorEqTrade
+            IfTrade_NETrade
+            IfTrade
+            StopTouchedTrailAuto
+            StopTouchedBracket
+            StopTouchedIfGTLast
+            StopTouchedIfLTLast
+            StopTouchedIfGTBid
+            StopTouchedIfLTBid
+            StopTouchedIfGTAsk
+            StopTouchedIfLTAsk
+            StopTouchedIfGTMid
+            StopTouchedIfLTMid
+            StopTouchedIfGTTrade
+            StopTouchedIfLTTrade
+            StopTouchedIfLTorEqTrade
+            StopTouching
+            None
+            StopLimit
+            NET
+            MarketOnClose
+            enum_PriceType_LimitOrMarket
+            enum_PriceType_MarketOrLimitOnCloseStop
+            enum_PriceType_BasisPoint
+            enum_PriceType_Orders
+            enum_PriceType_Net
+            enum_PriceType_MarketOnCloseStop
+            StoplimitMOC
+            AllOrNone
+            Bid
+            Ask
+            Last
+            Mid
+            Open
+            Close
+            VWAP
+            VWAP_Bid
+            VWAP_Ask
+            VWAP_Mid
+            High
+            Low
+            PassThrough
+            TrailStopLimit
+            StopAtTop
+            TrailStop
+            SyntheticStop
+            SyntheticStopLimit
+            TrailLimit
+        End Enum
+
+        Public Enum EnumOrderStatus
+            Open
+            INTERNALLY_DEFINED
+            FILLED
+            Ready_Running_Triggered_Armed_Queued
+            Submitted
+            Cancelled
+            Expired
+            PendingCancel
+            Rejected
+            FilledFully
+            NoneSet
+            FilledPartially
+            Unknown
+            Complete
+            Prepared
+            Pending
+            PartialFill
+            Unkown
+            Robot_Working
+            NotSet
+            Working
+            AddedToOrderQue
+            Order_Pair_Removed
+            Queued_Valid_Conditions_Executing
+            OrderExecuted
+            Cancel_Delete
+            Cancel_Pending
+            Executed
+            Canceled
+            Held
+            Pending_Cancelation
+            OrderSent_SentToMkt_AcceptedByMkt
+            DoneForDay_Executed_FullyFilled_Internal
+            CnxlConfirmed_Canceled
+            AwaitingCancellation
+            PartialCanceled
+            PartialExecuted
+            Edited
+            Replaced
+            [Nothing]
+            Cancel
+            AtExchange
+            Completed
+        End Enum
+
+        Public Enum EnumTriggerType
+            Above_Ask
+            Above_Bid
+            Above_Last
+            Above_Midpoint
+            Below_Ask
+            Below_Bid
+            Below_Last
+            Below_Midpoint
+            LimitTrigger1MarketTradeLT
+            LimitTrigger1MarketTradeGTEq
+            LimitTrigger1MarketTradeGT
+            LimitTrigger1MarketTradeEq
+            LimitTrigger1MarketTradeLessOrEqual
+            LimitTrigger1MarketTradeNEq
+            LimitEmbededCondTrade
+            ConditionalPriceTrailIfTouchedAuto
+            ConditionalPriceStopIfTouchedBracket
+            ConditionalPriceStopIfTouchedGTLast
+            ConditionalPriceStopIfTouchedLTLast
+            ConditionalPriceStopIfTouchedGTBid
+            ConditionalPriceStopIfTouchedLTBid
+            ConditionalPriceStopIfTouchedGTAsk
+            ConditionalPriceStopIfTouchedLTAsk
+            ConditionalPriceStopIfTouchedGTMid
+            ConditionalPriceStopIfTouchedLTMid
+            ConditionalPriceStopIfTouchedGTTrade
+            ConditionalPriceStopIfTouchedLTTrade
+            ConditionalPriceStopIfTouchedLTEqTrade
+            LimitEmbededCondStop
+            NotSet
+            Contingent_Entry
+            UserCondition
+            StopMarket
+            None
+            StopLimit
+        End Enum
+
+        Public Enum EnumOrderPointType
+            Sell_Point
+            [Stop]
+            Entry
+            Target
+            EntryPrice
+            StopLoss
+            StopDropDown
+            None
+            Limit
+            Stop_Trigger
+            TargetProfit
+        End Enum
+
+        Public Enum EnumOrderTerm
+            Day
+            None
+            GTC
+            AllOrNone
+            FAK
+            FillOrKill
+            ImmediateOrCancel
+            NoneSet
+            OnMOC
+            Good_till_Extended_Day
+            Day_Order
+            Fill_or_Kill
+            Immediate_or_Cancel
+            Good_till_Cancel
+            GoodTillExtendedDay
+            GoodTillCanceled
+        End Enum
+
+        Public Enum EnumOrderType
+            [Single]
+            [Option]
+            Stock
+            Template
+            none
+            Primary
+            LinkedLeg
+            LimitOrder
+            enum_ORDER_Option_Contract
+            enum_ORDER_Option_Manage
+            enum_ORDER_Market_Contract
+            enum_ORDER_Option_Spread_Contract
+            enum_ORDER_Limit_Contract
+            CAT_Status_Order
+            CAT_Strategy
+            CAT_CrossOver
+            Market
+        End Enum
+
+        Public Enum EnumRoutingDestination
+            Backtest
+            NewYorkStockExchange
+            enum_Routing_AgentToTradeAsAgent
+            Auto
+            Autoselect
+        End Enum
+
+        Public Enum EnumPendingOrderBehavior
+            None
+            Standard
+            Do_Not_Put_Root_Order_To_Pending
+            KeepPending
+            Transactional
+        End Enum
+
+        Public Enum EnumCancelledOrderBehavior
+            Cancel_All
+            Silent
+            Notify_Client
+            KeepPending
+            Repeat
+            PauseAndPlayLater
+        End Enum
+
+        Public Enum EnumRejectedOrderBehavior
+            None
+            Notify_Client
+            Silent
+        End Enum
+
+        Public Enum EnumRelativePriceLegType
+            None
+            Business_Days
+            NotSet
+        End Enum
+
+        Public Enum EnumConditionFollowPrice
+            Ask
+            Bid
+            Last
+            Mid
+            NotSpecified
+        End Enum
+
+        Public Enum EnumGroupOrderType
+            Template
+            Bracketed
+            Primary
+            none
+            enum_GroupOrderType_PrimaryGroupRoot
+        End Enum
+
+        Public Enum EnumOrderLegType
+            None
+        End Enum
+        Public Const PracticeAccountID As String = "PRACTICE"
+
+        Public Property accountID As String
+        Public Property BrokerID As String
+        Public Property orderId As String
+        Public Property clientOrderId As String
+        Public Property priceType As EnumPriceType = EnumPriceType.Limit
+        Public Property limitPrice As Decimal
+        Public Property stopPrice As Decimal
+        Public Property orderAction As enumOrderAction = enumOrderAction.Buy
+        Public Property orderedQuantity As Decimal
+        Public Property filledQuantity As Decimal
+        Public Property executedPrice As Decimal
+        Public Property orderStatus As EnumOrderStatus
+        Public Property orderTerm As EnumOrderTerm
+        Public Property orderType As EnumOrderType
+        Public Property orderPlacedTime As DateTime
+        Public Property orderExecutedTime As DateTime
+        Public Property RoutingDestination As EnumRoutingDestination
+        Public Property OrderPointType As EnumOrderPointType
+        Public Property OrderOrigin As EnumOrderOrigin
+        Public Property CancelledOrderBehavior As EnumCancelledOrderBehavior
+        Public Property RejectedOrderBehavior As EnumRejectedOrderBehavior
+        Public Property PendingOrderBehavior As EnumPendingOrderBehavior
+        Public Property TriggerType As EnumTriggerType
+        Public Property ParentGUID As String
+        Public Property RootOrderGUID As String
+        Public Property IsLinked As Boolean
+        Public Property IsModifiedOrder As Boolean
+        Public Property RobotGUID As String
+        Public Property StrategyID As String
+        Public Property Flag As String
+
+        Private _Quote As New Quote
+        <Xml.Serialization.XmlIgnore()> Public Property Quote As Quote
+            Get
+                Return _Quote
+            End Get
+            Set(value As Quote)
+                _Quote = value
+            End Set
+        End Property
+
+        ''' <summary>The order's symbol, kept in its quote.</summary>
+        Public Property symbol As String
+            Get
+                Return If(_Quote Is Nothing, Nothing, _Quote.symbol)
+            End Get
+            Set(value As String)
+                If _Quote Is Nothing Then _Quote = New Quote
+                _Quote.symbol = value
+            End Set
+        End Property
+
+        Public ReadOnly Property IsRobotOrder As Boolean
+            Get
+                Return Not String.IsNullOrEmpty(RobotGUID)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsSoldShort As Boolean
+            Get
+                Return IsShortAction(orderAction)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEnteringTrade As Boolean
+            Get
+                Return IsEnteringAction(orderAction)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsExitingTrade As Boolean
+            Get
+                Return Not IsEnteringAction(orderAction) AndAlso orderAction <> enumOrderAction.None
+            End Get
+        End Property
+
+        Public Function IsPracticeAccount() As Boolean
+            Return IsPracticeAccount(accountID)
+        End Function
+
+        Public Function IsCancelled() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.Cancelled, EnumOrderStatus.Canceled, EnumOrderStatus.Cancel, EnumOrderStatus.Cancel_Delete, EnumOrderStatus.CnxlConfirmed_Canceled, EnumOrderStatus.PartialCanceled, EnumOrderStatus.Expired
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        Public Function IsRejected() As Boolean
+            Return orderStatus = EnumOrderStatus.Rejected
+        End Function
+
+        ''' <summary>Whether the whole ordered quantity has filled.</summary>
+        Public Function IsCompletelyFilled() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.FILLED, EnumOrderStatus.FilledFully, EnumOrderStatus.Executed, EnumOrderStatus.OrderExecuted, EnumOrderStatus.DoneForDay_Executed_FullyFilled_Internal
+                    Return True
+            End Select
+            Return orderedQuantity > 0 AndAlso filledQuantity >= orderedQuantity
+        End Function
+
+        ''' <summary>Whether the order is still working and can be cancelled.</summary>
+        Public Function CanCancel() As Boolean
+            Return Not (IsCancelled() OrElse IsRejected() OrElse IsCompletelyFilled() OrElse orderStatus = EnumOrderStatus.PendingCancel OrElse orderStatus = EnumOrderStatus.Cancel_Pending)
+        End Function
+
+        ''' <summary>Whether the account is the local practice (paper) account.</summary>
+        Public Shared Function IsPracticeAccount(accountID As String) As Boolean
+            Return CommonShared.StringEquals(accountID, PracticeAccountID)
+        End Function
+
+        Public Shared Function GetPracticeAccountIDShared() As String
+            Return PracticeAccountID
+        End Function
+
+        Public Shared Function IsEnteringAction(a As enumOrderAction) As Boolean
+            Select Case a
+                Case enumOrderAction.Buy, enumOrderAction.SellShort, enumOrderAction.Buy_Open, enumOrderAction.Sell_Open
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        Public Shared Function IsShortAction(a As enumOrderAction) As Boolean
+            Return a = enumOrderAction.SellShort OrElse a = enumOrderAction.Sell_Open
+        End Function
+
+        Public Shared Function IsOptionOrderAction(a As enumOrderAction) As Boolean
+            Return a >= enumOrderAction.Buy_Open AndAlso a <= enumOrderAction.Sell_Close
+        End Function
+
+        ''' <summary>The side that closes a trade opened with a (an exit side stays as it is).</summary>
+        Public Shared Function GetExitActionType(a As enumOrderAction) As enumOrderAction
+            Select Case a
+                Case enumOrderAction.Buy : Return enumOrderAction.Sell
+                Case enumOrderAction.SellShort : Return enumOrderAction.Buy_to_Cover
+                Case enumOrderAction.Buy_Open : Return enumOrderAction.Sell_Close
+                Case enumOrderAction.Sell_Open : Return enumOrderAction.Buy_Close
+                Case Else : Return a
+            End Select
+        End Function
+
+        ''' <summary>The side that opens the trade a closes (an entry side stays as it is).</summary>
+        Public Shared Function GetEntryActionType(a As enumOrderAction) As enumOrderAction
+            Select Case a
+                Case enumOrderAction.Sell, enumOrderAction.Sell_to_Cover : Return enumOrderAction.Buy
+                Case enumOrderAction.Buy_to_Cover : Return enumOrderAction.SellShort
+                Case enumOrderAction.Sell_Close : Return enumOrderAction.Buy_Open
+                Case enumOrderAction.Buy_Close : Return enumOrderAction.Sell_Open
+                Case Else : Return a
+            End Select
+        End Function
+
+        ''' <summary>The opposite side: the exit of an entry, the entry of an exit.</summary>
+        Public Shared Function GetReverseActionType(a As enumOrderAction) As enumOrderAction
+            Return If(IsEnteringAction(a), GetExitActionType(a), GetEntryActionType(a))
+        End Function
+
+        Public Shared Function GetSharesLotsTitle(a As enumOrderAction) As String
+            Return If(IsOptionOrderAction(a), "Contracts", "Shares")
+        End Function
+
+        ''' <summary>Whether the price type moves its prices with the market (trailing types).</summary>
+        Public Shared Function IsVariablePriceType(p As EnumPriceType) As Boolean
+            Select Case p
+                Case EnumPriceType.Trailing, EnumPriceType.TrailStop, EnumPriceType.TrailLimit, EnumPriceType.TrailStopLimit, EnumPriceType.StopTouchedTrailAuto
+                    Return True
+            End Select
+            Return False
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OrderList
+        Inherits OrderBase
+
+    End Class
+
+End Namespace

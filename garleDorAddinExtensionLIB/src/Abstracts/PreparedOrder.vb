@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class PreparedOrder
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

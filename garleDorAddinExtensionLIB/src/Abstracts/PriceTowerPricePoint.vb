@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class PriceTowerPricePoint
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

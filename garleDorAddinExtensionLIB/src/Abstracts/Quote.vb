@@ -1,0 +1,198 @@
+Imports System.Globalization
+
+Namespace Abstracts
+
+    ''' <summary>
+    ''' A symbol's current market data: last trade, bid and ask with sizes, the day's figures, and
+    ''' for options the underlier, strike, type and expiration (OCC symbology: ROOT YYMMDD C/P
+    ''' strike x 1000 in eight digits).
+    ''' </summary>
+    <Serializable()> Public Class Quote
+        Inherits BaseAbstract
+
+        Public Enum EnumChangeState
+            Unchanged
+            Increasing
+            Decreasing
+        End Enum
+
+        Public Enum EnumType
+            Stock
+            [Option]
+            ETF
+            Index
+            Future
+            Forex
+            Fund
+            Real_Tick_Data
+            Gemini_Bar_Data
+            syn
+            Equity = Stock
+            STK = Stock
+            Standard = Stock
+            OPT = [Option]
+            secopt = [Option]
+            Option_ = [Option]
+            IND = Index
+            INDX = Index
+            Index_Quote = Index
+        End Enum
+
+        Public Property symbol As String
+        Public Property companyName As String
+        Public Property type As EnumType = EnumType.Stock
+        Public Property lastTrade As Decimal
+        Public Property bid As Decimal
+        Public Property ask As Decimal
+        Public Property bidSize As Long
+        Public Property askSize As Long
+        Public Property open As Decimal
+        Public Property high As Decimal
+        Public Property low As Decimal
+        Public Property prevClose As Decimal
+        Public Property high52 As Decimal
+        Public Property low52 As Decimal
+        Public Property volume As Long
+        Public Property [DateTime] As DateTime
+        Public Property MinTick As Decimal = 0.01D
+        Public Property Multiplier As Decimal = 1D
+        Public Property PendingApproval As Boolean
+
+        Public Property optionUnderlier As String
+        Public Property strikePrice As Decimal
+        Public Property OptionType As OptionChainBase.EnumchainType
+        Public Property expirationYear As Integer
+        Public Property expirationMonth As Integer
+        Public Property expirationDay As Integer
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(symbol As String)
+            Me.symbol = symbol
+        End Sub
+
+        Public ReadOnly Property mid As Decimal
+            Get
+                Return (bid + ask) / 2D
+            End Get
+        End Property
+
+        ''' <summary>Last trade less the previous close.</summary>
+        Public ReadOnly Property Change As Decimal
+            Get
+                Return If(prevClose = 0 OrElse lastTrade = 0, 0D, lastTrade - prevClose)
+            End Get
+        End Property
+
+        ''' <summary>Today's open less the previous close.</summary>
+        Public ReadOnly Property OpeningGap As Decimal
+            Get
+                Return If(prevClose = 0 OrElse open = 0, 0D, open - prevClose)
+            End Get
+        End Property
+
+        ''' <summary>Where the last trade stands in the spread: -1 at the bid, 1 at the ask.</summary>
+        Public ReadOnly Property PriceBidAskBias As Decimal
+            Get
+                If ask <= bid Then Return 0D
+                Return Math.Max(-1D, Math.Min(1D, (lastTrade - mid) / ((ask - bid) / 2D)))
+            End Get
+        End Property
+
+        ''' <summary>Where the last trade stands in the day's range: -1 at the low, 1 at the high.</summary>
+        Public ReadOnly Property PriceRangeBias As Decimal
+            Get
+                If high <= low Then Return 0D
+                Return (lastTrade - low) / (high - low) * 2D - 1D
+            End Get
+        End Property
+
+        Public ReadOnly Property IsOption As Boolean
+            Get
+                Return type = EnumType.Option OrElse Not String.IsNullOrEmpty(optionUnderlier)
+            End Get
+        End Property
+
+        ''' <summary>Whether the quote has a last trade and a spread.</summary>
+        Public Function IsDataReady() As Boolean
+            Return lastTrade > 0 AndAlso bid > 0 AndAlso ask > 0
+        End Function
+
+        ''' <summary>Whether the quote has any price at all.</summary>
+        Public Function IsAnyDataReady() As Boolean
+            Return lastTrade > 0 OrElse bid > 0 OrElse ask > 0
+        End Function
+
+        Public Function GetPriceFromPriceType(e As CommonShared.EnumQuotePriceType) As Decimal
+            Select Case e
+                Case CommonShared.EnumQuotePriceType.Ask : Return ask
+                Case CommonShared.EnumQuotePriceType.Bid : Return bid
+                Case CommonShared.EnumQuotePriceType.Midpoint : Return mid
+                Case CommonShared.EnumQuotePriceType.Midpoint_If_Last_is_Outside_Spread
+                    Return If(lastTrade < bid OrElse lastTrade > ask, mid, lastTrade)
+                Case CommonShared.EnumQuotePriceType.AvgPrice : Return GetAvgPrice()
+                Case Else : Return lastTrade
+            End Select
+        End Function
+
+        ''' <summary>The average of the last trade, bid and ask that are set.</summary>
+        Public Function GetAvgPrice() As Decimal
+            Dim p = {lastTrade, bid, ask}.Where(Function(v) v > 0).ToList
+            Return If(p.Any, p.Average, 0D)
+        End Function
+
+        Public Function IsTheSame(e As Quote) As Boolean
+            Return e IsNot Nothing AndAlso CommonShared.StringEquals(e.symbol, symbol)
+        End Function
+
+        Public Sub SetExpiration(d As DateTime?)
+            If d Is Nothing Then
+                expirationYear = 0 : expirationMonth = 0 : expirationDay = 0
+            Else
+                expirationYear = d.Value.Year : expirationMonth = d.Value.Month : expirationDay = d.Value.Day
+            End If
+        End Sub
+
+        Public Function GetExpiration() As DateTime
+            If expirationYear = 0 Then Return Nothing
+            Return New DateTime(expirationYear, expirationMonth, expirationDay)
+        End Function
+
+        Public Function OptionIsExpired() As Boolean
+            Return IsOption AndAlso expirationYear > 0 AndAlso GetExpiration() < Now.Date
+        End Function
+
+        ''' <summary>The option's OCC symbol, e.g. AAPL150117C00100000.</summary>
+        Public Function ToOptionSymbology() As String
+            Return String.Format(CultureInfo.InvariantCulture, "{0}{1:yyMMdd}{2}{3:00000000}",
+                                 If(optionUnderlier, "").Trim.ToUpperInvariant, GetExpiration(),
+                                 If(OptionType = OptionChainBase.EnumchainType.Put, "P", "C"), Math.Round(strikePrice * 1000D))
+        End Function
+
+        Private Shared ReadOnly OccPattern As New Text.RegularExpressions.Regex("^(?<root>[A-Za-z.]{1,6})\s*(?<date>\d{6})(?<cp>[CPcp])(?<strike>\d{8})$")
+
+        Public Shared Function IsOptionSymbology(s As String) As Boolean
+            Return s IsNot Nothing AndAlso OccPattern.IsMatch(s.Trim)
+        End Function
+
+        ''' <summary>Reads underlier, expiration, type and strike from an OCC symbol; False when it isn't one.</summary>
+        Public Function ConvertFromOptionSymbology(s As String) As Boolean
+            If Not IsOptionSymbology(s) Then Return False
+            Dim m = OccPattern.Match(s.Trim)
+            symbol = s.Trim
+            optionUnderlier = m.Groups("root").Value.ToUpperInvariant
+            SetExpiration(DateTime.ParseExact(m.Groups("date").Value, "yyMMdd", CultureInfo.InvariantCulture))
+            OptionType = If(m.Groups("cp").Value.ToUpperInvariant = "P", OptionChainBase.EnumchainType.Put, OptionChainBase.EnumchainType.Call)
+            strikePrice = CDec(m.Groups("strike").Value) / 1000D
+            type = EnumType.Option
+            Return True
+        End Function
+
+        Public Function ConvertFromOptionSymbology() As Boolean
+            Return ConvertFromOptionSymbology(symbol)
+        End Function
+
+    End Class
+
+End Namespace

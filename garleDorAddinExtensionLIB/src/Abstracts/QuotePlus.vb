@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class QuotePlus
+        Inherits Quote
+
+    End Class
+
+End Namespace

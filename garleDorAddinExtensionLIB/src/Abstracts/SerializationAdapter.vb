@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class SerializationAdapter(Of T)
+        Inherits BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class TwitterMessage
+        Inherits Message
+
+    End Class
+
+End Namespace

@@ -1,0 +1,32 @@
+Namespace Data.Collections
+
+    ''' <summary>A thread-safe list that takes only the items its constraint accepts.</summary>
+    Public Class ConcurrentListWithContraints(Of T)
+
+        Private ReadOnly _Items As New List(Of T)
+        Private ReadOnly _Constraint As Func(Of T, Boolean)
+
+        Public Sub New(Constraint As Func(Of T, Boolean))
+            _Constraint = Constraint
+        End Sub
+
+        ''' <summary>Adds the item when the constraint accepts it; True when added.</summary>
+        Public Function Add(item As T) As Boolean
+            If _Constraint IsNot Nothing AndAlso Not _Constraint(item) Then Return False
+            SyncLock _Items
+                _Items.Add(item)
+            End SyncLock
+            Return True
+        End Function
+
+        Public ReadOnly Property Count As Integer
+            Get
+                SyncLock _Items
+                    Return _Items.Count
+                End SyncLock
+            End Get
+        End Property
+
+    End Class
+
+End Namespace

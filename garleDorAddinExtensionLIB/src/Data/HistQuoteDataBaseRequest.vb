@@ -1,0 +1,131 @@
+Namespace Data
+
+    ''' <summary>
+    ''' A request for a symbol's price bars: the quote, the bar interval, the time span and the
+    ''' dates it covers, and how the host treats the answer (append live quotes, save to disk).
+    ''' </summary>
+    <Serializable()> Public Class HistQuoteDataBaseRequest
+        Inherits Abstracts.BaseAbstract
+
+        ''' <summary>
+        ''' The bar size. Minute bars and longer have their length in minutes as value (so callers
+        ''' can compute with it); second bars lie above SecondsBase. Saved files keep these numbers.
+        ''' </summary>
+        Public Enum EnumBarInterval
+            MiniTick_1 = 1
+            MiniTick_3 = 3
+            MiniTick_5 = 5
+            MiniTick_15 = 15
+            MiniTick_30 = 30
+            Hourly_60 = 60
+            Daily_1 = 1440
+            Weekly_7 = 10080
+            Monthly_30 = 43200
+            Yearly_364 = 524160
+            Seconds_1 = 1000001
+            Seconds_5 = 1000005
+            Seconds_10 = 1000010
+            Seconds_15 = 1000015
+            Seconds_30 = 1000030
+            Interval_1 = MiniTick_1
+            OneMinute = MiniTick_1
+            One_Minute = MiniTick_1
+            Minute_Bar = MiniTick_1
+            EveryMinute = MiniTick_1
+            ThreeMinutes = MiniTick_3
+            Min5 = MiniTick_5
+            M5 = MiniTick_5
+            FiveMinutes = MiniTick_5
+            FifteenMinutes = MiniTick_15
+            ThirtyMinutes = MiniTick_30
+            Interval_60 = Hourly_60
+            OneHour = Hourly_60
+            Bar1D = Daily_1
+            Daily = Daily_1
+            Day1 = Daily_1
+            OneDay = Daily_1
+            Bar1W = Weekly_7
+            Bar1M = Monthly_30
+            Bar1Y = Yearly_364
+            Sec1 = Seconds_1
+        End Enum
+
+        Public Const SecondsBase As Integer = 1000000
+
+        Public Enum EnumBarTimeSpan
+            None
+            Today
+            Day
+            Year01
+            Regular_Market_Hours_Only
+            CustomDates_Intraday
+            LiveCharting
+            Seconds
+            Minutes
+            Hours
+            Custom_Day
+            Special_Defined_Period
+            EveryMinute
+            Previous_Day_25000
+            Day_1 = Today
+            Current_Day_1 = Today
+        End Enum
+
+        Public Enum EnumChartTypes
+            Candlestick
+            line
+            close
+            high
+            low
+            open
+            Candle = Candlestick
+        End Enum
+
+        Public Property ID As String
+        Public Property Quote As New Abstracts.Quote
+        Public Property Interval As EnumBarInterval = EnumBarInterval.MiniTick_5
+        Public Property Time_Span As EnumBarTimeSpan = EnumBarTimeSpan.Today
+        Public Property StartTime As DateTime
+        Public Property EndTime As DateTime
+        Public Property UseAutoTimeSpanForStartTime As Boolean = True
+        Public Property UseAutoTimeSpanForEndTime As Boolean = True
+        Public Property AppendsQuoteData As Boolean
+        Public Property SaveChartToDisk As Boolean
+        Public Property IgnoreRequest As Boolean
+        Public Property IsTempData As Boolean
+
+        Public Property Symbol As String
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.symbol)
+            End Get
+            Set(value As String)
+                If Quote Is Nothing Then Quote = New Abstracts.Quote
+                Quote.symbol = value
+            End Set
+        End Property
+
+        ''' <summary>Whether the bars are shorter than a day.</summary>
+        Public Function IsIntradayRequest() As Boolean
+            Return Interval < EnumBarInterval.Daily_1 OrElse Interval > SecondsBase
+        End Function
+
+        ''' <summary>Copies the request's own settings from another request.</summary>
+        Public Sub CopyRequestFrom(e As HistQuoteDataBaseRequest)
+            If e Is Nothing Then Exit Sub
+            ID = e.ID
+            Quote = e.Quote
+            Interval = e.Interval
+            Time_Span = e.Time_Span
+            StartTime = e.StartTime
+            EndTime = e.EndTime
+            UseAutoTimeSpanForStartTime = e.UseAutoTimeSpanForStartTime
+            UseAutoTimeSpanForEndTime = e.UseAutoTimeSpanForEndTime
+            AppendsQuoteData = e.AppendsQuoteData
+            SaveChartToDisk = e.SaveChartToDisk
+            IsTempData = e.IsTempData
+            DataOwnerKey = e.DataOwnerKey
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,111 @@
+Namespace Data
+
+    ''' <summary>
+    ''' The bars a request returned, in time order, with the request it answers, the value arrays
+    ''' the indicators work on and the bar times the add-ins snap to.
+    ''' </summary>
+    <Serializable()> Public Class HistoricalDataPointChain
+        Inherits HistQuoteDataBaseRequest
+
+        Public Enum EmumValueType
+            Close
+            Open
+            High
+            Low
+            Median
+            Typical
+            Typical_Weighted
+            Closing_Price = Close
+        End Enum
+
+        Public Property Data As New List(Of HistoricalDataPoint)
+        Public Property DataReturnedInvalid As Boolean
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(Request As HistQuoteDataBaseRequest)
+            CopyRequestFrom(Request)
+        End Sub
+
+        ''' <summary>Whether there are bars to work on.</summary>
+        Public ReadOnly Property IsDataReady As Boolean
+            Get
+                Return Not DataReturnedInvalid AndAlso Data IsNot Nothing AndAlso Data.Count > 0
+            End Get
+        End Property
+
+        Public ReadOnly Property OpenValues As Double()
+            Get
+                Return Data.Select(Function(d) d.Open).ToArray
+            End Get
+        End Property
+
+        Public ReadOnly Property HighValues As Double()
+            Get
+                Return Data.Select(Function(d) d.High).ToArray
+            End Get
+        End Property
+
+        Public ReadOnly Property LowValues As Double()
+            Get
+                Return Data.Select(Function(d) d.Low).ToArray
+            End Get
+        End Property
+
+        Public ReadOnly Property CloseValues As Double()
+            Get
+                Return Data.Select(Function(d) d.Close).ToArray
+            End Get
+        End Property
+
+        Public ReadOnly Property VolumeValues As Double()
+            Get
+                Return Data.Select(Function(d) CDbl(d.Volume)).ToArray
+            End Get
+        End Property
+
+        ''' <summary>One value per bar: a price, the median (H+L)/2, the typical (H+L+C)/3 or the weighted typical (H+L+2C)/4.</summary>
+        Public Function GetPriceValues(e As EmumValueType) As Double()
+            Select Case e
+                Case EmumValueType.Open : Return OpenValues
+                Case EmumValueType.High : Return HighValues
+                Case EmumValueType.Low : Return LowValues
+                Case EmumValueType.Median : Return Data.Select(Function(d) (d.High + d.Low) / 2).ToArray
+                Case EmumValueType.Typical : Return Data.Select(Function(d) (d.High + d.Low + d.Close) / 3).ToArray
+                Case EmumValueType.Typical_Weighted : Return Data.Select(Function(d) (d.High + d.Low + 2 * d.Close) / 4).ToArray
+                Case Else : Return CloseValues
+            End Select
+        End Function
+
+        Public Function IndexOf(e As HistoricalDataPoint) As Integer
+            Return Data.IndexOf(e)
+        End Function
+
+        ''' <summary>The length of one bar of the interval, in ticks.</summary>
+        Public Shared Function IntervalToTicks(e As EnumBarInterval) As Long
+            If e > SecondsBase Then Return TimeSpan.FromSeconds(e - SecondsBase).Ticks
+            Return TimeSpan.FromMinutes(e).Ticks
+        End Function
+
+        ''' <summary>
+        ''' The start time of the bar that holds d: the latest bar that starts at or before d, or,
+        ''' without one, d rounded down to the interval.
+        ''' </summary>
+        Public Function GetSnapPoint(d As DateTime) As DateTime
+            Dim bar = Data.Where(Function(p) p IsNot Nothing AndAlso p.Date <= d).OrderBy(Function(p) p.Date).LastOrDefault
+            If bar IsNot Nothing Then Return bar.Date
+            If Not IsIntradayRequest() Then Return d.Date
+            Dim t = IntervalToTicks(Interval)
+            Return d.Date.AddTicks((d.TimeOfDay.Ticks \ t) * t)
+        End Function
+
+        ''' <summary>All bars as one: first open, highest high, lowest low, last close, total volume.</summary>
+        Public Function CompressToSingleDataPoint() As HistoricalDataPoint
+            If Not IsDataReady Then Return New HistoricalDataPoint
+            Return New HistoricalDataPoint(Data.First.Date, Data.First.Open, Data.Max(Function(d) d.High), Data.Min(Function(d) d.Low), Data.Last.Close, Data.Sum(Function(d) d.Volume))
+        End Function
+
+    End Class
+
+End Namespace

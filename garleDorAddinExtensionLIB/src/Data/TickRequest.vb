@@ -1,0 +1,8 @@
+Namespace Data
+
+    <Serializable()> Public Class TickRequest
+        Inherits Abstracts.BaseAbstract
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Enums
+
+    Public Enum EnumMarketCycleUnit
+        Minute
+    End Enum
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Enums
+
+    Public Enum EnumMaxMinType
+        Max
+    End Enum
+
+End Namespace

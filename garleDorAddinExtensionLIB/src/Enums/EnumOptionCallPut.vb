@@ -1,0 +1,8 @@
+Namespace Enums
+
+    Public Enum EnumOptionCallPut
+        Call_Option
+        Put_Option
+    End Enum
+
+End Namespace
