@@ -1,0 +1,56 @@
+Imports garleDor.Data
+Imports Xunit
+
+Namespace Model
+
+    Public Class CandleTests
+
+        Private Shared Function Bar(d As Date, o As Double, h As Double, l As Double, c As Double) As HistoricalDataPoint
+            Return New HistoricalDataPoint(d, o, h, l, c, 100)
+        End Function
+
+        <Fact>
+        Public Sub CandleMeasuresAndPricePoints()
+            Dim b = Bar(#12/14/2026 9:30:00 AM#, 10, 14, 8, 12)
+            Assert.True(b.IsBullish)
+            Assert.Equal(2.0, b.BodySize)
+            Assert.Equal(6.0, b.FullSize)
+            Assert.Equal(2.0, b.TopTail)
+            Assert.Equal(2.0, b.BottomTail)
+            Assert.Equal(12.0, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyHigh))
+            Assert.Equal(11.0, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.MidPoint))
+            Assert.Equal(34.0 / 3, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Typical), 10)
+            Assert.Equal(12.0, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Close_Price))
+            Assert.Equal(9.5, b.GetBarPercentage(HistoricalDataPoint.EnumCustomPercentagePricePointType.Full_Bar, 0.25D))
+            Assert.True(b.HasBodyPercentage(30D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Greater_Than))
+        End Sub
+
+        <Fact>
+        Public Sub TrueRangeReachesBackToThePreviousClose()
+            Dim prev = Bar(#12/11/2026#, 20, 21, 19, 20)
+            Dim gapDown = Bar(#12/14/2026#, 12, 14, 8, 12)
+            Assert.Equal(12.0, gapDown.GetTrueRange(prev, HistoricalDataPoint.EnumTrueRangeType.StandardATR))
+            Assert.Equal(6.0, gapDown.GetTrueRange(prev, HistoricalDataPoint.EnumTrueRangeType.Peaks))
+            Assert.Equal(8.0, gapDown.GetTrueRange(prev, HistoricalDataPoint.EnumTrueRangeType.ClosingPrice))
+            Assert.Equal(6.0, gapDown.GetTrueRange(Nothing, HistoricalDataPoint.EnumTrueRangeType.Standard))
+        End Sub
+
+        <Fact>
+        Public Sub TheChainGivesValueArraysSnapPointsAndOneCombinedBar()
+            Dim c As New HistoricalDataPointChain With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5}
+            c.Data.Add(Bar(#12/14/2026 9:30:00 AM#, 10, 12, 9, 11))
+            c.Data.Add(Bar(#12/14/2026 9:35:00 AM#, 11, 13, 10, 12))
+            Assert.True(c.IsDataReady)
+            Assert.Equal({11.0, 12.0}, c.CloseValues)
+            Assert.Equal({10.75, 11.75}, c.GetPriceValues(HistoricalDataPointChain.EmumValueType.Typical_Weighted))
+            Assert.Equal(#12/14/2026 9:35:00 AM#, c.GetSnapPoint(#12/14/2026 9:38:00 AM#))
+            Assert.Equal(TimeSpan.FromSeconds(15).Ticks, HistoricalDataPointChain.IntervalToTicks(HistQuoteDataBaseRequest.EnumBarInterval.Seconds_15))
+            Assert.Equal(TimeSpan.FromDays(1).Ticks, HistoricalDataPointChain.IntervalToTicks(HistQuoteDataBaseRequest.EnumBarInterval.Daily))
+            Dim one = c.CompressToSingleDataPoint
+            Assert.Equal({10.0, 13.0, 9.0, 12.0}, {one.Open, one.High, one.Low, one.Close})
+            Assert.Equal(200L, one.Volume)
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,69 @@
+Imports garleDor.Abstracts
+Imports garleDor.Data
+Imports Xunit
+
+Namespace Model
+
+    Public Class PersistenceTests
+
+        <Fact>
+        Public Sub AQuoteSavedToXmlLoadsBackIntoANewObject()
+            Dim q As New Quote("AAPL") With {.lastTrade = 101.25D, .bid = 101.2D, .ask = 101.3D, .type = Quote.EnumType.Option, .strikePrice = 100D}
+            q.SetExpiration(New Date(2015, 1, 17))
+
+            Dim copy As New Quote
+            copy.LoadFromXMLPart(q.Save.ToString)
+
+            Assert.Equal("AAPL", copy.symbol)
+            Assert.Equal(101.25D, copy.lastTrade)
+            Assert.Equal(Quote.EnumType.Option, copy.type)
+            Assert.Equal(New Date(2015, 1, 17), copy.GetExpiration)
+            Assert.Equal(q.ItemGUID, copy.ItemGUID)
+        End Sub
+
+        <Fact>
+        Public Sub EnumsAreSavedAsNumbersAndAliasesReadBackAsTheSameValue()
+            Dim o As New Order With {.orderAction = OrderBase.enumOrderAction.SSHR}
+            Dim x = o.Save
+            Assert.Equal(CInt(OrderBase.enumOrderAction.SellShort).ToString, x.Attribute("orderAction").Value)
+
+            x.Attribute("orderAction").Value = "BuyToClose"
+            Dim r As New Order
+            r.Load(x)
+            Assert.Equal(OrderBase.enumOrderAction.SBUY, r.orderAction)
+
+            Dim c As New HistQuoteDataBaseRequest
+            c.LoadFromXMLPart("<r Interval=""1440"" Time_Span=""Current_Day_1"" />")
+            Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.Bar1D, c.Interval)
+            Assert.Equal(HistQuoteDataBaseRequest.EnumBarTimeSpan.Today, c.Time_Span)
+        End Sub
+
+        <Fact>
+        Public Sub SaveToByKeyIsReadBackByGetLoadByKey()
+            Dim root = SuperSubBaseAbstract.CreateNewByName("Layout")
+            SuperSubBaseAbstract.SaveToByKey(root, "Quote", New Quote("MSFT").Save)
+            Dim q As New Quote
+            q.Load(SuperSubBaseAbstract.GetLoadByKey(root, "Quote"))
+            Assert.Equal("MSFT", q.symbol)
+            Assert.Null(SuperSubBaseAbstract.GetLoadByKey(root, "Missing"))
+        End Sub
+
+        <Fact>
+        Public Sub ErrorsCollectTextExceptionsAndOtherListsAndCategoriseOnlyUncategorised()
+            Dim e As New Errors
+            Assert.False(e.HasErrors)
+            e.Add("first")
+            e.Add(New InvalidOperationException("second"))
+            Dim other As New Errors("third")
+            other.ApplyCategory("Other")
+            e.Add(other)
+            e.ApplyCategory("Mine")
+
+            Assert.Equal({"first", "second", "third"}, e.Select(Function(i) i.Problem).ToArray)
+            Assert.Equal({"Mine", "Mine", "Other"}, e.Select(Function(i) i.Category).ToArray)
+            Assert.True(New Response.BasicResponse(New Exception("x")).HasErrors)
+        End Sub
+
+    End Class
+
+End Namespace
