@@ -1,0 +1,16 @@
+Namespace Addin
+
+    ''' <summary>
+    ''' The answer of a candlestick-pattern add-in: the patterns found.
+    ''' </summary>
+    <Serializable()> Public Class CandleStickPatternOutput : Inherits OutputTechnicalBase
+
+        Public Property Data As New List(Of CandleStickPatternOutputItem)
+
+        Public Sub Add(e As CandleStickPatternOutputItem)
+            Data.Add(e)
+        End Sub
+
+    End Class
+
+End Namespace

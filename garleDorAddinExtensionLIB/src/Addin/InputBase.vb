@@ -1,0 +1,29 @@
+Namespace Addin
+
+    ''' <summary>
+    ''' The input of an add-in run by the host. It names the request hint (why the host asks) and the
+    ''' property-extension context (what reads the output), and lists the output values it offers.
+    ''' </summary>
+    <Serializable()> Public Class InputBase : Inherits InputSuperBase
+
+        Public Enum EnumRequestHint
+            None = 0
+            RealtimeSignal = 1
+            consider_last_period = 2
+        End Enum
+
+        Public Enum EnumPropertyExtensionContext
+            None = 0
+            TradeManager = 1
+            Output_Value = 2
+            CommandPromptEditor = 3
+        End Enum
+
+        ''' <summary>The named values this input's add-in offers to property extensions (none by default).</summary>
+        Public Overridable Function GetPropertyExtensionOutputValueList() As List(Of PropertyExtensionOutputValueItem)
+            Return New List(Of PropertyExtensionOutputValueItem)
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,49 @@
+Namespace Addin
+
+    ''' <summary>
+    ''' The input of a PropertyExtensionBase add-in, which writes a value into a property
+    ''' (Target_Property) of another add-in's input. While it is edited, it asks the editor for the
+    ''' condition it belongs to (GetAddinEditorContext) to offer the properties it can write.
+    ''' </summary>
+    <Serializable()> Public Class PropertyExtensionInput : Inherits InputBase : Implements Interfaces.IRequestAddinEditorContext, Interfaces.ICreateCustomDataFormList
+
+        <Attributes.GeneratesCustomListOnDataForm()> Public Property Target_Property As String
+
+        <NonSerialized()> Public Event OnRequestAddinContext(ByRef obj As AddinEditorContext) Implements Interfaces.IRequestAddinEditorContext.OnRequestAddinContext
+
+        ''' <summary>The condition being edited, as the data form's listeners fill it in.</summary>
+        Public Function GetAddinEditorContext() As AddinEditorContext Implements Interfaces.IRequestAddinEditorContext.GetAddinEditorContext
+            Dim r As New AddinEditorContext
+            RaiseEvent OnRequestAddinContext(r)
+            Return r
+        End Function
+
+        ''' <summary>True when this extension can write the property: by default a writable numeric property.</summary>
+        Public Overridable Function CanExtendProperty(p As Reflection.PropertyInfo) As Boolean
+            If p Is Nothing OrElse Not p.CanWrite Then Return False
+            Select Case Type.GetTypeCode(p.PropertyType)
+                Case TypeCode.Decimal, TypeCode.Double, TypeCode.Single, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64
+                    Return True
+                Case Else
+                    Return False
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' The choices of Target_Property: the properties of the edited condition's input this
+        ''' extension can write (name, title). Other properties have no list.
+        ''' </summary>
+        Public Overridable Function GetCustomDataFormList(PropertyName As String) As List(Of KeyValuePair(Of String, String)) Implements Interfaces.ICreateCustomDataFormList.GetCustomDataFormList
+            Dim r As New List(Of KeyValuePair(Of String, String))
+            If PropertyName <> NameOf(Target_Property) Then Return r
+            Dim c = GetAddinEditorContext()
+            If c.Current Is Nothing OrElse c.Current.Input Is Nothing Then Return r
+            For Each p In c.Current.Input.GetType.GetProperties.Where(Function(x) CanExtendProperty(x))
+                r.Add(New KeyValuePair(Of String, String)(p.Name, p.Name.Replace("_", " ")))
+            Next
+            Return r
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,24 @@
+Namespace Addin
+
+    ''' <summary>
+    ''' The answer of a technical add-in: its lines. A property extension reads the last value of
+    ''' the line titled by its key, or of the first line.
+    ''' </summary>
+    <Serializable()> Public Class TechnicalOutput : Inherits OutputTechnicalBase
+
+        Public Property Data As New List(Of TechnicalDataChain)
+
+        Public Sub Add(e As TechnicalDataChain)
+            Data.Add(e)
+        End Sub
+
+        Public Overrides Function GetOutputValue(Key As String) As Double?
+            Dim chain = If(Key = Nothing, Nothing, Data.FirstOrDefault(Function(c) String.Equals(c.Title, Key, StringComparison.OrdinalIgnoreCase)))
+            If chain Is Nothing Then chain = Data.FirstOrDefault
+            If chain Is Nothing OrElse chain.Data.Count = 0 Then Return Nothing
+            Return chain.Data.Last.Value
+        End Function
+
+    End Class
+
+End Namespace

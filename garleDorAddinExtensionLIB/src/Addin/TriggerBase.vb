@@ -1,0 +1,24 @@
+Namespace Addin
+
+    ''' <summary>
+    ''' The base of a custom trigger of the price tower: GetData(TriggerInput-derived) answers with
+    ''' a TriggerOutput. The host hands it its data route first (SetDataSourceContext).
+    ''' </summary>
+    <Serializable()> Public MustInherit Class TriggerBase : Inherits AddinBase
+
+        Public Property DataSourceContext As New Data.DataSourceContext
+
+        Public Sub SetDataSourceContext(e As Data.DataSourceContext)
+            If e Is Nothing Then Return
+            If DataSourceContext Is Nothing Then DataSourceContext = New Data.DataSourceContext
+            DataSourceContext.CopyFrom(e)
+        End Sub
+
+        ''' <summary>True when the trigger applies to an order leg of the given type; all by default.</summary>
+        Public Overridable Function Triggers(e As Abstracts.OrderBase.EnumOrderLegType) As Boolean
+            Return True
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,9 @@
+Namespace Interfaces
+
+    ''' <summary>
+    ''' An input that property extensions leave alone.
+    ''' </summary>
+    Public Interface IIgnorePropertyExtensionInput
+    End Interface
+
+End Namespace

@@ -1,0 +1,9 @@
+Namespace Interfaces
+
+    ''' <summary>
+    ''' A data part that serves ticks.
+    ''' </summary>
+    Public Interface IRequestTicks
+    End Interface
+
+End Namespace
