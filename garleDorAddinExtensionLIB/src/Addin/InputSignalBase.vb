@@ -12,6 +12,11 @@ Namespace Addin
             End Get
         End Property
 
+        ''' <summary>True when the signal looks back over a window of candles; a signal that does overrides it.</summary>
+        Public Overridable Function UsesLookBack() As Boolean
+            Return False
+        End Function
+
     End Class
 
 End Namespace
