@@ -1,7 +1,23 @@
 Namespace Abstracts
 
+    ''' <summary>An account as listed: number, description, broker; and the local practice account's rules.</summary>
     <Serializable()> Public Class AccountBase
         Inherits AccountSuperBase
+
+        Public Property accountDesc As String
+        Public Property Title As String
+
+        Public Function IsPracticeAccount() As Boolean
+            Return OrderBase.IsPracticeAccount(accountID)
+        End Function
+
+        Public Shared Function IsPracticeAccount(accountID As String) As Boolean
+            Return OrderBase.IsPracticeAccount(accountID)
+        End Function
+
+        Public Shared Function GetPracticeAccountIDShared() As String
+            Return OrderBase.GetPracticeAccountIDShared()
+        End Function
 
     End Class
 

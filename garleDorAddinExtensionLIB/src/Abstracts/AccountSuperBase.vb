@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>The root of the account types: the account number and the broker (provider) that holds it.</summary>
     <Serializable()> Public Class AccountSuperBase
         Inherits BaseAbstract
 
@@ -7,6 +8,9 @@ Namespace Abstracts
             AccountGroup
             Practice
         End Enum
+
+        Public Property accountID As String
+        Public Property BrokerID As String
 
     End Class
 

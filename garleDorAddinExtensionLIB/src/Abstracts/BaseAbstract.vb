@@ -61,6 +61,16 @@ Namespace Abstracts
             Return Me.GetType.Name
         End Function
 
+        ''' <summary>Sets this object's properties from the columns of a database row with the same names.</summary>
+        Public Sub ReadFrom(r As System.Data.DataRow)
+            If r Is Nothing Then Exit Sub
+            For Each p In Me.GetType.GetProperties
+                If CanReadWrite(p) AndAlso r.Table.Columns.Contains(p.Name) AndAlso Not r.IsNull(p.Name) Then
+                    SetPropertyByName(Me, p.Name, r(p.Name))
+                End If
+            Next
+        End Sub
+
     End Class
 
 End Namespace

@@ -35,6 +35,7 @@ Namespace Abstracts
             Outside
             GreaterEqualTolerance
             EqualTo = Equal
+            [Equals] = Equal
             equal_to = Equal
             Greater_Than_Value_1 = Greater_Than
             Over = Greater_Than

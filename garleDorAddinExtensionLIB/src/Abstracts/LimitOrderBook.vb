@@ -1,7 +1,25 @@
 Namespace Abstracts
 
+    ''' <summary>
+    ''' A symbol's limit order book (level 2): its bid and ask levels, best first, and when it was
+    ''' received.
+    ''' </summary>
     <Serializable()> Public Class LimitOrderBook
         Inherits BaseAbstract
+
+        Public Property Quote As New Quote
+        Public Property Bids As New List(Of LOBSide)
+        Public Property Asks As New List(Of LOBSide)
+        Public Property Received As DateTime = Now
+
+        ''' <summary>The levels of one side; both sides (bids then asks) for None.</summary>
+        Public Function Side(e As LOBSide.EnumLOBSideType) As List(Of LOBSide)
+            Select Case e
+                Case LOBSide.EnumLOBSideType.Bid : Return Bids
+                Case LOBSide.EnumLOBSideType.Ask : Return Asks
+                Case Else : Return Bids.Concat(Asks).ToList
+            End Select
+        End Function
 
     End Class
 

@@ -101,7 +101,7 @@ Namespace Abstracts
         Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
         Public Property Quote As Quote
 
-        Public Property Items As New List(Of MarketCondition)
+        Public Property Items As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property Addin As Addin.AddinClassInfo
         Public Property Input As Addin.InputBase
         <NonSerialized()> Private _AddinSolution As Object

@@ -1,7 +1,35 @@
 Namespace Abstracts
 
-    <Serializable()> Public Class MarketConditionStatus
+    ''' <summary>
+    ''' The result of evaluating a condition: whether it holds (Valid), the add-in's output it was
+    ''' decided on (DataResult), whether the result is to be ignored, and the problems found.
+    ''' </summary>
+    Public Class MarketConditionStatus
         Inherits BaseAbstract
+
+        Public Property Valid As Boolean
+        Public Property DataResult As Object
+        Public Property IgnoreProcessing As Boolean
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(Valid As Boolean)
+            Me.Valid = Valid
+        End Sub
+
+        Public ReadOnly Property Has_Not_Error As Boolean
+            Get
+                Return Not Errors.HasErrors
+            End Get
+        End Property
+
+        ''' <summary>Whether the condition holds and was evaluated without problems.</summary>
+        Public ReadOnly Property Has_And_Error As Boolean
+            Get
+                Return Valid AndAlso Not Errors.HasErrors
+            End Get
+        End Property
 
     End Class
 

@@ -11,8 +11,9 @@ Namespace Abstracts
 
         Public Property Orders As New List(Of Order)
         Public Property OrderHistory As New List(Of OrderHistoryReference)
-        Public Property Conditions As New List(Of MarketCondition)
-        Public Property CancelConditions As New List(Of MarketCondition)
+        Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
+        Public Property CancelConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
+        Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property CustomTrigger As Addin.TriggerInput
         Public Property SymbolSelector As SymbolSelectorSetting
 
@@ -53,6 +54,18 @@ Namespace Abstracts
             e.IsLinked = True
             Orders.Add(e)
         End Sub
+
+        Public Function HasLegConditions() As Boolean
+            Return Conditions IsNot Nothing AndAlso Conditions.Any
+        End Function
+
+        Public Function HasCancelConditions() As Boolean
+            Return CancelConditions IsNot Nothing AndAlso CancelConditions.Any
+        End Function
+
+        Public Function HasPriceConditions() As Boolean
+            Return PriceConditions IsNot Nothing AndAlso PriceConditions.Any
+        End Function
 
         ''' <summary>Whether a condition (of the order or of one of its legs) must hold before it is placed.</summary>
         Public Function HasAnyRealConditions() As Boolean
@@ -97,6 +110,7 @@ Namespace Abstracts
             DropLegConditions()
             Conditions.Clear()
             CancelConditions.Clear()
+            PriceConditions.Clear()
         End Sub
 
         Public Sub DropCancelConditions()

@@ -382,6 +382,12 @@ Namespace Abstracts
             Return IsPracticeAccount(accountID)
         End Function
 
+        ''' <summary>Whether s undoes e: same account and symbol, the opposite side (quantities aside).</summary>
+        Public Function CanReverseTransactionIgnoreQuantity(s As OrderBase) As Boolean
+            Return s IsNot Nothing AndAlso CommonShared.StringEquals(accountID, s.accountID) AndAlso CommonShared.StringEquals(symbol, s.symbol) _
+                AndAlso IsEnteringTrade <> s.IsEnteringTrade AndAlso GetReverseActionType(orderAction) = s.orderAction
+        End Function
+
         Public Function IsCancelled() As Boolean
             Select Case orderStatus
                 Case EnumOrderStatus.Cancelled, EnumOrderStatus.Canceled, EnumOrderStatus.Cancel, EnumOrderStatus.Cancel_Delete, EnumOrderStatus.CnxlConfirmed_Canceled, EnumOrderStatus.PartialCanceled, EnumOrderStatus.Expired

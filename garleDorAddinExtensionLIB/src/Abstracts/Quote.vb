@@ -16,20 +16,21 @@ Namespace Abstracts
             Decreasing
         End Enum
 
+        ''' <summary>The kind of instrument; the first values match the product lookup's security types (na, EQ, INDX, MF).</summary>
         Public Enum EnumType
-            Stock
-            [Option]
-            ETF
-            Index
-            Future
-            Forex
-            Fund
-            Real_Tick_Data
-            Gemini_Bar_Data
-            syn
+            Standard = 0
+            Stock = 1
+            [Option] = 2
+            Index = 3
+            Fund = 4
+            ETF = 5
+            Future = 6
+            Forex = 7
+            Real_Tick_Data = 8
+            Gemini_Bar_Data = 9
+            syn = 10
             Equity = Stock
             STK = Stock
-            Standard = Stock
             OPT = [Option]
             secopt = [Option]
             Option_ = [Option]
@@ -70,6 +71,11 @@ Namespace Abstracts
 
         Public Sub New(symbol As String)
             Me.symbol = symbol
+        End Sub
+
+        Public Sub New(symbol As String, type As EnumType)
+            Me.symbol = symbol
+            Me.type = type
         End Sub
 
         Public ReadOnly Property mid As Decimal

@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>Which items of a list to return: all, the first MaxItems or the last MaxItems.</summary>
     <Serializable()> Public Class RangeOfItemsRequest
         Inherits BaseAbstract
 
@@ -8,6 +9,9 @@ Namespace Abstracts
             First
             Last
         End Enum
+
+        Public Property SelectionType As EnumType
+        Public Property MaxItems As Integer
 
     End Class
 

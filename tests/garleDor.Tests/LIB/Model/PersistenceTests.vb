@@ -49,6 +49,20 @@ Namespace Model
         End Sub
 
         <Fact>
+        Public Sub AnOptimizationSettingCopiesItsValuesAndStepsThroughThem()
+            Dim o As New OptimizationSetting With {.PropertyName = "Period", .Enabled = True}
+            o.SelectedValues.AddRange({5D, 10.5D})
+            Dim c = DirectCast(o.Copy, OptimizationSetting)
+            Assert.Equal({5D, 10.5D}, c.SelectedValues.ToArray)
+            Assert.Equal(5D, c.GetCurrentValue.Value)
+            c.IncrementFactorial()
+            Assert.False(c.IsComplete)
+            c.IncrementFactorial()
+            Assert.True(c.IsComplete)
+            Assert.False(c.GetCurrentValue.IsValid)
+        End Sub
+
+        <Fact>
         Public Sub ErrorsCollectTextExceptionsAndOtherListsAndCategoriseOnlyUncategorised()
             Dim e As New Errors
             Assert.False(e.HasErrors)

@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class OptionConfiguration
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace
