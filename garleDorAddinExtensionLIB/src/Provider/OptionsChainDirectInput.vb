@@ -1,0 +1,16 @@
+Namespace Provider
+
+    ''' <summary>
+    ''' A request for the option chain of Symbol that expires on ExpirateDate, asked of a provider directly.
+    ''' </summary>
+    <Serializable()> Public Class OptionsChainDirectInput : Inherits OnDemandDataProviderInput
+
+        Public Property ExpirateDate As Date
+
+        Public Overrides Function IsSafeRequest() As Boolean
+            Return Not String.IsNullOrWhiteSpace(Symbol) AndAlso ExpirateDate <> Date.MinValue
+        End Function
+
+    End Class
+
+End Namespace
