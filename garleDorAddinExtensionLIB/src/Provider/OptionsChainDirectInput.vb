@@ -7,10 +7,6 @@ Namespace Provider
 
         Public Property ExpirateDate As Date
 
-        Public Overrides Function IsSafeRequest() As Boolean
-            Return Not String.IsNullOrWhiteSpace(Symbol) AndAlso ExpirateDate <> Date.MinValue
-        End Function
-
     End Class
 
 End Namespace
