@@ -36,14 +36,6 @@ Namespace Addin
         Public Property Message As String
         Public Property Email_To_Address As String
 
-        Public Overrides Function IsValid() As Boolean
-            Errors.Clear()
-            If Times_To_Emit_Message < 1 Then Errors.Add("Times to emit the message must be at least 1.")
-            If Frequency_In_Minutes < 0 Then Errors.Add("The frequency in minutes can't be negative.")
-            If Route = EnumRoute.Email AndAlso String.IsNullOrWhiteSpace(Email_To_Address) Then Errors.Add("An e-mail route needs an address.")
-            Return Not Errors.HasErrors
-        End Function
-
     End Class
 
 End Namespace
