@@ -10,7 +10,6 @@ Namespace Abstracts
         Inherits OrderBase
 
         Public Property Orders As New List(Of Order)
-        Public Property OrderHistory As New List(Of OrderHistoryReference)
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property CancelConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)

@@ -151,6 +151,14 @@ Namespace Abstracts
             Cancel
             AtExchange
             Completed
+            New_ReadyForTransmit
+            Pending_Entry
+            Prepare
+            Zero_Unknown
+            ok_next_market_order
+            ok_open_market_order
+            partially_filled_cancel_pending
+            Rejected_By_Broker = Rejected
         End Enum
 
         Public Enum EnumTriggerType
@@ -203,25 +211,27 @@ Namespace Abstracts
             Limit
             Stop_Trigger
             TargetProfit
+            Linked_Stop_Order
         End Enum
 
         Public Enum EnumOrderTerm
             Day
             None
             GTC
+            Good_till_Extended_Day
             AllOrNone
-            FAK
             FillOrKill
             ImmediateOrCancel
-            NoneSet
             OnMOC
-            Good_till_Extended_Day
-            Day_Order
-            Fill_or_Kill
-            Immediate_or_Cancel
-            Good_till_Cancel
-            GoodTillExtendedDay
-            GoodTillCanceled
+            Trade_Session
+            Day_Order = Day
+            NoneSet = None
+            Good_till_Cancel = GTC
+            GoodTillCanceled = GTC
+            GoodTillExtendedDay = Good_till_Extended_Day
+            FAK = FillOrKill
+            Fill_or_Kill = FillOrKill
+            Immediate_or_Cancel = ImmediateOrCancel
         End Enum
 
         Public Enum EnumOrderType
@@ -242,6 +252,9 @@ Namespace Abstracts
             CAT_Strategy
             CAT_CrossOver
             Market
+            Simple_Execute
+            Watch
+            NoneSet = none
         End Enum
 
         Public Enum EnumRoutingDestination
@@ -258,6 +271,8 @@ Namespace Abstracts
             Do_Not_Put_Root_Order_To_Pending
             KeepPending
             Transactional
+            Place_once_Child_Trades_Are_All_Closed
+            Place_once_Main_Order_is_Filled
         End Enum
 
         Public Enum EnumCancelledOrderBehavior
@@ -295,6 +310,12 @@ Namespace Abstracts
             Primary
             none
             enum_GroupOrderType_PrimaryGroupRoot
+            Bracket
+            MESO_Groups
+            Market
+            OSO_Groups
+            Pacakged
+            SingleOrder
         End Enum
 
         Public Enum EnumOrderLegType
@@ -332,6 +353,7 @@ Namespace Abstracts
         Public Property RobotGUID As String
         Public Property StrategyID As String
         Public Property Flag As String
+        Public Property OrderHistory As New List(Of OrderHistoryReference)
 
         Private _Quote As New Quote
         <Xml.Serialization.XmlIgnore()> Public Property Quote As Quote
@@ -375,6 +397,13 @@ Namespace Abstracts
         Public ReadOnly Property IsExitingTrade As Boolean
             Get
                 Return Not IsEnteringAction(orderAction) AndAlso orderAction <> enumOrderAction.None
+            End Get
+        End Property
+
+        ''' <summary>Whether this is a plain share trade (not an option side or an option quote).</summary>
+        Public ReadOnly Property IsCommonTrade As Boolean
+            Get
+                Return Not IsOptionOrderAction(orderAction) AndAlso (Quote Is Nothing OrElse Not Quote.IsOption)
             End Get
         End Property
 

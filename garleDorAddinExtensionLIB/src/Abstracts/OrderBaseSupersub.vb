@@ -9,6 +9,10 @@ Namespace Abstracts
             OrderEntryForm
             UI
             RobotOrderModel
+            Button
+            Final
+            Robot
+            User
         End Enum
 
         Public Enum EnumTrailByType

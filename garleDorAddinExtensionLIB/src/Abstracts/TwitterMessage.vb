@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>A message for the short-text channel; it carries the fields of Message.</summary>
     <Serializable()> Public Class TwitterMessage
         Inherits Message
 

@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class BracketedOrderPlusColumn
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace

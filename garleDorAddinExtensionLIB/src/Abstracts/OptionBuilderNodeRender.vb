@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class OptionBuilderNodeRender
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace

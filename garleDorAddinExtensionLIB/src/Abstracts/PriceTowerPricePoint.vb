@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class PriceTowerPricePoint
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace
