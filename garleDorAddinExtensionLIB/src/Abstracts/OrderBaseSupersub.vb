@@ -1,0 +1,25 @@
+Namespace Abstracts
+
+    <Serializable()> Public Class OrderBaseSupersub
+        Inherits BaseAbstract
+
+        Public Enum EnumOrderOrigin
+            Backtesting
+            OrderTicket
+            OrderEntryForm
+            UI
+            RobotOrderModel
+            Button
+            Final
+            Robot
+            User
+        End Enum
+
+        Public Enum EnumTrailByType
+            NotSet
+            Value
+        End Enum
+
+    End Class
+
+End Namespace
