@@ -11,6 +11,12 @@ Namespace Addin
             Data.Add(e)
         End Sub
 
+        Public Overrides ReadOnly Property HasData As Boolean
+            Get
+                Return Data.Count > 0
+            End Get
+        End Property
+
     End Class
 
 End Namespace

@@ -39,6 +39,20 @@ Namespace Addin
             End Set
         End Property
 
+        ''' <summary>The title lists show: the add-in's title and its input's subtitle.</summary>
+        Public ReadOnly Property Title As String
+            Get
+                If Addin Is Nothing Then Return Nothing
+                If Input Is Nothing OrElse String.IsNullOrWhiteSpace(Input.SubTitle) Then Return Addin.Title
+                Return Addin.Title & " " & Input.SubTitle.Trim
+            End Get
+        End Property
+
+        ''' <summary>Tells lists that show Title that it changed (after the input was edited).</summary>
+        Public Sub UpdateTitle()
+            NotifyChange("Title")
+        End Sub
+
         ''' <summary>True when both the add-in entry and its input are there.</summary>
         Public ReadOnly Property IsPopulated As Boolean
             Get

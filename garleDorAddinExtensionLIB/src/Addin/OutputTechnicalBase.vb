@@ -7,6 +7,13 @@ Namespace Addin
 
         Public Property Flag_Color As System.Windows.Media.Color
 
+        ''' <summary>True when the output holds something to chart; an output that carries data says so.</summary>
+        Public Overridable ReadOnly Property HasData As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
     End Class
 
 End Namespace

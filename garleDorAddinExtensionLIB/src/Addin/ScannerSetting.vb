@@ -20,6 +20,11 @@ Namespace Addin
             End Set
         End Property
 
+        ''' <summary>True when a scanner and its input are set.</summary>
+        Public Function HasSettings() As Boolean
+            Return ProviderInfo IsNot Nothing AndAlso Input IsNot Nothing
+        End Function
+
         Public Overrides Function Save() As XElement
             Dim r As XElement = MyBase.Save()
             If ProviderInfo IsNot Nothing Then r.Add(New XElement("ProviderInfo", ProviderInfo.Save()))

@@ -24,6 +24,12 @@ Namespace Addin
             Return CDbl(Data.Last.Value)
         End Function
 
+        Public Overrides ReadOnly Property HasData As Boolean
+            Get
+                Return Data.Count > 0
+            End Get
+        End Property
+
     End Class
 
 End Namespace

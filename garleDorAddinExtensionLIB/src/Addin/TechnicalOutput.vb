@@ -19,6 +19,12 @@ Namespace Addin
             Return chain.Data.Last.Value
         End Function
 
+        Public Overrides ReadOnly Property HasData As Boolean
+            Get
+                Return Data.Any(Function(c) c.Data.Count > 0)
+            End Get
+        End Property
+
     End Class
 
 End Namespace

@@ -20,6 +20,8 @@ Namespace Attributes
         Public Property Title As String
         Public Property Expandable As Boolean
         Public Property IsSpacerOnly As Boolean
+        ''' <summary>True puts the separator below its property instead of above it.</summary>
+        Public Property ShowBelow As Boolean
 
     End Class
 

@@ -10,6 +10,9 @@ Namespace Attributes
         Public Property DataType As SqlDbType = SqlDbType.NVarChar
         Public Property Size As String
         Public Property IsNullAble As Boolean = True
+        Public Property PrimaryKey As Boolean
+        ''' <summary>True for a column the database numbers itself.</summary>
+        Public Property IsIDENTITY As Boolean
 
         Public ReadOnly Property HasSize As Boolean
             Get

@@ -7,6 +7,10 @@ Namespace Interfaces
 
         Function GetOnDemandDirectDataQuoteShortID() As String
         Function ExclusivelySupportsOnDemandDirectDataQuote() As Boolean
+        ''' <summary>The quote symbol that stands for this input's request.</summary>
+        Function GetQuoteSymbol() As String
+        ''' <summary>Sets the input's request from such a quote symbol.</summary>
+        Sub UpdateInputFromQuoteSymbol(QuoteSymbol As String)
     End Interface
 
 End Namespace
