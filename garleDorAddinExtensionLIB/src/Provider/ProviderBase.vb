@@ -107,6 +107,7 @@ Namespace Provider
         Public Property SupportsOrderMenu As Boolean = True
         Public Property SupportsOptionSelectionViaCalendarToo As Boolean
         Public Property Supports_FIXML As Boolean
+        Public Property DoesNotSupportEquityWeeklyOptions As Boolean
         Public Property QuoteDJI As String = "$DJI"
         Public Property QuoteNASD As String = "$COMPX"
         Public Property QuoteSPX As String = "$SPX"
@@ -114,6 +115,20 @@ Namespace Provider
         ''' <summary>True when the provider serves top lists (it implements ISupportEquityTopListEnumerations).</summary>
         Public Function SupportsEquityTopLists() As Boolean
             Return TypeOf Me Is ISupportEquityTopListEnumerations
+        End Function
+
+        ''' <summary>
+        ''' The price types an order form offers: the plain order types a broker takes for an order or
+        ''' option form, every type but Invalid and NoType_Disabled for a conditional (program-run) order.
+        ''' </summary>
+        Public Overridable Function GetListOfOrderPriceTypes(e As EnumPriceTypesMode) As List(Of Abstracts.OrderBase.EnumPriceType)
+            If e = EnumPriceTypesMode.Conditional Then
+                Return [Enum].GetValues(GetType(Abstracts.OrderBase.EnumPriceType)).Cast(Of Abstracts.OrderBase.EnumPriceType).
+                    Where(Function(t) t <> Abstracts.OrderBase.EnumPriceType.Invalid AndAlso t <> Abstracts.OrderBase.EnumPriceType.NoType_Disabled).Distinct.ToList
+            End If
+            Return New List(Of Abstracts.OrderBase.EnumPriceType) From {
+                Abstracts.OrderBase.EnumPriceType.Market, Abstracts.OrderBase.EnumPriceType.Limit,
+                Abstracts.OrderBase.EnumPriceType.STOP, Abstracts.OrderBase.EnumPriceType.Stop_Limit}
         End Function
 
         ''' <summary>The names of an enum the provider offers on forms; all by default.</summary>
