@@ -2,7 +2,7 @@ Namespace Abstracts
 
     ''' <summary>The root of the account types: the account number and the broker (provider) that holds it.</summary>
     <Serializable()> Public Class AccountSuperBase
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumTradingContextType
             AccountGroup

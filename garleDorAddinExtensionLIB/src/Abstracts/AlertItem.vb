@@ -1,5 +1,10 @@
 Namespace Abstracts
 
+    ''' <summary>
+    ''' An alert: conditions that, once met, notify the user (in the program, by sound, e-mail or
+    ''' text) and then delete, deactivate or re-activate the alert. The "Quietly" calls change its
+    ''' state without notifying bound views; SyncStatus publishes those changes later.
+    ''' </summary>
     <Serializable()> Public Class AlertItem
         Inherits BaseAbstract
 
@@ -18,8 +23,100 @@ Namespace Abstracts
         End Enum
 
         Public Enum EnumSounds
+            None
             Alert01
         End Enum
+
+        Public Property Title As String
+        Public Property Target As EnumAlertTarget = EnumAlertTarget.InApp
+        Public Property Email As String
+        Public Property Sound As EnumSounds = EnumSounds.Alert01
+        Public Property CompletionAction As EnumAlertCompletionAction = EnumAlertCompletionAction.DeActivate
+        Public Property IsOneTimeAlert As Boolean
+        Public Property IsOnline As Boolean = True
+        Public Property IsProcessing As Boolean
+        Public Property LastUpdated As DateTime
+        Public Property MarketConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
+
+        Private _RequiresStatusUpdate As Boolean
+        Public ReadOnly Property RequiresStatusUpdate As Boolean
+            Get
+                Return _RequiresStatusUpdate
+            End Get
+        End Property
+
+        Public Sub TimeStampLastUpdated()
+            LastUpdated = Now
+        End Sub
+
+        Public Function GetFilename() As String
+            Return ItemGUID & ".xml"
+        End Function
+
+        ''' <summary>The e-mail text: the alert's title and the conditions that were met.</summary>
+        Public Function GetEmailMessage() As String
+            Dim sb As New Text.StringBuilder
+            sb.AppendLine("Alert: " & Title)
+            sb.AppendLine("Time: " & Now.ToString("G", Globalization.CultureInfo.InvariantCulture))
+            For Each c In MarketConditions
+                sb.AppendLine(" - " & c.Title)
+            Next
+            Return sb.ToString
+        End Function
+
+        Public Sub SetAsProcessingQuietly()
+            _IsProcessingQuiet(True)
+        End Sub
+
+        Public Sub TakeOfflineQuietly()
+            SetQuietly(False)
+        End Sub
+
+        Public Sub BringOnlineQuitely()
+            SetQuietly(True)
+        End Sub
+
+        Private Sub _IsProcessingQuiet(value As Boolean)
+            SupressNotifyChange()
+            IsProcessing = value
+            ResumeNotifyChange()
+            _RequiresStatusUpdate = True
+        End Sub
+
+        Private Sub SetQuietly(Online As Boolean)
+            SupressNotifyChange()
+            IsOnline = Online
+            IsProcessing = False
+            ResumeNotifyChange()
+            _RequiresStatusUpdate = True
+        End Sub
+
+        ''' <summary>Publishes the changes made quietly to bound views.</summary>
+        Public Sub SyncStatus()
+            If Not _RequiresStatusUpdate Then Exit Sub
+            _RequiresStatusUpdate = False
+            NotifyChange("IsOnline")
+            NotifyChange("IsProcessing")
+        End Sub
+
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            Dim c = CreateNewXElement("MarketConditions")
+            For Each m In MarketConditions
+                c.Add(m.Save)
+            Next
+            x.Add(c)
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            MarketConditions = New ObjectModel.ObservableCollection(Of MarketCondition)
+            If e.Element("MarketConditions") Is Nothing Then Exit Sub
+            For Each m In e.Element("MarketConditions").Elements
+                MarketConditions.Add(New MarketCondition(m))
+            Next
+        End Sub
 
     End Class
 

@@ -71,6 +71,11 @@ Namespace Abstracts
             Next
         End Sub
 
+        ''' <summary>Whether e stands for the same item as this one (by default: the same ItemGUID).</summary>
+        Public Overridable Function IsTheSame(e As BaseAbstract) As Boolean
+            Return e IsNot Nothing AndAlso CommonShared.StringEquals(ItemGUID, e.ItemGUID)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,7 +1,13 @@
 Namespace Abstracts
 
+    ''' <summary>An account's trading of the day: market value at the start and now, number of buys and sells.</summary>
     <Serializable()> Public Class IntradayDetails
         Inherits BaseAbstract
+
+        Public Property InitialMarketValue As Decimal
+        Public Property IntradayMarketValue As Decimal
+        Public Property Buys As Integer
+        Public Property Sells As Integer
 
     End Class
 

@@ -5,12 +5,24 @@ Namespace Abstracts
     ''' received.
     ''' </summary>
     <Serializable()> Public Class LimitOrderBook
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Property Quote As New Quote
         Public Property Bids As New List(Of LOBSide)
         Public Property Asks As New List(Of LOBSide)
         Public Property Received As DateTime = Now
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(symbol As String)
+            Quote = New Quote(symbol)
+        End Sub
+
+        Public Overrides Function IsTheSame(e As BaseAbstract) As Boolean
+            Dim b = TryCast(e, LimitOrderBook)
+            Return b IsNot Nothing AndAlso Quote IsNot Nothing AndAlso Quote.IsTheSame(b.Quote)
+        End Function
 
         ''' <summary>The levels of one side; both sides (bids then asks) for None.</summary>
         Public Function Side(e As LOBSide.EnumLOBSideType) As List(Of LOBSide)

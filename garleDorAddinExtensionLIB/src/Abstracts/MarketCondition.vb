@@ -114,6 +114,47 @@ Namespace Abstracts
             End Set
         End Property
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(e As XElement)
+            Load(e)
+        End Sub
+
+        ''' <summary>Saves the node with its add-in, its input and its children.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            If Addin IsNot Nothing Then SaveToByKey(x, "Addin", Addin.Save)
+            If Input IsNot Nothing Then
+                Dim i = Input.Save
+                i.SetAttributeValue("MappedAssemblyReferenceDLL", Input.MappedAssemblyReferenceDLL)
+                i.SetAttributeValue("MappedAssemblyReferenceTypeName", Input.MappedAssemblyReferenceTypeName)
+                SaveToByKey(x, "Input", i)
+            End If
+            Dim c = CreateNewXElement("Items")
+            For Each i In Items
+                c.Add(i.Save)
+            Next
+            x.Add(c)
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            Dim a = GetLoadByKey(e, "Addin")
+            If a IsNot Nothing Then
+                Addin = New Addin.AddinClassInfo
+                Addin.Load(a)
+            End If
+            If e.Element("Input") IsNot Nothing Then Input = TryCast(CreateObjectInstanceFromMappedAssemblyReference("Input", e), Addin.InputBase)
+            Items = New ObjectModel.ObservableCollection(Of MarketCondition)
+            If e.Element("Items") IsNot Nothing Then
+                For Each i In e.Element("Items").Elements
+                    Items.Add(New MarketCondition(i))
+                Next
+            End If
+        End Sub
+
         Public Sub StampLastProcessed()
             LastProcessed = Now
         End Sub
@@ -132,6 +173,11 @@ Namespace Abstracts
                 If f IsNot Nothing Then Return f
             Next
             Return Nothing
+        End Function
+
+        ''' <summary>The module of this tree with the given title, for the order o whose condition list (Items) holds the tree.</summary>
+        Public Function FindModuleByName(o As Order, Items As List(Of MarketCondition), Name As String) As MarketCondition
+            Return FindModuleByName(Name)
         End Function
 
         Public Shared Function IsAndType(e As CommonShared.EnumBooleanOperatorTypes) As Boolean

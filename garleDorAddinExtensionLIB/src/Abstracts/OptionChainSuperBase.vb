@@ -2,7 +2,7 @@ Namespace Abstracts
 
     ''' <summary>The root of the option chain types: what kind of instrument the chain lists.</summary>
     <Serializable()> Public Class OptionChainSuperBase
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumType
             [Option]

@@ -25,6 +25,7 @@ Namespace Abstracts
         End Property
 
         Public Property IsFolder As Boolean
+        Public Property Message As String
         Public Property RequestPermission As Boolean
         Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
         Public Property PlacementAttempt As Integer

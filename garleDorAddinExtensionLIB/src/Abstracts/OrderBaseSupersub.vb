@@ -1,7 +1,7 @@
 Namespace Abstracts
 
     <Serializable()> Public Class OrderBaseSupersub
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumOrderOrigin
             Backtesting

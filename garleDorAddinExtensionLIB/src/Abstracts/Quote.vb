@@ -8,7 +8,7 @@ Namespace Abstracts
     ''' strike x 1000 in eight digits).
     ''' </summary>
     <Serializable()> Public Class Quote
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumChangeState
             Unchanged
@@ -41,6 +41,7 @@ Namespace Abstracts
 
         Public Property symbol As String
         Public Property companyName As String
+        Public Property symbolDesc As String
         Public Property type As EnumType = EnumType.Stock
         Public Property lastTrade As Decimal
         Public Property bid As Decimal
@@ -148,8 +149,10 @@ Namespace Abstracts
             Return If(p.Any, p.Average, 0D)
         End Function
 
-        Public Function IsTheSame(e As Quote) As Boolean
-            Return e IsNot Nothing AndAlso CommonShared.StringEquals(e.symbol, symbol)
+        ''' <summary>Quotes are the same when their symbols are.</summary>
+        Public Overrides Function IsTheSame(e As BaseAbstract) As Boolean
+            Dim q = TryCast(e, Quote)
+            Return q IsNot Nothing AndAlso CommonShared.StringEquals(q.symbol, symbol)
         End Function
 
         Public Sub SetExpiration(d As DateTime?)

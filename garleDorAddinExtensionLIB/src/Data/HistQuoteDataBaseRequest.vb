@@ -5,7 +5,7 @@ Namespace Data
     ''' dates it covers, and how the host treats the answer (append live quotes, save to disk).
     ''' </summary>
     <Serializable()> Public Class HistQuoteDataBaseRequest
-        Inherits Abstracts.BaseAbstract
+        Inherits Abstracts.SubscriptionObject
 
         ''' <summary>
         ''' The bar size. Minute bars and longer have their length in minutes as value (so callers

@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class StrategyOptimizer
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace

@@ -1,8 +1,0 @@
-Namespace Abstracts
-
-    <Serializable()> Public Class SymbolMapping
-        Inherits BaseAbstract
-
-    End Class
-
-End Namespace
