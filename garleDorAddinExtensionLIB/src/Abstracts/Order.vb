@@ -46,6 +46,90 @@ Namespace Abstracts
             Me.symbol = symbol
         End Sub
 
+        Public Property IgnoreAssociatedOrderNumber As Boolean
+
+        Public Function HasOrders() As Boolean
+            Return Orders IsNot Nothing AndAlso Orders.Count > 0
+        End Function
+
+        ''' <summary>Whether a leg (at any depth) is still neither filled nor cancelled.</summary>
+        Public Function HasUnFilledOrders() As Boolean
+            Return Orders.Any(Function(o) Not (o.IsCompletelyFilled OrElse o.IsCancelled OrElse o.IsRejected) OrElse o.HasUnFilledOrders)
+        End Function
+
+        ''' <summary>Replaces the folder legs by the legs they hold.</summary>
+        Public Sub UnpackInnerFolderOrders()
+            Dim r As New List(Of Order)
+            For Each o In Orders
+                If o.IsFolder Then
+                    o.UnpackInnerFolderOrders()
+                    r.AddRange(o.Orders)
+                Else
+                    r.Add(o)
+                End If
+            Next
+            Orders = r
+        End Sub
+
+        Public Sub SyncTerms()
+            For Each o In Orders
+                o.orderTerm = orderTerm
+                o.SyncTerms()
+            Next
+        End Sub
+
+        Public Sub SyncRouting()
+            For Each o In Orders
+                o.RoutingDestination = RoutingDestination
+                o.SyncRouting()
+            Next
+        End Sub
+
+        ''' <summary>Gives every leg this order's account, broker and root.</summary>
+        Public Sub SyncIDInfo()
+            For Each o In Orders
+                o.accountID = accountID
+                o.BrokerID = BrokerID
+                o.RootOrderGUID = If(String.IsNullOrEmpty(RootOrderGUID), ItemGUID, RootOrderGUID)
+                o.SyncIDInfo()
+            Next
+        End Sub
+
+        Public Sub SyncOrderedQuantity()
+            For Each o In Orders
+                o.orderedQuantity = orderedQuantity
+                o.SyncOrderedQuantity()
+            Next
+        End Sub
+
+        ''' <summary>Forgets the broker's numbers of this order and of its legs, so it can be placed anew.</summary>
+        Public Sub ResetAllIDs()
+            orderId = Nothing
+            clientOrderId = Nothing
+            For Each o In Orders
+                o.ResetAllIDs()
+            Next
+        End Sub
+
+        Public Sub RemoveAllMarkedForRemoval()
+            Orders.RemoveAll(Function(o) o.MarkedForRemoval)
+            For Each o In Orders
+                o.RemoveAllMarkedForRemoval()
+            Next
+        End Sub
+
+        Public Sub AddOrderHistory(o As OrderBase)
+            If o IsNot Nothing Then OrderHistory.Add(New OrderHistoryReference(o))
+        End Sub
+
+        Public Function GetHistoricalOrderByOrderID(orderId As String) As OrderHistoryReference
+            Return OrderHistory.LastOrDefault(Function(h) CommonShared.StringEquals(h.orderId, orderId))
+        End Function
+
+        Public Function GetHistoricalOrderByOrderGUID(GUID As String) As OrderHistoryReference
+            Return OrderHistory.LastOrDefault(Function(h) CommonShared.StringEquals(h.ItemGUID, GUID))
+        End Function
+
         ''' <summary>Adds a leg under this order, linked to it and to its root.</summary>
         Public Sub Add(e As Order)
             If e Is Nothing Then Exit Sub

@@ -323,6 +323,59 @@ Namespace Abstracts
         End Enum
         Public Const PracticeAccountID As String = "PRACTICE"
 
+        Public Enum EnumMarketSession
+            Regular
+            Extended
+        End Enum
+
+        Public Property marketSession As EnumMarketSession
+        Public Property allOrNone As Boolean
+        Public Property reserveOrder As Boolean
+        Public Property reserveQuantity As Decimal
+        Public Property ShareConversionType As MarketMath.EnumShareConversionType
+        Public Property groupOrderType As EnumGroupOrderType
+        Public Property VariablePriceOffset As Decimal
+        Public Property UseExpires As Boolean
+        Public Property Expires As DateTime
+        Public Property LastAssociatedOrderStatus As EnumOrderStatus
+        Public Property Permission_Pending_TimeOut_In_Minutes As Integer
+        Public Property FailedAttempts As Integer
+        Public Property ProcessedQuantity As Decimal
+
+        Public Function IsExpired() As Boolean
+            Return UseExpires AndAlso Now > Expires
+        End Function
+
+        Public Function IsMarketPriceType() As Boolean
+            Return priceType = EnumPriceType.Market OrElse priceType = EnumPriceType.MarketOnClose
+        End Function
+
+        Public Function IsLimitPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.Limit, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailLimit, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStopLimit, EnumPriceType.StoplimitMOC
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        Public Function IsStopPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.STOP, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailStop, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStop, EnumPriceType.SyntheticStopLimit, EnumPriceType.StoplimitMOC
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>Whether placing the order needs the current quote: market and trailing prices, or a share conversion.</summary>
+        Public Function RequiresCurrentQuote() As Boolean
+            Return IsMarketPriceType() OrElse IsVariablePriceType(priceType) OrElse RequiresSharesLotsConversion()
+        End Function
+
+        ''' <summary>Whether the quantity is given in another unit than shares (lots, a dollar amount, a percentage).</summary>
+        Public Function RequiresSharesLotsConversion() As Boolean
+            Return ShareConversionType <> MarketMath.EnumShareConversionType.Shares
+        End Function
+
         Public Property accountID As String
         Public Property BrokerID As String
         Public Property orderId As String

@@ -20,6 +20,8 @@ Namespace Abstracts
             Value
         End Enum
 
+        Public Property TrailByType As EnumTrailByType
+
     End Class
 
 End Namespace

@@ -1,30 +1,19 @@
 Namespace Abstracts
 
     ''' <summary>
-    ''' One execution report kept in an order's history: the leg's side, status, quantities and
-    ''' price when the broker reported it.
+    ''' One execution report kept in an order's history: a copy of the leg (side, status, quantities,
+    ''' price, times) as the broker reported it.
     ''' </summary>
     <Serializable()> Public Class OrderHistoryReference
-        Inherits OrderBase
+        Inherits Order
 
         Public Sub New()
         End Sub
 
-        ''' <summary>A history entry taken from an order list row.</summary>
-        Public Sub New(e As OrderList)
+        Public Sub New(e As OrderBase)
             If e Is Nothing Then Exit Sub
-            accountID = e.accountID
+            CopyFrom(e)
             Quote = e.Quote
-            orderId = e.orderId
-            clientOrderId = e.clientOrderId
-            orderAction = e.orderAction
-            orderStatus = e.orderStatus
-            priceType = e.priceType
-            orderedQuantity = e.orderedQuantity
-            filledQuantity = e.filledQuantity
-            executedPrice = e.executedPrice
-            orderPlacedTime = e.orderPlacedTime
-            orderExecutedTime = e.orderExecutedTime
         End Sub
 
     End Class

@@ -121,9 +121,56 @@ Namespace Abstracts
             End Get
         End Property
 
-        ''' <summary>Whether the quote has a last trade and a spread.</summary>
-        Public Function IsDataReady() As Boolean
-            Return lastTrade > 0 AndAlso bid > 0 AndAlso ask > 0
+        ''' <summary>Set by the provider once the quote holds the market's data.</summary>
+        Public Property IsDataReady As Boolean
+
+        Public Property numTrades As Long
+
+        ''' <summary>The first price that is set, looking at the last trade, then the bid, then the ask.</summary>
+        Public Function GetFirstPriceAboveZeroOfLast_Bid_ASk() As Decimal
+            Return {lastTrade, bid, ask}.FirstOrDefault(Function(p) p > 0)
+        End Function
+
+        ''' <summary>The option as people read it, e.g. "AAPL Jan 17 2015 100 Call".</summary>
+        Public Function GetOptionDisplayName() As String
+            Return String.Format(CultureInfo.InvariantCulture, "{0} {1:MMM dd yyyy} {2:0.##} {3}", optionUnderlier, GetExpiration(), strikePrice,
+                                 If(OptionType = OptionChainBase.EnumchainType.Put, "Put", "Call"))
+        End Function
+
+        Private Shared ReadOnly IndexSymbols As String() = {"$DJI", "DJI", "$COMPX", "$COMP", "NASD", "$SPX", "SPX"}
+
+        ''' <summary>Whether the symbol is one of the Dow, Nasdaq composite or S&amp;P 500 index symbols.</summary>
+        Public Shared Function IsDowNasdaqSPXSymbol(s As String) As Boolean
+            Return s IsNot Nothing AndAlso IndexSymbols.Contains(s.Trim.ToUpperInvariant)
+        End Function
+
+        ''' <summary>Sets the kind of instrument from the symbol: an OCC option symbol, an index, or else a stock; an empty symbol is not ready.</summary>
+        Public Sub SetFromSymbol(s As String)
+            If String.IsNullOrWhiteSpace(s) Then
+                IsDataReady = False
+            ElseIf Not ConvertFromOptionSymbology(s) Then
+                symbol = s.Trim
+                If IsDowNasdaqSPXSymbol(symbol) Then type = EnumType.Index
+            End If
+        End Sub
+
+        ''' <summary>Sets the contract size (100 for options) and the price increment from the price.</summary>
+        Public Sub ApplyFinalSettings()
+            If IsOption Then
+                Multiplier = 100D
+                MinTick = If(lastTrade < 3D, 0.05D, 0.1D)
+            Else
+                Multiplier = 1D
+                MinTick = If(lastTrade > 0 AndAlso lastTrade < 1D, 0.0001D, 0.01D)
+            End If
+        End Sub
+
+        ''' <summary>Just what identifies the quote (symbol and kind), to load into another quote object.</summary>
+        Public Function SaveMinimum() As XElement
+            Dim x = CreateNewXElement(Me)
+            SaveAttribute(x, "symbol", symbol)
+            SaveAttribute(x, "type", CInt(type).ToString)
+            Return x
         End Function
 
         ''' <summary>Whether the quote has any price at all.</summary>
