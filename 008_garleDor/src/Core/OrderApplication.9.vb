@@ -300,7 +300,7 @@ Namespace Core
 					Case LinxClientCallBackEvent.EnumEventType.OrderRejected
 						Master.Applications.Linx.Host.Send_OrderRejectedEvent(r)
 					Case LinxClientCallBackEvent.EnumEventType.OrderPlaced
-						Master.Applications.Linx.Host.Send_OrderPlaced(r)
+						Master.Applications.Linx.Host.Send_OrderPlacedEvent(r)
 				End Select
 
 

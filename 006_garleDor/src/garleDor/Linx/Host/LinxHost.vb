@@ -127,10 +127,12 @@ Namespace garleDor.Linx.Host
             CType(svcBehaviorATR, ServiceModel.ServiceBehaviorAttribute).ConcurrencyMode = ServiceModel.ConcurrencyMode.Multiple
             serviceHost.Description.Name = t.FullName
 
-            ' Default endpoints, one per base address scheme, are added only when configuration
-            ' supplied none.
+            ' Endpoints, one per service contract with the configured binding, are added only when
+            ' configuration supplied none.
             If serviceHost.Description.Endpoints.Count = 0 Then
-                serviceHost.AddDefaultEndpoints()
+                For Each contract In garleDor.Linx.Utility.LinxUtility.GetServiceContracts(t)
+                    serviceHost.AddServiceEndpoint(contract, c.CreateBinding(), "")
+                Next
             End If
 
             ' Discovery is added only when the configuration allows it. Exceptions in either step

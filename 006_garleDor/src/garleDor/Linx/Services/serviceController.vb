@@ -43,4 +43,10 @@ Namespace garleDor.Linx.Services
         Inherits garleDor.Addin.AddInOrderApplication
 
     End Class
+
+    <ServiceModel.ServiceBehavior(InstanceContextMode:=ServiceModel.InstanceContextMode.PerSession, ConcurrencyMode:=ServiceModel.ConcurrencyMode.Multiple)>
+    Public Class LinxMessaging
+        Inherits garleDor.Addin.AddInMessagingApplication
+
+    End Class
 End Namespace

@@ -1,0 +1,13 @@
+Imports System.ServiceModel
+
+Namespace Interfaces
+
+    ''' <summary>
+    ''' The Linx data service. It names no operation yet (no caller uses one), so the host serves
+    ''' it once it has one.
+    ''' </summary>
+    <ServiceContract()>
+    Public Interface LinxData
+    End Interface
+
+End Namespace
