@@ -24,9 +24,9 @@ Module Program
         client.Configuration.BindingType = host.Configuration.BindingType
 
         Console.WriteLine("SystemInfo service: " & client.Services.GetSystemInfoServiceState().Data.ToString())
-        For Each path In client.SystemInfo.GetAddinDllPaths().Data
-            Console.WriteLine("Add-in: " & path)
-        Next
+        Dim paths = client.SystemInfo.GetAddinDllPaths().Data
+        Console.WriteLine("Add-ins in " & addinFolder & ": " & paths.Count)
+        paths.ForEach(Sub(path) Console.WriteLine("  " & path))
 
         Dim received As New Threading.ManualResetEvent(False)
         AddHandler client.OnOrderPlacedEvent, Sub(e)
