@@ -3,7 +3,7 @@ Namespace Addin
     ''' <summary>
     ''' The program's account part, as the add-ins and remote clients reach it.
     ''' </summary>
-    Public Class AddInAccountApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInAccountApplicationInterface
+    Public Class AddInAccountApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInAccountApplicationInterface, Interfaces.LinxAccount
 
         Public Sub New()
         End Sub

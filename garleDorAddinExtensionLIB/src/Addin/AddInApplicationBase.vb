@@ -6,6 +6,7 @@ Namespace Addin
     ''' LIB never references the program itself. A facade without a program answers with an error.
     ''' </summary>
     Public MustInherit Class AddInApplicationBase
+        Implements Linx.API.Interfaces.ILinxServiceProviderBase
 
         Private _Master As Object
         Private _Host As Object
@@ -50,8 +51,13 @@ Namespace Addin
         End Sub
 
         ''' <summary>Connects a hosted service facade: the configuration carries the program's master.</summary>
-        Public Overridable Sub ConnectService(c As Object)
-            Connect(If(c Is Nothing, Nothing, CallByName(c, "Master", CallType.Get)))
+        Public Overridable Sub ConnectService(c As Linx.API.Configuration.ServiceHostConfiguration) Implements Linx.API.Interfaces.ILinxServiceProviderBase.ConnectService
+            Connect(If(c Is Nothing, Nothing, c.Master))
+        End Sub
+
+        ''' <summary>Disconnects a hosted service facade from the program (the host is closing).</summary>
+        Public Overridable Sub DisconnectService() Implements Linx.API.Interfaces.ILinxServiceProviderBase.DisconnectService
+            Connect(Nothing)
         End Sub
 
     End Class

@@ -5,7 +5,7 @@ Namespace Addin
     ''' continuous analyses, module jumps and property-extension values. The contract members go to
     ''' the program's part through IAddInDataApplicationInterface, the others by name.
     ''' </summary>
-    Public Class AddInDataApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInDataApplicationInterface
+    Public Class AddInDataApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInDataApplicationInterface, Interfaces.LinxData
 
         ''' <summary>Where data comes from; the names that mean the same route share a value.</summary>
         Public Enum EnumDataSourceRoute

@@ -3,7 +3,7 @@ Namespace Addin
     ''' <summary>
     ''' The program's messaging for add-ins: reports sent by e-mail.
     ''' </summary>
-    Public Class AddInMessagingApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInMessagingInterface
+    Public Class AddInMessagingApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInMessagingInterface, Interfaces.LinxMessaging
 
         Public Sub New()
         End Sub
@@ -18,7 +18,7 @@ Namespace Addin
             End Get
         End Property
 
-        Public Function SendReport(e As Arguments.DataReportArgument) As Response.BasicResponse Implements Interfaces.IAddInMessagingInterface.SendReport
+        Public Function SendReport(e As Arguments.DataReportArgument) As Response.BasicResponse Implements Interfaces.IAddInMessagingInterface.SendReport, Interfaces.LinxMessaging.SendReport
             Return CType(Host, Interfaces.IAddInMessagingInterface).SendReport(e)
         End Function
 

@@ -4,7 +4,7 @@ Namespace Addin
     ''' The program's monitor for add-ins (e.garleDor.Monitor): event log, benchmarks, notifications,
     ''' the system state and the event subscription of remote clients.
     ''' </summary>
-    Public Class AddInMonitorApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInMonitorInterface
+    Public Class AddInMonitorApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInMonitorInterface, Interfaces.LinxMonitor
 
         Public Sub New()
         End Sub
@@ -66,11 +66,11 @@ Namespace Addin
             Return CType(Host.GetLAllLogEvents(), Response.GenericResponse(Of List(Of Abstracts.LogEvent)))
         End Function
 
-        Public Overridable Function SubscribeToEvents() As Response.GenericResponse(Of Boolean) Implements Interfaces.IAddInMonitorInterface.SubscribeToEvents
+        Public Overridable Function SubscribeToEvents() As Response.GenericResponse(Of Boolean) Implements Interfaces.IAddInMonitorInterface.SubscribeToEvents, Interfaces.LinxServerClientRegistrationInterface.SubscribeToEvents
             Return Contract.SubscribeToEvents()
         End Function
 
-        Public Overridable Function UnSubscribeToEvents() As Response.GenericResponse(Of Boolean) Implements Interfaces.IAddInMonitorInterface.UnSubscribeToEvents
+        Public Overridable Function UnSubscribeToEvents() As Response.GenericResponse(Of Boolean) Implements Interfaces.IAddInMonitorInterface.UnSubscribeToEvents, Interfaces.LinxServerClientRegistrationInterface.UnSubscribeToEvents
             Return Contract.UnSubscribeToEvents()
         End Function
 

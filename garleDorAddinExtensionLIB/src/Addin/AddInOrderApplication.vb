@@ -6,7 +6,7 @@ Namespace Addin
     ''' program's order part by name: its contract (IAddInOrderApplicationInterface) names a type of
     ''' the program and so lives in the program.
     ''' </summary>
-    Public Class AddInOrderApplication : Inherits AddInApplicationBase
+    Public Class AddInOrderApplication : Inherits AddInApplicationBase : Implements Interfaces.LinxOrder
 
         ''' <summary>The data points of an account, its positions and the orders linked to a run.</summary>
         Public Enum EnumOrderDatPointType

@@ -3,7 +3,7 @@ Namespace Addin
     ''' <summary>
     ''' The program's robot part, as the add-ins and remote clients reach it.
     ''' </summary>
-    Public Class AddInRobotApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInRobotApplicationInterface
+    Public Class AddInRobotApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInRobotApplicationInterface, Interfaces.LinxRobot
 
         Public Sub New()
         End Sub

@@ -4,7 +4,7 @@ Namespace Addin
     ''' The program's system services for add-ins (e.garleDor.SystemInfo): its folders, its add-in
     ''' folders, ping and the watching of script files.
     ''' </summary>
-    Public Class AddInSystemInfoApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInSystemInfoInterface
+    Public Class AddInSystemInfoApplication : Inherits AddInApplicationBase : Implements Interfaces.IAddInSystemInfoInterface, Interfaces.LinxSystemInfo
 
         ''' <summary>
         ''' The program's folders. The program places them by number: 0 to 2, 7 to 9, 11, 12, 14 and
@@ -61,11 +61,11 @@ Namespace Addin
             End Get
         End Property
 
-        Public Function GetAddinDllPaths() As Response.GenericResponse(Of List(Of String)) Implements Interfaces.IAddInSystemInfoInterface.GetAddinDllPaths
+        Public Function GetAddinDllPaths() As Response.GenericResponse(Of List(Of String)) Implements Interfaces.IAddInSystemInfoInterface.GetAddinDllPaths, Interfaces.LinxSystemInfo.GetAddinDllPaths
             Return Contract.GetAddinDllPaths()
         End Function
 
-        Public Function Ping() As Response.BasicResponse Implements Interfaces.IAddInSystemInfoInterface.Ping
+        Public Function Ping() As Response.BasicResponse Implements Interfaces.IAddInSystemInfoInterface.Ping, Interfaces.LinxSystemInfo.Ping
             Return Contract.Ping()
         End Function
 
