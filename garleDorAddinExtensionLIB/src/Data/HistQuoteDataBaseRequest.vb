@@ -81,7 +81,22 @@ Namespace Data
             Candle = Candlestick
         End Enum
 
+        Private _ID As String
+        ''' <summary>The chart's key (for the disk cache): set explicitly, or made from the request by GetID.</summary>
         Public Property ID As String
+            Get
+                Return If(_ID, GetID(Interval))
+            End Get
+            Set(value As String)
+                _ID = value
+            End Set
+        End Property
+
+        ''' <summary>The key of this chart at another bar interval: symbol, interval, time span and dates.</summary>
+        Public Function GetID(e As EnumBarInterval) As String
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0}_{1}_{2}_{3:yyyyMMddHHmm}_{4:yyyyMMddHHmm}",
+                                 If(Symbol, "").ToUpperInvariant, CInt(e), CInt(Time_Span), StartTime, EndTime)
+        End Function
         Public Property Quote As New Abstracts.Quote
         Public Property Interval As EnumBarInterval = EnumBarInterval.MiniTick_5
         Public Property Time_Span As EnumBarTimeSpan = EnumBarTimeSpan.Today
@@ -112,7 +127,7 @@ Namespace Data
         ''' <summary>Copies the request's own settings from another request.</summary>
         Public Sub CopyRequestFrom(e As HistQuoteDataBaseRequest)
             If e Is Nothing Then Exit Sub
-            ID = e.ID
+            _ID = e._ID
             Quote = e.Quote
             Interval = e.Interval
             Time_Span = e.Time_Span

@@ -100,6 +100,32 @@ Namespace Data
             Return d.Date.AddTicks((d.TimeOfDay.Ticks \ t) * t)
         End Function
 
+        ''' <summary>
+        ''' The bars combined into bars of a longer interval (e.g. 1-minute bars into 5-minute bars):
+        ''' each group of bars that fall in the same period becomes one bar (first open, highest
+        ''' high, lowest low, last close, total volume) dated at the period's start.
+        ''' </summary>
+        Public Function ConvertTo(e As EnumBarInterval) As HistoricalDataPointChain
+            Dim r As New HistoricalDataPointChain(Me)
+            r.Interval = e
+            r.ID = Nothing
+            For Each g In Data.Where(Function(d) d IsNot Nothing).OrderBy(Function(d) d.Date).GroupBy(Function(d) PeriodStart(d.Date, e))
+                r.Data.Add(New HistoricalDataPoint(g.Key, g.First.Open, g.Max(Function(d) d.High), g.Min(Function(d) d.Low), g.Last.Close, g.Sum(Function(d) d.Volume)))
+            Next
+            Return r
+        End Function
+
+        Private Shared Function PeriodStart(d As DateTime, e As EnumBarInterval) As DateTime
+            Select Case e
+                Case EnumBarInterval.Yearly_364 : Return New DateTime(d.Year, 1, 1)
+                Case EnumBarInterval.Monthly_30 : Return New DateTime(d.Year, d.Month, 1)
+                Case EnumBarInterval.Weekly_7 : Return d.Date.AddDays(-((7 + CInt(d.DayOfWeek) - CInt(DayOfWeek.Monday)) Mod 7))
+                Case EnumBarInterval.Daily_1 : Return d.Date
+            End Select
+            Dim t = IntervalToTicks(e)
+            Return d.Date.AddTicks((d.TimeOfDay.Ticks \ t) * t)
+        End Function
+
         ''' <summary>All bars as one: first open, highest high, lowest low, last close, total volume.</summary>
         Public Function CompressToSingleDataPoint() As HistoricalDataPoint
             If Not IsDataReady Then Return New HistoricalDataPoint

@@ -49,6 +49,10 @@ Namespace Model
             Dim one = c.CompressToSingleDataPoint
             Assert.Equal({10.0, 13.0, 9.0, 12.0}, {one.Open, one.High, one.Low, one.Close})
             Assert.Equal(200L, one.Volume)
+            c.Data.Add(Bar(#12/14/2026 9:45:00 AM#, 12, 12.5, 11, 11.5))
+            Dim quarter = c.ConvertTo(HistQuoteDataBaseRequest.EnumBarInterval.FifteenMinutes)
+            Assert.Equal({#12/14/2026 9:30:00 AM#, #12/14/2026 9:45:00 AM#}, quarter.Data.Select(Function(d) d.Date).ToArray)
+            Assert.Equal({13.0, 12.5}, quarter.HighValues)
         End Sub
 
     End Class
