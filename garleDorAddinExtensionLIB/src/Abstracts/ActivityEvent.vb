@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>The program activities the messaging application announces (start-up, permissions, orders, fills, robots), each of which can play a sound.</summary>
     <Serializable()> Public Class ActivityEvent
         Inherits BaseAbstract
 

@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>The root of the order types: where an order came from and how a trailing price moves (by value or by percent).</summary>
     <Serializable()> Public Class OrderBaseSupersub
         Inherits SubscriptionObject
 

@@ -1,5 +1,6 @@
 Namespace Abstracts
 
+    ''' <summary>The commands an order manager can give for an order: cancel it, cancel all, modify it.</summary>
     <Serializable()> Public Class OrderCommand
         Inherits BaseAbstract
 

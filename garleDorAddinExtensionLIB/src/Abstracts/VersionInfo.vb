@@ -1,4 +1,9 @@
 Namespace Abstracts
+    ''' <summary>
+    ''' A release of the program: its version, engine version, whether the update is forced (and
+    ''' from which version), its description and the minimum version it needs. One type for the
+    ''' updater (003) and the trading desk (008), which writes it to garleDorVersion_WPF.XML.
+    ''' </summary>
     <Serializable()>
     Public Class VersionInfo
         Inherits BaseAbstract

@@ -1,5 +1,6 @@
 Namespace Enums
 
+    ''' <summary>The time unit a rate (change per unit of time) is expressed in.</summary>
     Public Enum EnumMarketCycleUnit
         Minute
     End Enum

@@ -1,5 +1,6 @@
 Namespace Enums
 
+    ''' <summary>How values are averaged: simple mean, exponential, or median.</summary>
     Public Enum EnumMathAverageType
         Sma
         EMA

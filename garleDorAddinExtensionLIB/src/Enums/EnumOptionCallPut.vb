@@ -1,5 +1,6 @@
 Namespace Enums
 
+    ''' <summary>The side of an option: call or put.</summary>
     Public Enum EnumOptionCallPut
         Call_Option
         Put_Option
