@@ -7,6 +7,15 @@ Namespace Abstracts
         Public Property accountDesc As String
         Public Property Title As String
 
+        ''' <summary>How lists show the account: its title, else its description, else its number.</summary>
+        Public ReadOnly Property DisplayName As String
+            Get
+                If Not String.IsNullOrEmpty(Title) Then Return Title
+                If Not String.IsNullOrEmpty(accountDesc) Then Return accountDesc
+                Return accountID
+            End Get
+        End Property
+
         Public Function IsPracticeAccount() As Boolean
             Return OrderBase.IsPracticeAccount(accountID)
         End Function

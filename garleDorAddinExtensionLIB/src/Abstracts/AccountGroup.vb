@@ -7,6 +7,12 @@ Namespace Abstracts
         Public Property Title As String
         Public Property Accounts As New List(Of Account)
 
+        Public ReadOnly Property DisplayName As String
+            Get
+                Return Title
+            End Get
+        End Property
+
         Public Sub New()
         End Sub
 

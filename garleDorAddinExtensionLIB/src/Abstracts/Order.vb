@@ -118,6 +118,17 @@ Namespace Abstracts
             Next
         End Sub
 
+        ''' <summary>The leg of this tree (at any depth) named by e.RelativeGUID, or Nothing.</summary>
+        Public Function GetRelativeOrder(e As OrderProxy) As Order
+            If e Is Nothing Then Return Nothing
+            For Each o In Orders
+                If CommonShared.StringEquals(o.ItemGUID, e.RelativeGUID) Then Return o
+                Dim f = o.GetRelativeOrder(e)
+                If f IsNot Nothing Then Return f
+            Next
+            Return Nothing
+        End Function
+
         Public Sub AddOrderHistory(o As OrderBase)
             If o IsNot Nothing Then OrderHistory.Add(New OrderHistoryReference(o))
         End Sub

@@ -8,6 +8,21 @@ Namespace Abstracts
 
         Public Property AssociatedOrder As Order
 
+        Private _OrderGUID As String
+        ''' <summary>The order (leg) asked about: set explicitly, or the associated order itself.</summary>
+        Public Property OrderGUID As String
+            Get
+                If _OrderGUID IsNot Nothing OrElse AssociatedOrder Is Nothing Then Return _OrderGUID
+                Return AssociatedOrder.ItemGUID
+            End Get
+            Set(value As String)
+                _OrderGUID = value
+            End Set
+        End Property
+
+        ''' <summary>A related leg of the same order tree to look up.</summary>
+        Public Property RelativeGUID As String
+
         Public Sub New()
         End Sub
 

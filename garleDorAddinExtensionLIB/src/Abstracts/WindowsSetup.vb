@@ -15,6 +15,7 @@ Namespace Abstracts
         Public Property CanResize As Boolean = True
         Public Property SavesToLayout As Boolean = True
         Public Property AllowOnlyOnePerLayoutView As Boolean
+        Public Property IsMaximized As Boolean
 
     End Class
 
