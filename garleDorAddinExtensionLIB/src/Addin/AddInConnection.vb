@@ -9,7 +9,6 @@ Namespace Addin
 
         Private Shared _Current As AddInConnection
 
-        Private _Data As AddInDataApplication
         Private _Order As AddInOrderApplication
         Private _SystemInfo As AddInSystemInfoApplication
         Private _Monitor As AddInMonitorApplication
@@ -33,13 +32,6 @@ Namespace Addin
             Set(value As AddInConnection)
                 _Current = value
             End Set
-        End Property
-
-        Public ReadOnly Property Data As AddInDataApplication
-            Get
-                If _Data Is Nothing Then _Data = New AddInDataApplication(Master)
-                Return _Data
-            End Get
         End Property
 
         Public ReadOnly Property Order As AddInOrderApplication

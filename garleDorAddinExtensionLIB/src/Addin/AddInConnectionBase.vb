@@ -26,6 +26,16 @@ Namespace Addin
 
         Public Property RuntimeMode As EnumRuntimeMode
 
+        Private _Data As AddInDataApplication
+
+        ''' <summary>The program's market data.</summary>
+        Public ReadOnly Property Data As AddInDataApplication
+            Get
+                If _Data Is Nothing Then _Data = New AddInDataApplication(Master)
+                Return _Data
+            End Get
+        End Property
+
         Public Event OnProgress(Progress As Integer)
 
         ''' <summary>Reports how far a running add-in or script is, in percent (kept within 0 to 100).</summary>

@@ -24,6 +24,15 @@ Namespace Addin
             End Set
         End Property
 
+        ''' <summary>The current time: the program's, which a back test sets to its simulated time.</summary>
+        Public ReadOnly Property Now As Date
+            Get
+                Dim c = AddinConnection
+                Dim d = If(c Is Nothing, Nothing, c.DataSourceContext)
+                Return If(d Is Nothing, Date.Now, d.CurrentTime)
+            End Get
+        End Property
+
         ''' <summary>The title the host shows for the solution.</summary>
         Public Overridable Function GetSolutionTitle() As String
             Dim a = AddinInfo

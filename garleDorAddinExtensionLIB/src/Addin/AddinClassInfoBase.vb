@@ -6,7 +6,7 @@ Namespace Addin
     ''' list per bucket; the other names of EnumAddinType that add-ins use are aliases of those buckets
     ''' (same value), so every add-in lands in a list the program shows.
     ''' </summary>
-    <Serializable()> Public Class AddinClassInfoBase : Inherits Abstracts.SuperBaseAbstract
+    <Serializable()> Public Class AddinClassInfoBase : Inherits Abstracts.SuperSubBaseAbstract
 
         Public Enum EnumAddinType
             None = 0

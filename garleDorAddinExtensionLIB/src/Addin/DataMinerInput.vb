@@ -6,7 +6,7 @@ Namespace Addin
     <Serializable()> Public Class DataMinerInput : Inherits InputBase
 
         ''' <summary>The child results the host hands the data miner.</summary>
-        <Attributes.HideFormMember()> Public Property Sources As New List(Of DataMiningSource)
+        <Attributes.HideFormMember()> Public Property DataSource As New List(Of DataMiningSource)
 
     End Class
 

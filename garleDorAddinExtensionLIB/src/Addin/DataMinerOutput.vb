@@ -5,7 +5,7 @@ Namespace Addin
     ''' </summary>
     <Serializable()> Public Class DataMinerOutput : Inherits OutputTechnicalBase
 
-        Public Property Data As New List(Of DataMinerOutputItem)
+        Public Property Data As New List(Of SignalOutputItem)
 
         Public Overrides Function GetOutputValue(Key As String) As Double?
             If Data.Count = 0 Then Return Nothing

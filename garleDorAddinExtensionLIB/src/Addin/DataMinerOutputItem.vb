@@ -1,22 +1,17 @@
 Namespace Addin
 
     ''' <summary>
-    ''' One finding of a data miner: a value, the time it belongs to and the signal it stands for.
+    ''' One finding of a data miner: a signal with a value and the time it belongs to; a data miner's
+    ''' output takes these and plain signals alike.
     ''' </summary>
-    <Serializable()> Public Class DataMinerOutputItem
+    <Serializable()> Public Class DataMinerOutputItem : Inherits SignalOutputItem
 
         Public Sub New()
         End Sub
 
         Public Sub New(Value As Decimal, [Date] As Date, SignalType As SignalOutputItem.EnumSignalType)
-            Me.Value = Value
-            Me.Date = [Date]
-            Me.SignalType = SignalType
+            MyBase.New(Value, [Date], SignalType)
         End Sub
-
-        Public Property Value As Decimal
-        Public Property [Date] As Date
-        Public Property SignalType As SignalOutputItem.EnumSignalType
 
     End Class
 

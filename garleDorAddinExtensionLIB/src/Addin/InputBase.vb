@@ -19,6 +19,12 @@ Namespace Addin
             CommandPromptEditor = 3
         End Enum
 
+        ''' <summary>The weight of this condition's result when a weighting data miner averages its children.</summary>
+        Public Property Addin_Weighting As Decimal = 1D
+
+        ''' <summary>Which results of this condition a weighting data miner takes in.</summary>
+        Public Property Addin_Weighting_Behavior As Interfaces.EnumAddin_Weighting_Behavior
+
         ''' <summary>The named values this input's add-in offers to property extensions (none by default).</summary>
         Public Overridable Function GetPropertyExtensionOutputValueList() As List(Of PropertyExtensionOutputValueItem)
             Return New List(Of PropertyExtensionOutputValueItem)

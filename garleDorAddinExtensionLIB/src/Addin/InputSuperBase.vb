@@ -23,6 +23,13 @@ Namespace Addin
             End Set
         End Property
 
+        ''' <summary>The Display attribute (title, description) of o's property PropertyName, or Nothing.</summary>
+        Public Shared Function GetPropertyDisplayAttribute(o As Object, PropertyName As String) As ComponentModel.DataAnnotations.DisplayAttribute
+            Dim p = Abstracts.SuperSubBaseAbstract.GetPropertyInfo(o, PropertyName)
+            If p Is Nothing Then Return Nothing
+            Return CType(Attribute.GetCustomAttribute(p, GetType(ComponentModel.DataAnnotations.DisplayAttribute)), ComponentModel.DataAnnotations.DisplayAttribute)
+        End Function
+
         <Attributes.HideFormMember()> Public Property DataSourceContext As New Data.DataSourceContext
         <Attributes.HideFormMember()> Public Property AssociatedOrderInfo As Abstracts.OrderProxy
         <Attributes.HideFormMember()> Public Property StrategyID As String

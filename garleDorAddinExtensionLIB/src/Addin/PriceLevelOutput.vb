@@ -7,6 +7,19 @@ Namespace Addin
 
         Public Property Data As New List(Of PriceLevelOutputItem)
 
+        ' Kept as Object so that the class also loads where WPF is missing (the tests under Mono).
+        <NonSerialized()> Private _Pen As Object
+
+        ''' <summary>The pen the levels are drawn with.</summary>
+        Public Property Pen As System.Windows.Media.Pen
+            Get
+                Return CType(_Pen, System.Windows.Media.Pen)
+            End Get
+            Set(value As System.Windows.Media.Pen)
+                _Pen = value
+            End Set
+        End Property
+
         Public Sub Add(e As PriceLevelOutputItem)
             Data.Add(e)
         End Sub

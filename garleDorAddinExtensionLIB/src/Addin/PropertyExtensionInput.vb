@@ -9,6 +9,16 @@ Namespace Addin
 
         <Attributes.GeneratesCustomListOnDataForm()> Public Property Target_Property As String
 
+        ''' <summary>The property Target_Property names on the input of the condition being edited, or Nothing.</summary>
+        <Attributes.HideFormMember(), Xml.Serialization.XmlIgnore()>
+        Public ReadOnly Property Target_PropertyInfo As Reflection.PropertyInfo
+            Get
+                Dim c = GetAddinEditorContext()
+                If c.Current Is Nothing OrElse c.Current.Input Is Nothing OrElse String.IsNullOrEmpty(Target_Property) Then Return Nothing
+                Return c.Current.Input.GetType.GetProperty(Target_Property)
+            End Get
+        End Property
+
         <NonSerialized()> Public Event OnRequestAddinContext(ByRef obj As AddinEditorContext) Implements Interfaces.IRequestAddinEditorContext.OnRequestAddinContext
 
         ''' <summary>The condition being edited, as the data form's listeners fill it in.</summary>

@@ -3,18 +3,18 @@ Namespace Addin
     ''' <summary>
     ''' The decision of a quote signal on the current quote.
     ''' </summary>
-    <Serializable()> Public Class QuoteSignalOutputItem
+    <Serializable()> Public Class QuoteSignalOutputItem : Inherits TechnicalOutputItem
 
         Public Sub New()
+            Me.Date = Now
         End Sub
 
         Public Sub New(SignalType As SignalOutputItem.EnumSignalType)
+            Me.New()
             Me.SignalType = SignalType
         End Sub
 
         Public Property SignalType As SignalOutputItem.EnumSignalType
-        Public Property Value As Decimal
-        Public Property [Date] As Date = Now
 
     End Class
 

@@ -74,10 +74,11 @@ Namespace Addin
             End If
         End Sub
 
-        Public Sub New(Value As Decimal, [Date] As Date, SignalType As EnumSignalType)
-            Me.Value = Value
+        ''' <summary>A signal at a price (field) and time.</summary>
+        Public Sub New(field As Decimal, [Date] As Date, Signal As EnumSignalType)
+            Me.Value = field
             Me.Date = [Date]
-            Me.SignalType = SignalType
+            Me.SignalType = Signal
         End Sub
 
         Public Property Value As Decimal
@@ -96,6 +97,12 @@ Namespace Addin
                 Return SignalType = EnumSignalType.Sell
             End Get
         End Property
+
+        ''' <summary>The candle of the signal, or, without one, a candle whose prices are all the signal's value at its time.</summary>
+        Public Function ToHistoricalDataPoint() As Data.HistoricalDataPoint
+            If Data IsNot Nothing Then Return Data
+            Return New Data.HistoricalDataPoint With {.Date = Me.Date, .Open = Value, .High = Value, .Low = Value, .Close = Value}
+        End Function
 
         ''' <summary>True when the filter keeps this signal.</summary>
         Public Function IsIncluded(f As BuySellInclusionFilter) As Boolean

@@ -5,7 +5,7 @@ Namespace Addin
     ''' </summary>
     <Serializable()> Public Class TechnicalDataChain
 
-        <NonSerialized()> Private _Pen As System.Windows.Media.Pen
+        <NonSerialized()> Private _Pen As Object ' Object: the class also loads where WPF is missing (the tests under Mono)
 
         Public Sub New()
         End Sub

@@ -8,6 +8,18 @@ Namespace Addin
 
         Public Property Data As New List(Of TechnicalDataChain)
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>One line, titled by the price point, of that price point (open, high, low, close ...) of each candle.</summary>
+        Public Sub New(Candles As Data.HistoricalDataPointChain, PricePoint As Data.HistoricalDataPoint.EnumPricePointType)
+            Dim line As New TechnicalDataChain(PricePoint.ToString)
+            If Candles IsNot Nothing AndAlso Candles.Data IsNot Nothing Then
+                line.Data.AddRange(Candles.Data.Select(Function(c) New TechnicalOutputItem(c.GetPricePointValue(PricePoint), c.Date)))
+            End If
+            Add(line)
+        End Sub
+
         Public Sub Add(e As TechnicalDataChain)
             Data.Add(e)
         End Sub

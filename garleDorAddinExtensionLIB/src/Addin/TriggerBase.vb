@@ -14,8 +14,16 @@ Namespace Addin
             DataSourceContext.CopyFrom(e)
         End Sub
 
+        ''' <summary>The part of an order a trigger is offered for (the price tower's entry, stop-loss or target point, or the order alone).</summary>
+        Public Enum EnumOrderLegType
+            Order_Leg_Only
+            Entry
+            StopLoss
+            Target
+        End Enum
+
         ''' <summary>True when the trigger applies to an order leg of the given type; all by default.</summary>
-        Public Overridable Function Triggers(e As Abstracts.OrderBase.EnumOrderLegType) As Boolean
+        Public Overridable Function Triggers(e As EnumOrderLegType) As Boolean
             Return True
         End Function
 

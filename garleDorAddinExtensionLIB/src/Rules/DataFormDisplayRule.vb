@@ -23,6 +23,13 @@ Namespace Rules
             End If
         End Sub
 
+        ''' <summary>Swaps the two lists: what was to be shown is hidden and the other way round.</summary>
+        Public Sub Invert()
+            Dim s = ShowProperties
+            ShowProperties = HideProperties
+            HideProperties = s
+        End Sub
+
     End Class
 
 End Namespace

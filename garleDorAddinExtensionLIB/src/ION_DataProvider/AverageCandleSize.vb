@@ -1,4 +1,4 @@
-Namespace Indicators
+Namespace ION_DataProvider
 
     ''' <summary>
     ''' The average size of the candles of a chain: high to low (full size) or open to close (body).

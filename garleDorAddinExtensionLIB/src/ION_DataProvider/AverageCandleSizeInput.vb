@@ -1,4 +1,4 @@
-Namespace Indicators
+Namespace ION_DataProvider
 
     ''' <summary>
     ''' Which size of a candle AverageCandleSize measures.
