@@ -325,7 +325,10 @@ Namespace Abstracts
 
         Public Enum EnumMarketSession
             Regular
-            Extended
+            ExtendedHours
+            enum_MarketSession_CollarTime
+            Normal = Regular
+            Extended = ExtendedHours
         End Enum
 
         Public Property marketSession As EnumMarketSession
