@@ -1,7 +1,8 @@
 Namespace Abstracts
 
+    ''' <summary>The root of the order types: where an order came from and how a trailing price moves (by value or by percent).</summary>
     <Serializable()> Public Class OrderBaseSupersub
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumOrderOrigin
             Backtesting
@@ -19,6 +20,8 @@ Namespace Abstracts
             NotSet
             Value
         End Enum
+
+        Public Property TrailByType As EnumTrailByType
 
     End Class
 
