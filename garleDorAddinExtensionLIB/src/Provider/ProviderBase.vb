@@ -64,13 +64,20 @@ Namespace Provider
 
 #Region "Identity"
 
-        Public Property ProviderID As String
+        ''' <summary>The provider's id (orders' BrokerID): the UniqueGUID of its catalogue entry.</summary>
+        Public ReadOnly Property ProviderID As String
+            Get
+                Dim a = AddinInfo
+                Return If(a Is Nothing, Nothing, a.UniqueGUID)
+            End Get
+        End Property
+
         Public Property KeyName As String
 
         ''' <summary>The provider's catalogue entry; by default named after KeyName.</summary>
         Public Overridable ReadOnly Property AddinInfo As Addin.AddinClassInfo Implements Interfaces.IAddinClassInfo.AddinInfo
             Get
-                Return New Addin.AddinClassInfo With {.Title = KeyName, .UniqueGUID = ProviderID, .Tag = KeyName}
+                Return New Addin.AddinClassInfo With {.Title = KeyName, .Tag = KeyName}
             End Get
         End Property
 
