@@ -50,6 +50,9 @@ Namespace AddinFramework
             rule.AddToogleType(New List(Of String) From {"Value_1", "Value_2"}, False)
             Assert.Equal({"Output_Value"}, rule.ShowProperties)
             Assert.Equal({"Value_1", "Value_2"}, rule.HideProperties)
+            rule.Invert()
+            Assert.Equal({"Value_1", "Value_2"}, rule.ShowProperties)
+            Assert.Equal({"Output_Value"}, rule.HideProperties)
         End Sub
 
     End Class
