@@ -20,10 +20,10 @@ Namespace Addin
         End Enum
 
         ''' <summary>The weight of this condition's result when a weighting data miner averages its children.</summary>
-        Public Property Addin_Weighting As Decimal = 1D
+        <Attributes.StrategyWeightingProperty()> Public Property Addin_Weighting As Decimal = 1D
 
         ''' <summary>Which results of this condition a weighting data miner takes in.</summary>
-        Public Property Addin_Weighting_Behavior As Interfaces.EnumAddin_Weighting_Behavior
+        <Attributes.StrategyWeightingProperty()> Public Property Addin_Weighting_Behavior As Interfaces.EnumAddin_Weighting_Behavior
 
         ''' <summary>The named values this input's add-in offers to property extensions (none by default).</summary>
         Public Overridable Function GetPropertyExtensionOutputValueList() As List(Of PropertyExtensionOutputValueItem)
