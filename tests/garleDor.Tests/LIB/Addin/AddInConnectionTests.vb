@@ -15,6 +15,7 @@ Namespace AddinFramework
 
     Public Class FakeMaster
         Public ReadOnly Property Applications As New FakeApplications
+        Public Property DataSourceContext As Global.garleDor.Data.DataSourceContext
     End Class
 
     Friend Class SampleSignal : Inherits Global.garleDor.Addin.SignalBase
@@ -34,6 +35,15 @@ Namespace AddinFramework
             Dim q = New SampleSignal().AddinConnection.Data.Quote("IBM")
             Assert.Equal("IBM", q.symbol)
             Assert.Equal(12.5D, q.lastTrade)
+        End Sub
+
+        <Fact>
+        Public Sub ASolutionsTimeIsTheBackTestsSimulatedTime()
+            Dim master As New FakeMaster
+            master.DataSourceContext = New Global.garleDor.Data.DataSourceContext With {
+                .Route = Global.garleDor.Addin.AddInDataApplication.EnumDataSourceRoute.BackTest, .CurrentTime = #1/2/2020 10:30:00 AM#}
+            Dim solution As New SampleSignal With {.AddinConnection = New Global.garleDor.Addin.AddInConnection(master)}
+            Assert.Equal(#1/2/2020 10:30:00 AM#, solution.Now)
         End Sub
 
         <Fact>
