@@ -56,6 +56,53 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>The unrealized gain in percent of the cost (25 = 25 %).</summary>
+        Public ReadOnly Property Unrealized_PCT_Gain As Decimal
+            Get
+                Return If(costBasis = 0, 0D, UnrealizedGain / Math.Abs(costBasis) * 100)
+            End Get
+        End Property
+
+        ''' <summary>The gain in percent of the cost.</summary>
+        Public ReadOnly Property GainPCTN As Decimal
+            Get
+                Return If(costBasis = 0, 0D, Gain / Math.Abs(costBasis) * 100)
+            End Get
+        End Property
+
+        ''' <summary>The value of the position as the broker reports it.</summary>
+        Public Property marketValue As Decimal
+
+        ''' <summary>The position's quote (the same object as Quote).</summary>
+        Public ReadOnly Property InnerQuote As Quote
+            Get
+                Return Quote
+            End Get
+        End Property
+
+        Public ReadOnly Property IsOption As Boolean
+            Get
+                Return Quote IsNot Nothing AndAlso Quote.IsOption
+            End Get
+        End Property
+
+        Public ReadOnly Property callPut As OptionChainBase.EnumchainType
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.OptionType)
+            End Get
+        End Property
+
+        Public ReadOnly Property strikePrice As Decimal
+            Get
+                Return If(Quote Is Nothing, 0D, Quote.strikePrice)
+            End Get
+        End Property
+
+        Public Sub SetOptionExpirationDate(d As DateTime?)
+            If Quote Is Nothing Then Quote = New Quote
+            Quote.SetExpiration(d)
+        End Sub
+
         ''' <summary>An order that opens this position: buy for a long, sell short for a short, the position's quantity.</summary>
         Public Function ConvertToOrder() As Order
             Return New Order With {.accountID = accountID, .BrokerID = BrokerID, .Quote = Quote, .orderedQuantity = Math.Abs(qty),

@@ -96,7 +96,33 @@ Namespace Abstracts
             End Select
         End Function
 
+        ''' <summary>CompareValues for prices read as Double (the same rules).</summary>
+        Public Function CompareValues(Value As Double, [Operator] As EnumOperatorTypes, Value_1 As Double, Optional Value_2 As Double = 0) As Boolean
+            Select Case [Operator]
+                Case EnumOperatorTypes.Equal : Return Value = Value_1
+                Case EnumOperatorTypes.Greater_Than : Return Value > Value_1
+                Case EnumOperatorTypes.Less_Than : Return Value < Value_1
+                Case EnumOperatorTypes.GreaterThan_Or_Equal_To : Return Value >= Value_1
+                Case EnumOperatorTypes.LessThan_Or_Equal_To : Return Value <= Value_1
+                Case EnumOperatorTypes.Not_Equal : Return Value <> Value_1
+                Case EnumOperatorTypes.Between : Return Value >= Math.Min(Value_1, Value_2) AndAlso Value <= Math.Max(Value_1, Value_2)
+                Case EnumOperatorTypes.Outside : Return Value < Math.Min(Value_1, Value_2) OrElse Value > Math.Max(Value_1, Value_2)
+                Case EnumOperatorTypes.GreaterEqualTolerance : Return Value >= Value_1 - Math.Abs(Value_2)
+                Case Else : Return False
+            End Select
+        End Function
+
         Public Function CompareValues(Value As Decimal, [Operator] As EnumOperatorTypes_One_Operator, Value_1 As Decimal) As Boolean
+            Select Case [Operator]
+                Case EnumOperatorTypes_One_Operator.Greater_Than : Return Value > Value_1
+                Case EnumOperatorTypes_One_Operator.LessThan : Return Value < Value_1
+                Case EnumOperatorTypes_One_Operator.equals : Return Value = Value_1
+                Case EnumOperatorTypes_One_Operator.More_Than_Or_Equal_To : Return Value >= Value_1
+                Case Else : Return False
+            End Select
+        End Function
+
+        Public Function CompareValues(Value As Double, [Operator] As EnumOperatorTypes_One_Operator, Value_1 As Double) As Boolean
             Select Case [Operator]
                 Case EnumOperatorTypes_One_Operator.Greater_Than : Return Value > Value_1
                 Case EnumOperatorTypes_One_Operator.LessThan : Return Value < Value_1
@@ -148,6 +174,11 @@ Namespace Abstracts
         ''' <summary>Whether e has a child element named Key.</summary>
         Public Function KeyExist(e As XElement, Key As String) As Boolean
             Return e IsNot Nothing AndAlso e.Element(Key) IsNot Nothing
+        End Function
+
+        ''' <summary>A new document with an XML declaration (1.0, utf-8).</summary>
+        Public Function CreateNewXDocument() As XDocument
+            Return SuperBaseAbstract.CreateNewXDocument
         End Function
 
     End Module

@@ -102,6 +102,23 @@ Namespace Abstracts
         Public Property Quote As Quote
 
         Public Property Items As New ObjectModel.ObservableCollection(Of MarketCondition)
+        ''' <summary>The condition's values as entered (a price, a time ...).</summary>
+        Public Property Value1 As String
+        Public Property Value2 As String
+
+        <NonSerialized()> Private _Parent As MarketCondition
+        ''' <summary>The node that holds this one (set by Add and Load), or Nothing for a root.</summary>
+        Public ReadOnly Property Parent As MarketCondition
+            Get
+                Return _Parent
+            End Get
+        End Property
+
+        Public ReadOnly Property ParentConditionType As EnumConditionTypes
+            Get
+                Return If(_Parent Is Nothing, Nothing, _Parent.ConditionType)
+            End Get
+        End Property
         Public Property Addin As Addin.AddinClassInfo
         Public Property Input As Addin.InputBase
         <NonSerialized()> Private _AddinSolution As Object
@@ -150,10 +167,27 @@ Namespace Abstracts
             Items = New ObjectModel.ObservableCollection(Of MarketCondition)
             If e.Element("Items") IsNot Nothing Then
                 For Each i In e.Element("Items").Elements
-                    Items.Add(New MarketCondition(i))
+                    Add(New MarketCondition(i))
                 Next
             End If
         End Sub
+
+        Public Sub Add(c As MarketCondition)
+            c._Parent = Me
+            Items.Add(c)
+        End Sub
+
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+
+        Public Function HasConditions() As Boolean
+            Return Items IsNot Nothing AndAlso Items.Count > 0
+        End Function
+
+        Public Function HasEnabledConditions() As Boolean
+            Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled)
+        End Function
 
         Public Sub StampLastProcessed()
             LastProcessed = Now

@@ -18,6 +18,20 @@ Namespace Abstracts
             Me.Valid = Valid
         End Sub
 
+        Public ReadOnly Property HasErrors As Boolean
+            Get
+                Return Errors.HasErrors
+            End Get
+        End Property
+
+        Public Sub AddError(e As Exception)
+            Errors.Add(e)
+        End Sub
+
+        Public Sub AddError(e As String)
+            Errors.Add(e)
+        End Sub
+
         Public ReadOnly Property Has_Not_Error As Boolean
             Get
                 Return Not Errors.HasErrors

@@ -13,6 +13,23 @@ Namespace Abstracts
         Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
         Public Property Order As Order
         Public Property ValueOverrides As Object
+        ''' <summary>Whether the order (or idea) is being entered: global conditions check on entry or on exit.</summary>
+        Public Property IsEntering As Boolean
+        Public Property RobotGUID As String
+        Public Property IsRobot As Boolean
+        ''' <summary>The evaluation serves a property extension (the trade manager), not a trade decision.</summary>
+        Public Property OutputForPropertyExtensionsUse As Boolean
+        ''' <summary>The children's results a data-mining strategy runs on (its DataSource).</summary>
+        Public Property ChildData As List(Of Addin.DataMiningSource)
+        ''' <summary>Only the add-in's data output is wanted (the first pass of a data-mining strategy).</summary>
+        Public Property RequiresDataOutputOnly As Boolean
+        ''' <summary>The add-in's output is to be kept in the status's DataResult.</summary>
+        Public Property AttachDataResult As Boolean
+
+        ''' <summary>The order the conditions belong to, as the input sees it.</summary>
+        Public Function GetAssociatedOrderInfo() As OrderProxy
+            Return New OrderProxy(Order)
+        End Function
 
         Public Sub New()
         End Sub

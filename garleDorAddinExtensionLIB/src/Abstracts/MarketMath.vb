@@ -153,6 +153,16 @@ Namespace Abstracts
             Return d.Date.Add(SessionEnd)
         End Function
 
+        ''' <summary>Today's session start (the date of TimeEST).</summary>
+        Public Function IntraDayStartTime() As DateTime
+            Return IntraDayStartTime(TimeEST)
+        End Function
+
+        ''' <summary>Today's session end (the date of TimeEST).</summary>
+        Public Function IntraDayEndTime() As DateTime
+            Return IntraDayEndTime(TimeEST)
+        End Function
+
         Public Function GetConvertedToIntraDayStartTime(d As DateTime) As DateTime
             Return IntraDayStartTime(d)
         End Function

@@ -26,8 +26,14 @@ Namespace Abstracts
 
         Public Property IsFolder As Boolean
         Public Property Message As String
-        Public Property RequestPermission As Boolean
         Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
+        Public Property PermissionState As Security.PermissionRequest.EnumPermissionState
+        Public Property AlertSourceID As String
+        Public Property AlertTitle As String
+        Public Property AlertTarget As AlertItem.EnumAlertTarget
+        Public Property AlertSound As AlertItem.EnumSounds
+        ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
+        Public Property RelativePriceLegType As EnumRelativePriceLegType
         Public Property PlacementAttempt As Integer
         Public Property ProcessAfter As DateTime
         Public Property TimeStamped As DateTime
@@ -200,6 +206,81 @@ Namespace Abstracts
         Public Sub TimeStamp()
             TimeStamped = Now
         End Sub
+
+        ''' <summary>Asks for the user's permission before the order is placed, as the request says.</summary>
+        Public Sub RequestPermission(e As Security.PermissionRequest)
+            PermissionRequestType = e.PermissionRequestType
+            PermissionState = Security.PermissionRequest.EnumPermissionState.Required
+            If Not String.IsNullOrEmpty(e.AlertTitle) Then AlertTitle = e.AlertTitle
+        End Sub
+
+        ''' <summary>No permission is asked for, or it was granted.</summary>
+        Public Function HasPermission() As Boolean
+            Return PermissionRequestType = Security.PermissionRequest.EnumRequestType.NoneSet OrElse PermissionState = Security.PermissionRequest.EnumPermissionState.Granted
+        End Function
+
+        Public Sub ClearPermissions()
+            PermissionState = Security.PermissionRequest.EnumPermissionState.None
+        End Sub
+
+        Public Function HasAlert() As Boolean
+            Return AlertTarget <> AlertItem.EnumAlertTarget.None
+        End Function
+
+        Public Sub DropAlerts()
+            AlertTarget = AlertItem.EnumAlertTarget.None
+            AlertSound = AlertItem.EnumSounds.None
+        End Sub
+
+        Public Sub DropPriceConditions()
+            PriceConditions.Clear()
+        End Sub
+
+        ''' <summary>
+        ''' Forgets what the broker did with this order and its legs (numbers, status, fills,
+        ''' attempts, history, permission), so it can be placed as a new order.
+        ''' </summary>
+        Public Sub Reset()
+            orderId = Nothing
+            clientOrderId = Nothing
+            orderStatus = Nothing
+            filledQuantity = 0
+            executedPrice = 0
+            ProcessedQuantity = 0
+            TotalFilledOutstanding = 0
+            orderPlacedTime = Nothing
+            orderExecutedTime = Nothing
+            PlacementAttempt = 0
+            FailedAttempts = 0
+            ResponseExecutedPrice = 0
+            ResponseExecutedTime = Nothing
+            ResponseWasCancelled = False
+            OrderHistory.Clear()
+            ClearPermissions()
+            For Each o In Orders
+                o.Reset()
+            Next
+        End Sub
+
+        ''' <summary>The side a for the quote type: the option form (buy to open ...) for options, else the stock form.</summary>
+        Public Shared Function ConvertOrderAction(a As enumOrderAction, t As Quote.EnumType) As enumOrderAction
+            If t = Quote.EnumType.Option Then
+                Select Case a
+                    Case enumOrderAction.Buy : Return enumOrderAction.Buy_Open
+                    Case enumOrderAction.Sell, enumOrderAction.Sell_to_Cover : Return enumOrderAction.Sell_Close
+                    Case enumOrderAction.SellShort : Return enumOrderAction.Sell_Open
+                    Case enumOrderAction.Buy_to_Cover : Return enumOrderAction.Buy_Close
+                End Select
+            Else
+                Select Case a
+                    Case enumOrderAction.Buy_Open : Return enumOrderAction.Buy
+                    Case enumOrderAction.Sell_Close : Return enumOrderAction.Sell
+                    Case enumOrderAction.Sell_Open : Return enumOrderAction.SellShort
+                    Case enumOrderAction.Buy_Close : Return enumOrderAction.Buy_to_Cover
+                End Select
+            End If
+            Return a
+        End Function
 
         Public Sub DropAllConditions()
             DropLegConditions()

@@ -18,6 +18,28 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>The option's strike, kept on the row's quote.</summary>
+        Public Property strikePrice As Decimal
+            Get
+                Return If(Quote Is Nothing, 0D, Quote.strikePrice)
+            End Get
+            Set(value As Decimal)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.strikePrice = value
+            End Set
+        End Property
+
+        ''' <summary>The option's expiration, kept on the row's quote.</summary>
+        Public Property ExpirationDate As DateTime
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.GetExpiration)
+            End Get
+            Set(value As DateTime)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.SetExpiration(If(value = Nothing, CType(Nothing, DateTime?), value))
+            End Set
+        End Property
+
         Public Function GetBuySellTitle() As String
             Return orderAction.ToString.Replace("_", " ")
         End Function

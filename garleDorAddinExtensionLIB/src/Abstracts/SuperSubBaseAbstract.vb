@@ -70,6 +70,16 @@ Namespace Abstracts
             SetPropertyByName(Me, p.Name, Value)
         End Sub
 
+        ''' <summary>Sets o's property p from a value or its text.</summary>
+        Public Sub SetProperty(o As Object, p As PropertyInfo, Value As Object)
+            SetPropertyByName(o, p.Name, Value)
+        End Sub
+
+        ''' <summary>Sets this object's property MemberName from a value or its text.</summary>
+        Public Overloads Sub SetPropertyByName(MemberName As String, Value As Object)
+            SetPropertyByName(Me, MemberName, Value)
+        End Sub
+
     End Class
 
 End Namespace

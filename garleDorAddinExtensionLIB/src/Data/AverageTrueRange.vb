@@ -34,6 +34,17 @@ Namespace Data
             End If
         End Sub
 
+        ''' <summary>The average true range of consecutive bars (the first against nothing); 0 without bars.</summary>
+        Public Shared Function GetATRTrueRange(Bars As IEnumerable(Of HistoricalDataPoint), True_Range_Type As HistoricalDataPoint.EnumTrueRangeType) As Double
+            Dim ranges As New List(Of Double)
+            Dim previous As HistoricalDataPoint = Nothing
+            For Each b In Bars.Where(Function(x) x IsNot Nothing)
+                ranges.Add(b.GetTrueRange(previous, True_Range_Type))
+                previous = b
+            Next
+            Return If(ranges.Count = 0, 0, ranges.Average)
+        End Function
+
     End Class
 
 End Namespace

@@ -82,6 +82,10 @@ Namespace Data
             Me.Volume = Volume
         End Sub
 
+        Public Sub New(Open As Double, High As Double, Low As Double, Close As Double, Volume As Long, [Date] As DateTime)
+            Me.New([Date], Open, High, Low, Close, Volume)
+        End Sub
+
         Public Function IsBullish() As Boolean
             Return Close > Open
         End Function
@@ -167,13 +171,18 @@ Namespace Data
             End Select
         End Function
 
-        Private Shared Function Compare(v As Double, Percentage As Decimal, o As Abstracts.CommonShared.EnumOperatorTypes) As Boolean
-            Return Abstracts.CommonShared.CompareValues(CDec(v), o, Percentage, 0D)
+        Private Shared Function Compare(v As Double, Percentage As Decimal, o As Abstracts.CommonShared.EnumOperatorTypes, Optional Percentage2 As Decimal = 0D) As Boolean
+            Return Abstracts.CommonShared.CompareValues(CDec(v), o, Percentage, Percentage2)
         End Function
 
-        ''' <summary>Whether the body's share of the bar (in percent) compares to Percentage.</summary>
+        ''' <summary>Whether the body's share of the bar (0.4 = 40 %) compares to Percentage.</summary>
         Public Function HasBodyPercentage(Percentage As Decimal, o As Abstracts.CommonShared.EnumOperatorTypes) As Boolean
             Return Compare(ShareOfBar(BodySize), Percentage, o)
+        End Function
+
+        ''' <summary>Whether the body's share of the bar compares to two bounds (Between: 0.01, 0.4).</summary>
+        Public Function HasBodyPercentage(Percentage1 As Decimal, Percentage2 As Decimal, o As Abstracts.CommonShared.EnumOperatorTypes) As Boolean
+            Return Compare(ShareOfBar(BodySize), Percentage1, o, Percentage2)
         End Function
 
         Public Function HasTopTailPercentage(Percentage As Decimal, o As Abstracts.CommonShared.EnumOperatorTypes) As Boolean
@@ -186,7 +195,7 @@ Namespace Data
 
         Private Function ShareOfBar(v As Double) As Double
             If FullSize = 0 Then Return 0
-            Return v / FullSize * 100
+            Return v / FullSize
         End Function
 
         ''' <summary>The bar as a point: X is its time (MarketMath.DateToValue), Y its close.</summary>

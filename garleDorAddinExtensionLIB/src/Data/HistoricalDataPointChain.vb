@@ -78,6 +78,18 @@ Namespace Data
             End Select
         End Function
 
+        Public Sub Add(e As HistoricalDataPoint)
+            Data.Add(e)
+        End Sub
+
+        Public Sub AddRange(e As IEnumerable(Of HistoricalDataPoint))
+            Data.AddRange(e)
+        End Sub
+
+        Public Sub Clear()
+            Data.Clear()
+        End Sub
+
         Public Function IndexOf(e As HistoricalDataPoint) As Integer
             Return Data.IndexOf(e)
         End Function
@@ -86,6 +98,19 @@ Namespace Data
         Public Shared Function IntervalToTicks(e As EnumBarInterval) As Long
             If e > SecondsBase Then Return TimeSpan.FromSeconds(e - SecondsBase).Ticks
             Return TimeSpan.FromMinutes(e).Ticks
+        End Function
+
+        ''' <summary>The time n bars of the interval take.</summary>
+        Public Shared Function ConvertCandleToTime(n As Integer, e As EnumBarInterval) As TimeSpan
+            Return TimeSpan.FromTicks(n * IntervalToTicks(e))
+        End Function
+
+        Public Shared Function IntervalToTimeSpan(e As EnumBarInterval) As TimeSpan
+            Return TimeSpan.FromTicks(IntervalToTicks(e))
+        End Function
+
+        Public Shared Function IntervalToMinutes(e As EnumBarInterval) As Double
+            Return IntervalToTimeSpan(e).TotalMinutes
         End Function
 
         ''' <summary>

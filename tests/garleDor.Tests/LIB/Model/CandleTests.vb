@@ -22,7 +22,8 @@ Namespace Model
             Assert.Equal(34.0 / 3, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Typical), 10)
             Assert.Equal(12.0, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Close_Price))
             Assert.Equal(9.5, b.GetBarPercentage(HistoricalDataPoint.EnumCustomPercentagePricePointType.Full_Bar, 0.25D))
-            Assert.True(b.HasBodyPercentage(30D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Greater_Than))
+            Assert.True(b.HasBodyPercentage(0.3D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Greater_Than))
+            Assert.False(b.HasBodyPercentage(0.01D, 0.3D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Between))
         End Sub
 
         <Fact>
