@@ -252,6 +252,16 @@ Namespace Abstracts
             CType(CopyUsingXML, SuperBaseAbstract).Load(Save)
         End Function
 
+        ''' <summary>A deep copy of the object with its children and lists (binary serialization; events are not copied).</summary>
+        Function CopyUsingBinary() As Object
+            Using m As New IO.MemoryStream
+                Dim f As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                f.Serialize(m, Me)
+                m.Position = 0
+                Return f.Deserialize(m)
+            End Using
+        End Function
+
 
         ''' <summary>
         ''' Copying method that is overrideable

@@ -108,6 +108,10 @@ Namespace Data
         Public Property SaveChartToDisk As Boolean
         Public Property IgnoreRequest As Boolean
         Public Property IsTempData As Boolean
+        ''' <summary>Which quote price streaming quotes add to the bars (Append).</summary>
+        Public Property PriceBasis As Abstracts.CommonShared.EnumQuotePriceType
+        ''' <summary>The data route and the (back-test) time the request is made in.</summary>
+        Public Property DataSourceContext As New DataSourceContext
 
         Public Property Symbol As String
             Get
@@ -139,6 +143,8 @@ Namespace Data
             SaveChartToDisk = e.SaveChartToDisk
             IsTempData = e.IsTempData
             DataOwnerKey = e.DataOwnerKey
+            PriceBasis = e.PriceBasis
+            If e.DataSourceContext IsNot Nothing Then DataSourceContext.CopyFrom(e.DataSourceContext)
         End Sub
 
     End Class

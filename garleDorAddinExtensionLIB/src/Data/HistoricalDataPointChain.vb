@@ -90,6 +90,117 @@ Namespace Data
             Data.Clear()
         End Sub
 
+        ''' <summary>Adds the bars of e whose time of day lies between the times of day of StartTime and EndTime.</summary>
+        Public Sub AddRange(e As HistoricalDataPointChain, StartTime As DateTime, EndTime As DateTime)
+            If e Is Nothing Then Return
+            Data.AddRange(e.Data.Where(Function(d) d IsNot Nothing AndAlso d.Date.TimeOfDay >= StartTime.TimeOfDay AndAlso d.Date.TimeOfDay <= EndTime.TimeOfDay))
+        End Sub
+
+        ''' <summary>The bars of e replace these (the request stays).</summary>
+        Public Sub LoadFrom(e As HistoricalDataPointChain)
+            Data = If(e Is Nothing, New List(Of HistoricalDataPoint), New List(Of HistoricalDataPoint)(e.Data))
+            DataReturnedInvalid = e IsNot Nothing AndAlso e.DataReturnedInvalid
+        End Sub
+
+        ''' <summary>Takes e's request (symbol, interval, times) and data route, not its bars.</summary>
+        Public Sub CopyContext(e As HistoricalDataPointChain)
+            CopyRequestFrom(e)
+            DataSourceRoute = e.DataSourceRoute
+        End Sub
+
+        ''' <summary>
+        ''' Merges the bars of e into these: a bar of the same time replaces the old one, newer
+        ''' and missing bars are added, and the bars stay in time order.
+        ''' </summary>
+        Public Sub Update(e As HistoricalDataPointChain)
+            If e Is Nothing OrElse e.Data Is Nothing Then Return
+            SyncLock Data
+                Dim byDate = Data.Where(Function(d) d IsNot Nothing).GroupBy(Function(d) d.Date).ToDictionary(Function(g) g.Key, Function(g) g.Last)
+                For Each d In e.Data.Where(Function(x) x IsNot Nothing)
+                    byDate(d.Date) = d
+                Next
+                Data = byDate.Values.OrderBy(Function(d) d.Date).ToList
+            End SyncLock
+        End Sub
+
+        ''' <summary>Whether a streaming quote can be added to these bars: a chain that appends quotes, of the quote's symbol, with bars and a price.</summary>
+        Public Function CanAppend(q As Abstracts.Quote) As Boolean
+            Return AppendsQuoteData AndAlso q IsNot Nothing AndAlso IsDataReady AndAlso IsIntradayRequest() AndAlso
+                Abstracts.CommonShared.StringEquals(q.symbol, Quote.symbol) AndAlso q.GetPriceFromPriceType(PriceBasis) > 0
+        End Function
+
+        ''' <summary>
+        ''' Adds a streaming quote (its price by PriceBasis, at its time) to the bar that holds its
+        ''' time: the last bar's high, low and close move with it, or a new bar starts.
+        ''' </summary>
+        Public Sub Append(q As Abstracts.Quote)
+            Dim p As Double = q.GetPriceFromPriceType(PriceBasis)
+            Dim t = If(q.DateTime = Nothing, Now, q.DateTime)
+            Dim start = PeriodStart(t, Interval)
+            SyncLock Data
+                Dim last = Data.LastOrDefault
+                If last IsNot Nothing AndAlso last.Date = start Then
+                    last.High = Math.Max(last.High, p)
+                    last.Low = Math.Min(last.Low, p)
+                    last.Close = p
+                ElseIf last Is Nothing OrElse start > last.Date Then
+                    Data.Add(New HistoricalDataPoint(start, p, p, p, p, 0))
+                End If
+            End SyncLock
+        End Sub
+
+        ''' <summary>Drops the last n bars.</summary>
+        Public Sub Truncate(n As Integer)
+            If n <= 0 Then Return
+            Data.RemoveRange(Math.Max(0, Data.Count - n), Math.Min(n, Data.Count))
+        End Sub
+
+        ''' <summary>Drops the bars before d.</summary>
+        Public Sub TruncateBefore(d As DateTime)
+            Data.RemoveAll(Function(b) b Is Nothing OrElse b.Date < d)
+        End Sub
+
+        ''' <summary>Whether a bar is sound: prices above zero and the high not below the low, open or close.</summary>
+        Private Shared Function IsValidBar(b As HistoricalDataPoint) As Boolean
+            Return b IsNot Nothing AndAlso b.Low > 0 AndAlso b.High >= b.Low AndAlso b.High >= Math.Max(b.Open, b.Close) AndAlso b.Low <= Math.Min(b.Open, b.Close)
+        End Function
+
+        ''' <summary>Drops unsound bars and doubles of a time (the later one stays), and puts the bars in time order.</summary>
+        Public Sub ApplyDataIntegrityCheck()
+            SyncLock Data
+                Data = Data.Where(AddressOf IsValidBar).GroupBy(Function(d) d.Date).Select(Function(g) g.Last).OrderBy(Function(d) d.Date).ToList
+            End SyncLock
+        End Sub
+
+        ''' <summary>Bars that are all sound, in time order, without doubles.</summary>
+        Public ReadOnly Property IsHealthy As Boolean
+            Get
+                If Not IsDataReady Then Return False
+                For i = 0 To Data.Count - 1
+                    If Not IsValidBar(Data(i)) Then Return False
+                    If i > 0 AndAlso Data(i).Date <= Data(i - 1).Date Then Return False
+                Next
+                Return True
+            End Get
+        End Property
+
+        ''' <summary>Whether the bars start with the session (an intraday chart of a day the symbol didn't trade from the open is not full).</summary>
+        Public ReadOnly Property IsFullTradingDay As Boolean
+            Get
+                If Not IsDataReady Then Return False
+                If Not IsIntradayRequest() Then Return True
+                Dim first = Data.First.Date
+                Return first < Abstracts.MarketMath.IntraDayStartTime(first).AddTicks(IntervalToTicks(Interval))
+            End Get
+        End Property
+
+        Public Function GetSystemStateReportItem() As Abstracts.SystemStateReportItem
+            Dim r As New Abstracts.SystemStateReportItem(If(ID, Symbol), Data.Count & " bars")
+            r.Add(New Abstracts.SystemStateReportItem("Healthy", IsHealthy))
+            If IsDataReady Then r.Add(New Abstracts.SystemStateReportItem("Last bar", Data.Last.Date))
+            Return r
+        End Function
+
         Public Function IndexOf(e As HistoricalDataPoint) As Integer
             Return Data.IndexOf(e)
         End Function

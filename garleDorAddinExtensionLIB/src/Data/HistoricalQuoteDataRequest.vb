@@ -14,6 +14,16 @@ Namespace Data
         Public Property MultipleDays_Days_Back As Integer
         Public Property MultipleDays_DaysType As EnumMultipleDays_DaysType
         Public Property Avoid_Weekends As Boolean = True
+        ''' <summary>The kind of the requested symbol (stock, option ...).</summary>
+        Public Property Type As Abstracts.Quote.EnumType
+        ''' <summary>How many of the last bars the answer leaves out.</summary>
+        Public Property Truncated_Intervals As Integer
+        ''' <summary>The caller only reads the answer, so the pooled chain itself may be handed out.</summary>
+        Public Property IsSafeRequest As Boolean
+
+        Public Function RequiresTruncation() As Boolean
+            Return Truncated_Intervals > 0
+        End Function
 
     End Class
 

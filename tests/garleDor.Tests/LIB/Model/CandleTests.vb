@@ -56,6 +56,32 @@ Namespace Model
             Assert.Equal({13.0, 12.5}, quarter.HighValues)
         End Sub
 
+        <Fact>
+        Public Sub StreamingQuotesGrowTheBarsAndTheCopyKeepsThem()
+            Dim c As New HistoricalDataPointChain With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5, .AppendsQuoteData = True}
+            c.Quote.symbol = "ABC"
+            c.Data.Add(Bar(#12/14/2026 9:30:00 AM#, 10, 12, 9, 11))
+            c.Data.Add(Bar(#12/14/2026 9:35:00 AM#, 11, 13, 10, 12))
+            Dim q As New garleDor.Abstracts.Quote("ABC") With {.lastTrade = 14, .DateTime = #12/14/2026 9:37:00 AM#}
+            Assert.True(c.CanAppend(q))
+            Assert.False(c.CanAppend(New garleDor.Abstracts.Quote("XYZ") With {.lastTrade = 14}))
+            c.Append(q)
+            q.lastTrade = 9.5D : q.DateTime = #12/14/2026 9:41:00 AM#
+            c.Append(q)
+            Assert.Equal({12.0, 14.0, 9.5}, c.HighValues)
+            Assert.Equal({9.0, 10.0, 9.5}, c.LowValues)
+            Assert.Equal(#12/14/2026 9:40:00 AM#, c.Data.Last.Date)
+            Dim copy = CType(c.CopyUsingBinary, HistoricalDataPointChain)
+            copy.Truncate(2)
+            Assert.Equal(1, copy.Data.Count)
+            Assert.Equal(3, c.Data.Count)
+            c.Data.Add(Bar(#12/14/2026 9:35:00 AM#, 1, 0.5, 2, 1))
+            Assert.False(c.IsHealthy)
+            c.ApplyDataIntegrityCheck()
+            Assert.True(c.IsHealthy)
+            Assert.Equal(14.0, c.Data(1).High)
+        End Sub
+
     End Class
 
 End Namespace
