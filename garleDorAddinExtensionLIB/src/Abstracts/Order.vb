@@ -13,7 +13,6 @@ Namespace Abstracts
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property CancelConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
-        Public Property CustomTrigger As Addin.TriggerInput
         Public Property SymbolSelector As SymbolSelectorSetting
 
         <NonSerialized()> Private _Session As New Collections.Session
@@ -32,6 +31,24 @@ Namespace Abstracts
         Public Property AlertTitle As String
         Public Property AlertTarget As AlertItem.EnumAlertTarget
         Public Property AlertSound As AlertItem.EnumSounds
+        Public Property AccountName As String
+        ''' <summary>The quantity the entry was placed with (exit legs size from it).</summary>
+        Public Property EntryQuantity As Decimal
+        Public Property groupOrderId As String
+        ''' <summary>Some orders of the group were processed, not all.</summary>
+        Public Property GroupPartiallyProcessed As Boolean
+        ''' <summary>The leg's price as first set, before it followed the market.</summary>
+        Public Property OriginalLegPrice As Decimal
+        ''' <summary>Which quote price a price condition of this order follows.</summary>
+        Public Property conditionFollowPrice As EnumConditionFollowPrice
+
+        ''' <summary>The order's ItemGUID.</summary>
+        Public ReadOnly Property Guid As String
+            Get
+                Return ItemGUID
+            End Get
+        End Property
+
         ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
         Public Property RelativePriceLegType As EnumRelativePriceLegType
         Public Property PlacementAttempt As Integer
@@ -173,6 +190,77 @@ Namespace Abstracts
             Return (Conditions IsNot Nothing AndAlso Conditions.Any) OrElse CustomTrigger IsNot Nothing OrElse Orders.Any(Function(o) o.HasAnyRealConditions)
         End Function
 
+        ''' <summary>The conditions of a group: A the leg's own conditions, B its price conditions, C its cancel conditions.</summary>
+        Public Function GetConditions(type As MarketCondition.EnumGroupType) As List(Of MarketCondition)
+            Select Case type
+                Case MarketCondition.EnumGroupType.B_PriceConditions : Return PriceConditions.ToList
+                Case MarketCondition.EnumGroupType.C_CancelConditions : Return CancelConditions.ToList
+                Case Else : Return Conditions.ToList
+            End Select
+        End Function
+
+        ''' <summary>Whether an enabled condition of the group tests something.</summary>
+        Public Function HasRealConditions(type As MarketCondition.EnumGroupType) As Boolean
+            Return GetConditions(type).Any(Function(c) c IsNot Nothing AndAlso c.IsEnabled AndAlso c.HasRealConditions)
+        End Function
+
+        Public Function HasRealLegConditions() As Boolean
+            Return HasRealConditions(MarketCondition.EnumGroupType.A_PriceConditions)
+        End Function
+
+        Public Function HasRealCancelConditions() As Boolean
+            Return HasRealConditions(MarketCondition.EnumGroupType.C_CancelConditions)
+        End Function
+
+        ''' <summary>Whether an enabled leg condition is joined by Or.</summary>
+        Public Function HasLegConditionsWithOrOperator() As Boolean
+            Return Conditions.Any(Function(c) c IsNot Nothing AndAlso c.IsEnabled AndAlso MarketCondition.IsORType(c.BooleanOperator))
+        End Function
+
+        Public Function IsRootOrder() As Boolean
+            Return String.IsNullOrEmpty(ParentGUID)
+        End Function
+
+        Public Function OrderHistoryAnyExist() As Boolean
+            Return OrderHistory.Any
+        End Function
+
+        ''' <summary>A folder holds its legs: an order with legs becomes one.</summary>
+        Public Sub ConvertToFolderIfHasChildren()
+            If HasOrders() Then IsFolder = True
+        End Sub
+
+        Public Sub MarkChildOrdersForRemoval()
+            Orders.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        Public Sub MarkNonFolderChildOrdersForRemoval()
+            Orders.Where(Function(o) Not o.IsFolder).ToList.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        Public Sub MarkNonFolderChildOrdersForRemovalByParentID(ParentGUID As String)
+            Orders.Where(Function(o) Not o.IsFolder AndAlso CommonShared.StringEquals(o.ParentGUID, ParentGUID)).ToList.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        ''' <summary>Makes the order a market order (no limit or stop price).</summary>
+        Public Sub ConvertToMarketOrder()
+            priceType = EnumPriceType.Market
+            limitPrice = 0
+            stopPrice = 0
+        End Sub
+
+        ''' <summary>A condition that fired turns the order into a market order, unless it is a limit order.</summary>
+        Public Sub ConvertToMarketOrderIfIsNotLimitType()
+            If priceType <> EnumPriceType.Limit Then ConvertToMarketOrder()
+        End Sub
+
+        ''' <summary>The limit and stop prices rounded to the tick.</summary>
+        Public Sub CorrectPrices(MinTick As Decimal)
+            If MinTick <= 0 Then Return
+            limitPrice = Math.Round(limitPrice / MinTick) * MinTick
+            stopPrice = Math.Round(stopPrice / MinTick) * MinTick
+        End Sub
+
         Public Function HasFilledOrders() As Boolean
             Return OrderHistory.Any(Function(h) h.IsCompletelyFilled) OrElse Orders.Any(Function(o) o.IsCompletelyFilled OrElse o.HasFilledOrders)
         End Function
@@ -199,7 +287,7 @@ Namespace Abstracts
         End Sub
 
         Public Sub ReIssueClientID()
-            clientOrderId = Guid.NewGuid.ToString("N")
+            clientOrderId = System.Guid.NewGuid.ToString("N")
         End Sub
 
         ''' <summary>Records now as the moment the order was prepared, so it is not executed outside its window.</summary>
@@ -284,7 +372,6 @@ Namespace Abstracts
 
         Public Sub DropAllConditions()
             DropLegConditions()
-            Conditions.Clear()
             CancelConditions.Clear()
             PriceConditions.Clear()
         End Sub
@@ -293,14 +380,9 @@ Namespace Abstracts
             CancelConditions.Clear()
         End Sub
 
+        ''' <summary>Drops this leg's own conditions (the A group).</summary>
         Public Sub DropLegConditions()
-            For Each o In Orders
-                o.DropAllConditions()
-            Next
-        End Sub
-
-        Public Sub DropCustomTriggerInfo()
-            CustomTrigger = Nothing
+            Conditions.Clear()
         End Sub
 
         Public Sub DropSession()

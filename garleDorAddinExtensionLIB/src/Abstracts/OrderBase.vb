@@ -406,6 +406,31 @@ Namespace Abstracts
         Public Property RootOrderGUID As String
         Public Property IsLinked As Boolean
         Public Property IsModifiedOrder As Boolean
+        Public Property IsModifedOrder As Boolean
+            Get
+                Return IsModifiedOrder
+            End Get
+            Set(value As Boolean)
+                IsModifiedOrder = value
+            End Set
+        End Property
+        ''' <summary>The add-in trigger (its input and add-in) that must fire before the order is placed.</summary>
+        Public Property CustomTrigger As Addin.InputAndAddinReference
+        Public Property trailPrice As Decimal
+        Public Property triggerPrice As Decimal
+
+        Public Function HasCustomTrigger() As Boolean
+            Return CustomTrigger IsNot Nothing
+        End Function
+
+        Public Sub DropCustomTriggerInfo()
+            CustomTrigger = Nothing
+        End Sub
+
+        ''' <summary>Whether the price type moves the order's prices with the market.</summary>
+        Public Function IsTrailing() As Boolean
+            Return IsVariablePriceType(priceType)
+        End Function
         Public Property RobotGUID As String
         Public Property StrategyID As String
         Public Property Flag As String
