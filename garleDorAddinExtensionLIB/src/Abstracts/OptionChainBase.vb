@@ -18,6 +18,21 @@ Namespace Abstracts
 
         Public Property chainType As EnumchainType
 
+        ''' <summary>The side of the chain (chainType).</summary>
+        Public Property OptionType As EnumchainType
+            Get
+                Return chainType
+            End Get
+            Set(value As EnumchainType)
+                chainType = value
+            End Set
+        End Property
+
+        ''' <summary>The side as a word (Call, Put, Both ...).</summary>
+        Public Shared Function ChainTypeToString(e As EnumchainType) As String
+            Return e.ToString.Replace("_", "")
+        End Function
+
     End Class
 
 End Namespace

@@ -4,11 +4,6 @@ Namespace Abstracts
     <Serializable()> Public Class OptionChainExpirationDate
         Inherits OptionChain
 
-        Public Function GetExpiration() As DateTime
-            If expirationYear = 0 Then Return Nothing
-            Return New DateTime(expirationYear, expirationMonth, expirationDay)
-        End Function
-
         ''' <summary>The date as the lists show it, e.g. "Jan 17 2015".</summary>
         Public Function GetDateDisplay() As String
             Return GetExpiration().ToString("MMM dd yyyy", Globalization.CultureInfo.InvariantCulture)

@@ -55,6 +55,57 @@ Namespace Abstracts
         Public Property high52 As Decimal
         Public Property low52 As Decimal
         Public Property volume As Long
+        Public Property lowBid As Decimal
+        Public Property lowAsk As Decimal
+        Public Property highBid As Decimal
+        Public Property highAsk As Decimal
+        Public Property bidTime As DateTime
+        Public Property askTime As DateTime
+        Public Property prevDayVolume As Long
+        Public Property eps As Decimal
+        Public Property beta As Decimal
+        Public Property Currency As String
+
+        ''' <summary>The day's volume (volume).</summary>
+        Public Property totalVolume As Long
+            Get
+                Return volume
+            End Get
+            Set(value As Long)
+                volume = value
+            End Set
+        End Property
+
+        ''' <summary>The last trade's price (lastTrade).</summary>
+        Public ReadOnly Property LastPrice As Decimal
+            Get
+                Return lastTrade
+            End Get
+        End Property
+
+        ''' <summary>Data that add-ins serve (tick or bar data), not the broker's feed.</summary>
+        Public ReadOnly Property IsCustomRoutedQuote As Boolean
+            Get
+                Return type = EnumType.Real_Tick_Data OrElse type = EnumType.Gemini_Bar_Data
+            End Get
+        End Property
+
+        ''' <summary>Whether an order can be placed on the quote: a symbol that is not an index and not add-in data.</summary>
+        Public Function CanOrder() As Boolean
+            Return Not String.IsNullOrWhiteSpace(symbol) AndAlso type <> EnumType.Index AndAlso Not IsCustomRoutedQuote
+        End Function
+
+        ''' <summary>Whether q is a quote of the same symbol.</summary>
+        Public Function CompareTo(q As Quote) As Boolean
+            Return IsTheSame(q)
+        End Function
+
+        Public Function GetSystemStateReportItem() As SystemStateReportItem
+            Dim r As New SystemStateReportItem(symbol, lastTrade)
+            r.Add(New SystemStateReportItem("Data ready", IsDataReady))
+            r.Add(New SystemStateReportItem("Time", [DateTime]))
+            Return r
+        End Function
         Public Property [DateTime] As DateTime
         Public Property MinTick As Decimal = 0.01D
         Public Property Multiplier As Decimal = 1D

@@ -10,6 +10,8 @@ Namespace Arguments
         Public Property Symbol As String
         Public Property QueueLimit As Integer
         Public Property PurgeTimeOut As TimeSpan
+        ''' <summary>How often the quote is sampled.</summary>
+        Public Property Frequency As TimeSpan
 
     End Class
 
