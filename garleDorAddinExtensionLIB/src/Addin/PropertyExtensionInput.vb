@@ -7,7 +7,14 @@ Namespace Addin
     ''' </summary>
     <Serializable()> Public Class PropertyExtensionInput : Inherits InputBase : Implements Interfaces.IRequestAddinEditorContext, Interfaces.ICreateCustomDataFormList
 
+        ''' <summary>How the condition that feeds the extension is validated; the host hands it on with the condition request.</summary>
+        Public Enum EnumPropertyExtensionInputBehavior
+            None = 0
+        End Enum
+
         <Attributes.GeneratesCustomListOnDataForm()> Public Property Target_Property As String
+
+        Public Property Validation_Behavior As EnumPropertyExtensionInputBehavior
 
         ''' <summary>The property Target_Property names on the input of the condition being edited, or Nothing.</summary>
         <Attributes.HideFormMember(), Xml.Serialization.XmlIgnore()>
