@@ -102,6 +102,22 @@ Namespace Abstracts
         Public Property Quote As Quote
 
         Public Property Items As New ObjectModel.ObservableCollection(Of MarketCondition)
+        ''' <summary>The share (in percent) of the enabled children that must hold (PercentageOfTotalChildrenToMeet).</summary>
+        Public Property Probability As Double
+        ''' <summary>The node skips its own check; its children can still run.</summary>
+        Public Property IgnoreMe As Boolean
+        ''' <summary>The root node the program builds for a form's conditions.</summary>
+        Public Property IsRootSystemType As Boolean
+        Public Property News As NewsSource
+        Public Property Formula As New MarketConditionFormula
+
+        ''' <summary>The script a RunScript node runs (its Code).</summary>
+        Public ReadOnly Property ScriptCode As String
+            Get
+                Return Code
+            End Get
+        End Property
+
         ''' <summary>The condition's values as entered (a price, a time ...).</summary>
         Public Property Value1 As String
         Public Property Value2 As String
@@ -142,6 +158,7 @@ Namespace Abstracts
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
             If Addin IsNot Nothing Then SaveToByKey(x, "Addin", Addin.Save)
+            If Formula IsNot Nothing AndAlso Not String.IsNullOrEmpty(Formula.Formula) Then SaveToByKey(x, "Formula", Formula.Save)
             If Input IsNot Nothing Then
                 Dim i = Input.Save
                 i.SetAttributeValue("MappedAssemblyReferenceDLL", Input.MappedAssemblyReferenceDLL)
@@ -162,6 +179,11 @@ Namespace Abstracts
             If a IsNot Nothing Then
                 Addin = New Addin.AddinClassInfo
                 Addin.Load(a)
+            End If
+            Dim f = GetLoadByKey(e, "Formula")
+            If f IsNot Nothing Then
+                Formula = New MarketConditionFormula
+                Formula.Load(f)
             End If
             If e.Element("Input") IsNot Nothing Then Input = TryCast(CreateObjectInstanceFromMappedAssemblyReference("Input", e), Addin.InputBase)
             Items = New ObjectModel.ObservableCollection(Of MarketCondition)
@@ -187,6 +209,47 @@ Namespace Abstracts
 
         Public Function HasEnabledConditions() As Boolean
             Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled)
+        End Function
+
+        ''' <summary>The node of this tree (this one included) whose add-in input runs for the strategy StrategyID, or Nothing.</summary>
+        Public Function FindAddin(StrategyID As String) As MarketCondition
+            If Input IsNot Nothing AndAlso CommonShared.StringEquals(ItemGUID, StrategyID) Then Return Me
+            For Each c In Items
+                Dim f = c.FindAddin(StrategyID)
+                If f IsNot Nothing Then Return f
+            Next
+            Return Nothing
+        End Function
+
+        Public Function FindAddinInput(StrategyID As String) As Addin.InputBase
+            Dim f = FindAddin(StrategyID)
+            Return If(f Is Nothing, Nothing, f.Input)
+        End Function
+
+        ''' <summary>The module of Items (a top node of an order's conditions) that holds the add-in of e's strategy.</summary>
+        Public Function FindModule(e As Addin.InputBase, Items As List(Of MarketCondition)) As MarketCondition
+            If e Is Nothing OrElse Items Is Nothing Then Return Nothing
+            Return Items.FirstOrDefault(Function(m) m IsNot Nothing AndAlso m.FindAddin(e.StrategyID) IsNot Nothing)
+        End Function
+
+        ''' <summary>The enabled direct children that test something.</summary>
+        Public Function RealChildrenCountNoDeep() As Integer
+            Return Items.Where(Function(c) c.IsEnabled AndAlso c.HasRealConditions).Count
+        End Function
+
+        ''' <summary>The nodes below this one (at any depth) that test something themselves (an add-in or code).</summary>
+        Public Function RealCount() As Integer
+            Return Items.Sum(Function(c) If(c.Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(c.Code), 1, 0) + c.RealCount)
+        End Function
+
+        ''' <summary>
+        ''' Whether the children are evaluated after this node passed: not for the types that
+        ''' evaluate their children themselves (AddinStrategy, PercentageOfTotalChildrenToMeet),
+        ''' nor when the result is to be ignored.
+        ''' </summary>
+        Public Function CanCheckChildren(e As MarketConditionStatus) As Boolean
+            If e IsNot Nothing AndAlso e.IgnoreProcessing Then Return False
+            Return ConditionType <> EnumConditionTypes.AddinStrategy AndAlso ConditionType <> EnumConditionTypes.PercentageOfTotalChildrenToMeet
         End Function
 
         Public Sub StampLastProcessed()

@@ -49,6 +49,19 @@ Namespace Model
         End Sub
 
         <Fact>
+        Public Sub AConditionTreeReloadsWithItsChildrenValuesAndFormula()
+            Dim root As New MarketCondition With {.Title = "Root", .ConditionType = MarketCondition.EnumConditionTypes.PropertyExtension}
+            root.Add(New MarketCondition With {.Title = "Price", .ConditionType = MarketCondition.EnumConditionTypes.QuoteAbove, .Value1 = "12.5"})
+            root.Items(0).Formula.Formula = "a + b"
+            Dim back As New MarketCondition(root.Save)
+            Dim child = back.FindModuleByName("Price")
+            Assert.Equal("12.5", child.Value1)
+            Assert.Equal("a + b", child.Formula.Formula)
+            Assert.Equal(MarketCondition.EnumConditionTypes.PropertyExtension, child.ParentConditionType)
+            Assert.Same(back, child.Parent)
+        End Sub
+
+        <Fact>
         Public Sub AnOptimizationSettingCopiesItsValuesAndStepsThroughThem()
             Dim o As New OptimizationSetting With {.PropertyName = "Period", .Enabled = True}
             o.SelectedValues.AddRange({5D, 10.5D})
