@@ -34,11 +34,16 @@ Namespace Abstracts
             End Set
         End Property
 
-        ''' <summary>The cost per share.</summary>
-        Public ReadOnly Property PricePaid As Decimal
+        Private _PricePaid As Decimal?
+        ''' <summary>The cost per share: as the broker reports it, else the cost basis over the quantity.</summary>
+        Public Property PricePaid As Decimal
             Get
+                If _PricePaid.HasValue Then Return _PricePaid.Value
                 Return If(qty = 0, 0D, costBasis / Math.Abs(qty))
             End Get
+            Set(value As Decimal)
+                _PricePaid = value
+            End Set
         End Property
 
         ''' <summary>The gain at the last trade: value less cost, reversed for a short position.</summary>
@@ -97,6 +102,62 @@ Namespace Abstracts
                 Return If(Quote Is Nothing, 0D, Quote.strikePrice)
             End Get
         End Property
+
+        Public Property LongShort As EnumLongShort
+            Get
+                Return longOrShort
+            End Get
+            Set(value As EnumLongShort)
+                longOrShort = value
+            End Set
+        End Property
+
+        Public Sub SetLongShort(IsShort As Boolean)
+            longOrShort = If(IsShort, EnumLongShort.Short, EnumLongShort.Long)
+        End Sub
+
+        Public Property description As String
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.symbolDesc)
+            End Get
+            Set(value As String)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.symbolDesc = value
+            End Set
+        End Property
+
+        Public Property typeCode As Quote.EnumType
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.type)
+            End Get
+            Set(value As Quote.EnumType)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.type = value
+            End Set
+        End Property
+
+        ''' <summary>The position's symbol (an option's OCC symbol).</summary>
+        Public Function GetQuoteAsSymbol() As String
+            Return symbol
+        End Function
+
+        Public Function GetCostBasisMartketValue() As Decimal
+            Return costBasis
+        End Function
+
+        ''' <summary>Adds a change of the position (a fill): its quantity, cost and value.</summary>
+        Public Sub Append(e As AccountPosition)
+            qty += e.qty
+            costBasis += e.costBasis
+            marketValue += e.marketValue
+        End Sub
+
+        ''' <summary>Takes the current quote and values the position at its last trade.</summary>
+        Public Sub RecaluteUsingCurrentQuote(q As Quote)
+            If q Is Nothing Then Exit Sub
+            Quote = q
+            marketValue = q.lastTrade * Math.Abs(qty) * If(q.Multiplier = 0, 1D, q.Multiplier)
+        End Sub
 
         Public Sub SetOptionExpirationDate(d As DateTime?)
             If Quote Is Nothing Then Quote = New Quote

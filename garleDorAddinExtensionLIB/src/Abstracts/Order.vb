@@ -24,14 +24,12 @@ Namespace Abstracts
         End Property
 
         Public Property IsFolder As Boolean
-        Public Property Message As String
         Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
         Public Property PermissionState As Security.PermissionRequest.EnumPermissionState
         Public Property AlertSourceID As String
         Public Property AlertTitle As String
         Public Property AlertTarget As AlertItem.EnumAlertTarget
         Public Property AlertSound As AlertItem.EnumSounds
-        Public Property AccountName As String
         ''' <summary>The quantity the entry was placed with (exit legs size from it).</summary>
         Public Property EntryQuantity As Decimal
         Public Property groupOrderId As String
@@ -51,7 +49,6 @@ Namespace Abstracts
 
         ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
         Public Property RelativePriceLegType As EnumRelativePriceLegType
-        Public Property PlacementAttempt As Integer
         Public Property ProcessAfter As DateTime
         Public Property TimeStamped As DateTime
 

@@ -304,20 +304,6 @@ Namespace Abstracts
             NotSpecified
         End Enum
 
-        Public Enum EnumGroupOrderType
-            Template
-            Bracketed
-            Primary
-            none
-            enum_GroupOrderType_PrimaryGroupRoot
-            Bracket
-            MESO_Groups
-            Market
-            OSO_Groups
-            Pacakged
-            SingleOrder
-        End Enum
-
         Public Enum EnumOrderLegType
             None
         End Enum
@@ -381,8 +367,6 @@ Namespace Abstracts
 
         Public Property accountID As String
         Public Property BrokerID As String
-        Public Property orderId As String
-        Public Property clientOrderId As String
         Public Property priceType As EnumPriceType = EnumPriceType.Limit
         Public Property limitPrice As Decimal
         Public Property stopPrice As Decimal
@@ -395,7 +379,6 @@ Namespace Abstracts
         Public Property orderType As EnumOrderType
         Public Property orderPlacedTime As DateTime
         Public Property orderExecutedTime As DateTime
-        Public Property RoutingDestination As EnumRoutingDestination
         Public Property OrderPointType As EnumOrderPointType
         Public Property OrderOrigin As EnumOrderOrigin
         Public Property CancelledOrderBehavior As EnumCancelledOrderBehavior
@@ -406,6 +389,14 @@ Namespace Abstracts
         Public Property RootOrderGUID As String
         Public Property IsLinked As Boolean
         Public Property IsModifiedOrder As Boolean
+        Public Property Message As String
+        Public Property AccountName As String
+        Public Property PlacementAttempt As Integer
+
+        ''' <summary>The order's quote.</summary>
+        Public Function ConvertToQuote() As Quote
+            Return Quote
+        End Function
         Public Property IsModifedOrder As Boolean
             Get
                 Return IsModifiedOrder

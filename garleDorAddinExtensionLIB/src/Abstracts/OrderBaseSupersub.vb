@@ -21,7 +21,29 @@ Namespace Abstracts
             Value
         End Enum
 
+        Public Enum EnumSide
+            Buy
+            Sell
+        End Enum
+
+        Public Enum EnumGroupOrderType
+            Template
+            Bracketed
+            Primary
+            none
+            enum_GroupOrderType_PrimaryGroupRoot
+            Bracket
+            MESO_Groups
+            Market
+            OSO_Groups
+            Pacakged
+            SingleOrder
+        End Enum
+
         Public Property TrailByType As EnumTrailByType
+        Public Property orderId As String
+        Public Property clientOrderId As String
+        Public Property RoutingDestination As OrderBase.EnumRoutingDestination
 
     End Class
 

@@ -40,6 +40,119 @@ Namespace Abstracts
             End Set
         End Property
 
+        Public Property Notes As String
+        Public Property Side As EnumSide
+        ''' <summary>The broker's number of the root order this row belongs to.</summary>
+        Public Property associatedRootOrderId As String
+        ''' <summary>The market size seen when a practice fill was last simulated (last trade and bid/ask).</summary>
+        Public Property BidAskSizeReferenceLast As Decimal
+        Public Property BidAskSizeReference As Decimal
+
+        Public Property Qty As Decimal
+            Get
+                Return orderedQuantity
+            End Get
+            Set(value As Decimal)
+                orderedQuantity = value
+            End Set
+        End Property
+
+        Public Property ClientID As String
+            Get
+                Return clientOrderId
+            End Get
+            Set(value As String)
+                clientOrderId = value
+            End Set
+        End Property
+
+        Public ReadOnly Property sym As String
+            Get
+                Return symbol
+            End Get
+        End Property
+
+        Public Property expYear As Integer
+            Get
+                Return If(Quote Is Nothing, 0, Quote.expirationYear)
+            End Get
+            Set(value As Integer)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.expirationYear = value
+            End Set
+        End Property
+
+        Public Property expMonth As Integer
+            Get
+                Return If(Quote Is Nothing, 0, Quote.expirationMonth)
+            End Get
+            Set(value As Integer)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.expirationMonth = value
+            End Set
+        End Property
+
+        Public Property expDay As Integer
+            Get
+                Return If(Quote Is Nothing, 0, Quote.expirationDay)
+            End Get
+            Set(value As Integer)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.expirationDay = value
+            End Set
+        End Property
+
+        Public Property callPut As OptionChainBase.EnumchainType
+            Get
+                Return If(Quote Is Nothing, Nothing, Quote.OptionType)
+            End Get
+            Set(value As OptionChainBase.EnumchainType)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.OptionType = value
+            End Set
+        End Property
+
+        Public Function IsOpeningTrade() As Boolean
+            Return IsEnteringTrade
+        End Function
+
+        Public Function IsClosingTrade() As Boolean
+            Return IsExitingTrade
+        End Function
+
+        ''' <summary>Whether the row trades a long position (buy and its sale), not a short one.</summary>
+        Public Function IsLongSide() As Boolean
+            Return Not IsShortAction(GetEntryActionType(orderAction))
+        End Function
+
+        ''' <summary>The same broker order of the same account.</summary>
+        Public Function IsTheSameByOrderIDAndAccount(o As OrderList) As Boolean
+            Return o IsNot Nothing AndAlso CommonShared.StringEquals(orderId, o.orderId) AndAlso CommonShared.StringEquals(accountID, o.accountID)
+        End Function
+
+        Public Function UniqueAccountAndSymbolID() As String
+            Return accountID & "_" & symbol
+        End Function
+
+        Public Function getLastFillDate() As DateTime
+            Return orderExecutedTime
+        End Function
+
+        ''' <summary>When the row shows on a chart: its execution, or its placement before that.</summary>
+        Public ReadOnly Property TimeFrame As DateTime
+            Get
+                Return If(orderExecutedTime = Nothing, orderPlacedTime, orderExecutedTime)
+            End Get
+        End Property
+
+        ''' <summary>The position the row's fill makes: its filled quantity at the executed price, long or short by its side.</summary>
+        Public Function ConvertToAccountPosition() As AccountPosition
+            Dim p As New AccountPosition(BrokerID) With {.accountID = accountID, .Quote = Quote, .qty = filledQuantity,
+                                                        .costBasis = executedPrice * filledQuantity * If(Quote Is Nothing OrElse Quote.Multiplier = 0, 1D, Quote.Multiplier)}
+            p.SetLongShort(IsSoldShort)
+            Return p
+        End Function
+
         Public Function GetBuySellTitle() As String
             Return orderAction.ToString.Replace("_", " ")
         End Function

@@ -112,6 +112,32 @@ Namespace Data
         Public Property PriceBasis As Abstracts.CommonShared.EnumQuotePriceType
         ''' <summary>The data route and the (back-test) time the request is made in.</summary>
         Public Property DataSourceContext As New DataSourceContext
+        ''' <summary>The symbol's quote is requested from the feed along with the bars.</summary>
+        Public Property ProcessQuoteRequest As Boolean
+        ''' <summary>Off a live route the times follow the data source context (SyncStartEndTimes).</summary>
+        Public Property UseSyncStartEndTimeLogic As Boolean = True
+        ''' <summary>How often the server failed this request.</summary>
+        Public Property RequestCounter As Integer
+
+        Public Sub IncrementRequestCounter()
+            RequestCounter += 1
+        End Sub
+
+        Public Function ServerRequestIsOverLimit(Limit As Integer) As Boolean
+            Return RequestCounter >= Limit
+        End Function
+
+        ''' <summary>
+        ''' Takes the context: off the live route (practice, simulation, back-test) the request
+        ''' covers the context's day up to its current time, so no bar after that time is asked for.
+        ''' </summary>
+        Public Sub SyncStartEndTimes(e As DataSourceContext)
+            If e Is Nothing Then Exit Sub
+            DataSourceContext.CopyFrom(e)
+            If e.Route = Addin.AddInDataApplication.EnumDataSourceRoute.LIVE Then Exit Sub
+            If e.CurrentDayStartTime <> Nothing Then StartTime = e.CurrentDayStartTime
+            EndTime = e.CurrentTime
+        End Sub
 
         Public Property Symbol As String
             Get

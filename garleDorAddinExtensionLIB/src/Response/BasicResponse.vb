@@ -12,6 +12,14 @@ Namespace Response
             If Errors IsNot Nothing Then Me.Errors.Add(Errors)
         End Sub
 
+        ''' <summary>The problems of several calls in one response.</summary>
+        Public Sub New(Errors As IEnumerable(Of Abstracts.Errors))
+            If Errors Is Nothing Then Exit Sub
+            For Each e In Errors.Where(Function(x) x IsNot Nothing)
+                Me.Errors.Add(e)
+            Next
+        End Sub
+
         Public Sub New(Problem As String)
             AddError(Problem)
         End Sub
