@@ -30,6 +30,8 @@ Namespace Abstracts
         Public Property totalLongValue As Decimal
         Public Property totalShortValue As Decimal
         Public Property totalSecuritiesMktValue As Decimal
+        Public Property netCash As Decimal
+        Public Property marginableSecurities As Decimal
 
         Public Sub New()
         End Sub

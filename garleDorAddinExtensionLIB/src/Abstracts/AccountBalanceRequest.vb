@@ -6,6 +6,18 @@ Namespace Abstracts
 
         Public Property Account As Account
 
+        Public ReadOnly Property accountID As String
+            Get
+                Return If(Account Is Nothing, Nothing, Account.accountID)
+            End Get
+        End Property
+
+        Public ReadOnly Property BrokerID As String
+            Get
+                Return If(Account Is Nothing, Nothing, Account.BrokerID)
+            End Get
+        End Property
+
         Public Sub New()
         End Sub
 

@@ -28,6 +28,20 @@ Namespace Abstracts
             Return OrderBase.GetPracticeAccountIDShared()
         End Function
 
+        Public Shared Function GetPracticeAccountIDShared(index As Integer) As String
+            Return OrderBase.GetPracticeAccountIDShared(index)
+        End Function
+
+        Public Function GetPracticeAccountID() As String
+            Return GetPracticeAccountIDShared()
+        End Function
+
+        Public Property accountName As String
+        ''' <summary>Cash or margin, as the broker names it.</summary>
+        Public Property marginLevel As String
+        Public Property netAccountValue As Decimal
+        Public Property TradingContextType As EnumTradingContextType
+
     End Class
 
 End Namespace

@@ -37,6 +37,13 @@ Namespace Abstracts
         Public Property IsProcessing As Boolean
         Public Property LastUpdated As DateTime
         Public Property MarketConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
+        ''' <summary>A message given by the program (an order fill) instead of the one made from the conditions.</summary>
+        Public Property EmailMessage As String
+
+        ''' <summary>Whether the alert is checked: online and not already being processed.</summary>
+        Public Function CanSendAlert() As Boolean
+            Return IsOnline AndAlso Not IsProcessing
+        End Function
 
         Private _RequiresStatusUpdate As Boolean
         Public ReadOnly Property RequiresStatusUpdate As Boolean
@@ -55,6 +62,7 @@ Namespace Abstracts
 
         ''' <summary>The e-mail text: the alert's title and the conditions that were met.</summary>
         Public Function GetEmailMessage() As String
+            If Not String.IsNullOrEmpty(EmailMessage) Then Return EmailMessage
             Dim sb As New Text.StringBuilder
             sb.AppendLine("Alert: " & Title)
             sb.AppendLine("Time: " & Now.ToString("G", Globalization.CultureInfo.InvariantCulture))

@@ -71,6 +71,27 @@ Namespace Abstracts
             Next
         End Sub
 
+        ''' <summary>Writes this object's saved properties into the columns of a database row with the same names.</summary>
+        Public Sub WriteToRow(r As System.Data.DataRow)
+            If r Is Nothing Then Exit Sub
+            For Each p In Me.GetType.GetProperties
+                If CanReadWrite(p) AndAlso r.Table.Columns.Contains(p.Name) Then
+                    Dim v = p.GetValue(Me, Nothing)
+                    r(p.Name) = If(v Is Nothing, CObj(DBNull.Value), If(TypeOf v Is [Enum], Convert.ToInt32(v), v))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>How a grid shows the property: prices and amounts with two decimals, times as date and time.</summary>
+        Public Function GetStringFormat(p As Reflection.PropertyInfo) As String
+            If p Is Nothing Then Return Nothing
+            Select Case Type.GetTypeCode(p.PropertyType)
+                Case TypeCode.Decimal, TypeCode.Double, TypeCode.Single : Return "N2"
+                Case TypeCode.DateTime : Return "g"
+                Case Else : Return Nothing
+            End Select
+        End Function
+
         ''' <summary>Whether e stands for the same item as this one (by default: the same ItemGUID).</summary>
         Public Overridable Function IsTheSame(e As BaseAbstract) As Boolean
             Return e IsNot Nothing AndAlso CommonShared.StringEquals(ItemGUID, e.ItemGUID)

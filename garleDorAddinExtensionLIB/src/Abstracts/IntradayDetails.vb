@@ -6,6 +6,7 @@ Namespace Abstracts
 
         Public Property InitialMarketValue As Decimal
         Public Property IntradayMarketValue As Decimal
+        Public Property CurrentMarketValue As Decimal
         Public Property Buys As Integer
         Public Property Sells As Integer
 

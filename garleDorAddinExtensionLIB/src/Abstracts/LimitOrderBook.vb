@@ -11,6 +11,21 @@ Namespace Abstracts
         Public Property Bids As New List(Of LOBSide)
         Public Property Asks As New List(Of LOBSide)
         Public Property Received As DateTime = Now
+        ''' <summary>How many price levels per side are asked for.</summary>
+        Public Property Depth As Integer
+
+        ''' <summary>Whether both sides have levels.</summary>
+        Public Function HasDepthPopulated() As Boolean
+            Return Bids.Any AndAlso Asks.Any
+        End Function
+
+        ''' <summary>Whether a level (side, price or size) differs from the book e (a snapshot worth keeping).</summary>
+        Public Function HasStreamingChanges(e As LimitOrderBook) As Boolean
+            If e Is Nothing Then Return True
+            Dim same = Function(a As List(Of LOBSide), b As List(Of LOBSide)) a.Count = b.Count AndAlso
+                           a.Zip(b, Function(x, y) x.Price = y.Price AndAlso x.Size = y.Size).All(Function(t) t)
+            Return Not (same(Bids, e.Bids) AndAlso same(Asks, e.Asks))
+        End Function
 
         Public Sub New()
         End Sub

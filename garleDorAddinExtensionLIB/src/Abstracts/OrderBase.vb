@@ -105,6 +105,10 @@ Namespace Abstracts
             SyntheticStop
             SyntheticStopLimit
             TrailLimit
+            LimitOnOpen
+            LimitOnClose
+            Limit_OnOpen = LimitOnOpen
+            Limit_OnClose = LimitOnClose
         End Enum
 
         Public Enum EnumOrderStatus
@@ -516,12 +520,18 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Whether the account is the local practice (paper) account.</summary>
+        ''' <summary>Whether the account is one of the practice accounts (PRACTICE, PRACTICE_1 ...).</summary>
         Public Shared Function IsPracticeAccount(accountID As String) As Boolean
-            Return CommonShared.StringEquals(accountID, PracticeAccountID)
+            Return accountID IsNot Nothing AndAlso (CommonShared.StringEquals(accountID, PracticeAccountID) OrElse accountID.StartsWith(PracticeAccountID & "_", StringComparison.OrdinalIgnoreCase))
         End Function
 
         Public Shared Function GetPracticeAccountIDShared() As String
             Return PracticeAccountID
+        End Function
+
+        ''' <summary>The ID of the practice account number index (0 is PRACTICE itself).</summary>
+        Public Shared Function GetPracticeAccountIDShared(index As Integer) As String
+            Return If(index <= 0, PracticeAccountID, PracticeAccountID & "_" & index)
         End Function
 
         Public Shared Function IsEnteringAction(a As enumOrderAction) As Boolean

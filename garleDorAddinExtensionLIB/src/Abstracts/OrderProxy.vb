@@ -30,6 +30,18 @@ Namespace Abstracts
             Me.AssociatedOrder = AssociatedOrder
         End Sub
 
+        Public ReadOnly Property ParentGUID As String
+            Get
+                Return If(AssociatedOrder Is Nothing, Nothing, AssociatedOrder.ParentGUID)
+            End Get
+        End Property
+
+        Public ReadOnly Property RootOrderGUID As String
+            Get
+                Return If(AssociatedOrder Is Nothing, Nothing, AssociatedOrder.RootOrderGUID)
+            End Get
+        End Property
+
         Public ReadOnly Property HasOrderInfo As Boolean
             Get
                 Return AssociatedOrder IsNot Nothing
