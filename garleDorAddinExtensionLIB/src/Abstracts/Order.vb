@@ -39,6 +39,8 @@ Namespace Abstracts
         Public Property OriginalLegPrice As Decimal
         ''' <summary>Which quote price a price condition of this order follows.</summary>
         Public Property conditionFollowPrice As EnumConditionFollowPrice
+        ''' <summary>A command of a strategy utility (cancel orders ...) that the order carries instead of being placed.</summary>
+        Public Property Specialized_Order_Command As Addin.StrategyUtilityOutputItem
 
         ''' <summary>The order's ItemGUID.</summary>
         Public ReadOnly Property Guid As String
@@ -365,6 +367,90 @@ Namespace Abstracts
                 End Select
             End If
             Return a
+        End Function
+
+        ''' <summary>A multi-leg option order (a spread).</summary>
+        Public Function IsAdvancedOptionOrdertype() As Boolean
+            Return orderType = EnumOrderType.enum_ORDER_Option_Spread_Contract
+        End Function
+
+        ''' <summary>A condition asks for the cancel.</summary>
+        Public Sub CancelByCondition()
+            RequestCancel()
+        End Sub
+
+        Public Function HasSelectionSymbols() As Boolean
+            Return SymbolSelector IsNot Nothing AndAlso SymbolSelector.Enabled
+        End Function
+
+        Public Function ContainsEntryOrder() As Boolean
+            Return IsEnteringTrade OrElse Orders.Any(Function(o) o.ContainsEntryOrder)
+        End Function
+
+        ''' <summary>Drops the conditions of the entry legs (this order and its legs that enter a trade).</summary>
+        Public Sub StripEntryOrderConditions()
+            If IsEnteringTrade Then DropAllConditions()
+            For Each o In Orders
+                o.StripEntryOrderConditions()
+            Next
+        End Sub
+
+        ''' <summary>Disabled conditions are dropped (they would never run).</summary>
+        Public Sub DropDisabledStrategies()
+            For Each l In {Conditions, CancelConditions, PriceConditions}
+                For Each c In l.Where(Function(x) x Is Nothing OrElse Not x.IsEnabled).ToList
+                    l.Remove(c)
+                Next
+            Next
+        End Sub
+
+        ''' <summary>Each leg's side in the form its quote type takes (option or stock).</summary>
+        Public Sub SyncOrderActionsPerQuoteType()
+            If Quote IsNot Nothing Then orderAction = ConvertOrderAction(orderAction, Quote.type)
+            For Each o In Orders
+                o.SyncOrderActionsPerQuoteType()
+            Next
+        End Sub
+
+        Public Sub SyncAccountID()
+            For Each o In Orders
+                o.accountID = accountID
+                o.SyncAccountID()
+            Next
+        End Sub
+
+        Public Sub SyncPriceType()
+            For Each o In Orders
+                o.priceType = priceType
+                o.SyncPriceType()
+            Next
+        End Sub
+
+        Public Sub SyncGroupType()
+            For Each o In Orders
+                o.groupOrderType = groupOrderType
+                o.SyncGroupType()
+            Next
+        End Sub
+
+        Public Function IsExpiredRobotOrderToBeRemoved() As Boolean
+            Return IsRobotOrder AndAlso IsExpired()
+        End Function
+
+        Public Function IsCancelledRobotOrderToBeRemoved() As Boolean
+            Return IsRobotOrder AndAlso IsCancelled()
+        End Function
+
+        ''' <summary>A pending permission was not answered within Permission_Pending_TimeOut_In_Minutes of the request (TimeStamp).</summary>
+        Public Function PermissionHasTimedOut() As Boolean
+            Return PermissionState = Security.PermissionRequest.EnumPermissionState.Pending AndAlso Permission_Pending_TimeOut_In_Minutes > 0 AndAlso
+                Now > TimeStamped.AddMinutes(Permission_Pending_TimeOut_In_Minutes)
+        End Function
+
+        ''' <summary>The side that enters a position of the given type on the quote (buy to open / sell to open for options).</summary>
+        Public Shared Function GetEnteringOrderAction(q As Quote, e As AccountPosition.EnumLongShort) As enumOrderAction
+            Dim a = If(e = AccountPosition.EnumLongShort.Short, enumOrderAction.SellShort, enumOrderAction.Buy)
+            Return ConvertOrderAction(a, If(q Is Nothing, Quote.EnumType.Stock, q.type))
         End Function
 
         Public Sub DropAllConditions()

@@ -515,11 +515,47 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Whether the order is still working and can be cancelled.</summary>
+        ''' <summary>Asks the broker to cancel the order (it stays listed with its status).</summary>
+        Public Sub RequestCancel()
+            orderStatus = EnumOrderStatus.PendingCancel
+        End Sub
+
+        Public Function IsCancelRequestedByAnyType() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.PendingCancel, EnumOrderStatus.Cancel_Pending, EnumOrderStatus.Pending_Cancelation, EnumOrderStatus.AwaitingCancellation
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>Whether the order waits in the program's queue (not yet at the broker).</summary>
+        Public Function IsQueued() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.AddedToOrderQue, EnumOrderStatus.Queued_Valid_Conditions_Executing, EnumOrderStatus.Ready_Running_Triggered_Armed_Queued
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>The net and combination price types of multi-leg option orders.</summary>
+        Public Function IsAdvancedOptionPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.NET, EnumPriceType.enum_PriceType_Net, EnumPriceType.enum_PriceType_LimitOrMarket, EnumPriceType.enum_PriceType_MarketOrLimitOnCloseStop,
+                     EnumPriceType.enum_PriceType_BasisPoint, EnumPriceType.enum_PriceType_Orders, EnumPriceType.enum_PriceType_MarketOnCloseStop
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>The side of the position the order trades: short for a short sale and its cover, else long.</summary>
+        Public Function AccountPositionType() As AccountPosition.EnumLongShort
+            Return If(IsShortAction(GetEntryActionType(orderAction)), AccountPosition.EnumLongShort.Short, AccountPosition.EnumLongShort.Long)
+        End Function
+
         Public Function CanCancel() As Boolean
             Return Not (IsCancelled() OrElse IsRejected() OrElse IsCompletelyFilled() OrElse orderStatus = EnumOrderStatus.PendingCancel OrElse orderStatus = EnumOrderStatus.Cancel_Pending)
         End Function
 
-        ''' <summary>Whether the account is the local practice (paper) account.</summary>
         ''' <summary>Whether the account is one of the practice accounts (PRACTICE, PRACTICE_1 ...).</summary>
         Public Shared Function IsPracticeAccount(accountID As String) As Boolean
             Return accountID IsNot Nothing AndAlso (CommonShared.StringEquals(accountID, PracticeAccountID) OrElse accountID.StartsWith(PracticeAccountID & "_", StringComparison.OrdinalIgnoreCase))
