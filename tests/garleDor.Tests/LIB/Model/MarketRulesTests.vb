@@ -52,6 +52,27 @@ Namespace Model
             o.orderedQuantity = 10 : o.filledQuantity = 10
             Assert.True(o.IsCompletelyFilled)
             Assert.False(o.CanCancel)
+            Assert.Equal(OrderBase.enumOrderAction.Sell_Open, Order.ConvertOrderAction(OrderBase.enumOrderAction.SellShort, Quote.EnumType.Option))
+            Assert.Equal(OrderBase.enumOrderAction.Buy_to_Cover, Order.ConvertOrderAction(OrderBase.enumOrderAction.Buy_Close, Quote.EnumType.Stock))
+            Assert.True(OrderBase.IsPracticeAccount(AccountBase.GetPracticeAccountIDShared(2)))
+        End Sub
+
+        <Fact>
+        Public Sub AnOrderIsResetForANewPlacementAndWaitsForItsPermission()
+            Dim o As New Order With {.orderId = "7", .filledQuantity = 5, .orderStatus = OrderBase.EnumOrderStatus.FILLED}
+            o.Add(New Order With {.orderId = "8"})
+            o.Conditions.Add(New MarketCondition With {.Code = "x"})
+            o.PriceConditions.Add(New MarketCondition With {.Code = "y", .IsEnabled = False})
+            Assert.True(o.HasRealLegConditions)
+            Assert.False(o.HasRealConditions(MarketCondition.EnumGroupType.B_PriceConditions))
+            o.RequestPermission(New Security.PermissionRequest(Security.PermissionRequest.EnumRequestType.AlertBox))
+            Assert.False(o.HasPermission)
+            o.Reset()
+            Assert.Null(o.Orders(0).orderId)
+            Assert.Equal(0D, o.filledQuantity)
+            Assert.False(o.HasPermission)
+            o.PermissionState = Security.PermissionRequest.EnumPermissionState.Granted
+            Assert.True(o.HasPermission)
         End Sub
 
         <Fact>
