@@ -70,6 +70,13 @@ Namespace Data
         Public Property Close As Double
         Public Property Volume As Long
 
+        ''' <summary>The bar's value as one number (its close).</summary>
+        Public ReadOnly Property Value As Double
+            Get
+                Return Close
+            End Get
+        End Property
+
         Public Sub New()
         End Sub
 
