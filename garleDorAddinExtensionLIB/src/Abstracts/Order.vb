@@ -13,7 +13,6 @@ Namespace Abstracts
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property CancelConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
-        Public Property CustomTrigger As Addin.TriggerInput
         Public Property SymbolSelector As SymbolSelectorSetting
 
         <NonSerialized()> Private _Session As New Collections.Session
@@ -25,10 +24,33 @@ Namespace Abstracts
         End Property
 
         Public Property IsFolder As Boolean
-        Public Property Message As String
-        Public Property RequestPermission As Boolean
         Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
-        Public Property PlacementAttempt As Integer
+        Public Property PermissionState As Security.PermissionRequest.EnumPermissionState
+        Public Property AlertSourceID As String
+        Public Property AlertTitle As String
+        Public Property AlertTarget As AlertItem.EnumAlertTarget
+        Public Property AlertSound As AlertItem.EnumSounds
+        ''' <summary>The quantity the entry was placed with (exit legs size from it).</summary>
+        Public Property EntryQuantity As Decimal
+        Public Property groupOrderId As String
+        ''' <summary>Some orders of the group were processed, not all.</summary>
+        Public Property GroupPartiallyProcessed As Boolean
+        ''' <summary>The leg's price as first set, before it followed the market.</summary>
+        Public Property OriginalLegPrice As Decimal
+        ''' <summary>Which quote price a price condition of this order follows.</summary>
+        Public Property conditionFollowPrice As EnumConditionFollowPrice
+        ''' <summary>A command of a strategy utility (cancel orders ...) that the order carries instead of being placed.</summary>
+        Public Property Specialized_Order_Command As Addin.StrategyUtilityOutputItem
+
+        ''' <summary>The order's ItemGUID.</summary>
+        Public ReadOnly Property Guid As String
+            Get
+                Return ItemGUID
+            End Get
+        End Property
+
+        ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
+        Public Property RelativePriceLegType As EnumRelativePriceLegType
         Public Property ProcessAfter As DateTime
         Public Property TimeStamped As DateTime
 
@@ -167,6 +189,77 @@ Namespace Abstracts
             Return (Conditions IsNot Nothing AndAlso Conditions.Any) OrElse CustomTrigger IsNot Nothing OrElse Orders.Any(Function(o) o.HasAnyRealConditions)
         End Function
 
+        ''' <summary>The conditions of a group: A the leg's own conditions, B its price conditions, C its cancel conditions.</summary>
+        Public Function GetConditions(type As MarketCondition.EnumGroupType) As List(Of MarketCondition)
+            Select Case type
+                Case MarketCondition.EnumGroupType.B_PriceConditions : Return PriceConditions.ToList
+                Case MarketCondition.EnumGroupType.C_CancelConditions : Return CancelConditions.ToList
+                Case Else : Return Conditions.ToList
+            End Select
+        End Function
+
+        ''' <summary>Whether an enabled condition of the group tests something.</summary>
+        Public Function HasRealConditions(type As MarketCondition.EnumGroupType) As Boolean
+            Return GetConditions(type).Any(Function(c) c IsNot Nothing AndAlso c.IsEnabled AndAlso c.HasRealConditions)
+        End Function
+
+        Public Function HasRealLegConditions() As Boolean
+            Return HasRealConditions(MarketCondition.EnumGroupType.A_PriceConditions)
+        End Function
+
+        Public Function HasRealCancelConditions() As Boolean
+            Return HasRealConditions(MarketCondition.EnumGroupType.C_CancelConditions)
+        End Function
+
+        ''' <summary>Whether an enabled leg condition is joined by Or.</summary>
+        Public Function HasLegConditionsWithOrOperator() As Boolean
+            Return Conditions.Any(Function(c) c IsNot Nothing AndAlso c.IsEnabled AndAlso MarketCondition.IsORType(c.BooleanOperator))
+        End Function
+
+        Public Function IsRootOrder() As Boolean
+            Return String.IsNullOrEmpty(ParentGUID)
+        End Function
+
+        Public Function OrderHistoryAnyExist() As Boolean
+            Return OrderHistory.Any
+        End Function
+
+        ''' <summary>A folder holds its legs: an order with legs becomes one.</summary>
+        Public Sub ConvertToFolderIfHasChildren()
+            If HasOrders() Then IsFolder = True
+        End Sub
+
+        Public Sub MarkChildOrdersForRemoval()
+            Orders.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        Public Sub MarkNonFolderChildOrdersForRemoval()
+            Orders.Where(Function(o) Not o.IsFolder).ToList.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        Public Sub MarkNonFolderChildOrdersForRemovalByParentID(ParentGUID As String)
+            Orders.Where(Function(o) Not o.IsFolder AndAlso CommonShared.StringEquals(o.ParentGUID, ParentGUID)).ToList.ForEach(Sub(o) o.MarkForRemoval())
+        End Sub
+
+        ''' <summary>Makes the order a market order (no limit or stop price).</summary>
+        Public Sub ConvertToMarketOrder()
+            priceType = EnumPriceType.Market
+            limitPrice = 0
+            stopPrice = 0
+        End Sub
+
+        ''' <summary>A condition that fired turns the order into a market order, unless it is a limit order.</summary>
+        Public Sub ConvertToMarketOrderIfIsNotLimitType()
+            If priceType <> EnumPriceType.Limit Then ConvertToMarketOrder()
+        End Sub
+
+        ''' <summary>The limit and stop prices rounded to the tick.</summary>
+        Public Sub CorrectPrices(MinTick As Decimal)
+            If MinTick <= 0 Then Return
+            limitPrice = Math.Round(limitPrice / MinTick) * MinTick
+            stopPrice = Math.Round(stopPrice / MinTick) * MinTick
+        End Sub
+
         Public Function HasFilledOrders() As Boolean
             Return OrderHistory.Any(Function(h) h.IsCompletelyFilled) OrElse Orders.Any(Function(o) o.IsCompletelyFilled OrElse o.HasFilledOrders)
         End Function
@@ -193,7 +286,7 @@ Namespace Abstracts
         End Sub
 
         Public Sub ReIssueClientID()
-            clientOrderId = Guid.NewGuid.ToString("N")
+            clientOrderId = System.Guid.NewGuid.ToString("N")
         End Sub
 
         ''' <summary>Records now as the moment the order was prepared, so it is not executed outside its window.</summary>
@@ -201,9 +294,167 @@ Namespace Abstracts
             TimeStamped = Now
         End Sub
 
+        ''' <summary>Asks for the user's permission before the order is placed, as the request says.</summary>
+        Public Sub RequestPermission(e As Security.PermissionRequest)
+            PermissionRequestType = e.PermissionRequestType
+            PermissionState = Security.PermissionRequest.EnumPermissionState.Required
+            If Not String.IsNullOrEmpty(e.AlertTitle) Then AlertTitle = e.AlertTitle
+        End Sub
+
+        ''' <summary>No permission is asked for, or it was granted.</summary>
+        Public Function HasPermission() As Boolean
+            Return PermissionRequestType = Security.PermissionRequest.EnumRequestType.NoneSet OrElse PermissionState = Security.PermissionRequest.EnumPermissionState.Granted
+        End Function
+
+        Public Sub ClearPermissions()
+            PermissionState = Security.PermissionRequest.EnumPermissionState.None
+        End Sub
+
+        Public Function HasAlert() As Boolean
+            Return AlertTarget <> AlertItem.EnumAlertTarget.None
+        End Function
+
+        Public Sub DropAlerts()
+            AlertTarget = AlertItem.EnumAlertTarget.None
+            AlertSound = AlertItem.EnumSounds.None
+        End Sub
+
+        Public Sub DropPriceConditions()
+            PriceConditions.Clear()
+        End Sub
+
+        ''' <summary>
+        ''' Forgets what the broker did with this order and its legs (numbers, status, fills,
+        ''' attempts, history, permission), so it can be placed as a new order.
+        ''' </summary>
+        Public Sub Reset()
+            orderId = Nothing
+            clientOrderId = Nothing
+            orderStatus = Nothing
+            filledQuantity = 0
+            executedPrice = 0
+            ProcessedQuantity = 0
+            TotalFilledOutstanding = 0
+            orderPlacedTime = Nothing
+            orderExecutedTime = Nothing
+            PlacementAttempt = 0
+            FailedAttempts = 0
+            ResponseExecutedPrice = 0
+            ResponseExecutedTime = Nothing
+            ResponseWasCancelled = False
+            OrderHistory.Clear()
+            ClearPermissions()
+            For Each o In Orders
+                o.Reset()
+            Next
+        End Sub
+
+        ''' <summary>The side a for the quote type: the option form (buy to open ...) for options, else the stock form.</summary>
+        Public Shared Function ConvertOrderAction(a As enumOrderAction, t As Quote.EnumType) As enumOrderAction
+            If t = Quote.EnumType.Option Then
+                Select Case a
+                    Case enumOrderAction.Buy : Return enumOrderAction.Buy_Open
+                    Case enumOrderAction.Sell, enumOrderAction.Sell_to_Cover : Return enumOrderAction.Sell_Close
+                    Case enumOrderAction.SellShort : Return enumOrderAction.Sell_Open
+                    Case enumOrderAction.Buy_to_Cover : Return enumOrderAction.Buy_Close
+                End Select
+            Else
+                Select Case a
+                    Case enumOrderAction.Buy_Open : Return enumOrderAction.Buy
+                    Case enumOrderAction.Sell_Close : Return enumOrderAction.Sell
+                    Case enumOrderAction.Sell_Open : Return enumOrderAction.SellShort
+                    Case enumOrderAction.Buy_Close : Return enumOrderAction.Buy_to_Cover
+                End Select
+            End If
+            Return a
+        End Function
+
+        ''' <summary>A multi-leg option order (a spread).</summary>
+        Public Function IsAdvancedOptionOrdertype() As Boolean
+            Return orderType = EnumOrderType.enum_ORDER_Option_Spread_Contract
+        End Function
+
+        ''' <summary>A condition asks for the cancel.</summary>
+        Public Sub CancelByCondition()
+            RequestCancel()
+        End Sub
+
+        Public Function HasSelectionSymbols() As Boolean
+            Return SymbolSelector IsNot Nothing AndAlso SymbolSelector.Enabled
+        End Function
+
+        Public Function ContainsEntryOrder() As Boolean
+            Return IsEnteringTrade OrElse Orders.Any(Function(o) o.ContainsEntryOrder)
+        End Function
+
+        ''' <summary>Drops the conditions of the entry legs (this order and its legs that enter a trade).</summary>
+        Public Sub StripEntryOrderConditions()
+            If IsEnteringTrade Then DropAllConditions()
+            For Each o In Orders
+                o.StripEntryOrderConditions()
+            Next
+        End Sub
+
+        ''' <summary>Disabled conditions are dropped (they would never run).</summary>
+        Public Sub DropDisabledStrategies()
+            For Each l In {Conditions, CancelConditions, PriceConditions}
+                For Each c In l.Where(Function(x) x Is Nothing OrElse Not x.IsEnabled).ToList
+                    l.Remove(c)
+                Next
+            Next
+        End Sub
+
+        ''' <summary>Each leg's side in the form its quote type takes (option or stock).</summary>
+        Public Sub SyncOrderActionsPerQuoteType()
+            If Quote IsNot Nothing Then orderAction = ConvertOrderAction(orderAction, Quote.type)
+            For Each o In Orders
+                o.SyncOrderActionsPerQuoteType()
+            Next
+        End Sub
+
+        Public Sub SyncAccountID()
+            For Each o In Orders
+                o.accountID = accountID
+                o.SyncAccountID()
+            Next
+        End Sub
+
+        Public Sub SyncPriceType()
+            For Each o In Orders
+                o.priceType = priceType
+                o.SyncPriceType()
+            Next
+        End Sub
+
+        Public Sub SyncGroupType()
+            For Each o In Orders
+                o.groupOrderType = groupOrderType
+                o.SyncGroupType()
+            Next
+        End Sub
+
+        Public Function IsExpiredRobotOrderToBeRemoved() As Boolean
+            Return IsRobotOrder AndAlso IsExpired()
+        End Function
+
+        Public Function IsCancelledRobotOrderToBeRemoved() As Boolean
+            Return IsRobotOrder AndAlso IsCancelled()
+        End Function
+
+        ''' <summary>A pending permission was not answered within Permission_Pending_TimeOut_In_Minutes of the request (TimeStamp).</summary>
+        Public Function PermissionHasTimedOut() As Boolean
+            Return PermissionState = Security.PermissionRequest.EnumPermissionState.Pending AndAlso Permission_Pending_TimeOut_In_Minutes > 0 AndAlso
+                Now > TimeStamped.AddMinutes(Permission_Pending_TimeOut_In_Minutes)
+        End Function
+
+        ''' <summary>The side that enters a position of the given type on the quote (buy to open / sell to open for options).</summary>
+        Public Shared Function GetEnteringOrderAction(q As Quote, e As AccountPosition.EnumLongShort) As enumOrderAction
+            Dim a = If(e = AccountPosition.EnumLongShort.Short, enumOrderAction.SellShort, enumOrderAction.Buy)
+            Return ConvertOrderAction(a, If(q Is Nothing, Quote.EnumType.Stock, q.type))
+        End Function
+
         Public Sub DropAllConditions()
             DropLegConditions()
-            Conditions.Clear()
             CancelConditions.Clear()
             PriceConditions.Clear()
         End Sub
@@ -212,14 +463,9 @@ Namespace Abstracts
             CancelConditions.Clear()
         End Sub
 
+        ''' <summary>Drops this leg's own conditions (the A group).</summary>
         Public Sub DropLegConditions()
-            For Each o In Orders
-                o.DropAllConditions()
-            Next
-        End Sub
-
-        Public Sub DropCustomTriggerInfo()
-            CustomTrigger = Nothing
+            Conditions.Clear()
         End Sub
 
         Public Sub DropSession()

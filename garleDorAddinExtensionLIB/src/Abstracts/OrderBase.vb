@@ -105,6 +105,10 @@ Namespace Abstracts
             SyntheticStop
             SyntheticStopLimit
             TrailLimit
+            LimitOnOpen
+            LimitOnClose
+            Limit_OnOpen = LimitOnOpen
+            Limit_OnClose = LimitOnClose
         End Enum
 
         Public Enum EnumOrderStatus
@@ -304,20 +308,6 @@ Namespace Abstracts
             NotSpecified
         End Enum
 
-        Public Enum EnumGroupOrderType
-            Template
-            Bracketed
-            Primary
-            none
-            enum_GroupOrderType_PrimaryGroupRoot
-            Bracket
-            MESO_Groups
-            Market
-            OSO_Groups
-            Pacakged
-            SingleOrder
-        End Enum
-
         Public Enum EnumOrderLegType
             None
         End Enum
@@ -381,8 +371,6 @@ Namespace Abstracts
 
         Public Property accountID As String
         Public Property BrokerID As String
-        Public Property orderId As String
-        Public Property clientOrderId As String
         Public Property priceType As EnumPriceType = EnumPriceType.Limit
         Public Property limitPrice As Decimal
         Public Property stopPrice As Decimal
@@ -395,7 +383,6 @@ Namespace Abstracts
         Public Property orderType As EnumOrderType
         Public Property orderPlacedTime As DateTime
         Public Property orderExecutedTime As DateTime
-        Public Property RoutingDestination As EnumRoutingDestination
         Public Property OrderPointType As EnumOrderPointType
         Public Property OrderOrigin As EnumOrderOrigin
         Public Property CancelledOrderBehavior As EnumCancelledOrderBehavior
@@ -406,6 +393,39 @@ Namespace Abstracts
         Public Property RootOrderGUID As String
         Public Property IsLinked As Boolean
         Public Property IsModifiedOrder As Boolean
+        Public Property Message As String
+        Public Property AccountName As String
+        Public Property PlacementAttempt As Integer
+
+        ''' <summary>The order's quote.</summary>
+        Public Function ConvertToQuote() As Quote
+            Return Quote
+        End Function
+        Public Property IsModifedOrder As Boolean
+            Get
+                Return IsModifiedOrder
+            End Get
+            Set(value As Boolean)
+                IsModifiedOrder = value
+            End Set
+        End Property
+        ''' <summary>The add-in trigger (its input and add-in) that must fire before the order is placed.</summary>
+        Public Property CustomTrigger As Addin.InputAndAddinReference
+        Public Property trailPrice As Decimal
+        Public Property triggerPrice As Decimal
+
+        Public Function HasCustomTrigger() As Boolean
+            Return CustomTrigger IsNot Nothing
+        End Function
+
+        Public Sub DropCustomTriggerInfo()
+            CustomTrigger = Nothing
+        End Sub
+
+        ''' <summary>Whether the price type moves the order's prices with the market.</summary>
+        Public Function IsTrailing() As Boolean
+            Return IsVariablePriceType(priceType)
+        End Function
         Public Property RobotGUID As String
         Public Property StrategyID As String
         Public Property Flag As String
@@ -495,17 +515,59 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Whether the order is still working and can be cancelled.</summary>
+        ''' <summary>Asks the broker to cancel the order (it stays listed with its status).</summary>
+        Public Sub RequestCancel()
+            orderStatus = EnumOrderStatus.PendingCancel
+        End Sub
+
+        Public Function IsCancelRequestedByAnyType() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.PendingCancel, EnumOrderStatus.Cancel_Pending, EnumOrderStatus.Pending_Cancelation, EnumOrderStatus.AwaitingCancellation
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>Whether the order waits in the program's queue (not yet at the broker).</summary>
+        Public Function IsQueued() As Boolean
+            Select Case orderStatus
+                Case EnumOrderStatus.AddedToOrderQue, EnumOrderStatus.Queued_Valid_Conditions_Executing, EnumOrderStatus.Ready_Running_Triggered_Armed_Queued
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>The net and combination price types of multi-leg option orders.</summary>
+        Public Function IsAdvancedOptionPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.NET, EnumPriceType.enum_PriceType_Net, EnumPriceType.enum_PriceType_LimitOrMarket, EnumPriceType.enum_PriceType_MarketOrLimitOnCloseStop,
+                     EnumPriceType.enum_PriceType_BasisPoint, EnumPriceType.enum_PriceType_Orders, EnumPriceType.enum_PriceType_MarketOnCloseStop
+                    Return True
+            End Select
+            Return False
+        End Function
+
+        ''' <summary>The side of the position the order trades: short for a short sale and its cover, else long.</summary>
+        Public Function AccountPositionType() As AccountPosition.EnumLongShort
+            Return If(IsShortAction(GetEntryActionType(orderAction)), AccountPosition.EnumLongShort.Short, AccountPosition.EnumLongShort.Long)
+        End Function
+
         Public Function CanCancel() As Boolean
             Return Not (IsCancelled() OrElse IsRejected() OrElse IsCompletelyFilled() OrElse orderStatus = EnumOrderStatus.PendingCancel OrElse orderStatus = EnumOrderStatus.Cancel_Pending)
         End Function
 
-        ''' <summary>Whether the account is the local practice (paper) account.</summary>
+        ''' <summary>Whether the account is one of the practice accounts (PRACTICE, PRACTICE_1 ...).</summary>
         Public Shared Function IsPracticeAccount(accountID As String) As Boolean
-            Return CommonShared.StringEquals(accountID, PracticeAccountID)
+            Return accountID IsNot Nothing AndAlso (CommonShared.StringEquals(accountID, PracticeAccountID) OrElse accountID.StartsWith(PracticeAccountID & "_", StringComparison.OrdinalIgnoreCase))
         End Function
 
         Public Shared Function GetPracticeAccountIDShared() As String
             Return PracticeAccountID
+        End Function
+
+        ''' <summary>The ID of the practice account number index (0 is PRACTICE itself).</summary>
+        Public Shared Function GetPracticeAccountIDShared(index As Integer) As String
+            Return If(index <= 0, PracticeAccountID, PracticeAccountID & "_" & index)
         End Function
 
         Public Shared Function IsEnteringAction(a As enumOrderAction) As Boolean
