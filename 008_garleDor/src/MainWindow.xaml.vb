@@ -11,11 +11,11 @@ Partial Public Class MainWindow
 
     Private Sub MainWindow_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) _
         Handles Me.Closing
-        ' Logoff runs before Core.Master.ShutDown; the close itself is never cancelled here.
+        ' Logoff runs before the master's ShutDown; the close itself is never cancelled here.
         LogOffUser()
 
         '' Stop all current clock processing. 
-        garleDor.Core.Master.ShutDown()
+        A.DD.GetMaster.ShutDown()
     End Sub
 
     Public Sub New()

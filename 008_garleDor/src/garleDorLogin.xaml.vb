@@ -453,7 +453,7 @@ Partial Public NotInheritable Class garleDorLogin
     End Sub
 
     Private Sub RetrieveAndSendCredentials_Response(sender As Object,
-                                                    response As SylaTro.TradeDeskWS.RetrieveAndSendCredentialsResponse)
+                                                    response As garleDor.TradeDeskWS.RetrieveAndSendCredentialsResponse)
         Try
             If response.Body.RetrieveAndSendCredentialsResult Then
                 Display_LoginStatus("Credentials found!", Visibility.Visible, True)

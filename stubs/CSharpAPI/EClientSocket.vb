@@ -34,4 +34,24 @@ Public Class EClientSocket
     Public Sub reqManagedAccts()
         _wrapper.error(-1, NotConnected, "Not connected")
     End Sub
+
+    Public Sub placeOrder(id As Integer, contract As Contract, order As Order)
+        _wrapper.error(id, NotConnected, "Not connected")
+    End Sub
+
+    Public Sub cancelOrder(orderId As Integer)
+        _wrapper.error(orderId, NotConnected, "Not connected")
+    End Sub
+
+    Public Sub reqAllOpenOrders()
+        _wrapper.error(-1, NotConnected, "Not connected")
+    End Sub
+
+    Public Sub reqHistoricalData(tickerId As Integer, contract As Contract, endDateTime As String, durationString As String, barSizeSetting As String, whatToShow As String, useRTH As Integer, formatDate As Integer, chartOptions As List(Of TagValue))
+        _wrapper.error(tickerId, NotConnected, "Not connected")
+    End Sub
+
+    Public Sub reqMarketDepth(tickerId As Integer, contract As Contract, numRows As Integer, mktDepthOptions As List(Of TagValue))
+        _wrapper.error(tickerId, NotConnected, "Not connected")
+    End Sub
 End Class

@@ -1,4 +1,4 @@
-Namespace Broker
+Namespace Brokers
 Public NotInheritable Class BrokerInfo
     ''' <summary>
     ''' The identifier is kept as text and defaults to "0", so compare it as a string.

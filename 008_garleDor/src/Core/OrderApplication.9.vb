@@ -363,7 +363,7 @@ Namespace Core
 
 
 				' Holds every account's order list pool, keyed by string.
-				Dim AllOrderListsForAllAccounts As Dictionary(Of String, DataPool) = Master.DataManager.Item(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
+				Dim AllOrderListsForAllAccounts As Dictionary(Of String, DataPool) = Master.DataManager(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
 
 				AllOrderListsForAllAccounts.ForEach(Sub(p)
 

@@ -856,6 +856,45 @@ Namespace Core
 
         End Function
 
+        ''' <summary>
+        ''' How a condition runs its add-in (technicals, signals, scripts, data miners, strategy
+        ''' add-ins), for conditions, robots and back-tests alike: the solution is loaded once and
+        ''' cached on the condition, its input is connected to this program and to the request's
+        ''' quote and order, a data miner gets the pooled results of the condition's children
+        ''' (e.ChildData), and its GetData runs. The output is the status's DataResult, and the
+        ''' output's errors are the status's errors: an add-in reports an unmet condition as errors.
+        ''' </summary>
+        Friend Function GetConditionResultForTechnical(c As MarketCondition, e As MarketConditonRequestArgument) As MarketConditionStatus
+            Dim res As New MarketConditionStatus
+            If c.Addin Is Nothing Then
+                res.Errors.Add("There is no addin associated with condition.")
+                Return res
+            End If
+            If c.AddinSolution Is Nothing Then c.AddinSolution = LoadAddin(c.Addin)
+            If c.AddinSolution Is Nothing Then
+                res.Errors.Add("Can't load addin.")
+                Return res
+            End If
+            If c.Input Is Nothing Then
+                res.Errors.Add("Can't load addin input.")
+                Return res
+            End If
+            LoadAddinInputObject(c.Input, e.Quote, e)
+            If e.ChildData IsNot Nothing AndAlso TypeOf c.Input Is DataMinerInput Then CType(c.Input, DataMinerInput).DataSource = e.ChildData
+            Try
+                res.DataResult = c.AddinSolution.GetData(c.Input)
+            Catch ex As Exception
+                res.Errors.Add(ex)
+                Return res
+            End Try
+            If res.DataResult Is Nothing Then
+                res.Errors.Add("Addin didn't response with an output.")
+            Else
+                res.Errors.Add(res.DataResult.Errors)
+            End If
+            Return res
+        End Function
+
 #End Region
 
         ''' <summary>

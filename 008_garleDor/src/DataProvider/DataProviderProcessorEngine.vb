@@ -177,7 +177,7 @@ Namespace DataProvider
                     Case ProviderBase.EnumProviderServices.Order_Que
                         ''======================================================================
                         ''This covers orders
-                        Dim GetActiveOrderQue = From cc In Master.DataManager.Item(DataPoolManager.EnumServicesSubTypes.Order_Que)
+                        Dim GetActiveOrderQue = From cc In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que)
                                                 Where cc.Value.Items.Any(Function(o As Order) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval AndAlso o.IsExecutableLiveSingularOrder AndAlso Not o.HasAnyRealConditions AndAlso (Not o.ProcessAfter.HasValue OrElse o.ProcessAfter.Value <= Now))
 
                         ' The account pool chosen is the one whose lowest PlacementAttempt, over
@@ -382,7 +382,7 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.Order_Que_Cancel
 
-                        Dim GetActiveOrderQue = From cc In Master.DataManager.Item(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
+                        Dim GetActiveOrderQue = From cc In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
                                                 Where cc.Value.Items.Any(Function(o As OrderList) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval)
 
                         Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Min(Function(oo As OrderList) oo.PlacementAttempt)).FirstOrDefault

@@ -272,7 +272,7 @@ Namespace DataProvider
                         ' Only the first combinedBalances entry is used. An empty array throws
                         ' here, and the outer Catch returns the still-empty list.
                         Dim combined = CType(obj("combinedBalances"), Object())(0)
-                        Dim RC As New A.RC
+                        Dim RC As New A.AccountBalance
                         With AccBalance
                             .BrokerID = ProviderID
 
@@ -823,7 +823,7 @@ Namespace DataProvider
         ''' Builds the request path for each service. When the needed symbolId is not cached, no URL
         ''' is built and only GetQuoteOrAdd is called for the symbol. The caller then sends nothing.
         ''' </summary>
-        Public Function GetURLBasedOnSubService(dr As DataRouter, HostURL As String) As OrderProcessParameters
+        Public Overloads Function GetURLBasedOnSubService(dr As DataRouter, HostURL As String) As OrderProcessParameters
             Dim isPostMethod = False
             Dim id As String = Nothing
             Dim ret As OrderProcessParameters

@@ -272,7 +272,7 @@ Namespace DataProvider
 
                     Dim xd As XElement = CType(doc.FirstNode, XElement).Element("accountbalance")
 
-                    Dim ax As New RC()
+                    Dim ax As New A.AccountBalance()
 
                     ' reflection loader
                     With ax
@@ -684,7 +684,7 @@ Namespace DataProvider
                             w.OrderQty.Load(orderqty)
 
                             'Populate Order List 
-                            o = w.ToOrderList()
+                            o = FixOrderConverter.ToOrderList(w)
 
                             If o.IsCompletelyFilled AndAlso o.executedPrice = 0 AndAlso o.limitPrice > 0 Then
                                 o.executedPrice = o.limitPrice
@@ -716,7 +716,7 @@ Namespace DataProvider
 
                         o.clientOrderId = w.clientorderid
                         o.orderId = w.OrdID
-                        o.orderStatus = w.OrdStatus.FromFIXOrderStatus
+                        o.orderStatus = FixOrderConverter.FromFIXOrderStatus(w.OrdStatus)
 
                         drx.Data = o
 
@@ -742,7 +742,7 @@ Namespace DataProvider
 
                         o.clientOrderId = w.clientorderid
                         o.orderId = w.OrdID
-                        o.orderStatus = w.OrdStatus.FromFIXOrderStatus
+                        o.orderStatus = FixOrderConverter.FromFIXOrderStatus(w.OrdStatus)
                     Catch ex As Exception
 
                     End Try

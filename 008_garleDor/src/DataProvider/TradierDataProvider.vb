@@ -174,7 +174,7 @@ Public NotInheritable Class TradierDataProvider
                 ' FirstNode is the root element, and the balance fields are read from its direct
                 ' children.
                 Dim b As XElement = m.FirstNode
-                Dim Balances As New BalanceDetails
+                Dim Balances As New A.AccountBalance
                 ' The margin section is read only when present. Without it those buying-power
                 ' fields keep their defaults.
                 If b.Element("margin") IsNot Nothing Then

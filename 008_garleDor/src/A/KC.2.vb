@@ -1,0 +1,9 @@
+Namespace Global.A
+    Partial Friend Class KC
+        ''' <summary>Set once Dispose has run.</summary>
+        Private aco As Boolean
+        Friend Property ControlName As String
+        Friend Property DependacyName As String
+        Friend Property Convertor As System.Windows.Data.IValueConverter
+    End Class
+End Namespace
