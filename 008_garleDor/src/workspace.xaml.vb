@@ -108,7 +108,7 @@ Partial Public NotInheritable Class WorkSpace : Inherits UserControl : Implement
         End Select
         ActiveWorkspaceWindow = e
 
-        Master.Applications.IO.Preferences("LastWorkSpaceWindow") = CStr(e)
+        Master.Applications.IO("LastWorkSpaceWindow") = CStr(e)
     End Sub
 
     Private Sub HideWindows()

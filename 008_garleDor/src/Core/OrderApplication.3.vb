@@ -322,7 +322,7 @@ Namespace Core
             If s = Data.DataContainers.DataPoolManager.EnumServicesSubTypes.Prepared_Orders Then
                 ToList(l).ForEach(New Action(Of BaseAbstract)(Sub(o)
 
-                                                                  Master.DataManager.RemovePreparedOrders(DirectCast(o, Abstracts.Order))
+                                                                  Master.DataManager.PoolOfPreparedOrders(DirectCast(o, Abstracts.Order).accountID).RemoveByItemGUID(DirectCast(o, Abstracts.Order))
 
                                                               End Sub))
                 SavePracticeList(s)

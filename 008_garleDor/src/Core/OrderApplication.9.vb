@@ -493,7 +493,7 @@ Namespace Core
 				' Orders with no symbol, no quote, or a last price of zero are never selected.
 				If n.symbol IsNot Nothing Then
 
-					LastQuote = Master.Applications.Quote.GetLastPrice(n.symbol)
+					LastQuote = Master.Applications.Data.Quote(n.symbol)
 
 
 					If Not LastQuote Is Nothing Then
