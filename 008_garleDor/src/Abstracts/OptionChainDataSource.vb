@@ -11,7 +11,7 @@ Public NotInheritable Class OptionChainDataSource : Implements ISubscribe, IDisp
         ' Used as the subscriber key when the request is registered in the pool.
         ItemGUID = Guid.NewGuid.ToString
     End Sub
-    Public Property ItemGUID As String
+    Public Property ItemGUID As String Implements ISubscribe.ItemGUID
 
     Private WithEvents OptionChain As CollectionViewSource = New CollectionViewSource
 

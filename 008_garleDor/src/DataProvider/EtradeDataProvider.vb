@@ -81,7 +81,7 @@ Public NotInheritable Class EtradeDataProvider
         Return _SupportedServicesMapping
     End Function
 
-    Public Overrides ReadOnly Property Authentication As Security.AuthenticationInfo
+    Public Overrides ReadOnly Property Authentication As Provider.Security.AuthenticationInfo
         Get
             Return New Security.Authentication_OAuthV2 With {.AuthenticationMethod = Security.AuthenticationInfo.EnumAuthenticationMethod.OAuthVersion2}
         End Get
