@@ -11,8 +11,8 @@ Friend Class NC
 
     Friend Sub Load(ByVal e As XElement)
         If e Is Nothing Then Exit Sub
-        For Each a In e.Attributes
-            SetValue(a.Name.LocalName, a.Value)
+        For Each at In e.Attributes
+            SetValue(at.Name.LocalName, at.Value)
         Next
     End Sub
 
