@@ -1,7 +1,7 @@
 Namespace Abstracts
 
     <Serializable()> Public Class OrderBaseSupersub
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumOrderOrigin
             Backtesting
@@ -19,6 +19,8 @@ Namespace Abstracts
             NotSet
             Value
         End Enum
+
+        Public Property TrailByType As EnumTrailByType
 
     End Class
 
