@@ -532,7 +532,7 @@ Namespace Abstracts
     End Sub
 
     Private Started As Date
-    Friend Optimizations As New StrategyOptimizer
+    Friend Optimizations As New Global.A.OptimizationManager
     Sub InitializeTimeOut()
         Started = Now
     End Sub

@@ -2140,7 +2140,7 @@ Public NotInheritable Class BackTestApplication
         ApplyOptimizationLoopStateToOrder(Me.CurrentBackTest.Order.Copy, Me.CurrentBackTest.Optimizations)
     End Sub
 
-    Friend Sub ApplyOptimizationLoopStateToOrder(o As Order, co As ClipBoard)
+    Friend Sub ApplyOptimizationLoopStateToOrder(o As Order, co As Global.A.OptimizationManager)
 
         If o.HasCancelConditions Then
             ApplyOptimizationLoopStateToMarketCondition(o.CancelConditions, co)
@@ -2158,7 +2158,7 @@ Public NotInheritable Class BackTestApplication
 
     End Sub
 
-    Private Sub ApplyOptimizationLoopStateToMarketCondition(A As ObservableCollection(Of MarketCondition), co As ClipBoard)
+    Private Sub ApplyOptimizationLoopStateToMarketCondition(A As ObservableCollection(Of MarketCondition), co As Global.A.OptimizationManager)
 
         For Each c As MarketCondition In A
             ApplyOptimizationLoopStateToStrategy(c, co)
@@ -2166,7 +2166,7 @@ Public NotInheritable Class BackTestApplication
 
     End Sub
 
-    Friend Sub ApplyOptimizationLoopStateToStrategy(m As MarketCondition, co As ClipBoard)
+    Friend Sub ApplyOptimizationLoopStateToStrategy(m As MarketCondition, co As Global.A.OptimizationManager)
 
         Dim s As OptimizationSetting
         Dim rt As OptimizationSettingResult
@@ -2226,7 +2226,7 @@ Public NotInheritable Class BackTestApplication
 
     End Sub
 
-    Friend Sub LoadOptimizations(o As Order, co As ClipBoard)
+    Friend Sub LoadOptimizations(o As Order, co As Global.A.OptimizationManager)
 
         If o.HasCancelConditions Then
             LoadOptimizations(o.CancelConditions, co)
@@ -2245,7 +2245,7 @@ Public NotInheritable Class BackTestApplication
     End Sub
 
 
-    Private Sub LoadOptimizations(A As ObservableCollection(Of MarketCondition), co As ClipBoard)
+    Private Sub LoadOptimizations(A As ObservableCollection(Of MarketCondition), co As Global.A.OptimizationManager)
 
         For Each c As MarketCondition In A
             LoadOptimizations(c, co)
@@ -2253,7 +2253,7 @@ Public NotInheritable Class BackTestApplication
 
     End Sub
 
-    Private Sub LoadOptimizations(m As MarketCondition, co As ClipBoard)
+    Private Sub LoadOptimizations(m As MarketCondition, co As Global.A.OptimizationManager)
 
         ' Must walk the same tree as ApplyOptimizationLoopStateToStrategy, or settings are loaded
         ' that are never applied, or looked up and not found.
