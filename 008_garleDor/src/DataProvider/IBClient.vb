@@ -146,7 +146,7 @@ Namespace DataProvider
             Return l
         End Function
 
-        Public Sub [error](ByVal id As Integer, ByVal errorCode As Integer, ByVal errorMsg As String) Implements IBApi.EWrapper.error
+        Public Sub [error](ByVal id As Integer, ByVal errorCode As Integer, ByVal errorMsg As String) Implements IBApi.EWrapper.[error]
             If _Tickers.ContainsKey(id) OrElse _Books.ContainsKey(id) Then _Refused(id) = True Else _Errors.Enqueue(errorMsg)
         End Sub
 
