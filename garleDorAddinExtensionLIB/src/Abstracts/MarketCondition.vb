@@ -118,6 +118,9 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>Which quote price a QuoteAbove/QuoteBelow condition compares with Value1.</summary>
+        Public Property conditionFollowPrice As OrderBase.EnumConditionFollowPrice = OrderBase.EnumConditionFollowPrice.Last
+
         ''' <summary>The condition's values as entered (a price, a time ...).</summary>
         Public Property Value1 As String
         Public Property Value2 As String
@@ -252,13 +255,42 @@ Namespace Abstracts
             Return ConditionType <> EnumConditionTypes.AddinStrategy AndAlso ConditionType <> EnumConditionTypes.PercentageOfTotalChildrenToMeet
         End Function
 
+        ''' <summary>
+        ''' A price condition on the quote q: QuoteAbove holds once the followed price (ask, bid,
+        ''' mid or last) reaches Value1 or more, QuoteBelow once it reaches Value1 or less; else the
+        ''' status carries the reason.
+        ''' </summary>
+        Public Function GetConditionStatus(q As Quote) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            Dim target As Decimal
+            If q Is Nothing OrElse Not Decimal.TryParse(Value1, target) Then
+                r.AddError("No quote or price to compare.")
+                Return r
+            End If
+            Dim price As Decimal
+            Select Case conditionFollowPrice
+                Case OrderBase.EnumConditionFollowPrice.Ask : price = q.ask
+                Case OrderBase.EnumConditionFollowPrice.Bid : price = q.bid
+                Case OrderBase.EnumConditionFollowPrice.Mid : price = q.mid
+                Case Else : price = q.lastTrade
+            End Select
+            Select Case ConditionType
+                Case EnumConditionTypes.QuoteAbove : r.Valid = price >= target
+                Case EnumConditionTypes.QuoteBelow : r.Valid = price <= target
+                Case Else : r.AddError(ConditionType.ToString & " is not a price condition.")
+            End Select
+            If Not r.Valid AndAlso Not r.HasErrors Then r.AddError(String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} has not reached {2}.", conditionFollowPrice, price, target))
+            Return r
+        End Function
+
         Public Sub StampLastProcessed()
             LastProcessed = Now
         End Sub
 
-        ''' <summary>Whether this node tests something: an add-in, code, or an enabled child that does.</summary>
+        ''' <summary>Whether this node tests something: an add-in, code, a quote price, or an enabled child that does.</summary>
         Public Function HasRealConditions() As Boolean
             If Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(Code) Then Return True
+            If (ConditionType = EnumConditionTypes.QuoteAbove OrElse ConditionType = EnumConditionTypes.QuoteBelow) AndAlso Not String.IsNullOrEmpty(Value1) Then Return True
             Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled AndAlso c.HasRealConditions)
         End Function
 

@@ -453,6 +453,63 @@ Namespace Abstracts
             Return ConvertOrderAction(a, If(q Is Nothing, Quote.EnumType.Stock, q.type))
         End Function
 
+        ''' <summary>The trigger type of a price type (the stop-if-touched and if-trade types have one each; stop limit and stop their own).</summary>
+        Public Shared Function ConvertEnumTriggerType(p As EnumPriceType) As EnumTriggerType
+            Select Case p
+                Case EnumPriceType.StopTouchedTrailAuto : Return EnumTriggerType.ConditionalPriceTrailIfTouchedAuto
+                Case EnumPriceType.StopTouchedBracket : Return EnumTriggerType.ConditionalPriceStopIfTouchedBracket
+                Case EnumPriceType.StopTouchedIfGTLast : Return EnumTriggerType.ConditionalPriceStopIfTouchedGTLast
+                Case EnumPriceType.StopTouchedIfLTLast : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTLast
+                Case EnumPriceType.StopTouchedIfGTBid : Return EnumTriggerType.ConditionalPriceStopIfTouchedGTBid
+                Case EnumPriceType.StopTouchedIfLTBid : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTBid
+                Case EnumPriceType.StopTouchedIfGTAsk : Return EnumTriggerType.ConditionalPriceStopIfTouchedGTAsk
+                Case EnumPriceType.StopTouchedIfLTAsk : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTAsk
+                Case EnumPriceType.StopTouchedIfGTMid : Return EnumTriggerType.ConditionalPriceStopIfTouchedGTMid
+                Case EnumPriceType.StopTouchedIfLTMid : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTMid
+                Case EnumPriceType.StopTouchedIfGTTrade : Return EnumTriggerType.ConditionalPriceStopIfTouchedGTTrade
+                Case EnumPriceType.StopTouchedIfLTTrade : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTTrade
+                Case EnumPriceType.StopTouchedIfLTorEqTrade : Return EnumTriggerType.ConditionalPriceStopIfTouchedLTEqTrade
+                Case EnumPriceType.IfTrade_LTrade : Return EnumTriggerType.LimitTrigger1MarketTradeLT
+                Case EnumPriceType.IfTrade_GTorEqTrade : Return EnumTriggerType.LimitTrigger1MarketTradeGTEq
+                Case EnumPriceType.IfTrade_GTrade : Return EnumTriggerType.LimitTrigger1MarketTradeGT
+                Case EnumPriceType.IfTrade_ETrade : Return EnumTriggerType.LimitTrigger1MarketTradeEq
+                Case EnumPriceType.IfTrade_LTorEqTrade : Return EnumTriggerType.LimitTrigger1MarketTradeLessOrEqual
+                Case EnumPriceType.IfTrade_NETrade : Return EnumTriggerType.LimitTrigger1MarketTradeNEq
+                Case EnumPriceType.StopLimit, EnumPriceType.Stop_Limit : Return EnumTriggerType.StopLimit
+                Case EnumPriceType.STOP : Return EnumTriggerType.StopMarket
+                Case Else : Return EnumTriggerType.None
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' Gives the order a price condition for the trigger: the quote's ask, bid, mid or last
+        ''' price (trade = last) at or above Price for the Above/GT triggers, at or below for the
+        ''' Below/LT ones; the other triggers follow the last price, upwards for a short position
+        ''' (its stop is above) and downwards for a long one.
+        ''' </summary>
+        Public Shared Sub AttachTriggerConditionsBase(o As Order, t As EnumTriggerType, q As Quote, Price As Decimal, IsSoldShort As Boolean)
+            If o Is Nothing Then Exit Sub
+            Dim n = t.ToString
+            Dim above As Boolean
+            If n.StartsWith("Above_") OrElse n.Contains("IfTouchedGT") OrElse n.Contains("MarketTradeGT") Then
+                above = True
+            ElseIf n.StartsWith("Below_") OrElse n.Contains("IfTouchedLT") OrElse n.Contains("MarketTradeL") Then
+                above = False
+            Else
+                above = IsSoldShort
+            End If
+            Dim follow = EnumConditionFollowPrice.Last
+            If n.EndsWith("Ask") Then follow = EnumConditionFollowPrice.Ask
+            If n.EndsWith("Bid") Then follow = EnumConditionFollowPrice.Bid
+            If n.EndsWith("Mid") OrElse n.EndsWith("Midpoint") Then follow = EnumConditionFollowPrice.Mid
+            o.PriceConditions.Add(New MarketCondition With {
+                .Title = t.ToString.Replace("_", " ") & " " & Price.ToString(Globalization.CultureInfo.InvariantCulture),
+                .ConditionType = If(above, MarketCondition.EnumConditionTypes.QuoteAbove, MarketCondition.EnumConditionTypes.QuoteBelow),
+                .GroupType = MarketCondition.EnumGroupType.B_PriceConditions,
+                .Quote = If(q, o.Quote), .conditionFollowPrice = follow,
+                .Value1 = CStr(Price)})
+        End Sub
+
         Public Sub DropAllConditions()
             DropLegConditions()
             CancelConditions.Clear()

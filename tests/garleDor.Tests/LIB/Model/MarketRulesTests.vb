@@ -58,6 +58,23 @@ Namespace Model
         End Sub
 
         <Fact>
+        Public Sub AStopTriggerBecomesAPriceConditionOnTheFollowedPrice()
+            Dim q As New Quote("X") With {.lastTrade = 10D, .bid = 9.9D, .ask = 10.1D}
+            Dim o As New Order With {.Quote = q, .orderAction = OrderBase.enumOrderAction.Buy}
+            Assert.Equal(OrderBase.EnumTriggerType.ConditionalPriceStopIfTouchedLTBid, Order.ConvertEnumTriggerType(OrderBase.EnumPriceType.StopTouchedIfLTBid))
+            Order.AttachTriggerConditionsBase(o, OrderBase.EnumTriggerType.ConditionalPriceStopIfTouchedLTBid, q, 9.5D, False)
+            Order.AttachTriggerConditionsBase(o, OrderBase.EnumTriggerType.StopMarket, q, 10.5D, True)
+            Assert.True(o.HasRealConditions(MarketCondition.EnumGroupType.B_PriceConditions))
+            Dim belowBid = o.PriceConditions(0)
+            Dim shortStop = o.PriceConditions(1)
+            Assert.False(belowBid.GetConditionStatus(q).Valid)
+            Assert.False(shortStop.GetConditionStatus(q).Valid)
+            q.bid = 9.5D : q.lastTrade = 10.5D
+            Assert.True(belowBid.GetConditionStatus(q).Valid)
+            Assert.True(shortStop.GetConditionStatus(q).Valid)
+        End Sub
+
+        <Fact>
         Public Sub AnOrderIsResetForANewPlacementAndWaitsForItsPermission()
             Dim o As New Order With {.orderId = "7", .filledQuantity = 5, .orderStatus = OrderBase.EnumOrderStatus.FILLED}
             o.Add(New Order With {.orderId = "8"})
