@@ -283,14 +283,27 @@ Namespace Abstracts
             Return r
         End Function
 
+        ''' <summary>A TimeNow condition at the time d: it holds from the time of day in Value1 (until the one in Value2, when given).</summary>
+        Public Function GetConditionStatus(d As DateTime) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            Dim t1, t2 As DateTime
+            If Not DateTime.TryParse(Value1, t1) Then
+                r.AddError("No time to compare.")
+                Return r
+            End If
+            r.Valid = d.TimeOfDay >= t1.TimeOfDay AndAlso (Not DateTime.TryParse(Value2, t2) OrElse d.TimeOfDay <= t2.TimeOfDay)
+            If Not r.Valid Then r.AddError(String.Format("{0:T} is outside the condition's time.", d))
+            Return r
+        End Function
+
         Public Sub StampLastProcessed()
             LastProcessed = Now
         End Sub
 
-        ''' <summary>Whether this node tests something: an add-in, code, a quote price, or an enabled child that does.</summary>
+        ''' <summary>Whether this node tests something: an add-in, code, a quote price or time, or an enabled child that does.</summary>
         Public Function HasRealConditions() As Boolean
             If Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(Code) Then Return True
-            If (ConditionType = EnumConditionTypes.QuoteAbove OrElse ConditionType = EnumConditionTypes.QuoteBelow) AndAlso Not String.IsNullOrEmpty(Value1) Then Return True
+            If (ConditionType = EnumConditionTypes.QuoteAbove OrElse ConditionType = EnumConditionTypes.QuoteBelow OrElse ConditionType = EnumConditionTypes.TimeNow) AndAlso Not String.IsNullOrEmpty(Value1) Then Return True
             Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled AndAlso c.HasRealConditions)
         End Function
 
