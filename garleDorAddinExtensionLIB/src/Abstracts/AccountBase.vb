@@ -40,7 +40,6 @@ Namespace Abstracts
         ''' <summary>Cash or margin, as the broker names it.</summary>
         Public Property marginLevel As String
         Public Property netAccountValue As Decimal
-        Public Property TradingContextType As EnumTradingContextType
 
     End Class
 

@@ -11,6 +11,7 @@ Namespace Abstracts
 
         Public Property accountID As String
         Public Property BrokerID As String
+        Public Property TradingContextType As EnumTradingContextType
 
     End Class
 

@@ -6,6 +6,16 @@ Namespace Abstracts
         Public Property Filter As String
         Public Property Description As String
 
+        ''' <summary>The extension pattern of the filter (Filter).</summary>
+        Public Property ExtensionFilter As String
+            Get
+                Return Filter
+            End Get
+            Set(value As String)
+                Filter = value
+            End Set
+        End Property
+
         Public Sub New()
         End Sub
 

@@ -17,6 +17,16 @@ Namespace Abstracts
 
         Public Property Received As DateTime = Now
 
+        ''' <summary>When the snapshot was taken (Received).</summary>
+        Public Property Created As DateTime
+            Get
+                Return Received
+            End Get
+            Set(value As DateTime)
+                Received = value
+            End Set
+        End Property
+
         Public Function GetDatapoint(e As EnumLevel_1_DataPointType) As Decimal
             Select Case e
                 Case EnumLevel_1_DataPointType.Bid : Return bid

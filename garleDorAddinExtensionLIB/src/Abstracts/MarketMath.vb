@@ -145,6 +145,12 @@ Namespace Abstracts
             Return d >= From AndAlso d < [To]
         End Function
 
+        ''' <summary>The price rounded to the nearest tick (unchanged without a tick).</summary>
+        Public Function Round(Price As Decimal, MinTick As Decimal) As Decimal
+            If MinTick <= 0 Then Return Price
+            Return Math.Round(Price / MinTick) * MinTick
+        End Function
+
         Public Function IntraDayStartTime(d As DateTime) As DateTime
             Return d.Date.Add(SessionStart)
         End Function

@@ -23,7 +23,11 @@ Namespace Abstracts
         Public Property SelectedValues As New List(Of Decimal)
 
         Public Function HasSettingsAndEnabled() As Boolean
-            Return Enabled AndAlso SelectedValues IsNot Nothing AndAlso SelectedValues.Count > 0
+            Return Enabled AndAlso HasSettings()
+        End Function
+
+        Public Function HasSettings() As Boolean
+            Return SelectedValues IsNot Nothing AndAlso SelectedValues.Count > 0
         End Function
 
         Public Sub Initialize()

@@ -537,8 +537,8 @@ Namespace Abstracts
             SymbolSelector = Nothing
         End Sub
 
-        Public Sub RemoveRobotInfo()
-            RobotGUID = Nothing
+        Public Overrides Sub RemoveRobotInfo()
+            MyBase.RemoveRobotInfo()
             For Each o In Orders
                 o.RemoveRobotInfo()
             Next

@@ -418,6 +418,10 @@ Namespace Abstracts
             Return CustomTrigger IsNot Nothing
         End Function
 
+        Public Overridable Sub RemoveRobotInfo()
+            RobotGUID = Nothing
+        End Sub
+
         Public Sub DropCustomTriggerInfo()
             CustomTrigger = Nothing
         End Sub

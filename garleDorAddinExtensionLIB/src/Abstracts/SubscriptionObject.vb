@@ -29,6 +29,17 @@ Namespace Abstracts
             End SyncLock
         End Sub
 
+        ''' <summary>Data that is not kept in the pools (asked for once).</summary>
+        Public Property IsTempData As Boolean
+
+        ''' <summary>Takes the subscribers of e that this object lacks.</summary>
+        Public Sub SubscriptionsCopyFrom(e As SubscriptionObject)
+            If e Is Nothing Then Exit Sub
+            For Each k In e.Subscribers.ToList
+                Subscribe(k)
+            Next
+        End Sub
+
         Public Function HasNoSubscribers() As Boolean
             Return Subscribers.Count = 0
         End Function

@@ -17,6 +17,13 @@ Namespace Abstracts
         Public Property Addin As Addin.AddinClassInfo
         Public Property Input As Addin.SymbolSelectorInput
 
+        ''' <summary>How the final symbols are chosen (the input's filter).</summary>
+        Public ReadOnly Property Filter As Addin.SymbolSelectorInput.EnumFinalSymbolSelectionFilterType
+            Get
+                Return If(Input Is Nothing, Nothing, Input.Filter)
+            End Get
+        End Property
+
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
             If DirectQuote IsNot Nothing Then SaveToByKey(x, "DirectQuote", DirectQuote.Save)

@@ -107,7 +107,6 @@ Namespace Data
         Public Property AppendsQuoteData As Boolean
         Public Property SaveChartToDisk As Boolean
         Public Property IgnoreRequest As Boolean
-        Public Property IsTempData As Boolean
         ''' <summary>Which quote price streaming quotes add to the bars (Append).</summary>
         Public Property PriceBasis As Abstracts.CommonShared.EnumQuotePriceType
         ''' <summary>The data route and the (back-test) time the request is made in.</summary>

@@ -9,6 +9,13 @@ Namespace Response
         Public Sub New()
         End Sub
 
+        ''' <summary>Takes in the result of one more call: its problems, and its data as this response's data.</summary>
+        Public Sub AddResult(e As GenericResponse(Of T))
+            If e Is Nothing Then Exit Sub
+            Errors.Add(e.Errors)
+            Data = e.Data
+        End Sub
+
         Public Sub New(Data As T)
             Me.Data = Data
         End Sub

@@ -19,6 +19,18 @@ Namespace Data.Collections
             Return True
         End Function
 
+        Public Function Remove(item As T) As Boolean
+            SyncLock _Items
+                Return _Items.Remove(item)
+            End SyncLock
+        End Function
+
+        Public Function Contains(item As T) As Boolean
+            SyncLock _Items
+                Return _Items.Contains(item)
+            End SyncLock
+        End Function
+
         Public ReadOnly Property Count As Integer
             Get
                 SyncLock _Items
