@@ -27,7 +27,7 @@ Namespace Abstracts
             End Set
         End Property
 
-        Public Function GetDatapoint(e As EnumLevel_1_DataPointType) As Decimal
+        Public Function GetDatapoint(e As EnumLevel_1_DataPointType) As Decimal?
             Select Case e
                 Case EnumLevel_1_DataPointType.Bid : Return bid
                 Case EnumLevel_1_DataPointType.Ask : Return ask

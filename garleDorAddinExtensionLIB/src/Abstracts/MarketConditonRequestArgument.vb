@@ -19,6 +19,8 @@ Namespace Abstracts
         Public Property IsRobot As Boolean
         ''' <summary>The evaluation serves a property extension (the trade manager), not a trade decision.</summary>
         Public Property OutputForPropertyExtensionsUse As Boolean
+        ''' <summary>How the property extension validates (handed on to the input).</summary>
+        Public Property PropertyExtension_Validation_Behavior As Addin.PropertyExtensionInput.EnumPropertyExtensionInputBehavior
         ''' <summary>The children's results a data-mining strategy runs on (its DataSource).</summary>
         Public Property ChildData As List(Of Addin.DataMiningSource)
         ''' <summary>Only the add-in's data output is wanted (the first pass of a data-mining strategy).</summary>

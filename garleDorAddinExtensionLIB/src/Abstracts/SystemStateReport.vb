@@ -1,52 +1,33 @@
 Namespace Abstracts
 
-    ''' <summary>A titled report of a part's state: its lines and the reports of its sub-parts.</summary>
+    ''' <summary>
+    ''' A titled report of a part's state: the root item of a tree of lines (items), where the
+    ''' reports of sub-parts are items too.
+    ''' </summary>
     <Serializable()> Public Class SystemStateReport
-        Inherits BaseAbstract
-
-        Public Property Title As String
-        Public Property Items As New List(Of SystemStateReportItem)
-        Public Property Reports As New List(Of SystemStateReport)
+        Inherits SystemStateReportItem
 
         Public Sub New()
         End Sub
 
         Public Sub New(Title As String)
-            Me.Title = Title
+            MyBase.New(Title)
         End Sub
 
-        Public Sub Add(e As SystemStateReportItem)
-            If e IsNot Nothing Then Items.Add(e)
-        End Sub
-
-        Public Sub Add(e As SystemStateReport)
-            If e IsNot Nothing Then Reports.Add(e)
-        End Sub
-
-        ''' <summary>The report as indented text.</summary>
+        ''' <summary>The report as indented text, with the problems of each part under it.</summary>
         Public Overrides Function ToString() As String
             Dim sb As New Text.StringBuilder
-            Write(sb, 0)
+            WriteItem(sb, Me, 0)
             Return sb.ToString
         End Function
 
-        Private Sub Write(sb As Text.StringBuilder, Depth As Integer)
-            sb.AppendLine(New String(" "c, Depth * 2) & Title)
-            For Each i In Items
-                WriteItem(sb, i, Depth + 1)
-            Next
-            For Each e In Errors
-                sb.AppendLine(New String(" "c, (Depth + 1) * 2) & "Error: " & e.Problem)
-            Next
-            For Each r In Reports
-                r.Write(sb, Depth + 1)
-            Next
-        End Sub
-
         Private Shared Sub WriteItem(sb As Text.StringBuilder, i As SystemStateReportItem, Depth As Integer)
-            sb.AppendLine(New String(" "c, Depth * 2) & i.ToString)
+            sb.AppendLine(New String(" "c, Depth * 2) & If(TypeOf i Is SystemStateReport, i.Title, i.ToString))
             For Each c In i.Items
                 WriteItem(sb, c, Depth + 1)
+            Next
+            For Each e In i.Errors
+                sb.AppendLine(New String(" "c, (Depth + 1) * 2) & "Error: " & e.Problem)
             Next
         End Sub
 
