@@ -7,7 +7,7 @@ Namespace Abstracts
     ''' keep (Session).
     ''' </summary>
     <Serializable()> Public Class Order
-        Inherits OrderBase
+        Inherits ActiveOrderBase
 
         Public Property Orders As New List(Of Order)
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
@@ -54,11 +54,6 @@ Namespace Abstracts
         Public Property ProcessAfter As DateTime
         Public Property TimeStamped As DateTime
 
-        Public Property ResponseExecutedPrice As Decimal
-        Public Property ResponseExecutedTime As DateTime
-        Public Property ResponseOrderAction As enumOrderAction
-        Public Property ResponseWasCancelled As Boolean
-        Public Property ResponseWasSoldSHort As Boolean
         Public Property TotalFilledOutstanding As Decimal
 
         Public Sub New()
