@@ -107,6 +107,13 @@ Namespace Data
         Public Property AppendsQuoteData As Boolean
         Public Property SaveChartToDisk As Boolean
         Public Property IgnoreRequest As Boolean
+        ''' <summary>The bar interval (Interval).</summary>
+        Public ReadOnly Property BarInterval As EnumBarInterval
+            Get
+                Return Interval
+            End Get
+        End Property
+
         ''' <summary>Which quote price streaming quotes add to the bars (Append).</summary>
         Public Property PriceBasis As Abstracts.CommonShared.EnumQuotePriceType
         ''' <summary>The data route and the (back-test) time the request is made in.</summary>
