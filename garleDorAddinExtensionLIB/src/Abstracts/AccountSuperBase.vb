@@ -1,0 +1,17 @@
+Namespace Abstracts
+
+    ''' <summary>The root of the account types: the account number and the broker (provider) that holds it.</summary>
+    <Serializable()> Public Class AccountSuperBase
+        Inherits BaseAbstract
+
+        Public Enum EnumTradingContextType
+            AccountGroup
+            Practice
+        End Enum
+
+        Public Property accountID As String
+        Public Property BrokerID As String
+
+    End Class
+
+End Namespace
