@@ -106,6 +106,7 @@ Partial Public Class MainWindow
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub _TradeDeskService_GetCurrentVersionWPFCompleted(sender As Object, e As TradeDeskWS.GetCurrentVersionWPFCompletedEventArgs) Handles _TradeDeskService.GetCurrentVersionWPFCompleted
+        If e.Error IsNot Nothing Then ServerConnectionIsBadToGARLEDOR() : Return
         Dim remoteVersion As Abstracts.VersionInfo = New Abstracts.VersionInfo()
         remoteVersion.LoadFromXMLPart(e.Result)
         Dim localVersion As Abstracts.VersionInfo = GetLocalVerionWPF()
@@ -192,7 +193,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Threading.Thread.Sleep(3000)
+        System.Threading.Thread.Sleep(3000)
         StartUp()
     End Sub
 
