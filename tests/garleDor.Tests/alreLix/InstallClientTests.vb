@@ -103,8 +103,8 @@ Public Class InstallClientTests
         Dim c As New InstallClient, soap = TradeDeskService()
         CreateInstructions(c)
         Dim version As New TaskCompletionSource(Of String), done As New TaskCompletionSource(Of Boolean), progress As New List(Of Integer)
-        AddHandler soap.GetCurrentVersionWPFCompleted, Sub(s, e) version.SetResult(e.Result)
-        AddHandler soap.GetInstallInstructionsWPFCompleted, Sub(s, e) c.BeginInstall(e.Result, App, Install)
+        AddHandler soap.GetCurrentVersionWPFCompleted, Sub(s, e) If e.Error Is Nothing Then version.SetResult(e.Result) Else version.SetException(e.Error)
+        AddHandler soap.GetInstallInstructionsWPFCompleted, Sub(s, e) If e.Error Is Nothing Then c.BeginInstall(e.Result, App, Install) Else done.SetException(e.Error)
         AddHandler c.Progress, Sub(p) progress.Add(p)
         AddHandler c.OnUpdateCompleted, Sub(ok) done.SetResult(ok)
 
