@@ -10,7 +10,6 @@ Namespace Abstracts
         Inherits OrderBase
 
         Public Property Orders As New List(Of Order)
-        Public Property OrderHistory As New List(Of OrderHistoryReference)
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property CancelConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
@@ -26,6 +25,7 @@ Namespace Abstracts
         End Property
 
         Public Property IsFolder As Boolean
+        Public Property Message As String
         Public Property RequestPermission As Boolean
         Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
         Public Property PlacementAttempt As Integer

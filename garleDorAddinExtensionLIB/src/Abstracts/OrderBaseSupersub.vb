@@ -1,7 +1,7 @@
 Namespace Abstracts
 
     <Serializable()> Public Class OrderBaseSupersub
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Enum EnumOrderOrigin
             Backtesting
@@ -9,6 +9,10 @@ Namespace Abstracts
             OrderEntryForm
             UI
             RobotOrderModel
+            Button
+            Final
+            Robot
+            User
         End Enum
 
         Public Enum EnumTrailByType
