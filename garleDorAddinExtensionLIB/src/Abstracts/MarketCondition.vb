@@ -102,6 +102,42 @@ Namespace Abstracts
         Public Property Quote As Quote
 
         Public Property Items As New ObjectModel.ObservableCollection(Of MarketCondition)
+        ''' <summary>The share (in percent) of the enabled children that must hold (PercentageOfTotalChildrenToMeet).</summary>
+        Public Property Probability As Double
+        ''' <summary>The node skips its own check; its children can still run.</summary>
+        Public Property IgnoreMe As Boolean
+        ''' <summary>The root node the program builds for a form's conditions.</summary>
+        Public Property IsRootSystemType As Boolean
+        Public Property News As NewsSource
+        Public Property Formula As New MarketConditionFormula
+
+        ''' <summary>The script a RunScript node runs (its Code).</summary>
+        Public ReadOnly Property ScriptCode As String
+            Get
+                Return Code
+            End Get
+        End Property
+
+        ''' <summary>Which quote price a QuoteAbove/QuoteBelow condition compares with Value1.</summary>
+        Public Property conditionFollowPrice As OrderBase.EnumConditionFollowPrice = OrderBase.EnumConditionFollowPrice.Last
+
+        ''' <summary>The condition's values as entered (a price, a time ...).</summary>
+        Public Property Value1 As String
+        Public Property Value2 As String
+
+        <NonSerialized()> Private _Parent As MarketCondition
+        ''' <summary>The node that holds this one (set by Add and Load), or Nothing for a root.</summary>
+        Public ReadOnly Property Parent As MarketCondition
+            Get
+                Return _Parent
+            End Get
+        End Property
+
+        Public ReadOnly Property ParentConditionType As EnumConditionTypes
+            Get
+                Return If(_Parent Is Nothing, Nothing, _Parent.ConditionType)
+            End Get
+        End Property
         Public Property Addin As Addin.AddinClassInfo
         Public Property Input As Addin.InputBase
         <NonSerialized()> Private _AddinSolution As Object
@@ -125,6 +161,7 @@ Namespace Abstracts
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
             If Addin IsNot Nothing Then SaveToByKey(x, "Addin", Addin.Save)
+            If Formula IsNot Nothing AndAlso Not String.IsNullOrEmpty(Formula.Formula) Then SaveToByKey(x, "Formula", Formula.Save)
             If Input IsNot Nothing Then
                 Dim i = Input.Save
                 i.SetAttributeValue("MappedAssemblyReferenceDLL", Input.MappedAssemblyReferenceDLL)
@@ -146,22 +183,127 @@ Namespace Abstracts
                 Addin = New Addin.AddinClassInfo
                 Addin.Load(a)
             End If
+            Dim f = GetLoadByKey(e, "Formula")
+            If f IsNot Nothing Then
+                Formula = New MarketConditionFormula
+                Formula.Load(f)
+            End If
             If e.Element("Input") IsNot Nothing Then Input = TryCast(CreateObjectInstanceFromMappedAssemblyReference("Input", e), Addin.InputBase)
             Items = New ObjectModel.ObservableCollection(Of MarketCondition)
             If e.Element("Items") IsNot Nothing Then
                 For Each i In e.Element("Items").Elements
-                    Items.Add(New MarketCondition(i))
+                    Add(New MarketCondition(i))
                 Next
             End If
         End Sub
+
+        Public Sub Add(c As MarketCondition)
+            c._Parent = Me
+            Items.Add(c)
+        End Sub
+
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+
+        Public Function HasConditions() As Boolean
+            Return Items IsNot Nothing AndAlso Items.Count > 0
+        End Function
+
+        Public Function HasEnabledConditions() As Boolean
+            Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled)
+        End Function
+
+        ''' <summary>The node of this tree (this one included) whose add-in input runs for the strategy StrategyID, or Nothing.</summary>
+        Public Function FindAddin(StrategyID As String) As MarketCondition
+            If Input IsNot Nothing AndAlso CommonShared.StringEquals(ItemGUID, StrategyID) Then Return Me
+            For Each c In Items
+                Dim f = c.FindAddin(StrategyID)
+                If f IsNot Nothing Then Return f
+            Next
+            Return Nothing
+        End Function
+
+        Public Function FindAddinInput(StrategyID As String) As Addin.InputBase
+            Dim f = FindAddin(StrategyID)
+            Return If(f Is Nothing, Nothing, f.Input)
+        End Function
+
+        ''' <summary>The module of Items (a top node of an order's conditions) that holds the add-in of e's strategy.</summary>
+        Public Function FindModule(e As Addin.InputBase, Items As List(Of MarketCondition)) As MarketCondition
+            If e Is Nothing OrElse Items Is Nothing Then Return Nothing
+            Return Items.FirstOrDefault(Function(m) m IsNot Nothing AndAlso m.FindAddin(e.StrategyID) IsNot Nothing)
+        End Function
+
+        ''' <summary>The enabled direct children that test something.</summary>
+        Public Function RealChildrenCountNoDeep() As Integer
+            Return Items.Where(Function(c) c.IsEnabled AndAlso c.HasRealConditions).Count
+        End Function
+
+        ''' <summary>The nodes below this one (at any depth) that test something themselves (an add-in or code).</summary>
+        Public Function RealCount() As Integer
+            Return Items.Sum(Function(c) If(c.Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(c.Code), 1, 0) + c.RealCount)
+        End Function
+
+        ''' <summary>
+        ''' Whether the children are evaluated after this node passed: not for the types that
+        ''' evaluate their children themselves (AddinStrategy, PercentageOfTotalChildrenToMeet),
+        ''' nor when the result is to be ignored.
+        ''' </summary>
+        Public Function CanCheckChildren(e As MarketConditionStatus) As Boolean
+            If e IsNot Nothing AndAlso e.IgnoreProcessing Then Return False
+            Return ConditionType <> EnumConditionTypes.AddinStrategy AndAlso ConditionType <> EnumConditionTypes.PercentageOfTotalChildrenToMeet
+        End Function
+
+        ''' <summary>
+        ''' A price condition on the quote q: QuoteAbove holds once the followed price (ask, bid,
+        ''' mid or last) reaches Value1 or more, QuoteBelow once it reaches Value1 or less; else the
+        ''' status carries the reason.
+        ''' </summary>
+        Public Function GetConditionStatus(q As Quote) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            Dim target As Decimal
+            If q Is Nothing OrElse Not Decimal.TryParse(Value1, target) Then
+                r.AddError("No quote or price to compare.")
+                Return r
+            End If
+            Dim price As Decimal
+            Select Case conditionFollowPrice
+                Case OrderBase.EnumConditionFollowPrice.Ask : price = q.ask
+                Case OrderBase.EnumConditionFollowPrice.Bid : price = q.bid
+                Case OrderBase.EnumConditionFollowPrice.Mid : price = q.mid
+                Case Else : price = q.lastTrade
+            End Select
+            Select Case ConditionType
+                Case EnumConditionTypes.QuoteAbove : r.Valid = price >= target
+                Case EnumConditionTypes.QuoteBelow : r.Valid = price <= target
+                Case Else : r.AddError(ConditionType.ToString & " is not a price condition.")
+            End Select
+            If Not r.Valid AndAlso Not r.HasErrors Then r.AddError(String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} has not reached {2}.", conditionFollowPrice, price, target))
+            Return r
+        End Function
+
+        ''' <summary>A TimeNow condition at the time d: it holds from the time of day in Value1 (until the one in Value2, when given).</summary>
+        Public Function GetConditionStatus(d As DateTime) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            Dim t1, t2 As DateTime
+            If Not DateTime.TryParse(Value1, t1) Then
+                r.AddError("No time to compare.")
+                Return r
+            End If
+            r.Valid = d.TimeOfDay >= t1.TimeOfDay AndAlso (Not DateTime.TryParse(Value2, t2) OrElse d.TimeOfDay <= t2.TimeOfDay)
+            If Not r.Valid Then r.AddError(String.Format("{0:T} is outside the condition's time.", d))
+            Return r
+        End Function
 
         Public Sub StampLastProcessed()
             LastProcessed = Now
         End Sub
 
-        ''' <summary>Whether this node tests something: an add-in, code, or an enabled child that does.</summary>
+        ''' <summary>Whether this node tests something: an add-in, code, a quote price or time, or an enabled child that does.</summary>
         Public Function HasRealConditions() As Boolean
             If Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(Code) Then Return True
+            If (ConditionType = EnumConditionTypes.QuoteAbove OrElse ConditionType = EnumConditionTypes.QuoteBelow OrElse ConditionType = EnumConditionTypes.TimeNow) AndAlso Not String.IsNullOrEmpty(Value1) Then Return True
             Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled AndAlso c.HasRealConditions)
         End Function
 

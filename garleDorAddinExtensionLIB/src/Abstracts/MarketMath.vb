@@ -145,12 +145,28 @@ Namespace Abstracts
             Return d >= From AndAlso d < [To]
         End Function
 
+        ''' <summary>The price rounded to the nearest tick (unchanged without a tick).</summary>
+        Public Function Round(Price As Decimal, MinTick As Decimal) As Decimal
+            If MinTick <= 0 Then Return Price
+            Return Math.Round(Price / MinTick) * MinTick
+        End Function
+
         Public Function IntraDayStartTime(d As DateTime) As DateTime
             Return d.Date.Add(SessionStart)
         End Function
 
         Public Function IntraDayEndTime(d As DateTime) As DateTime
             Return d.Date.Add(SessionEnd)
+        End Function
+
+        ''' <summary>Today's session start (the date of TimeEST).</summary>
+        Public Function IntraDayStartTime() As DateTime
+            Return IntraDayStartTime(TimeEST)
+        End Function
+
+        ''' <summary>Today's session end (the date of TimeEST).</summary>
+        Public Function IntraDayEndTime() As DateTime
+            Return IntraDayEndTime(TimeEST)
         End Function
 
         Public Function GetConvertedToIntraDayStartTime(d As DateTime) As DateTime

@@ -52,6 +52,44 @@ Namespace Model
             o.orderedQuantity = 10 : o.filledQuantity = 10
             Assert.True(o.IsCompletelyFilled)
             Assert.False(o.CanCancel)
+            Assert.Equal(OrderBase.enumOrderAction.Sell_Open, Order.ConvertOrderAction(OrderBase.enumOrderAction.SellShort, Quote.EnumType.Option))
+            Assert.Equal(OrderBase.enumOrderAction.Buy_to_Cover, Order.ConvertOrderAction(OrderBase.enumOrderAction.Buy_Close, Quote.EnumType.Stock))
+            Assert.True(OrderBase.IsPracticeAccount(AccountBase.GetPracticeAccountIDShared(2)))
+        End Sub
+
+        <Fact>
+        Public Sub AStopTriggerBecomesAPriceConditionOnTheFollowedPrice()
+            Dim q As New Quote("X") With {.lastTrade = 10D, .bid = 9.9D, .ask = 10.1D}
+            Dim o As New Order With {.Quote = q, .orderAction = OrderBase.enumOrderAction.Buy}
+            Assert.Equal(OrderBase.EnumTriggerType.ConditionalPriceStopIfTouchedLTBid, Order.ConvertEnumTriggerType(OrderBase.EnumPriceType.StopTouchedIfLTBid))
+            Order.AttachTriggerConditionsBase(o, OrderBase.EnumTriggerType.ConditionalPriceStopIfTouchedLTBid, q, 9.5D, False)
+            Order.AttachTriggerConditionsBase(o, OrderBase.EnumTriggerType.StopMarket, q, 10.5D, True)
+            Assert.True(o.HasRealConditions(MarketCondition.EnumGroupType.B_PriceConditions))
+            Dim belowBid = o.PriceConditions(0)
+            Dim shortStop = o.PriceConditions(1)
+            Assert.False(belowBid.GetConditionStatus(q).Valid)
+            Assert.False(shortStop.GetConditionStatus(q).Valid)
+            q.bid = 9.5D : q.lastTrade = 10.5D
+            Assert.True(belowBid.GetConditionStatus(q).Valid)
+            Assert.True(shortStop.GetConditionStatus(q).Valid)
+        End Sub
+
+        <Fact>
+        Public Sub AnOrderIsResetForANewPlacementAndWaitsForItsPermission()
+            Dim o As New Order With {.orderId = "7", .filledQuantity = 5, .orderStatus = OrderBase.EnumOrderStatus.FILLED}
+            o.Add(New Order With {.orderId = "8"})
+            o.Conditions.Add(New MarketCondition With {.Code = "x"})
+            o.PriceConditions.Add(New MarketCondition With {.Code = "y", .IsEnabled = False})
+            Assert.True(o.HasRealLegConditions)
+            Assert.False(o.HasRealConditions(MarketCondition.EnumGroupType.B_PriceConditions))
+            o.RequestPermission(New Security.PermissionRequest(Security.PermissionRequest.EnumRequestType.AlertBox))
+            Assert.False(o.HasPermission)
+            o.Reset()
+            Assert.Null(o.Orders(0).orderId)
+            Assert.Equal(0D, o.filledQuantity)
+            Assert.False(o.HasPermission)
+            o.PermissionState = Security.PermissionRequest.EnumPermissionState.Granted
+            Assert.True(o.HasPermission)
         End Sub
 
         <Fact>
