@@ -68,10 +68,10 @@ Public NotInheritable Class ATRAdvancedInput
 
     <Attributes.FormSeparator("ATR Details")>
     <ComponentModel.DataAnnotations.Display(Description:="Determines how the ATR is calculated.")>
-    Public Property True_Range_Type As Data.HistoricalDataPoint.EnumTrueRangeType Implements Interfaces.IHistoricalDataWindowSelection.True_Range_Type
+    Public Property True_Range_Type As Data.HistoricalDataPoint.EnumTrueRangeType
 
     <ComponentModel.DataAnnotations.Display(Name:="Calculation Method", Description:="Specifies the method used to calculate the value.")>
-    Public Property AverageType As Enums.EnumMathAverageType Implements Interfaces.IHistoricalDataWindowSelection.AverageType
+    Public Property AverageType As Enums.EnumMathAverageType
 
     <ComponentModel.DataAnnotations.Display(Description:="Include current candle when calculating ATR. Suggested value is false as including an incomplete candle would skew ATR calculation.")>
     Public Property Include_Current_Candle As Boolean

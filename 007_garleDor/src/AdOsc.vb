@@ -53,7 +53,7 @@ Public NotInheritable Class GenericIndicatorLoaderAdOsc
     ''' Builds the same array as the override. A caller holding the typed input binds to this
     ''' overload.
     ''' </summary>
-    Friend Function GetParameterArray(e As GenericIndicatorInputAdOsc) As Object
+    Friend Overloads Function GetParameterArray(e As GenericIndicatorInputAdOsc) As Object
         Return New Object() {e.In_StartIndex, e.In_EndIndex, e.In_HighValues, e.In_LowValues, e.In_CloseValues, e.In_VolumeValues, e.Fast_Period, e.Slow_Period, e.Out_BeginIndex, e.Out_ValuesLength, e.Out_ReturnValues}
     End Function
 
@@ -90,7 +90,7 @@ Public NotInheritable Class GenericIndicatorLoaderAdOsc
 
             If rc = TicTacTec.TA.Library.Core.RetCode.Success Then
                 t.Data.Add(New Addin.TechnicalDataChain(AddinInfo.Title))
-                DataHelper.LoadTechnicalData(t.Data(0), h, e.Out_BeginIndex, e.Out_ValuesLength, e.Out_ReturnValues, e.Offset, e.Interval)
+                DataHelper.LoadTechnicalData(t.Data(0), h, e.OutputData(8), e.OutputData(9), e.Out_ReturnValues, e.Offset, e.Interval)
                 t.Data(0).Pen = e.Period_Color
             Else
                 t.Errors.Add(rc.ToString)

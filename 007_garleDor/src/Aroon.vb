@@ -53,7 +53,7 @@ Public NotInheritable Class GenericIndicatorLoaderAroon
         ' Down is passed before Up. Swapping them swaps which array receives which line.
         Return New Object() {e.In_StartIndex, e.In_EndIndex, e.In_HighValues, e.In_LowValues, e.Period, e.Out_BeginIndex, e.Out_ValuesLength, DirectCast(e, GenericIndicatorInputAroon).Out_AroonDown, DirectCast(e, GenericIndicatorInputAroon).Out_AroonUP}
     End Function
-    Friend Function GetParameterArray(e As GenericIndicatorInputAroon) As Object
+    Friend Overloads Function GetParameterArray(e As GenericIndicatorInputAroon) As Object
         Return New Object() {e.In_StartIndex, e.In_EndIndex, e.In_HighValues, e.In_LowValues, e.Period, e.Out_BeginIndex, e.Out_ValuesLength, e.Out_AroonDown, e.Out_AroonUP}
     End Function
 
@@ -80,12 +80,12 @@ Public NotInheritable Class GenericIndicatorLoaderAroon
             If rc = 0 Then
                 t.Data.Add(New Addin.TechnicalDataChain(AddinInfo.Title))
                 'Down
-                DataHelper.LoadTechnicalData(t.Data(0), h, e.Out_BeginIndex, e.Out_ValuesLength, e.Out_AroonDown, e.Offset, e.Interval)
+                DataHelper.LoadTechnicalData(t.Data(0), h, e.OutputData(5), e.OutputData(6), e.Out_AroonDown, e.Offset, e.Interval)
                 t.Data(0).Pen = e.Aroon_Down_Color
 
                 'UP
                 t.Data.Add(New Addin.TechnicalDataChain(AddinInfo.Title))
-                DataHelper.LoadTechnicalData(t.Data(1), h, e.Out_BeginIndex, e.Out_ValuesLength, e.Out_AroonUP, e.Offset, e.Interval)
+                DataHelper.LoadTechnicalData(t.Data(1), h, e.OutputData(5), e.OutputData(6), e.Out_AroonUP, e.Offset, e.Interval)
                 t.Data(1).Pen = e.Aroon_UP_Color
             Else
                 t.Errors.Add(rc.ToString)

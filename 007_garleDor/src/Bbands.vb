@@ -67,7 +67,7 @@ Public NotInheritable Class GenericIndicatorLoaderBbands
     Friend Overrides Function GetParameterArray(e As GenericTechincalInput) As Object
         ' Entries are passed by position, so reordering this array changes which argument each
         ' value fills.
-        Return New Object() {e.In_StartIndex, e.In_EndIndex, e.In_CloseValues, e.Period, DirectCast(e, GenericIndicatorInputBbands).Dev_Down, DirectCast(e, GenericIndicatorInputBbands).Dev_Up, DirectCast(e, GenericIndicatorInputBbands).MA_Type, e.Out_BeginIndex, e.Out_ValuesLength, DirectCast(e, GenericIndicatorInputBbands).Out_UpperBand, DirectCast(e, GenericIndicatorInputBbands).Out_MiddleBand, DirectCast(e, GenericIndicatorInputBbands).Out_LowerBand}
+        Return New Object() {e.In_StartIndex, e.In_EndIndex, e.In_CloseValues, e.Period, DirectCast(e, GenericIndicatorInputBbands).Dev_Up, DirectCast(e, GenericIndicatorInputBbands).Dev_Down, DirectCast(e, GenericIndicatorInputBbands).MA_Type, e.Out_BeginIndex, e.Out_ValuesLength, DirectCast(e, GenericIndicatorInputBbands).Out_UpperBand, DirectCast(e, GenericIndicatorInputBbands).Out_MiddleBand, DirectCast(e, GenericIndicatorInputBbands).Out_LowerBand}
     End Function
 
 
@@ -95,11 +95,11 @@ Public NotInheritable Class GenericIndicatorLoaderBbands
             Dim rc = GetIndicatorData(e)
 
 
-            ' The full array length replaces whatever length the call reported.
-            e.Out_ValuesLength = e.Out_UpperBand.Length
+            ' The count and the first index TA-Lib reported.
+            e.Out_ValuesLength = CInt(e.OutputData(8))
 
-            ' The first value with a full window. For example, Period 20 gives 19.
-            e.Out_BeginIndex = e.Period - 1
+            ' The first bar with a full window, e.g. 19 for a simple average of 20.
+            e.Out_BeginIndex = CInt(e.OutputData(7))
 
             ' A return code of 0 means success. Any other code becomes error text.
             If rc = 0 Then

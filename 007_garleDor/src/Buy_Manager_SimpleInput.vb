@@ -136,7 +136,7 @@ Public Class Buy_Manager_SimpleInput
     ''' </summary>
     Private _ATR_Selection_Size As Integer = 5
     <Display(Description:="Specifies the size of the amount of candles used to determine the ATR.")>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _ATR_Selection_Size
         End Get
@@ -147,7 +147,7 @@ Public Class Buy_Manager_SimpleInput
 
     Private _ATR_Selection_Shift As Integer
     <Display(Description:="Specifies the amount of candles from the current candle to begin ATR selection from.")>
-    Public Property Selection_Shift As Integer
+    Public Property Selection_Shift As Integer Implements IHistoricalDataWindowSelection.Selection_Shift
         Get
             Return _ATR_Selection_Shift
         End Get

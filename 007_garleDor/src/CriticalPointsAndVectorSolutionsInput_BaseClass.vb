@@ -39,7 +39,7 @@ Public MustInherit Class CriticalPointsAndVectorSolutionsInput_BaseClass
     ''' Flag_Color is kept off the generated form, and every other name is accepted. Overrides can
     ''' exclude more names.
     ''' </summary>
-    Public Overridable Function CanAddproperty(PropertyName As String) As Boolean Implements IDataFormGenerateMultipleProperties.CanAddproperty
+    Public Overridable Function CanAddproperty(PropertyName As String) As Boolean
 
         Select Case PropertyName
             Case "Flag_Color"

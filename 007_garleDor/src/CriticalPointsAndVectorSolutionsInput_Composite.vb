@@ -158,7 +158,7 @@ Public NotInheritable Class CriticalPointsAndVectorSolutionsInput_Composite
         MyBase.CopyFrom(e)
         Return GetData(Me)
     End Function
-    Public Function GetData(ByVal e As CriticalPointsAndVectorSolutionsInput_Composite) As SignalOutput
+    Public Overloads Function GetData(ByVal e As CriticalPointsAndVectorSolutionsInput_Composite) As SignalOutput
         Dim result As New SignalOutput
         ' Callers always get at least one error for invalid input. The generic message is
         ' added when e reported none.

@@ -53,7 +53,7 @@ Public NotInheritable Class Spread_Indicator
 
     Public Function GetData(e As Spread_IndicatorSharedInput) As TechnicalOutput
         ' All computation happens in this call. This class holds only add-in metadata.
-        Return Global.A.S.GetData(e)
+        Return Global.A.Spread_IndicatorShared.GetData(e)
     End Function
 
 

@@ -233,7 +233,7 @@ Public NotInheritable Class Flow_SwitchInput
         Return MyBase.IsValid()
     End Function
 
-    Public Function GetSessionKeyName() As String
+    Public Function GetSessionKeyName() As String Implements Interfaces.IDirectModuleBehaviorForAddin.GetSessionKeyName
         ' For example, "My Key" becomes "My_Key".
         Return Key.Replace(" ", "_")
     End Function

@@ -176,7 +176,7 @@ Public NotInheritable Class Basic_Script_AddinInput
 
     Private _Script As String
     <ComponentModel.DataAnnotations.Display(Order:=1000)>
-    <Attributes.FormCustomControlAttribute(garleDor.Attributes.FormCustomControlAttribute.EnumCustomControl.VisualBasic, "ScriptingControlState")>
+    <Attributes.FormCustomControlAttribute(Attributes.FormCustomControlAttribute.EnumCustomControl.VisualBasic, "ScriptingControlState")>
     <Attributes.HideSettingFromAddinAutoTitleDisplay()>
     Public Property Script As String
         Get

@@ -211,7 +211,7 @@ Public Class Level_1_AnalysisInput
                 ' Data_Point_1 hides all second-point fields. The ratio shows them, and its
                 ' average type then follows Apply_Math_Average_2.
                 Select Case Me.AnalysisType
-                    Case EnumLevel_1_AnalysisTypes.Data_Point_1
+                    Case EnumLevel_1_AnalysisTypes.Single_Data_Point
                         AddToogle.Add("Math_Average_Type_2")
                         GetDataFormDisplayRules.HideProperties.AddRange(AddToogle)
                         GetDataFormDisplayRules.HideProperties.Add("Math_Average_Type_2")

@@ -67,12 +67,8 @@ Imports garleDor.Interfaces
   Private _Section_Type_Filter As DataHelper.BullBearBehavior3OptionAny
 
   Public Property Selection_Window_Size As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Size
-  ''' <summary>
-  ''' Exposed to the interface as Selection_Window_Offset, so code working through
-  ''' IHistoricalDataWindowSelection sees that name, not Selection_Shift.
-  ''' </summary>
   <Display(Name:="Selection Shift", Description:="Specifies the amount to shift the candle selection in the past from the current candle.")>
-  Public Property Selection_Shift As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Offset
+  Public Property Selection_Shift As Integer Implements IHistoricalDataWindowSelection.Selection_Shift
     Get
       Return _Selection_Window_Offset
     End Get

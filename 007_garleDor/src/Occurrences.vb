@@ -143,7 +143,7 @@ Public NotInheritable Class Occurrences
             filtered_max = filtered_min.Add(div)
             matches = firstItem.Where(Function(d) d >= filtered_min AndAlso d <= filtered_max).ToList
             If DataHelper.MeetsMinimum(matches.Count, e.Min_Occurrences) _
-                AndAlso DataHelper.MeetsMinimum(matches.Count, e.Max_Occurrences) Then
+                AndAlso DataHelper.MeetsMaximum(matches.Count, e.Max_Occurrences) Then
 
                 ' Each qualifying event emits the chosen signal at its own timestamp, with
                 ' value 0.

@@ -101,9 +101,9 @@ Public Class OrderPlacementDistributedInput
         R.ImageSourceMode = ImageDisplayDetails.EnumImageSourceMode.DirectBitmap
         ' Each call creates a fresh 400x400 bitmap cleared to transparent; the field keeps it so
         ' Dispose can release it.
-        bmp = New Drawing.Bitmap(400, 400)
+        bmp = New Bitmap(400, 400)
         With Graphics.FromImage(bmp)
-            .Clear(Drawing.Color.Transparent)
+            .Clear(System.Drawing.Color.Transparent)
         End With
         R.Bitmap = bmp
         Return R

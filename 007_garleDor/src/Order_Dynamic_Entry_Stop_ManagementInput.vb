@@ -106,10 +106,10 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_ManagementInput
 #Region "Historical Candle Selection"
 
     <System.ComponentModel.DataAnnotations.Display(Description:="Specifies ending position of historical candle selection. Zero denotes no ending selection, while 5 equals 5 candles in the past.")>
-    Property Selection_Window_Size As Integer = 3
+    Property Selection_Window_Size As Integer = 3 Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
 
     <System.ComponentModel.DataAnnotations.Display(Description:="Specifies starting position of historical candle selection. Zero denotes current candle, while 3 equals 3 candles in the past.")>
-    Property Selection_Shift As Integer
+    Property Selection_Shift As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Shift
 
 #End Region
 

@@ -57,7 +57,7 @@ Public NotInheritable Class FisherTriggerIndicator
         ' beforehand are ignored.
         e.FisherIndicator = FisherSharedInput.EnumFisherIndicator.Trigger_Indicator
         e.Transform_Target = FisherSharedInput.EnumFisherTransformTarget.Historical_Prices
-        Return FisherSharedIndicator.GetData(e)
+        Return Calculations.FisherTransformCalculator.GetData(e)
     End Function
 End Class
 
@@ -111,6 +111,6 @@ Public NotInheritable Class FisherIndicator
         ' As with the trigger, the caller's input is modified before the shared calculation runs.
         e.FisherIndicator = FisherSharedInput.EnumFisherIndicator.Fisher_Indicator
         e.Transform_Target = FisherSharedInput.EnumFisherTransformTarget.Historical_Prices
-        Return FisherSharedIndicator.GetData(e)
+        Return Calculations.FisherTransformCalculator.GetData(e)
     End Function
 End Class

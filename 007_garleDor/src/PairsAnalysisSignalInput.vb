@@ -52,10 +52,10 @@ Public NotInheritable Class PairsAnalysisSignalInput
     Public Property Population_Calculation As Enums.EnumMathAverageType
 
     <Display(Description:="Specifies the amount of bars from the current bar to use in the calculation. Suggested value is 1 or greater to exclude the current value.")>
-    Public Property Selection_Shift As Integer
+    Public Property Selection_Shift As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Shift
 
     <Display(Description:="Specifies the size of the amount of bars used in the calculation.")>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
 
     <Display(Name:="Fixed Value")>
     Public Property Value_1 As Double

@@ -161,7 +161,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
 
     Private _Price_Level_Minimum_Count As Integer = 0
     <Display(Name:="Selection Window", Description:="Specifies the size of the amount of signals. Zero denotes all will be selected", Order:=-9989)>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _Price_Level_Minimum_Count
         End Get
@@ -177,7 +177,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
 
     Private _Price_Level_Skip As Integer = 0
     <Display(Name:="Selection Offset", Description:="Specifies the amount to shift the candle selection in the past from the current candle.", Order:=-9988)>
-    Public Property Selection_Shift As Integer
+    Public Property Selection_Shift As Integer Implements IHistoricalDataWindowSelection.Selection_Shift
         Get
             Return _Price_Level_Skip
         End Get
@@ -323,7 +323,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
         Return _AllSolutionsAddinClassInfo
     End Function
 
-    Public Overridable Function CanAddproperty(p As Reflection.PropertyInfo) As Boolean Implements IDataFormGenerateMultipleProperties.CanAddproperty
+    Public Overridable Function CanAddproperty(p As Reflection.PropertyInfo) As Boolean
         ' Solution properties whose name and type match one of this class's own properties are
         ' skipped, so they are not shown twice. SolutionData_PLS is skipped so the serialized
         ' blob never appears as a field.

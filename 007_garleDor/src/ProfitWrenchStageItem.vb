@@ -92,7 +92,7 @@ Imports garleDor.Attributes
     Public Property ATR_Average_Type As Enums.EnumMathAverageType
 
     Private _Selection_Size As Integer = 5
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _Selection_Size
         End Get

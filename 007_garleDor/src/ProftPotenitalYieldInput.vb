@@ -35,9 +35,9 @@ Public NotInheritable Class ProftPotenitalYieldInput
 
     <Display(Name:="Candle Type Filter", Description:="Specifies the type of candle to include in selection.")>
     Public Property Section_Type_Filter As DataHelper.BullBearBehavior3OptionAny
-    Public Property Selection_Window_Size As Int32
+    Public Property Selection_Window_Size As Int32 Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
     <Display(Name:="Selection Shift", Description:="Specifies the amount to shift the candle selection in the past from the current candle.")>
-    Public Property Selection_Shift As Int32 Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Offset
+    Public Property Selection_Shift As Int32 Implements Interfaces.IHistoricalDataWindowSelection.Selection_Shift
 
     <Attributes.FormSeparator("Conditions")>
     <Display(Description:="Specifies the observation relative to the ATR calculations.")>

@@ -503,7 +503,7 @@ Public NotInheritable Class FisherCrosses
             ' All makes both chains available, and Data(1) is crossed against Data(0).
             input.FisherIndicator = FisherSharedInput.EnumFisherIndicator.All
 
-            Dim rFisher As TechnicalOutput = Fisher.GetData(input)
+            Dim rFisher As TechnicalOutput = Calculations.FisherTransformCalculator.GetData(input)
             ' The output is replaced by the crossing result. The offset is taken from the
             ' copied input, not read from e directly.
             output = rFisher.Data(1).ToPairCrossingBuySellSignals(rFisher.Data(0), input.Offset, e.Interval)

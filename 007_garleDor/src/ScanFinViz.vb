@@ -277,7 +277,7 @@ FormCustomControlAttribute(FormCustomControlAttribute.EnumCustomControl.Scriptin
     ''' Returns a flag controlling whether or not a specific source in the given Datagrid
     ''' gets added from the Add Additional Property dialog.
     ''' </summary>
-    Public Function CanAddproperty(PropertyName As String) As Boolean Implements Interfaces.IDataFormGenerateMultipleProperties.CanAddproperty
+    Public Function CanAddproperty(PropertyName As String) As Boolean
         Select Case PropertyName
             Case "Flag_Color"
                 Return False

@@ -131,7 +131,7 @@ Public NotInheritable Class BreakoutBreakDownInput
     Private _Selection_Size As Integer = 2
     <FormSeparator("Candle Selection")>
     <Display(Description:="Specifies ending position of historical candle selection.")>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _Selection_Size
         End Get
@@ -143,7 +143,7 @@ Public NotInheritable Class BreakoutBreakDownInput
         End Set
     End Property
     <Display(Description:="Specifies ending position of historical candle selection.")>
-    Public Property Selection_Shift As Integer
+    Public Property Selection_Shift As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Shift
     <Display(Description:="Specifies the limiting factor when calculating price levels.")>
     Public Property Selection_Price_Point_Limit As Enums.EnumMaxMinType
     <Display(Description:="Specifies the type of prices to use when calculating the prices levels to compare. Example :'Highs' would use the highs of the selected candles in comparison to the current candles price point.")>

@@ -85,7 +85,7 @@ Public NotInheritable Class SpecialCandle
                 _currentVal = histData.FullSize
 
                 _isSpecial = False
-                If e.Must_Be = enumSizeDifferencce.Greater_Than Then
+                If e.Must_Be = DataHelper.SizeComparer.Larger Then
                     ' Greater_Than: the bar must exceed the average scaled up. For example,
                     ' average 2.0 and Size_Difference 1.5 need a bar larger than 3.0.
                     _isSpecial = _lookBackAvg * e.Size_Difference < _currentVal

@@ -73,7 +73,7 @@ Public Class Spread_IndicatorSharedInput
 
     <System.ComponentModel.DataAnnotations.Display(Description:="Specifies total candles in historical selection. Zero denotes select all candles. Only is used if 'Use Average Type' is checked.")>
     <FormSeparator("Sizing & Selection")>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _Selection_Size
         End Get
@@ -84,7 +84,7 @@ Public Class Spread_IndicatorSharedInput
             _Selection_Size = value
         End Set
     End Property
-    Public Property Selection_Shift As Integer
+    Public Property Selection_Shift As Integer Implements IHistoricalDataWindowSelection.Selection_Shift
         Get
             Return _Selection_Shift
         End Get

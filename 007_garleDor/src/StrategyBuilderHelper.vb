@@ -51,7 +51,7 @@ Public NotInheritable Class SpreadSignal
         End If
 
         'Get the Spread values for the desired time duration
-        Dim oValues = A.S.GetData(e)
+        Dim oValues = A.Spread_IndicatorShared.GetData(e)
 
         ' Any error from the spread calculation ends the run, and no partial signals are returned.
         If (oValues.Errors.Any) Then

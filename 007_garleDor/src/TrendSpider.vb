@@ -37,7 +37,7 @@ Public NotInheritable Class TrendSpiderInput
     Private _Candles As Integer = 10
 
     <Display(Name:="Selection Window", Description:="Number of candles to use when determining the trend. Minimum value is 2.")>
-    Public Property Selection_Window_Size As Integer
+    Public Property Selection_Window_Size As Integer Implements IHistoricalDataWindowSelection.Selection_Window_Size
         Get
             Return _Candles
         End Get
@@ -68,7 +68,7 @@ Public NotInheritable Class TrendSpiderInput
 
     Public Overrides Function IsValid() As Boolean
         Errors.Clear()
-        AddMustBeGreaterThan(Errors, "Candles", Selection_Window_Size, 0)
+        TechnicalInputBase.AddMustBeGreaterThan(Errors, "Candles", Selection_Window_Size, 0)
         Return Not Errors.HasErrors
     End Function
 
