@@ -495,7 +495,7 @@ Imports garleDor.Addin
                 OrderTemplate.priceType = Abstracts.OrderBase.EnumPriceType.Stop_Limit
 
                 Select Case e.Limit_Offset_Type
-                    Case Buy_Manager_SimpleInput.LimitOffsetType.Normal
+                    Case Buy_Manager_SimpleInput.LimitOffsetType.Relative_To_Price_Source
 
                     Case Buy_Manager_SimpleInput.LimitOffsetType.Relative_To_Stop_Price 'limit = stop + limit
                         ' The stop is recomputed from the base first, and the limit is then offset

@@ -36,7 +36,7 @@ Public NotInheritable Class Cancel_Manager_Simple
 
             Select Case e.Mode
 
-                Case Cancel_Manager_SimpleInput.EnumActivityMode.Cancel_All_Orders_In_Trade_Deck
+                Case Cancel_Manager_SimpleInput.EnumActivityMode.Cancel_All_Open_Orders_Per_Associated_Account
                     lastresult = e.garleDor.Order.CancelAllOrders(_associtedaccountid)
 
                     If lastresult.Errors.Any Then output.Errors.Add(lastresult.Errors)

@@ -1,5 +1,8 @@
 Imports System.IO
 Imports System.Windows
+Imports System.Drawing
+Imports OpenFileDialog = System.Windows.Forms.OpenFileDialog
+Imports SaveFileDialog = System.Windows.Forms.SaveFileDialog
 Imports garleDor.Addin
 Imports garleDor.Abstracts
 

@@ -1,3 +1,5 @@
+Imports System.Drawing
+Imports System.Windows.Forms
 ''' <summary>
 ''' Mouse handler for the drawing control. It forwards input to the parent form's Pattern and Tool,
 ''' and asks for a repaint through OnUpdateSurface instead of drawing directly.
@@ -33,12 +35,12 @@ Public NotInheritable Class DrawSurface
 
     ' --- Draw Methods ---
     Public Sub MouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
-        ' In MousePositioned mode a left click adds a node at the cursor. In FreeForm mode,
+        ' In Point_To_Point mode a left click adds a node at the cursor. In FreeForm mode,
         ' starting a stroke clears the surface first, and a right click ends drawing. OnMouseDown
         ' fires twice for left and right clicks, so handlers must tolerate repeats.
         If e.Button = MouseButtons.Left Then
             Select Case ParentForm.Tool.Mode
-                Case DrawTool.EnumDrawingMode.MousePositioned
+                Case DrawTool.EnumDrawingMode.Point_To_Point
                     ParentForm.Tool.Draw(e)
                     ParentForm.Pattern.AddNode(New Node(e.X, e.Y, Now))
                 Case DrawTool.EnumDrawingMode.FreeForm
@@ -86,7 +88,7 @@ Public NotInheritable Class DrawSurface
                 Next
 
                 DrawPointTest(e, ParentForm.Pattern.Nodes(0), 1)
-                If ParentForm.Tool.Mode = DrawTool.EnumDrawingMode.MousePositioned Then
+                If ParentForm.Tool.Mode = DrawTool.EnumDrawingMode.Point_To_Point Then
                     If ParentForm.Tool.IsDrawing Then
                         DrawLine(e, ParentForm.Pattern.Nodes.Last, CurrentPoint, ParentForm.Pattern.Nodes.Count + 1)
                     End If
@@ -106,7 +108,7 @@ Public NotInheritable Class DrawSurface
         CurrentPoint = New Node(e.X, e.Y, Now)
 
         Select Case ParentForm.Tool.Mode
-            Case DrawTool.EnumDrawingMode.MousePositioned
+            Case DrawTool.EnumDrawingMode.Point_To_Point
                 RaiseEvent OnMouseMove(e)
                 UpdateSurface()
             Case DrawTool.EnumDrawingMode.FreeForm

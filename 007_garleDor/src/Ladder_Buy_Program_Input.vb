@@ -134,7 +134,7 @@ Public Class Ladder_Buy_Program_Input
 
     Public Overrides ReadOnly Property SubTitle As String
         Get
-            Return String.Format(MyBase.Symbol & " AS({0}) S({1}) AQ({2}) Q({3}) AOA({4}) OA({5}) ", Apply_Symbol.ToString, [Symbol].ToString, Apply_Quantity.ToString, Quantity.ToString, Apply_Order_Action.ToString, OrderAction.ToString)
+            Return String.Format(MyBase.Symbol & " AS({0}) S({1}) AQ({2}) Q({3}) AOA({4}) OA({5}) ", Apply_Symbol.ToString, [Symbol].ToString, Apply_Quantity.ToString, orderedQuantity.ToString, Apply_Order_Action.ToString, OrderAction.ToString)
         End Get
     End Property
 

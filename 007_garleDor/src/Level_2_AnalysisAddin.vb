@@ -97,7 +97,7 @@ Public NotInheritable Class Level_2_AnalysisAddin
             End If
             ' An analysis type not listed here returns a response with neither Data nor errors.
             Select Case e.Analysis_Type
-                Case Level_2_AnalysisInput.EnumLevel_2_AnalysisTypes.Data_Point_1
+                Case Level_2_AnalysisInput.EnumLevel_2_AnalysisTypes.Single_Data_Point
                     Return GetDataPoint(e, e.Side_Type_1, StreamingSnapShot, Level_2_AnalysisInput.EnumDataPointIndexType.Datapoint_1)
                 Case Level_2_AnalysisInput.EnumLevel_2_AnalysisTypes.Data_Point_1_Divided_By_Data_Point_2,
                      Level_2_AnalysisInput.EnumLevel_2_AnalysisTypes.Data_Point_1_Minus_Data_Point_2,
@@ -146,7 +146,7 @@ Public NotInheritable Class Level_2_AnalysisAddin
                     ' All averages the per-book value across every snapshot, using the book
                     ' statistic chosen for this data point.
                     Response.Data = DataHelper.CalcAverage(Books.Select(Function(b) GetSideValue(SideType, b, Side_Type, Side_Level, Side_Size_Stats)), Book_Stats)
-                Case Level_2_AnalysisInput.EnumArrayType.Index
+                Case Level_2_AnalysisInput.EnumArrayType.[Single]
                     ' SingleOrDefault throws when more than one book is passed. The exception
                     ' lands in Errors and Data stays Nothing. An empty sequence gives 0.
                     Response.Data = Books.Select(Function(b) GetSideValue(SideType, b, Side_Type, Side_Level, Side_Size_Stats)).SingleOrDefault()

@@ -80,8 +80,8 @@ Public NotInheritable Class MomentumRatio
                                                     End If
                                                     Return e.GetMomentumComplete(c, PreviousCandle, WindowSize, Counter)
                                                 End Function).
-                    Where(Of MomentumResponse)(Function(x) x IsNot Nothing). _
-                    ToList(Of MomentumResponse)()
+                    Where(Function(x) x IsNot Nothing). _
+                    ToList()
                 If rlist.Any Then
                     Dim ody As Data.HistoricalDataPoint = HD.Data(i)
 

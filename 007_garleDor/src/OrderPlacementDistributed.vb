@@ -150,9 +150,9 @@ Imports garleDor.Addin
         Dim offset_price As New List(Of Decimal)
         Dim qty_list As New List(Of Decimal)
         Dim qty_each_level As Decimal = B.orderedQuantity
-        ' Toward_Orginal_End steps prices downward (-1) and any other choice steps upward.
+        ' Descending steps prices downward (-1) and any other choice steps upward.
         ' Auto-invert flips this for short sales.
-        Dim distribute_direction As Decimal = If(A.Distribute_Direction = OrderPlacementDistributedInput.EnumDistributeDirection.Toward_Orginal_End, -1, 1)
+        Dim distribute_direction As Decimal = If(A.Distribute_Direction = OrderPlacementDistributedInput.EnumDistributionDirection.Descending, -1, 1)
         If A.Auto_Invert_Direction And B.IsSoldShort Then distribute_direction = Decimal.Negate(distribute_direction)
         Try
 

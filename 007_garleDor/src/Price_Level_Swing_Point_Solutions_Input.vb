@@ -215,6 +215,9 @@ Public Class Price_Level_Swing_Point_Solutions_Input
         End Set
     End Property
 
+    <Display(Name:="Price Level Pen", Description:="Specifies the pen the price level is drawn with.", Order:=-9950)>
+    Public Property Price_Level_Pen As Pen = GetDefaultPen()
+
     Private _Price_Level_Calculation_Type As EnumMathAverageType = EnumMathAverageType.Median
     <Display(Name:="Calculation Type", Description:="Specifies final price selection is determined mathematically.", Order:=-9960)>
     Public Property Price_Level_Calculation_Type As EnumMathAverageType
@@ -461,7 +464,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
                 ___solution.CopyFrom(Me)
                 ___solution.ConnectFrom(Me)
 
-                Dim _results As SignalOutput = CType(DataHelper.LoadAddin(Me.AddinReference.Addin), SignalBase).GetData(Me.GetSolution)
+                Dim _results As SignalOutput = DataHelper.LoadAddin(Me.AddinReference.Addin).GetData(Me.GetSolution)
 
                 _results = CType(DataHelper.LoadAddin(Me.AddinReference.Addin).GetData(Me.GetSolution), SignalOutput)
 

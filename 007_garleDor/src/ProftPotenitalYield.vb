@@ -81,7 +81,7 @@ Imports garleDor.Interfaces
     Private Shared Function GetObservationValue(ByVal Observation_Type As ProftPotenitalYieldInput.EnumYeildObservationType, ByVal Selection As List(Of HistoricalDataPoint)) As Decimal
 
         Select Case Observation_Type
-            Case ProftPotenitalYieldInput.EnumYeildObservationType.Yield
+            Case ProftPotenitalYieldInput.EnumYeildObservationType.Highest_Minus_Lowest_Point
                 Return (Selection.Max(Function(x) x.High) - Selection.Min(Function(x) x.Low))
         End Select
 

@@ -145,7 +145,7 @@ Public NotInheritable Class Renko
         ' The match is textual. Each brick value goes through CStr and is compared with the
         ' pattern token exactly as written, ignoring case, so a token such as "1.0" never
         ' matches a value that CStr renders as "1".
-        Dim bPattern2 As String = ",".Join((From p As TechnicalOutputItem In ((renkoData.Data.Skip(checkIndex + 1 - patterns.Length)).Take(patterns.Length)) Select CStr(p.Value)).ToArray).ToLower
+        Dim bPattern2 As String = String.Join(",", (From p As TechnicalOutputItem In ((renkoData.Data.Skip(checkIndex + 1 - patterns.Length)).Take(patterns.Length)) Select CStr(p.Value)).ToArray).ToLower
 
         If bPattern <> bPattern2 Then Exit Sub
 

@@ -43,7 +43,7 @@ Public NotInheritable Class FinScan
                 .Title = "[i] garleDor Market Scan"
                 .Description = "Filters stocks based on user-defined metrics."
                 .UniqueGUID = "4B382E78-FE94-42A3-B00A-F32E57A751AB"
-                .AddinType = EnumAddinType.ScannerDirectoryService
+                .AddinType = AddinClassInfo.EnumAddinType.ScannerDirectoryService
                 .Released = New Date(2014, 4, 25)
             End With
 

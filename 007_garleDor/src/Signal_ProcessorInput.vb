@@ -87,7 +87,7 @@ Public NotInheritable Class Signal_ProcessorInput : Inherits LocalSignalInputBas
         End Set
     End Property
 
-    Private _From_Point_Value_Source As garleDor.Data.HistoricalDataPoint.EnumPricePointType = garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
+    Private _From_Point_Value_Source As garleDor.Data.HistoricalDataPoint.EnumPricePointType = Global.garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
     ''' <summary>
     ''' Specifies the source of value to extract from the 'From point'.
     ''' </summary>
@@ -183,7 +183,7 @@ Public NotInheritable Class Signal_ProcessorInput : Inherits LocalSignalInputBas
     ''' This value is paired with Difference_Point_Value_Index, and both are governed by the display
     ''' rule below.
     ''' </summary>
-    Private _Difference_Point_Value_Source As garleDor.Data.HistoricalDataPoint.EnumPricePointType = garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
+    Private _Difference_Point_Value_Source As garleDor.Data.HistoricalDataPoint.EnumPricePointType = Global.garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
     ''' <summary>
     ''' Specifies the source of value to extract from the 'To point'.
     ''' </summary>

@@ -80,7 +80,7 @@ Public NotInheritable Class Swing_Point_Solutions_Input_Mutiple_Technicals
 						Info = CType(obj, IAddinClassInfo).AddinInfo
 						If Info IsNot Nothing AndAlso obj IsNot Nothing Then
 							Info.FullNameSpaceClassName = t.FullName
-							Info.Version = t.Assembly.FullName.Split(CChar(",")).Item(1).Split(CChar("=")).Item(1)
+							Info.Version = t.Assembly.FullName.Split(CChar(","))(1).Split(CChar("="))(1)
 							If TypeOf (obj) Is IGenerateMulitpleAddins Then
 								' One loaded type can supply several entries. Only those allowed
 								' on the price chart are listed. AddinList and Addins are filled
