@@ -230,10 +230,10 @@ Public Module DataHelper
 
     ''' <summary>Turns a per-bar value into a per-unit value (a move per bar of 5 minutes is a fifth of it per minute).</summary>
     Public Function ConvertUnits(Value As Double, Interval As HistQuoteDataBaseRequest.EnumBarInterval, Unit As EnumMarketCycleUnit) As Double
+        ' Minute is the one market cycle unit.
         Dim BarMinutes = TimeSpan.FromTicks(HistoricalDataPointChain.IntervalToTicks(Interval)).TotalMinutes
         If BarMinutes <= 0 Then Return Value
-        Dim UnitMinutes As Double = 1
-        Return Value / BarMinutes * UnitMinutes
+        Return Value / BarMinutes
     End Function
 
     ''' <summary>An enum member as a title: underscores become spaces ("__20" reads "20").</summary>

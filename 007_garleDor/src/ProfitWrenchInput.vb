@@ -652,7 +652,7 @@ Public NotInheritable Class ProfitWrenchInput
 
         ' Candle mode
         Select Case Stage_Behavior
-            Case ProfitWrenchStageItem.EnumStageBehavior.Snap_By_ATR_Factor, ProfitWrenchStageItem.EnumStageBehavior.Snap_By_Last_Candle
+            Case ProfitWrenchStageItem.EnumStageBehavior.Snap_By_ATR_Factor, ProfitWrenchStageItem.EnumStageBehavior.Snap_To_CandleStick_Metric
                 tps.AddRange(df_show)
 
             Case Else

@@ -90,7 +90,7 @@ Public NotInheritable Class QstickIndicator
                 Dim qstick As New TechnicalDataChain("Line")
                 ' Values start at bar Out_BeginIndex. TA-Lib gives no average for the first bars,
                 ' before a full window exists.
-                DataHelper.LoadTechnicalData(qstick, Hdc, iIndicator.Out_BeginIndex, iIndicator.Out_ReturnValues.Length - e.Period, iIndicator.Out_ReturnValues, 0D, e.Interval)
+                DataHelper.LoadTechnicalData(qstick, Hdc, iIndicator.Out_BeginIndex, iIndicator.Out_ValuesLength, iIndicator.Out_ReturnValues, 0D, e.Interval)
                 iIndicator = Nothing
 
 
