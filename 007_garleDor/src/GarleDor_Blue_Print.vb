@@ -35,7 +35,7 @@ Public NotInheritable Class garleDor_Blue_Print
                     ' The title is read from WindowSetup, so that property has to be able to build
                     ' itself without AddinInfo.
                     .Title = Windowsetup.Title
-                    .AddinType = garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
+                    .AddinType = Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
 
                 End With
             End If

@@ -9,7 +9,7 @@ Public Class Advanced_Script_Addin
             Return New garleDor.Addin.AddinClassInfo With {.Title = "[i] garleDor VB.Net, C# Scripting with Advanced dynamic parameter support.",
                                                           .Description = "Grants the ability to create trading solutions using script and also expose variables that can be consumed by the target script.",
                                                           .UniqueGUID = "AFD7188C-DC28-4AD3-BA5C-E059D033DD3A",
-                                                          .AddinType = garleDor.Addin.AddinClassInfo.EnumAddinType.Advanced_Junior,
+                                                          .AddinType = Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Advanced_Junior,
                                                           .SortPriority = 2,
                                                           .Released = New Date(2017, 9, 18)}
         End Get
@@ -105,7 +105,7 @@ Public Class Advanced_Script_Addin
                     DirectCast(input, garleDor.Addin.ScriptInputBase).Runtime_Mode = e.Runtime_Mode
                 End If
 
-                Dim om As Scripting.ScriptBase = garleDor.Scripting.ScriptingHelper.GetConditionResult(s, e, input) 'execute the target solution
+                Dim om As Scripting.ScriptBase = Global.garleDor.Scripting.ScriptingHelper.GetConditionResult(s, e, input) 'execute the target solution
                 If om.Errors.Any Then
                     res.Errors.Add(om.Errors)
                 Else
@@ -225,7 +225,7 @@ Public NotInheritable Class Basic_Script_Addin
             Return New garleDor.Addin.AddinClassInfo With {.Title = "[i] garleDor VB.Net, C# Scripting",
                                                           .Description = "Grants the ability to create trading solutions using script.",
                                                           .UniqueGUID = "25027BA9-8B52-4B81-A7E6-5AF37A20C500",
-                                                          .AddinType = garleDor.Addin.AddinClassInfo.EnumAddinType.Advanced_Junior,
+                                                          .AddinType = Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Advanced_Junior,
                                                           .Released = New Date(2017, 9, 18)}
         End Get
     End Property
@@ -251,7 +251,7 @@ Public NotInheritable Class Basic_Script_Addin
                 ' WatchesFileWhileExecuting is set, and e.Script is not updated afterward.
                 Advanced_Script_Addin.ProcessForFileWatching(s, e)
 
-                Dim om = garleDor.Scripting.ScriptingHelper.GetConditionResultToAddInConnectionMCS(s, e) 'execute the target solution
+                Dim om = Global.garleDor.Scripting.ScriptingHelper.GetConditionResultToAddInConnectionMCS(s, e) 'execute the target solution
                 If om.Errors.Any Then
                     res.Errors.Add(om.Errors)
                 Else

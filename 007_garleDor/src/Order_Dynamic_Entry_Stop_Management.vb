@@ -389,7 +389,7 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
 
         ' The candle prices are reduced by Simplify with Critical_Point_Tolerance, and the last
         ' remaining point on the required side of the quote is taken.
-        Dim LCriticalPoints = garleDor.Simplifynet.SimplifyUtility.Simplify((From o In p.Data Select New garleDorPoint(o, e.Candle_Price_Type)).ToList, e.Critical_Point_Tolerance)
+        Dim LCriticalPoints = Global.garleDor.Simplifynet.SimplifyUtility.Simplify((From o In p.Data Select New garleDorPoint(o, e.Candle_Price_Type)).ToList, e.Critical_Point_Tolerance)
         ' Compared against the Stop_Trigger quote price, not the entry limit.
         Dim QuotePrice = Quote.GetPriceFromPriceType(e.Stop_Trigger)
         Dim LPoint As garleDorPoint = Nothing

@@ -66,7 +66,7 @@ Public Class PairsAnalysisInput
     Public Property Calculation_Method As EnumCalcMethod
 
     <[Display](Description:="Specifies how prices are compared.", Order:=-900)>
-    Public Property Compare_Price As garleDor.Data.HistoricalDataPoint.EnumPricePointType = garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
+    Public Property Compare_Price As Global.garleDor.Data.HistoricalDataPoint.EnumPricePointType = Global.garleDor.Data.HistoricalDataPoint.EnumPricePointType.Close
     <HideFormMemberAttribute>
     Public Overrides Property Symbol As String
     Public Overrides ReadOnly Property SubTitle As String

@@ -16,8 +16,8 @@ Public NotInheritable Class QuandlOnDemandInput
     Sub New()
         ' The provider uses this whenever API_Key is Nothing or empty.
         Me.Base_API_Key = "YOUR_QUANDL_API_KEY"
-        Me.Interval = garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D
-        Me.TimeSpan = garleDor.Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01
+        Me.Interval = Global.garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D
+        Me.TimeSpan = Global.garleDor.Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01
     End Sub
 
     <FormSeparator("API Key")>
@@ -126,17 +126,17 @@ Public NotInheritable Class QuandlOnDemandInput
                         ParameterValueItem = param(i).Split("=")(1)
                         Select Case ParameterKeyItem
                             Case "cc"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.[Close], ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.[Close], ParameterValueItem)
                             Case "cd"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Date, ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Date, ParameterValueItem)
                             Case "ch"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.High, ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.High, ParameterValueItem)
                             Case "cl"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Low, ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Low, ParameterValueItem)
                             Case "co"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Open, ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Open, ParameterValueItem)
                             Case "cv"
-                                SetDatatableMappingIndex(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Volume, ParameterValueItem)
+                                SetDatatableMappingIndex(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Volume, ParameterValueItem)
                             Case "limit"
                                 ' Implicit String to Integer conversion. A non-numeric value
                                 ' throws and leaves Limit unchanged.
@@ -145,10 +145,10 @@ Public NotInheritable Class QuandlOnDemandInput
                                 Try
                                     ' Enum.Parse accepts names or numeric strings. A numeric
                                     ' string outside the enum still parses without error.
-                                    Me.Interval = [Enum].Parse(garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D.GetType, ParameterValueItem)
+                                    Me.Interval = [Enum].Parse(Global.garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D.GetType, ParameterValueItem)
                                 Catch ex As Exception
                                     'added to aviod loading corrupted
-                                    Me.Interval = garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D
+                                    Me.Interval = Global.garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D
                                 End Try
                             Case "start_date"
                                 ' Implicit String to Date conversion uses the current culture.
@@ -174,11 +174,11 @@ Public NotInheritable Class QuandlOnDemandInput
     Friend Sub SetinitMapping()
 
         If Me.DatatableMapping.Count = 0 Then
-            Me.DatatableMapping.Add(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Date, 0)
-            Me.DatatableMapping.Add(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Close, 1)
-            Me.DatatableMapping.Add(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Open, 1)
-            Me.DatatableMapping.Add(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.High, 1)
-            Me.DatatableMapping.Add(garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Low, 1)
+            Me.DatatableMapping.Add(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Date, 0)
+            Me.DatatableMapping.Add(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Close, 1)
+            Me.DatatableMapping.Add(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Open, 1)
+            Me.DatatableMapping.Add(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.High, 1)
+            Me.DatatableMapping.Add(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Low, 1)
         End If
     End Sub
     Function GetDataFormDisplayRules(PropertyName As String) As Rules.DataFormDisplayRule Implements Interfaces.IGenerateDataFormDisplayRules.GetDataFormDisplayRules

@@ -45,7 +45,7 @@ Public NotInheritable Class SystemReport
                 With _AddinInfo
                     .UniqueGUID = "99037A45-3550-43AA-YU98-789F65FCC756"
                     .Title = Windowsetup.Title
-                    .AddinType = garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
+                    .AddinType = Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
 
                 End With
             End If

@@ -43,7 +43,7 @@ Public NotInheritable Class Ticker_Analysis
                 With _AddinInfo
                     .UniqueGUID = "9DA1B30F-D117-4F8A-8517-1B77D4427381"
                     .Title = Windowsetup.Title
-                    .AddinType = garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
+                    .AddinType = Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Win_Form
 
                 End With
             End If

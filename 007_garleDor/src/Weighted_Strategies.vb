@@ -29,7 +29,7 @@ Public NotInheritable Class Weighted_StrategiesInput
         Dim buffer As New garleDor.Rules.DataFormDisplayRule
         Select Case PropertyName
             Case NameOf([Operator])
-                buffer.AddToogleType(NameOf(Value_2), garleDor.Abstracts.CommonShared.RequiresSecondValue(Me.Operator))
+                buffer.AddToogleType(NameOf(Value_2), Global.garleDor.Abstracts.CommonShared.RequiresSecondValue(Me.Operator))
         End Select
         Return buffer
     End Function
