@@ -22,7 +22,8 @@ Namespace Model
             Assert.Equal(34.0 / 3, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Typical), 10)
             Assert.Equal(12.0, b.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.Close_Price))
             Assert.Equal(9.5, b.GetBarPercentage(HistoricalDataPoint.EnumCustomPercentagePricePointType.Full_Bar, 0.25D))
-            Assert.True(b.HasBodyPercentage(30D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Greater_Than))
+            Assert.True(b.HasBodyPercentage(0.3D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Greater_Than))
+            Assert.False(b.HasBodyPercentage(0.01D, 0.3D, garleDor.Abstracts.CommonShared.EnumOperatorTypes.Between))
         End Sub
 
         <Fact>
@@ -49,6 +50,10 @@ Namespace Model
             Dim one = c.CompressToSingleDataPoint
             Assert.Equal({10.0, 13.0, 9.0, 12.0}, {one.Open, one.High, one.Low, one.Close})
             Assert.Equal(200L, one.Volume)
+            c.Data.Add(Bar(#12/14/2026 9:45:00 AM#, 12, 12.5, 11, 11.5))
+            Dim quarter = c.ConvertTo(HistQuoteDataBaseRequest.EnumBarInterval.FifteenMinutes)
+            Assert.Equal({#12/14/2026 9:30:00 AM#, #12/14/2026 9:45:00 AM#}, quarter.Data.Select(Function(d) d.Date).ToArray)
+            Assert.Equal({13.0, 12.5}, quarter.HighValues)
         End Sub
 
     End Class
