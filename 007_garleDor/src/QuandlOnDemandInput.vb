@@ -59,7 +59,7 @@ Public NotInheritable Class QuandlOnDemandInput
     ''' Zero or negative values count as unset and are not written. For example, code "DB/SET" with
     ''' Limit 100 and Close_Column_Index 4 gives "iqd.qdl.DB/SET&amp;limit=100&amp;cc=4".
     ''' </summary>
-    Public Function GetQuoteSymbol() As String
+    Public Function GetQuoteSymbol() As String Implements Interfaces.ISupportOnDemandDirectDataQuoteShortID.GetQuoteSymbol
 
         Dim Quote As New Text.StringBuilder
         ' Nothing and "" both match. In that case the error text is returned as the symbol instead
@@ -104,7 +104,7 @@ Public NotInheritable Class QuandlOnDemandInput
     ''' Everything before the first "&amp;" becomes Dataset_Code unchanged. The rest are key=value
     ''' pairs.
     ''' </summary>
-    Public Sub UpdateInputFromQuoteSymbol(QuoteSymbol As String)
+    Public Sub UpdateInputFromQuoteSymbol(QuoteSymbol As String) Implements Interfaces.ISupportOnDemandDirectDataQuoteShortID.UpdateInputFromQuoteSymbol
 
         Try
 
