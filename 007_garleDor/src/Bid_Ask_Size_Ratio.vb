@@ -113,7 +113,7 @@ Public NotInheritable Class BidAskSizeRatio
             Dim checkVal As Decimal = CDec(bpt.bidSize / bpt.askSize)
             Dim buyVal As Decimal = e.Bid_Factor / e.Ask_Factor
 
-            If CompareValues(checkVal, e.Condition, buyVal) Then
+            If CompareValues(checkVal, CType(e.Condition, EnumOperatorTypes), buyVal) Then
                 CurrentSignal = e.Signals
             End If
 

@@ -1,0 +1,159 @@
+Imports garleDor
+Imports garleDor.Addin
+Imports garleDor.Data
+Imports Xunit
+
+' 007's shared add-in rules (DataHelper), its swing point and simplification engines, the Kalman
+' filter and a TA-Lib loader's catalog, through the add-in pack's own code.
+Public Class AddinRulesTests
+
+    Private Class Window : Implements Interfaces.IHistoricalDataWindowSelection, Interfaces.IHistoricalDataWindowSelectionWithAllRequiredOption
+        Public Property Selection_Window_Size As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Window_Size
+        Public Property Selection_Shift As Integer Implements Interfaces.IHistoricalDataWindowSelection.Selection_Shift
+        Public Property Selection_Window_All_Candles_Required As Boolean Implements Interfaces.IHistoricalDataWindowSelectionWithAllRequiredOption.Selection_Window_All_Candles_Required
+    End Class
+
+    ' The TA-Lib buffers an indicator input carries.
+    Private Class Buffers : Implements Interfaces.ISupportInternalTechnicalInputsAndOuput
+        Public Property In_VolumeValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_VolumeValues
+        Public Property In_HighValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_HighValues
+        Public Property In_LowValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_LowValues
+        Public Property In_OpenValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_OpenValues
+        Public Property In_CloseValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_CloseValues
+        Public Property In_StartIndex As Integer Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_StartIndex
+        Public Property In_EndIndex As Integer Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.In_EndIndex
+        Public Property Out_BeginIndex As Integer Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.Out_BeginIndex
+        Public Property Out_ValuesLength As Integer Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.Out_ValuesLength
+        Public Property Out_ReturnValues As Double() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.Out_ReturnValues
+        Public Property Out_ReturnValuesInteger As Integer() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.Out_ReturnValuesInteger
+        Public Property OutputData As Object() Implements Interfaces.ISupportInternalTechnicalInputsAndOuput.OutputData
+    End Class
+
+    ' One candle a minute; high and low one above and below the close.
+    Private Shared Function Candles(ParamArray closes As Double()) As List(Of HistoricalDataPoint)
+        Return closes.Select(Function(c, i) New HistoricalDataPoint(New Date(2026, 1, 5, 10, i, 0), c, c + 1, c - 1, c, 100)).ToList
+    End Function
+
+    Private Shared Function Line(ParamArray values As Double()) As TechnicalDataChain
+        Dim t As New TechnicalDataChain("x")
+        t.Data.AddRange(values.Select(Function(v, i) New TechnicalOutputItem(v, New Date(2026, 1, 5, 10, i, 0))))
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub AWindowEndsShiftCandlesBackAndMayRequireAllItsCandles()
+        Dim h As New HistoricalDataPointChain
+        h.Data.AddRange(Candles(1, 2, 3, 4, 5, 6))
+        Dim w As New Window With {.Selection_Window_Size = 3, .Selection_Shift = 1}
+        Assert.Equal({2.0, 3.0, 4.0}, DataHelper.GetSelectionData(w, h, 4).Select(Function(c) c.Close))
+        Assert.Equal({1.0, 2.0}, DataHelper.GetSelectionData(w, h, 2).Select(Function(c) c.Close))
+        Assert.Equal({1.0, 2.0, 3.0, 4.0, 5.0}, DataHelper.GetSelectionData(w, h, 5, False).Select(Function(c) c.Close))
+        w.Selection_Window_All_Candles_Required = True
+        Assert.Empty(DataHelper.GetSelectionData(w, h, 2))
+        Assert.Equal(4, DataHelper.GetSelectionTotalIntervalSpan(w))
+    End Sub
+
+    <Fact>
+    Public Sub AveragesConstraintsAndTrueRanges()
+        Assert.Equal(2.5, DataHelper.CalcAverage({4.0, 1.0, 3.0, 2.0}, Enums.EnumMathAverageType.Median))
+        Assert.Equal(3.0, DataHelper.CalcAverage(New List(Of Long) From {2, 4}, Enums.EnumMathAverageType.Sma))
+        Assert.Equal(2.25, DataHelper.CalcAverage({1.0, 2.0, 3.0}, Enums.EnumMathAverageType.EMA))
+        ' Zero bounds are no bounds unless they are asked for.
+        Assert.Equal(7D, DataHelper.Constrain(7D, 0D, 0D, False))
+        Assert.Equal(0D, DataHelper.Constrain(7D, 0D, 0D))
+        Assert.Equal(5D, DataHelper.Constrain(7D, 0D, 5D, False))
+        ' Each candle against the one before; the last (current) one only when included.
+        Dim c = Candles(10, 13, 12)
+        Assert.Equal({2.0, 4.0}, DataHelper.GetATRValues(HistoricalDataPoint.EnumTrueRangeType.Standard, c, False))
+        Assert.Equal(3, DataHelper.GetATRValues(HistoricalDataPoint.EnumTrueRangeType.Standard, c, True).Count)
+    End Sub
+
+    <Fact>
+    Public Sub SignalsAreNormalisedFilteredAndInverted()
+        Dim t = Date.Today
+        Dim l As New List(Of SignalOutputItem) From {
+            New SignalOutputItem(1D, t, SignalOutputItem.EnumSignalType.Buy), New SignalOutputItem(2D, t, SignalOutputItem.EnumSignalType.Buy),
+            New SignalOutputItem(3D, t, SignalOutputItem.EnumSignalType.Sell), New SignalOutputItem(4D, t, SignalOutputItem.EnumSignalType.Buy)}
+        DataHelper.NormalizeBuySellData(l)
+        Assert.Equal({1D, 3D, 4D}, l.Select(Function(s) s.Value))
+        DataHelper.FilterBuySellData(l, SignalOutputItem.BuySellInclusionFilter.Buy_Only)
+        Assert.Equal({1D, 4D}, l.Select(Function(s) s.Value))
+        DataHelper.InvertSignals(l)
+        Assert.All(l, Sub(s) Assert.Equal(SignalOutputItem.EnumSignalType.Sell, s.SignalType))
+    End Sub
+
+    <Fact>
+    Public Sub CrossingLinesGiveBuysAndSellsAndTurnsGiveSwingSignals()
+        Dim r = Line(1, 3, 5, 1).ToPairCrossingBuySellSignals(Line(2, 2, 2, 2, 2), 0D, HistQuoteDataBaseRequest.EnumBarInterval.OneMinute)
+        Assert.Equal(New SignalOutputItem.EnumSignalType() {SignalOutputItem.EnumSignalType.Buy, SignalOutputItem.EnumSignalType.Sell}, r.Data.Select(Function(s) s.SignalType).ToArray)
+        Assert.Equal({1, 3}, r.Data.Select(Function(s) s.Date.Minute))
+        Dim o As New TechnicalOutput
+        o.Data.Add(Line(1, 3, 2, 0, 4))
+        Dim swings = DataHelper.GenerateSwingPointSignals(o)
+        Assert.Equal(New SignalOutputItem.EnumSignalType() {SignalOutputItem.EnumSignalType.Sell, SignalOutputItem.EnumSignalType.Buy}, swings.Data.Select(Function(s) s.SignalType).ToArray)
+        Assert.True(DataHelper.CrossesAbove(Candles(9)(0), Candles(11)(0), 10D))
+        Assert.False(DataHelper.CrossesAbove(Candles(11)(0), Candles(12)(0), 10D))
+    End Sub
+
+    <Fact>
+    Public Sub SwingPointsNeedTheirNeighboursOnBothSides()
+        Dim c = Candles(5, 8, 6, 4, 7, 6, 9)
+        Dim all = DataHelper.GetPivots(c, SwingPoint.EnumSwingPointSearchType.Simple_3_Point_Pattern, SwingPoint.EnumSwingPointSearchFilter.All)
+        Assert.Equal({8.0, 4.0, 7.0, 6.0}, all.Select(Function(p) p.DataPoint.Close))
+        Assert.Equal({4.0, 6.0}, DataHelper.GetPivots(c, SwingPoint.EnumSwingPointSearchType.Simple_3_Point_Pattern, SwingPoint.EnumSwingPointSearchFilter.Low_Point).Select(Function(p) p.DataPoint.Close))
+        ' Two on each side: the low at 4 passes, the high at 8 has one candle before it.
+        Dim complex = DataHelper.GetPivots(c, SwingPoint.EnumSwingPointSearchType.Complex_Patterns, SwingPoint.EnumSwingPointSearchFilter.All)
+        Assert.Equal({4.0}, complex.Select(Function(p) p.DataPoint.Close))
+        Dim p1 = DataHelper.IsPivot(c, 2, SwingPoint.EnumSwingPointSearchType.Simple_3_Point_Pattern)
+        Assert.True(p1.IsPivot)
+        Assert.Equal(9D, p1.High)
+    End Sub
+
+    <Fact>
+    Public Sub SimplificationKeepsTheCornersOnTheOriginalScale()
+        Dim pts = {New garleDorPoint(0, 0), New garleDorPoint(1, 1), New garleDorPoint(2, 2), New garleDorPoint(3, 10), New garleDorPoint(4, 0)}.ToList
+        Dim r = Simplifynet.SimplifyUtility.Simplify(pts, 0.5)
+        Assert.Equal({0.0, 2.0, 3.0, 4.0}, r.Select(Function(p) Math.Round(p.X, 6)))
+        Assert.Equal({0.0, 2.0, 10.0, 0.0}, r.Select(Function(p) Math.Round(p.Y, 6)))
+        Assert.True(r(2).Angle < 0)
+    End Sub
+
+    <Fact>
+    Public Sub TheKalmanFilterFollowsAMovingMeasurement()
+        Dim k As New VerySimpleKalman.Kalman1D
+        k.Reset(0.01, 0.01, 1, 1, 10)
+        Dim v As Double
+        For i = 0 To 200
+            v = k.Update(10 + i, 1)
+        Next
+        Assert.InRange(v, 209.0, 211.0)
+        Assert.InRange(k.Predicition(1) - v, 0.9, 1.1)
+    End Sub
+
+    <Fact>
+    Public Sub TheMovingAverageCatalogRunsThroughTaLib()
+        Dim entries = GenericTechnicalLoader.GetDynamicAddinListShared(Nothing, "Wma")
+        Assert.Equal({"Sma", "Ema", "Wma", "Dema", "Kama", "Tsf"}, entries.Select(Function(x) x.Tag))
+        Dim prices = Enumerable.Range(1, 10).Select(Function(i) CDbl(i)).ToList
+        For Each entry In entries
+            Dim b As New Buffers
+            Dim m = CType([Enum].Parse(GetType(DataHelper.MovingAverageList), entry.Tag), DataHelper.MovingAverageList)
+            Assert.Equal(TicTacTec.TA.Library.Core.RetCode.Success, DataHelper.GetMovingAverageListData(b, 3, m, prices))
+            Assert.True(b.Out_ValuesLength > 0, entry.Tag)
+        Next
+        Dim sma As New Buffers
+        DataHelper.GetMovingAverageListData(sma, 3, DataHelper.MovingAverageList.Sma, prices)
+        Assert.Equal(2, sma.Out_BeginIndex)
+        Assert.Equal({2.0, 3.0, 9.0}, {sma.Out_ReturnValues(0), sma.Out_ReturnValues(1), sma.Out_ReturnValues(7)})
+    End Sub
+
+    <Fact>
+    Public Sub CsvBecomesATable()
+        Dim t = DataHelper.CSVToDataTable("Date,Value,Note" & vbLf & "2026-01-05,1.5,""a, b""" & vbLf & "2026-01-06,2,""say """"hi""""""", True)
+        Assert.Equal({"Date", "Value", "Note"}, t.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal(2, t.Rows.Count)
+        Assert.Equal("a, b", t.Rows(0)("Note"))
+        Assert.Equal("say ""hi""", t.Rows(1)("Note"))
+    End Sub
+
+End Class
