@@ -64,13 +64,13 @@ Public NotInheritable Class MicrostructureAnalysis
         Select Case Observation_Type
             Case MicrostructureAnalysisInput.EnumObservationType.Candle_Body_To_Full_Size_Ratio
                 ' For example, a body of 2 in a candle with a full size of 5 gives 0.4.
-                valueList = data.Select(Function(x) x.BodySize / x.FullSize).ToList
+                valueList = data.Select(Function(x) CDec(x.BodySize / x.FullSize)).ToList
             Case MicrostructureAnalysisInput.EnumObservationType.Candle_Body_Mid_Point_Relative_To_Full_Size
-                valueList = data.Select(Function(x) (x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyMidPoint) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize).ToList
+                valueList = data.Select(Function(x) CDec((x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyMidPoint) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize)).ToList
             Case MicrostructureAnalysisInput.EnumObservationType.Candle_Body_Highs_Relative_To_Full_Size
-                valueList = data.Select(Function(x) (x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyHigh) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize).ToList
+                valueList = data.Select(Function(x) CDec((x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyHigh) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize)).ToList
             Case MicrostructureAnalysisInput.EnumObservationType.Candle_Body_Lows_Relative_To_Full_Size
-                valueList = data.Select(Function(x) (x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyLow) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize).ToList
+                valueList = data.Select(Function(x) CDec((x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.BodyLow) + x.GetPricePointValue(HistoricalDataPoint.EnumPricePointType.High)) / x.FullSize)).ToList
 
             ' Each candle is compared with the one just before it, so n candles give n-1
             ' flags. A plain mean of the flags 1, 0, 1 is about 0.667, the share of pairs that

@@ -196,11 +196,11 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 ' Critical-point types search the whole chain, not the window.
                 Stop_Price = GetCriticalPoint(StopSearchHistoricalDataPointChain, e, Quote)
             Case Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.Last_Lowest_Point_in_x_Candles, Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.Last_Highest_Point_in_x_Candles, Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.Last_Mid_Point_in_x_Candles
-                Stop_List = (From o In StopSearchHistoricalDataPointChain.Data.Skip(StopSearchCandleCount - (e.Selection_Window_Size + e.Selection_Shift)).Take(e.Selection_Window_Size) Select o.GetPricePointValue(e.Candle_Price_Type)).ToList
+                Stop_List = (From o In StopSearchHistoricalDataPointChain.Data.Skip(StopSearchCandleCount - (e.Selection_Window_Size + e.Selection_Shift)).Take(e.Selection_Window_Size) Select CDec(o.GetPricePointValue(e.Candle_Price_Type))).ToList
             Case Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.First_Lowest_Point_in_x_Candles, Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.First_Highest_Point_in_x_Candles, Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.First_Mid_Point_in_x_Candles
                 ' The First types take window + shift candles from the start, so here the shift
                 ' widens the window instead of moving it.
-                Stop_List = (From o In StopSearchHistoricalDataPointChain.Data.Take(e.Selection_Window_Size + e.Selection_Shift) Select o.GetPricePointValue(e.Candle_Price_Type)).ToList
+                Stop_List = (From o In StopSearchHistoricalDataPointChain.Data.Take(e.Selection_Window_Size + e.Selection_Shift) Select CDec(o.GetPricePointValue(e.Candle_Price_Type))).ToList
         End Select
         Select Case e.Stop_Type
             Case Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.Last_Highest_Point_in_x_Candles, Order_Dynamic_Entry_Stop_ManagementInput.EnumStopType.First_Highest_Point_in_x_Candles
