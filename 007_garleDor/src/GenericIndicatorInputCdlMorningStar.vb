@@ -87,7 +87,7 @@ Public NotInheritable Class GenericIndicatorLoaderCdlMorningStar
                     Call DataHelper.LoadData(
                         DataOutput,
                         MarketData,
-                        0,
+                        e.OutputData(7),
                         e.Out_ReturnValuesInteger.Length,
                         e.Out_ReturnValuesInteger,
                         e.Offset)

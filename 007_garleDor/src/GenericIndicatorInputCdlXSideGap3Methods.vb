@@ -75,7 +75,7 @@ Public NotInheritable Class GenericIndicatorLoaderCdlXSideGap3Methods
                     Call DataHelper.LoadData(
                         DataOutput,
                         MarketData,
-                        0,
+                        e.OutputData(6),
                         e.Out_ReturnValuesInteger.Length,
                         e.Out_ReturnValuesInteger,
                         e.Offset)
