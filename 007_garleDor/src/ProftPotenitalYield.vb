@@ -81,7 +81,7 @@ Imports garleDor.Interfaces
     Private Shared Function GetObservationValue(ByVal Observation_Type As ProftPotenitalYieldInput.EnumYeildObservationType, ByVal Selection As List(Of HistoricalDataPoint)) As Decimal
 
         Select Case Observation_Type
-            Case ProftPotenitalYieldInput.EnumYeildObservationType.Yield
+            Case ProftPotenitalYieldInput.EnumYeildObservationType.Highest_Minus_Lowest_Point
                 Return (Selection.Max(Function(x) x.High) - Selection.Min(Function(x) x.Low))
         End Select
 
@@ -107,7 +107,7 @@ Imports garleDor.Interfaces
     End Function
 
     Friend Shared Function GetATR(ByVal e As ProftPotenitalYieldInput, ByVal h As Data.HistoricalDataPointChain) As Decimal
-        Return DataHelper.GetATR(New ATRInput With {
+        Return DataHelper.GetATR(New A.P With {
        .Absolute_Size = e.ATR_Absolute_Size,
        .Selection_Method = e.ATR_Size_Selection_Method,
        .ATR_Type = e.ATR_Type,
