@@ -28,17 +28,6 @@ Namespace Abstracts
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property MarkedForRemoval As Boolean
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property DataSourceRoute As Addin.AddInDataApplication.EnumDataSourceRoute
 
-        <NonSerialized()> Private _Errors As New Errors
-        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Errors As Errors
-            Get
-                If _Errors Is Nothing Then _Errors = New Errors
-                Return _Errors
-            End Get
-            Set(value As Errors)
-                _Errors = value
-            End Set
-        End Property
-
         Public Sub MarkIsDirty()
             IsDirty = True
         End Sub

@@ -1,10 +1,10 @@
 Namespace Abstracts
 
-    ''' <summary>What switching robots on or off did: whether the robots' open orders were cancelled.</summary>
+    ''' <summary>Copies of the robot orders cancelled since the last reconcile pass, kept until it has handled their robots.</summary>
     <Serializable()> Public Class RobotSwitchSet
         Inherits BaseAbstract
 
-        Public Property RobotOrdersCancelled As Boolean
+        Public Property RobotOrdersCancelled As New List(Of Order)
 
     End Class
 

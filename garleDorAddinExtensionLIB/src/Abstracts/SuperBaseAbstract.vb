@@ -27,6 +27,17 @@ Namespace Abstracts
             End Set
         End Property
 
+        <NonSerialized()> Private _Errors As New Errors
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Errors As Errors
+            Get
+                If _Errors Is Nothing Then _Errors = New Errors
+                Return _Errors
+            End Get
+            Set(value As Errors)
+                _Errors = value
+            End Set
+        End Property
+
         Public Sub SaveToByKey(e As XElement, key As String)
             SaveToByKey(e, key, Save)
         End Sub
@@ -687,6 +698,10 @@ Namespace Abstracts
 
         Overridable Function SaveShallow(o As Object) As XElement
             Return SaveShallow(o, False)
+        End Function
+
+        Function SaveShallow() As XElement
+            Return SaveShallow(Me, False)
         End Function
 
         Overridable Function SaveShallow(ExcludeEmptyValues As Boolean) As XElement
