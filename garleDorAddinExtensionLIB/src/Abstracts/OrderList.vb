@@ -8,7 +8,37 @@ Namespace Abstracts
         Inherits OrderBase
 
         Public Property BatchID As String
-        Public Property ProcessedQuantityComplete As Boolean
+
+        ''' <summary>Profit and loss matching has used up the row's filled quantity.</summary>
+        Public ReadOnly Property ProcessedQuantityComplete As Boolean
+            Get
+                Return ProcessedQuantity >= filledQuantity
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The cash q units of this fill move: paid when entering a long or covering a short
+        ''' (negative), received when selling a long or entering a short (positive); price times
+        ''' q times the quote's multiplier.
+        ''' </summary>
+        Public Function GetMarketValueBasedOnEnterExit(q As Decimal) As Decimal
+            Dim m = If(Quote Is Nothing OrElse Quote.Multiplier = 0, 1D, Quote.Multiplier)
+            Return executedPrice * q * m * If(IsEnteringTrade = IsLongSide(), -1D, 1D)
+        End Function
+
+        ''' <summary>The broker's order number, under which the account's order list keeps the row.</summary>
+        Public ReadOnly Property orderNum As String
+            Get
+                Return orderId
+            End Get
+        End Property
+
+        ''' <summary>The row reports an executed order.</summary>
+        Public ReadOnly Property processed As Boolean
+            Get
+                Return orderStatus = EnumOrderStatus.OrderExecuted
+            End Get
+        End Property
 
         ''' <summary>The underlying symbol: the option's underlier, else the symbol.</summary>
         Public ReadOnly Property symbol_root As String
