@@ -441,6 +441,20 @@ Namespace Abstracts
             Return IsRobotOrder AndAlso IsCancelled()
         End Function
 
+        ''' <summary>An order of the robot that has not reached the broker yet (it has no order id).</summary>
+        Public Function IsUnProcessedRobotOrder(RobotGUID As String) As Boolean
+            Return IsRobotOrder AndAlso CommonShared.StringEquals(Me.RobotGUID, RobotGUID) AndAlso String.IsNullOrEmpty(orderId)
+        End Function
+
+        ''' <summary>
+        ''' The order can still execute: not filled, cancelled, rejected, expired or marked for
+        ''' removal; with IncludeChildren, or one of its child orders can.
+        ''' </summary>
+        Public Function IsExecutableOrder(IncludeChildren As Boolean) As Boolean
+            If Not (IsCompletelyFilled() OrElse IsCancelled() OrElse IsRejected() OrElse IsExpired() OrElse MarkedForRemoval) Then Return True
+            Return IncludeChildren AndAlso Orders.Any(Function(o) o.IsExecutableOrder(True))
+        End Function
+
         ''' <summary>A pending permission was not answered within Permission_Pending_TimeOut_In_Minutes of the request (TimeStamp).</summary>
         Public Function PermissionHasTimedOut() As Boolean
             Return PermissionState = Security.PermissionRequest.EnumPermissionState.Pending AndAlso Permission_Pending_TimeOut_In_Minutes > 0 AndAlso
