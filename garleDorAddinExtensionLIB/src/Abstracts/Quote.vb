@@ -130,6 +130,12 @@ Namespace Abstracts
             Me.type = type
         End Sub
 
+        ''' <summary>A quote of the data route (live, simulation ...) that the asking context runs on.</summary>
+        Public Sub New(symbol As String, type As EnumType, e As Interfaces.IDataSourceContext)
+            Me.New(symbol, type)
+            If e IsNot Nothing Then DataSourceRoute = e.DataSourceRoute
+        End Sub
+
         Public ReadOnly Property mid As Decimal
             Get
                 Return (bid + ask) / 2D

@@ -9,6 +9,21 @@ Namespace Provider
             Me.New(Nothing, ProviderDataResponseStatus.EnumResponseStatus.Unknown_Data_Request_Sent)
         End Sub
 
+        ''' <summary>
+        ''' From what a request returned: a basic response hands on its data and status; any other
+        ''' value is the data (Success), Nothing gives NoData.
+        ''' </summary>
+        Public Sub New(Result As Object)
+            If TypeOf Result Is ProviderDataResponseBasic Then
+                Dim b = CType(Result, ProviderDataResponseBasic)
+                If TypeOf b.Data Is T Then Data = CType(b.Data, T)
+                ResponseStatus = New ProviderDataResponseStatus(b.Status, b.ResponseStatus.Description)
+            Else
+                If TypeOf Result Is T Then Data = CType(Result, T)
+                ResponseStatus = New ProviderDataResponseStatus(If(Result Is Nothing, ProviderDataResponseStatus.EnumResponseStatus.NoData, ProviderDataResponseStatus.EnumResponseStatus.Success))
+            End If
+        End Sub
+
         Public Sub New(Data As T, Status As ProviderDataResponseStatus.EnumResponseStatus)
             Me.Data = Data
             ResponseStatus = New ProviderDataResponseStatus(Status)

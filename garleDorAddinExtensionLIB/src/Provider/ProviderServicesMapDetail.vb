@@ -18,6 +18,10 @@ Namespace Provider
         Public Sub New()
         End Sub
 
+        Public Sub New(Service As ProviderBase.EnumProviderServices)
+            Me.Service = Service
+        End Sub
+
         Public Sub New(Service As ProviderBase.EnumProviderServices, MaximumItemsPerRequest As Integer)
             Me.Service = Service
             Me.MaximumItemsPerRequest = Math.Max(1, MaximumItemsPerRequest)

@@ -18,7 +18,7 @@ Namespace Tools
         ''' <summary>The environment variable that names the vendor host; this machine when not set.</summary>
         Public Const HostSetting As String = "GARLEDOR_HOST"
 
-        Private Sub New()
+        Public Sub New()
         End Sub
 
         ''' <summary>
