@@ -185,7 +185,7 @@ Namespace DataProvider
                         ' before retried ones.
                         Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Min(Function(oo As Order) oo.PlacementAttempt)).FirstOrDefault
 
-                        Dim DataAfterWhere As BaseAbstract = Nothing
+                        Dim DataAfterWhere As Order = Nothing
 
                         ' When no pool has an eligible order, the chosen entry has no Value and
                         ' nothing is sent this round.
@@ -387,7 +387,7 @@ Namespace DataProvider
 
                         Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Min(Function(oo As OrderList) oo.PlacementAttempt)).FirstOrDefault
 
-                        Dim DataAfterWhere As BaseAbstract = Nothing
+                        Dim DataAfterWhere As OrderList = Nothing
 
                         If Not GetPoolByAccount.Value Is Nothing Then
 

@@ -51,7 +51,7 @@ Namespace Abstracts
 
         ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
         Public Property RelativePriceLegType As EnumRelativePriceLegType
-        Public Property ProcessAfter As DateTime
+        Public Property ProcessAfter As DateTime?
         Public Property TimeStamped As DateTime
 
         Public Property ResponseExecutedPrice As Decimal
@@ -444,6 +444,11 @@ Namespace Abstracts
         ''' <summary>An order of the robot that has not reached the broker yet (it has no order id).</summary>
         Public Function IsUnProcessedRobotOrder(RobotGUID As String) As Boolean
             Return IsRobotOrder AndAlso CommonShared.StringEquals(Me.RobotGUID, RobotGUID) AndAlso String.IsNullOrEmpty(orderId)
+        End Function
+
+        ''' <summary>A broker account's single order (no folder) not yet sent, that can still execute: what the provider engine places.</summary>
+        Public Function IsExecutableLiveSingularOrder() As Boolean
+            Return Not IsFolder AndAlso Not IsPracticeAccount() AndAlso String.IsNullOrEmpty(orderId) AndAlso IsExecutableOrder(False)
         End Function
 
         ''' <summary>
