@@ -253,6 +253,10 @@ Namespace Abstracts
             Return If(p.Any, p.Average, 0D)
         End Function
 
+        Public Shared Function GetAvgPrice(q As Quote) As Decimal
+            Return If(q Is Nothing, 0D, q.GetAvgPrice())
+        End Function
+
         ''' <summary>Quotes are the same when their symbols are.</summary>
         Public Overrides Function IsTheSame(e As BaseAbstract) As Boolean
             Dim q = TryCast(e, Quote)
