@@ -51,7 +51,7 @@ Namespace Abstracts
 
         ''' <summary>Whether the leg's price follows another leg's (None/NotSet: it doesn't).</summary>
         Public Property RelativePriceLegType As EnumRelativePriceLegType
-        Public Property ProcessAfter As DateTime
+        Public Property ProcessAfter As DateTime?
         Public Property TimeStamped As DateTime
 
         Public Property TotalFilledOutstanding As Decimal
@@ -434,6 +434,25 @@ Namespace Abstracts
 
         Public Function IsCancelledRobotOrderToBeRemoved() As Boolean
             Return IsRobotOrder AndAlso IsCancelled()
+        End Function
+
+        ''' <summary>An order of the robot that has not reached the broker yet (it has no order id).</summary>
+        Public Function IsUnProcessedRobotOrder(RobotGUID As String) As Boolean
+            Return IsRobotOrder AndAlso CommonShared.StringEquals(Me.RobotGUID, RobotGUID) AndAlso String.IsNullOrEmpty(orderId)
+        End Function
+
+        ''' <summary>A broker account's single order (no folder) not yet sent, that can still execute: what the provider engine places.</summary>
+        Public Function IsExecutableLiveSingularOrder() As Boolean
+            Return Not IsFolder AndAlso Not IsPracticeAccount() AndAlso String.IsNullOrEmpty(orderId) AndAlso IsExecutableOrder(False)
+        End Function
+
+        ''' <summary>
+        ''' The order can still execute: not filled, cancelled, rejected, expired or marked for
+        ''' removal; with IncludeChildren, or one of its child orders can.
+        ''' </summary>
+        Public Function IsExecutableOrder(IncludeChildren As Boolean) As Boolean
+            If Not (IsCompletelyFilled() OrElse IsCancelled() OrElse IsRejected() OrElse IsExpired() OrElse MarkedForRemoval) Then Return True
+            Return IncludeChildren AndAlso Orders.Any(Function(o) o.IsExecutableOrder(True))
         End Function
 
         ''' <summary>A pending permission was not answered within Permission_Pending_TimeOut_In_Minutes of the request (TimeStamp).</summary>

@@ -130,6 +130,12 @@ Namespace Abstracts
             Me.type = type
         End Sub
 
+        ''' <summary>A quote of the data route (live, simulation ...) that the asking context runs on.</summary>
+        Public Sub New(symbol As String, type As EnumType, e As Interfaces.IDataSourceContext)
+            Me.New(symbol, type)
+            If e IsNot Nothing Then DataSourceRoute = e.DataSourceRoute
+        End Sub
+
         Public ReadOnly Property mid As Decimal
             Get
                 Return (bid + ask) / 2D
@@ -245,6 +251,10 @@ Namespace Abstracts
         Public Function GetAvgPrice() As Decimal
             Dim p = {lastTrade, bid, ask}.Where(Function(v) v > 0).ToList
             Return If(p.Any, p.Average, 0D)
+        End Function
+
+        Public Shared Function GetAvgPrice(q As Quote) As Decimal
+            Return If(q Is Nothing, 0D, q.GetAvgPrice())
         End Function
 
         ''' <summary>Quotes are the same when their symbols are.</summary>
