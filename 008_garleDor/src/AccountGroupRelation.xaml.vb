@@ -64,7 +64,7 @@ Partial Public NotInheritable Class AccountGroupRelation : Inherits System.Windo
 
 #Region "Properites"
 
-    Private Sub CollectionChanged(ByVal sender As Object, ByVal e As Collections.Specialized.NotifyCollectionChangedEventArgs)
+    Private Sub CollectionChanged(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
 
         Me.FillCombo()
 

@@ -18,7 +18,7 @@ Public NotInheritable Class Advanced_Options_Order_Form
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shadows Property ItemGUID As String Implements Interfaces.ILayout.ItemGUID
+    Public Shadows Property ItemGUID As String Implements Interfaces.ISubscribe.ItemGUID
 
     ''' <summary>
     ''' Quote Symbol Lookup

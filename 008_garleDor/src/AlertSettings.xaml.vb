@@ -65,7 +65,7 @@ Public NotInheritable Class AlertSettings
         EndEdit(sender)
     End Sub
 
-    Private Sub EndEdit(A As Windows.Controls.DataForm)
+    Private Sub EndEdit(A As DataForm)
         A.CancelEdit()
     End Sub
 

@@ -88,7 +88,7 @@ Partial Public NotInheritable Class BracketOrderPlusTower
     ''' </summary>
     Public Property Increment As Decimal
 
-    Public Property ItemsSource() As System.Collections.IEnumerable Implements ILayout.ItemsSource
+    Public Property ItemsSource() As System.Collections.IEnumerable
         Get
             Return Me.PriceGridControl.ItemsSource
         End Get
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class BracketOrderPlusTower
         End Set
     End Property
 
-    Public Property CurrentScrollPosition As Double Implements ILayout.CurrentScrollPosition
+    Public Property CurrentScrollPosition As Double
         Get
             Return GetScrollVerticalPosition()
         End Get
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class BracketOrderPlusTower
             End Try
         End Set
     End Property
-    Public Property CurrentScrollPositionByPercentage As Double Implements ILayout.CurrentScrollPositionByPercentage
+    Public Property CurrentScrollPositionByPercentage As Double
         Get
             Return GetScrollVerticalPositionAsPercentage()
         End Get

@@ -10,6 +10,7 @@ Partial Public NotInheritable Class ChartView
     Inherits UserControl
     Implements ILayout
     Implements ISubscribe
+    Implements IItemGUID, ISelectedAccount
     Implements IDisposable
 
     Public Event OnChartIntervalChange(ByVal e As Data.HistQuoteDataBaseRequest.EnumBarInterval)
@@ -22,7 +23,7 @@ Partial Public NotInheritable Class ChartView
 
     Private mBeingDisposed As Boolean = False
 
-    Public Property ItemGUID As String Implements IItemGUID.ItemGUID
+    Public Property ItemGUID As String Implements IItemGUID.ItemGUID, ISubscribe.ItemGUID
 
     Public Property SelectedAccount As Abstracts.AccountBase Implements ISelectedAccount.SelectedAccount
         Get
@@ -34,13 +35,13 @@ Partial Public NotInheritable Class ChartView
     End Property
 
 
-    Public Function Save() As String Implements ILayout.Save
+    Public Function Save() As String
         ' The string returned here is what Load passes back to GSChart1.LoadLayout.
         Return GSChart1.Save.ToString
     End Function
 
 
-    Public Sub Load(ByVal e As String) Implements ILayout.Load
+    Public Sub Load(ByVal e As String)
         GSChart1.LoadLayout(e)
     End Sub
 

@@ -10,7 +10,7 @@ Imports System.ComponentModel
 Imports garleDor.Data
 Imports System.Windows
 
-<Security.SecuritySafeCritical()>
+<System.Security.SecuritySafeCritical()>
 Partial Public Class Chart_Generic
     Inherits Windows.Controls.UserControl
     Implements INotifyPropertyChanged, IDisposable

@@ -73,6 +73,8 @@ Partial Public NotInheritable Class ConditionForm_Advanced
     End Property
 
 #Region "ContextMenu Stuff"
+    ' The node the context menu acts on: set by ItemRightClick, cleared after each action.
+    Private _cm_ObjItm As ConditionRenderer
     Private Sub MenuItem_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         ' _cm_ObjItm is set only by a right-click on a node, so a menu click without one does
         ' nothing.
@@ -577,7 +579,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 
     End Sub
 
-    Friend Sub LoadSystemConditions(ByVal c As Collections.ObjectModel.ObservableCollection(Of MarketCondition))
+    Friend Sub LoadSystemConditions(ByVal c As System.Collections.ObjectModel.ObservableCollection(Of MarketCondition))
 
         Me.Treeview1.Items.Clear()
         Me._RootCondition.Clear()

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 
 Public NotInheritable Class CustomListFromStringComboxSelectedIndexConvertor
-	Implements Data.IValueConverter
+	Implements System.Windows.Data.IValueConverter
 
 	Public Sub New()
 		MyBase.New()

@@ -93,6 +93,10 @@ Public NotInheritable Class DataForm
     Public Property IgnoreColors As Boolean
     Public Property IgnorePens As Boolean
     Public Property AppendCustomColumnsPerMember As Boolean
+    ''' <summary>Widest a side title (the name left of an input) grows before it wraps.</summary>
+    Public Property SideTitleMaxWidth As Double = Double.PositiveInfinity
+    ''' <summary>Least width of the title column.</summary>
+    Public Property NameColumnWidth As Double
 
     Public WithEvents CustomForm As IDataForm
 
@@ -487,6 +491,7 @@ Public NotInheritable Class DataForm
         End With
         With formGrid.ColumnDefinitions(1)
             .Width = New GridLength(1, GridUnitType.Auto)
+            .MinWidth = NameColumnWidth
         End With
         With formGrid.ColumnDefinitions(2)
             .Width = New GridLength(1, GridUnitType.Auto)
@@ -745,6 +750,8 @@ Public NotInheritable Class DataForm
                                 .Text = Title
                                 .Margin = CloneThickness(ControlsMargin)
                                 .HorizontalAlignment = HorizontalAlignment.Right
+                                .MaxWidth = SideTitleMaxWidth
+                                .TextWrapping = TextWrapping.Wrap
                             End With
                             Grid.SetColumn(_TitleBlock, 1)
                             Grid.SetRow(_TitleBlock, rowIndex)

@@ -1,7 +1,7 @@
 Imports System.Windows
 
 Public NotInheritable Class EnumerationComboxSelectedIndexConvertor
-	Implements Data.IValueConverter
+	Implements System.Windows.Data.IValueConverter
 
 	Public PropertyType As Type
 

@@ -42,7 +42,7 @@ Partial Public Class GSChart
 
 #Region "ILayout"
 
-    Public Sub LoadLayout(ByVal e As String) Implements Interfaces.ILayout.LoadLayout
+    Public Sub LoadLayout(ByVal e As String)
         Try
             ' Any parse or load failure is swallowed, and the current layout stays in place.
             Dim ee As XDocument = XDocument.Load(New StringReader(e))
@@ -94,13 +94,13 @@ Partial Public Class GSChart
         End With
     End Sub
 
-    Public Function Save() As System.Xml.Linq.XElement Implements Interfaces.ILayout.Save
+    Public Function Save() As System.Xml.Linq.XElement
         Dim e As XElement = SuperSubBaseAbstract.CreateNewXElement(Me)
         SaveLayout(e)
         Return e
     End Function
 
-    Public Sub SaveLayout(e As XElement)
+    Public Sub SaveLayout(e As XElement) Implements Interfaces.ILayout.SaveLayout
         With Me
             Charts.SaveToByKey(e, "ChartCFG")
             SaveStrategyLayout(e, StrategySignals, NameOf(StrategySignals))

@@ -280,7 +280,7 @@ Partial Public Class GSChart
 
     End Sub
 
-    Private WithEvents PrintDoc As Drawing.Printing.PrintDocument
+    Private WithEvents PrintDoc As System.Drawing.Printing.PrintDocument
 
     Private Sub ChartMenuLabel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         ' Marking the mouse-down handled stops it from routing further.
@@ -479,7 +479,7 @@ Partial Public Class GSChart
     End Property
 #End Region 'Visibility 
 
-    Public Property ItemGUID As String Implements ILayout.ItemGUID
+    Public Property ItemGUID As String Implements ISubscribe.ItemGUID
         Get
             Return Me.Charts.DataOwnerKey
         End Get

@@ -141,44 +141,6 @@ Partial Public Class GSChart
 
 #End Region
 
-#Region "Layout"
-
-    ''' <summary>
-    ''' Filled in by InitializeComponent, so these are Nothing before it runs.
-    ''' </summary>
-    Friend WithEvents LayoutRoot As Grid
-    Friend WithEvents Row1 As RowDefinition
-    Friend WithEvents RowMainChartPrice As RowDefinition
-    Friend WithEvents RowSplitterMainChartVolume As RowDefinition
-    Friend WithEvents RowMainChartVolume As RowDefinition
-    Friend WithEvents RowSplitterMainChartTechnical As RowDefinition
-    Friend WithEvents RowMainChartTechnical As RowDefinition
-    Friend WithEvents MainChartPrice As ChartPlotter
-    Friend WithEvents ChartImage As Image
-    Friend WithEvents MarkerPointsGraph1 As MarkerPointsGraph
-    Friend WithEvents CandleStickPointMarker1 As GSCandleStickMarker
-    Friend WithEvents MainChartPriceLine As LineGraph
-    Friend WithEvents MarkerPointsGraph2 As MarkerPointsGraph
-    Friend WithEvents XAxisPrice As HorizontalDateTimeAxis
-    Friend WithEvents YAxisPrice As VerticalAxis
-    Friend WithEvents ChartMenuLabel As Image
-    Friend WithEvents ChartRefresh As Image
-    Friend WithEvents ChartMenuLabelText As TextBlock
-    Friend WithEvents ChartTechicalsList As StackPanel
-    Friend WithEvents SymbolLabelDescription As TextBlock
-    Friend WithEvents SymbolLabel As TextBlock
-    Friend WithEvents SplitterMain As GridSplitter
-    Friend WithEvents MainChartVolume As ChartPlotter
-    Friend WithEvents VolumeChart As BarChart
-    Friend WithEvents XAxisVolume As HorizontalDateTimeAxis
-    Friend WithEvents YAxisVolume As VerticalAxis
-    Friend WithEvents SplitterVolume As GridSplitter
-    Friend WithEvents MainChartTechnical As ChartPlotter
-    Friend WithEvents XAxisTechnical As HorizontalDateTimeAxis
-    Friend WithEvents YAxisTechnical As VerticalAxis
-
-#End Region
-
 #Region "Creation & Activation"
 
     Public Sub New()

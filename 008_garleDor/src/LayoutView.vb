@@ -27,10 +27,10 @@ Public NotInheritable Class LayoutView
 
 #Region "ILAYOUT PROPERTIES"
 
-    Public Property Text As String Implements Interfaces.ILayout.Text
-    Public Property IsFixed As Boolean Implements Interfaces.ILayout.IsFixed
-    Public Property CanRemove As Boolean Implements Interfaces.ILayout.CanRemove
-    Public Property SaveAsPartOfLayout As Boolean Implements Interfaces.ILayout.SaveAsPartOfLayout
+    Public Property Text As String
+    Public Property IsFixed As Boolean
+    Public Property CanRemove As Boolean
+    Public Property SaveAsPartOfLayout As Boolean
 
 #End Region
     ''' <summary>

@@ -31,7 +31,7 @@ Public NotInheritable Class MenuBuilder
     ''' </summary>
     Friend Shared Function SupportsTool(t As Core.UIApplication.EnumTools) As Boolean
         Select Case t
-            Case Core.UIApplication.EnumTools.Options_Builder, Core.UIApplication.EnumTools.Option_Chain
+            Case Core.UIApplication.EnumTools.Options_Builder, Core.UIApplication.EnumTools.Options_Chain
                 Return (A.DD.GetMaster.PrimaryProvider.SupportsOptionsAdvancedOrders)
             Case Core.UIApplication.EnumTools.Top_List
                 Return (A.DD.GetMaster.PrimaryProvider.SupportsEquityTopLists())

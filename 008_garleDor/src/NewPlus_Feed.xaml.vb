@@ -174,7 +174,7 @@ Partial Public NotInheritable Class NewPlus_Feed
     ''' Wird periodisch vom Tabcontrol ausgelöst, um inhalte aktuell zu halten
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub Refresh() Implements Interfaces.ILayout.Refresh
+    Public Sub Refresh()
         'NA
     End Sub
 

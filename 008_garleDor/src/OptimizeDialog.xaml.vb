@@ -8,7 +8,6 @@ Imports garleDor.Abstracts
 Imports garleDor.Tools
 
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Public NotInheritable Class OptimizeDialog
     Inherits Window
     Implements IComponentConnector, IDisposable
@@ -302,63 +301,4 @@ Public NotInheritable Class OptimizeDialog
     Private Sub CheckBox1_Unchecked(sender As Object, e As RoutedEventArgs) Handles CheckBox1.Unchecked
         Setting.Enabled = CheckBox1.IsChecked.Value
     End Sub
-#Region "UI references, do not touch!"
-    Friend WithEvents Edge As WindowStylePresenter
-    Friend WithEvents CheckBox1 As CheckBox
-    Friend WithEvents SettingLabel As TextBlock
-    Friend WithEvents Form1 As Grid
-    Friend WithEvents ButtonCancel As Button
-    Friend WithEvents ButtonOK As Button
-    Friend WithEvents Image1 As Image
-
-    Private _contentLoaded As Boolean
-    ''' <summary>
-    ''' InitializeComponent
-    ''' </summary>
-    <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")> _
-    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = True
-        Dim resourceLocater As System.Uri = New System.Uri("/jalraRo;component/ui/tools/condition/optimizedialog.xaml", System.UriKind.Relative)
-        System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-    <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"), _
-     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
-        If (connectionId = 1) Then
-            Me.Edge = CType(target, WindowStylePresenter)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.CheckBox1 = CType(target, CheckBox)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.SettingLabel = CType(target, TextBlock)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.Form1 = CType(target, Grid)
-            Return
-        End If
-        If (connectionId = 5) Then
-            Me.ButtonCancel = CType(target, Button)
-            Return
-        End If
-        If (connectionId = 6) Then
-            Me.ButtonOK = CType(target, Button)
-            Return
-        End If
-        If (connectionId = 7) Then
-            Me.Image1 = CType(target, Image)
-            Return
-        End If
-        Me._contentLoaded = True
-    End Sub
-
-#End Region
 End Class

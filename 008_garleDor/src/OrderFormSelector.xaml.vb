@@ -11,6 +11,7 @@ Public NotInheritable Class OrderFormSelector
     Implements Interfaces.ILayout
     Implements Interfaces.IFormDataChanged
     Implements Interfaces.IQuote
+    Implements Interfaces.ICondition
 
 #Region "IBacktestOrderForm"
     Public Event OnCanAddFormType(ByVal i As EnumOrderForms, ByVal Cancel As Boolean)
@@ -137,7 +138,7 @@ Public NotInheritable Class OrderFormSelector
 
 #Region "Optimization"
 
-    Public Property AppendOptimizationControls As Boolean Implements Interfaces.ICreateOrders.AppendOptimizationControls
+    Public Property AppendOptimizationControls As Boolean
         Get
             Return Form.AppendOptimizationControls
         End Get

@@ -17,7 +17,7 @@ Public NotInheritable Class ProductLookUp_Dialog
     Implements IQuote, ISubscribe, IDisposable
 
     Public Event OnSingleClickSelection()
-    Public Property ItemGUID As String
+    Public Property ItemGUID As String Implements ISubscribe.ItemGUID
 
     Private Sub Dialog_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.Key = Key.Escape Then

@@ -59,6 +59,15 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Fills one tab per settings group, brings the given panel to the front and raises
+    ''' On_DialogOpen, as CloseDialog raises On_DialogClose.
+    ''' </summary>
+    Private Sub InitializeDialog(ByVal Panel As garleDor.Core.ConfigApplication.EnumSettingPanels)
+        LoadSettings(Panel)
+        Master.Applications.UI.ExecuteUIEvent(Core.UIApplication.EnumUIEvent.On_DialogOpen)
+    End Sub
+
     Friend Sub CloseDialog()
         Master.Applications.UI.ExecuteUIEvent(Core.UIApplication.EnumUIEvent.On_DialogClose)
     End Sub

@@ -23,7 +23,7 @@ Public NotInheritable Class WatchListView
     Public ListOfQuotes As New BaseFilter
     Public Columns As New List(Of DataColumn)
 
-    Private Sub Configure(Save As Boolean) Handles SymbolLinkHeader1.OnConfigure
+    Private Sub Configure(Save As Boolean)
 
         If Save Then
             GetMaster.Applications.IO.ExportWithOptions(Me)
@@ -195,7 +195,7 @@ Public NotInheritable Class WatchListView
         Me.Columns.Clear()
         LoadDefaultColumns()
     End Sub
-    Public Sub LoadLayout(e As System.Xml.Linq.XElement) Implements ISaveLoad.LoadLayout
+    Public Sub LoadLayout(e As System.Xml.Linq.XElement) Implements ILayout.LoadLayout
         Dim abstract As BaseAbstract
         Dim quotes, x As XElement
         Dim quote As Quote
@@ -237,7 +237,7 @@ Public NotInheritable Class WatchListView
             Me.LoadDefaults()
         End If
     End Sub
-    Public Sub SaveLayout(e As System.Xml.Linq.XElement) Implements ISaveLoad.SaveLayout
+    Public Sub SaveLayout(e As System.Xml.Linq.XElement) Implements ILayout.SaveLayout
 
         Dim s As XElement
 
@@ -351,7 +351,7 @@ Public NotInheritable Class WatchListView
             Case Input.Key.Delete : Me.RemoveQuotefromdg()
         End Select
     End Sub
-    Private Sub Symbollink1_ConfigureButtonClicked(ByVal s As ConfigurationHelperButtonArguments)
+    Private Sub Symbollink1_ConfigureButtonClicked(ByVal s As ConfigurationHelperButtonArguments) Handles SymbolLinkHeader1.OnConfigure
         If Me.TriggerMenu.PlacementTarget IsNot SymbolLinkHeader1 Then Me.TriggerMenu.PlacementTarget = SymbolLinkHeader1
         Me.TriggerMenu.IsOpen = True
     End Sub
@@ -451,7 +451,7 @@ Public NotInheritable Class WatchListView
     Private Sub GridLayoutManager_BeforeAddBindedColumns(DataGrid As DataGrid, Bindargument As GridManagerColumnBindArgument, ByRef iscancelled As Boolean) Handles gm.BeforeAddBindedColumns
         GridManager.Attach_Quote_Templates(DataGrid, Bindargument, iscancelled)
     End Sub
-    Public Sub ClearAllQuotes() Implements ISubscribe.ClearAllQuotes
+    Public Sub ClearAllQuotes()
         ' Every quote is unsubscribed before the list is emptied.
         For Each q As Quote In ListOfQuotes
             GetMaster.DataManager.UnSubscribe(q, Me.ItemGUID)

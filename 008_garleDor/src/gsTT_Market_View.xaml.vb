@@ -52,7 +52,7 @@ Partial Public NotInheritable Class gsTT_Market_View : Implements ILayout, ISubs
     End Property
 
 
-    Public Sub InitializeSubComponents() Implements ISubscribe.InitializeSubComponents
+    Public Sub InitializeSubComponents()
         'Add code for initiating your properties and initial values.
 
         dt.Stop()

@@ -445,6 +445,43 @@ Partial Public NotInheritable Class gsWindow
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Counterpart of gsadLoadLayout: one element with the window's attributes and, as its first
+    ''' child, an element named by the content's type that the content fills through ILayout.
+    ''' </summary>
+    Private Sub gsadSaveLayout(ByVal e As XElement)
+        Dim ADASE As New Abstracts.BaseAbstract
+        Dim gsLayout As XElement = Abstracts.SuperBaseAbstract.CreateNewXElement(Me)
+        ADASE.SaveAttribute(gsLayout, "IsMaximized", IsMaximized)
+        ADASE.SaveAttribute(gsLayout, "CanResize", CanResize)
+        ADASE.SaveAttribute(gsLayout, "MinWidth", MinWidth)
+        ADASE.SaveAttribute(gsLayout, "MinHeight", MinHeight)
+        ADASE.SaveAttribute(gsLayout, "TitleContent", TitleContent)
+        ADASE.SaveAttribute(gsLayout, "SaveOnClose", SaveOnClose)
+        ADASE.SaveAttribute(gsLayout, "WindowSettingsKey", WindowSettingsKey)
+        ADASE.SaveAttribute(gsLayout, "IsNativeWindow", IsNativeWindow)
+        ADASE.SaveAttribute(gsLayout, "Width", Width)
+        ADASE.SaveAttribute(gsLayout, "Height", Height)
+        ADASE.SaveAttribute(gsLayout, "Z", Z)
+        ADASE.SaveAttribute(gsLayout, "X", Margin.Left)
+        ADASE.SaveAttribute(gsLayout, "Y", Margin.Top)
+        If IsNativeWindow AndAlso _NativeWindow IsNot Nothing Then
+            NativeWindowSize = New Size(_NativeWindow.Width, _NativeWindow.Height)
+            NativeWindowPosition = New Point(_NativeWindow.Left, _NativeWindow.Top)
+        End If
+        ADASE.SaveAttribute(gsLayout, "NativeWindowSize", NativeWindowSize.Width & "," & NativeWindowSize.Height)
+        ADASE.SaveAttribute(gsLayout, "NativeWindowPosition", NativeWindowPosition.X & "," & NativeWindowPosition.Y)
+        If TypeOf WindowContent Is Addin.AddInPlatformWindow Then
+            ADASE.SaveAttribute(gsLayout, "AddInPlatformWindowInfo", CType(WindowContent, Addin.AddInPlatformWindow).AddinInfo.UniqueGUID)
+        End If
+        If WindowContent IsNot Nothing Then
+            Dim content As XElement = Abstracts.SuperBaseAbstract.CreateNewXElement(WindowContent)
+            If TypeOf WindowContent Is Interfaces.ILayout Then CType(WindowContent, Interfaces.ILayout).SaveLayout(content)
+            gsLayout.Add(content)
+        End If
+        e.Add(gsLayout)
+    End Sub
 #End Region
 
     Public Sub SaveLayout(e As XElement) Implements Interfaces.ILayout.SaveLayout
@@ -560,23 +597,23 @@ Partial Public NotInheritable Class gsWindow
 
     Private cgrGrip As gsWindow.EnumGripLocation = EnumGripLocation.Grip_Bottom
     Private blnGrip As Boolean
-    Private cgrPoint As Drawing.Point
-    Private cgrRect As Drawing.Rectangle
+    Private cgrPoint As System.Drawing.Point
+    Private cgrRect As System.Drawing.Rectangle
     Private blnOffset As Boolean
     Public Sub ManageMouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         blnGrip = True
         cgrPoint = Convert(e.GetPosition(Parent))
         ' Snapshot of the bounds at press time. Every later move is measured against it, and the
         ' Integer rectangle rounds the coordinates to whole pixels.
-        cgrRect = New Drawing.Rectangle(X, Y, Width, Height)
+        cgrRect = New System.Drawing.Rectangle(X, Y, Width, Height)
         ' Capture keeps move and up events coming to the sender when the pointer leaves it during
         ' a fast drag.
         sender.CaptureMouse()
     End Sub
     Public Function Convert(ByVal [e] As System.Windows.Point) As System.Drawing.Point
-        Return New Drawing.Point([e].X, [e].Y)
+        Return New System.Drawing.Point([e].X, [e].Y)
     End Function
-    Private Sub ManageMouseMove(sender As Object, e As Drawing.Point)
+    Private Sub ManageMouseMove(sender As Object, e As System.Drawing.Point)
         ' While a button is held, the grip chosen at press time is kept, so a fast drag that
         ' crosses into the inner area does not change which edge is resized.
         If blnGrip Then Exit Sub

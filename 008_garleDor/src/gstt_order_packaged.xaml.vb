@@ -31,7 +31,7 @@ Public NotInheritable Class gsTT_Order_Packaged
     End Sub
 
     ' Public
-    Public Property ItemGUID As String Implements ILayout.ItemGUID
+    Public Property ItemGUID As String Implements ISubscribe.ItemGUID
 
     ' Private
     Private WithEvents AccountSelector1 As AccountSelector ', gets the selected Broker Account from layout

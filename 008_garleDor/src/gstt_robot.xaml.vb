@@ -181,7 +181,7 @@ Partial Public NotInheritable Class gsTT_Robot
     '''                  information (ie specific information about each 
     '''                  notification.   
     ''' </remarks>
-    Private Sub ReceiveNotification(ByRef aVal As Boolean, ByVal a As String) Implements ISubscribe.ReceiveNotification
+    Private Sub ReceiveNotification(ByRef aVal As Boolean, ByVal a As String)
         'the following code insures that only another GS_App_Window can send this GS_App_Window
         'a notification. This prevents a notification loop from occurring
         If Not ItemGUID = Nothing Then

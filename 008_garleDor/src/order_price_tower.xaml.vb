@@ -56,7 +56,7 @@ Public NotInheritable Class Order_Price_Tower
         End Set
     End Property
 
-    Public Property AppendOptimizationControls As Boolean Implements IQuote.AppendOptimizationControls
+    Public Property AppendOptimizationControls As Boolean
         Get
             Return ConditionSelector1.AppendOptimizationControls
         End Get
@@ -457,7 +457,7 @@ Public NotInheritable Class Order_Price_Tower
     ''' Each read builds a fresh order from the current controls and tower, and may show a
     ''' confirmation dialog. DataFormItem and SaveExport read it too. The setter ignores its value.
     ''' </summary>
-    Public Property Order As Order Implements IBacktestOrderForm.Order
+    Public Property Order As Order Implements IBacktestOrderForm.Order, ICreateOrders.Order
         Get
             _Order = New Order
             Dim SubAction_OrderAction = OrderBase.enumOrderAction.none
@@ -623,13 +623,13 @@ Public NotInheritable Class Order_Price_Tower
         End Set
     End Property
 
-    Public Property OrderOrigin As OrderBase.EnumOrderOrigin = OrderBase.EnumOrderOrigin.User Implements ICreateOrders.OrderOrigin
+    Public Property OrderOrigin As OrderBase.EnumOrderOrigin = OrderBase.EnumOrderOrigin.User
     Public Event OnQuoteChanged(Q As Quote) Implements IQuote.OnQuoteChanged
     ''' <summary>
     ''' Nothing is replaced by an empty quote. A quote that cannot be ordered is ignored, and the
     ''' same quote is not reloaded.
     ''' </summary>
-    Public Property Quote As Quote Implements IQuote.Quote, ICreateOrders.Quote
+    Public Property Quote As Quote Implements IQuote.Quote
         Get
             Return QuoteEntry1.Quote
         End Get
@@ -940,7 +940,7 @@ Public NotInheritable Class Order_Price_Tower
         e.Add(obj)
     End Sub
 
-    Public Sub Configure() Implements IQuote.Configure
+    Public Sub Configure()
         QuoteView2.Configure()
     End Sub
 
