@@ -10,6 +10,13 @@ Namespace Addin
 
         Public MustOverride ReadOnly Property AddinInfo As AddinClassInfo Implements Interfaces.IAddinClassInfo.AddinInfo
 
+        ''' <summary>The icon of the window's ribbon button (Header's analysis group); none by default.</summary>
+        Public Overridable ReadOnly Property Icon As ImageSource
+            Get
+                Return Nothing
+            End Get
+        End Property
+
         Public Property garleDor As AddInConnectionAnalysis
 
         ''' <summary>Builds the window's content; called by the host after the window is placed.</summary>
