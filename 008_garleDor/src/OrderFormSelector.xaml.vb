@@ -39,7 +39,7 @@ Public NotInheritable Class OrderFormSelector
     ''' Clears the hosted children before disposing the old form, so a disposed form is never left
     ''' in the visual tree.
     ''' </summary>
-    Public Sub SelectForm() Implements Interfaces.IBacktestOrderForm.SelectForm
+    Public Sub SelectForm()
         LayoutRoot.Children.Clear()
         If _Form Is Nothing = False Then CType(_Form, IDisposable).Dispose()
         Dim selected = SelectedForm
@@ -49,7 +49,7 @@ Public NotInheritable Class OrderFormSelector
         LayoutRoot.Children.Add(Form)
     End Sub
     Private _SelectedForm As EnumOrderForms = EnumOrderForms.Bracketed
-    Public Property SelectedForm As EnumOrderForms Implements Interfaces.IBacktestOrderForm.SelectedForm
+    Public Property SelectedForm As EnumOrderForms
         Get
             Return _SelectedForm
         End Get
@@ -58,7 +58,7 @@ Public NotInheritable Class OrderFormSelector
             _SelectedForm = value
         End Set
     End Property
-    Public Property ShowFormSelectionOptions() As Visibility Implements Interfaces.IBacktestOrderForm.ShowFormSelectionOptions
+    Public Property ShowFormSelectionOptions() As Visibility
         Get
             Return PanelFormOptions.Visibility
         End Get
@@ -138,7 +138,7 @@ Public NotInheritable Class OrderFormSelector
 
 #Region "Optimization"
 
-    Public Property AppendOptimizationControls As Boolean
+    Public Property AppendOptimizationControls As Boolean Implements Interfaces.IBacktestOrderForm.AppendOptimizationControls
         Get
             Return Form.AppendOptimizationControls
         End Get

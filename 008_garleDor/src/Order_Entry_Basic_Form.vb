@@ -26,6 +26,17 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
     Friend Shared Sub SetRoutingID(ByVal c As ComboBox, ByVal e As OrderBase.EnumRoutingDestination)
         SetComboIndex(c, CInt(e))
     End Sub
+    ''' <summary>
+    ''' Fills a routing combo with one item per destination (Tag = the value GetRoutingID reads)
+    ''' and selects Auto. Backtest is left out: only the back-test window routes there, in code.
+    ''' </summary>
+    Friend Shared Sub LoadRouting(ByVal c As ComboBox)
+        c.Items.Clear()
+        For Each d As OrderBase.EnumRoutingDestination In [Enum].GetValues(GetType(OrderBase.EnumRoutingDestination))
+            If d <> OrderBase.EnumRoutingDestination.Backtest Then c.Items.Add(New ComboBoxItem With {.Content = d.ToString.Replace("_", " "), .Tag = CInt(d)})
+        Next
+        SetRoutingID(c, OrderBase.EnumRoutingDestination.Auto)
+    End Sub
     Public Property SingleClick As Visibility
         Get
             Return btnSTSC.Visibility

@@ -45,7 +45,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
 
         AccountSelector1 = New AccountSelector(A.DD.GetMaster.Applications.LIC.IsAtLeastRobot, False)
 
-        gsTT_Order_Basic.LoadRouting(Me.Routing)
+        Order_Entry_Basic_Form.LoadRouting(Me.Routing)
         Me.Routing.Width = 80
         Me.Routing.HorizontalAlignment = Windows.HorizontalAlignment.Left
 

@@ -74,11 +74,11 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
 #End Region
 
     Friend Function GetRoutingID() As OrderBase.EnumRoutingDestination
-        Return gsTT_Order_Basic.GetRoutingID(Routing)
+        Return Order_Entry_Basic_Form.GetRoutingID(Routing)
     End Function
 
     Friend Sub SetRoutingID(e As OrderBase.EnumRoutingDestination)
-        gsTT_Order_Basic.SetRoutingID(Routing, e)
+        Order_Entry_Basic_Form.SetRoutingID(Routing, e)
     End Sub
 
     Private Sub PlaceOrder()
@@ -200,7 +200,7 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
 
 #Region "Routing"
     Private Sub LoadRouting()
-        gsTT_Order_Basic.LoadRouting(Routing)
+        Order_Entry_Basic_Form.LoadRouting(Routing)
     End Sub
 
     Private Sub AccountSelector1_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles AccountSelector1.SelectionChanged

@@ -76,11 +76,11 @@ Public NotInheritable Class gsTT_Order_Packaged
     End Sub
 
     Friend Function GetRoutingID() As garleDor.Abstracts.OrderBase.EnumRoutingDestination
-        Return gsTT_Order_Basic.GetRoutingID(Routing)
+        Return Order_Entry_Basic_Form.GetRoutingID(Routing)
     End Function
 
     Friend Sub SetRoutingID(e As OrderBase.EnumRoutingDestination)
-        gsTT_Order_Basic.SetRoutingID(Routing, e)
+        Order_Entry_Basic_Form.SetRoutingID(Routing, e)
     End Sub
 
 #Region "Order Placement"
@@ -210,7 +210,7 @@ Public NotInheritable Class gsTT_Order_Packaged
 
 
     Private Sub _loadRouting()
-        gsTT_Order_Basic.LoadRouting(Routing)
+        Order_Entry_Basic_Form.LoadRouting(Routing)
     End Sub
 
 #End Region

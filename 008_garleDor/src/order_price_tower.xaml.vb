@@ -30,7 +30,7 @@ Public NotInheritable Class Order_Price_Tower
     Private WithEvents ConditionSelector1 As New ConditionSelector
     Public Event OnAccuracyChanged(e As Decimal)
     Public Event OnGridSelectionChangedByMouse(SelectedQuote As Quote)
-    Public Property Conditions As New Dictionary(Of String, MarketConditionSettingReference)
+    Public Property Conditions As New Dictionary(Of String, MarketConditionSettingReference) Implements ICondition.Conditions
     Private bisInitialized As Boolean
     Public Event OnFormChanged() Implements IFormDataChanged.OnFormChanged
     Public Property ApplicationMode As EnumApplicationMode = EnumApplicationMode.Bracketed_Normal
@@ -56,7 +56,7 @@ Public NotInheritable Class Order_Price_Tower
         End Set
     End Property
 
-    Public Property AppendOptimizationControls As Boolean
+    Public Property AppendOptimizationControls As Boolean Implements IBacktestOrderForm.AppendOptimizationControls
         Get
             Return ConditionSelector1.AppendOptimizationControls
         End Get
@@ -457,7 +457,7 @@ Public NotInheritable Class Order_Price_Tower
     ''' Each read builds a fresh order from the current controls and tower, and may show a
     ''' confirmation dialog. DataFormItem and SaveExport read it too. The setter ignores its value.
     ''' </summary>
-    Public Property Order As Order Implements IBacktestOrderForm.Order, ICreateOrders.Order
+    Public Property Order As Order Implements IBacktestOrderForm.Order
         Get
             _Order = New Order
             Dim SubAction_OrderAction = OrderBase.enumOrderAction.none

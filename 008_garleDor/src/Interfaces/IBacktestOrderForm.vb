@@ -3,14 +3,12 @@ Imports garleDor.Abstracts
 Namespace Interfaces
 
     ''' <summary>
-    ''' An order form used inside the back-test window. It lives in the program because its form
-    ''' choice is the program's OrderFormSelector.EnumOrderForms.
+    ''' The order form that OrderFormSelector hosts (Order_Price_Tower): what the selector hands on
+    ''' to it (order, conditions, layout, new form, optimization controls) and the events it relays.
     ''' </summary>
     Public Interface IBacktestOrderForm
-        Property Order As Order
-        Property SelectedForm As OrderFormSelector.EnumOrderForms
-        Property ShowFormSelectionOptions As Windows.Visibility
-        Sub SelectForm()
+        Inherits ICreateOrders, ICondition, ILayout, INewOrderForm, IFormDataChanged, IQuote
+        Property AppendOptimizationControls As Boolean
     End Interface
 
 End Namespace
