@@ -30,7 +30,7 @@ Public NotInheritable Class Order_Price_Tower
     Private WithEvents ConditionSelector1 As New ConditionSelector
     Public Event OnAccuracyChanged(e As Decimal)
     Public Event OnGridSelectionChangedByMouse(SelectedQuote As Quote)
-    Public Property Conditions As New Dictionary(Of String, MarketConditionSettingReference)
+    Public Property Conditions As New Dictionary(Of String, MarketConditionSettingReference) Implements ICondition.Conditions
     Private bisInitialized As Boolean
     Public Event OnFormChanged() Implements IFormDataChanged.OnFormChanged
     Public Property ApplicationMode As EnumApplicationMode = EnumApplicationMode.Bracketed_Normal
@@ -56,7 +56,7 @@ Public NotInheritable Class Order_Price_Tower
         End Set
     End Property
 
-    Public Property AppendOptimizationControls As Boolean Implements IQuote.AppendOptimizationControls
+    Public Property AppendOptimizationControls As Boolean Implements IBacktestOrderForm.AppendOptimizationControls
         Get
             Return ConditionSelector1.AppendOptimizationControls
         End Get
@@ -623,13 +623,13 @@ Public NotInheritable Class Order_Price_Tower
         End Set
     End Property
 
-    Public Property OrderOrigin As OrderBase.EnumOrderOrigin = OrderBase.EnumOrderOrigin.User Implements ICreateOrders.OrderOrigin
+    Public Property OrderOrigin As OrderBase.EnumOrderOrigin = OrderBase.EnumOrderOrigin.User
     Public Event OnQuoteChanged(Q As Quote) Implements IQuote.OnQuoteChanged
     ''' <summary>
     ''' Nothing is replaced by an empty quote. A quote that cannot be ordered is ignored, and the
     ''' same quote is not reloaded.
     ''' </summary>
-    Public Property Quote As Quote Implements IQuote.Quote, ICreateOrders.Quote
+    Public Property Quote As Quote Implements IQuote.Quote
         Get
             Return QuoteEntry1.Quote
         End Get
@@ -940,7 +940,7 @@ Public NotInheritable Class Order_Price_Tower
         e.Add(obj)
     End Sub
 
-    Public Sub Configure() Implements IQuote.Configure
+    Public Sub Configure()
         QuoteView2.Configure()
     End Sub
 
