@@ -24,6 +24,10 @@ Namespace Abstracts
             Me.BrokerID = BrokerID
         End Sub
 
+        Public Function IsSameBroker(BrokerID As String) As Boolean
+            Return CommonShared.StringEquals(Me.BrokerID, BrokerID)
+        End Function
+
         Public Property symbol As String
             Get
                 Return If(Quote Is Nothing, Nothing, Quote.symbol)

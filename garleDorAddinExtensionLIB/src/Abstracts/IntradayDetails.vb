@@ -10,6 +10,11 @@ Namespace Abstracts
         Public Property Buys As Integer
         Public Property Sells As Integer
 
+        ''' <summary>Whether the account's net value moved since these details were last worked out.</summary>
+        Public Function RequiresUpdate(a As AccountBalance) As Boolean
+            Return a IsNot Nothing AndAlso a.netAccountValue <> CurrentMarketValue
+        End Function
+
     End Class
 
 End Namespace

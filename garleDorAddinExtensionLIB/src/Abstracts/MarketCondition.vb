@@ -96,7 +96,8 @@ Namespace Abstracts
         Public Property CodeType As EnumCodeType
         Public Property StrategyID As String
         Public Property StrategyLinkLocation As String
-        Public Property PublishStrategyLink As Boolean
+        ''' <summary>Whether a strategy link is published when its editor closes.</summary>
+        Public Property StrategyLinkPublishOnExit As Boolean
         Public Property LastProcessed As DateTime
         Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
         Public Property Quote As Quote
@@ -294,6 +295,20 @@ Namespace Abstracts
             r.Valid = d.TimeOfDay >= t1.TimeOfDay AndAlso (Not DateTime.TryParse(Value2, t2) OrElse d.TimeOfDay <= t2.TimeOfDay)
             If Not r.Valid Then r.AddError(String.Format("{0:T} is outside the condition's time.", d))
             Return r
+        End Function
+
+        ''' <summary>Whether a strategy link below this node points at the file of this node or of a link above it.</summary>
+        Public Function HasReciprocalLinks() As Boolean
+            Return HasReciprocalLinks(New List(Of String))
+        End Function
+
+        Private Function HasReciprocalLinks(paths As List(Of String)) As Boolean
+            If ConditionType = EnumConditionTypes.StrategyLink AndAlso Not String.IsNullOrEmpty(StrategyLinkLocation) Then
+                If paths.Any(Function(p) String.Equals(p, StrategyLinkLocation, StringComparison.OrdinalIgnoreCase)) Then Return True
+                paths = New List(Of String)(paths)
+                paths.Add(StrategyLinkLocation)
+            End If
+            Return Items.Any(Function(c) c IsNot Nothing AndAlso c.HasReciprocalLinks(paths))
         End Function
 
         Public Sub StampLastProcessed()

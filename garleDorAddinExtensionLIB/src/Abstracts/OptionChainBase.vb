@@ -18,6 +18,17 @@ Namespace Abstracts
 
         Public Property chainType As EnumchainType
 
+        ''' <summary>Whether the broker leaves adjusted (non-standard) options out of the chain.</summary>
+        Public Property skipAdjusted As Boolean
+
+        ''' <summary>Whether the request asks for the strikes alone, not the full chain.</summary>
+        Public Property RequiresStrikesOnly As Boolean
+
+        ''' <summary>The expiration as the date that the brokers' requests send.</summary>
+        Public Function ToExpirationDate() As DateTime
+            Return GetExpiration()
+        End Function
+
         ''' <summary>The side of the chain (chainType).</summary>
         Public Property OptionType As EnumchainType
             Get

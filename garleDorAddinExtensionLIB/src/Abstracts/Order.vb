@@ -56,6 +56,32 @@ Namespace Abstracts
 
         Public Property TotalFilledOutstanding As Decimal
 
+        ''' <summary>The quantity this order holds in house: what its fills left open (TotalFilledOutstanding).</summary>
+        Public ReadOnly Property PositionInHouse As Decimal
+            Get
+                Return TotalFilledOutstanding
+            End Get
+        End Property
+
+        ''' <summary>Whether the order may go out beside its siblings, without waiting for the group.</summary>
+        Public Property IsContingentParallel As Boolean
+
+        ''' <summary>The accounts of a grouped order: it is placed once per account.</summary>
+        Public Property Accounts As New List(Of Account)
+
+        Public Function IsGroupedAccount() As Boolean
+            Return Accounts IsNot Nothing AndAlso Accounts.Count > 0
+        End Function
+
+        ''' <summary>An order already in the broker's own form, sent as it is.</summary>
+        Public Property RawOrder As Object
+
+        Public Function HasRawOrder() As Boolean
+            Return RawOrder IsNot Nothing
+        End Function
+
+        Private _AssociatedOrderNumberList As New List(Of String)
+
         Public Sub New()
         End Sub
 
@@ -261,8 +287,39 @@ Namespace Abstracts
 
         ''' <summary>The broker order numbers of this order's history.</summary>
         Public Function AssociatedOrderNumbers() As List(Of String)
-            Return OrderHistory.Where(Function(h) Not String.IsNullOrEmpty(h.orderId)).Select(Function(h) h.orderId).Distinct.ToList
+            Dim l = OrderHistory.Where(Function(h) Not String.IsNullOrEmpty(h.orderId)).Select(Function(h) h.orderId)
+            If _AssociatedOrderNumberList IsNot Nothing Then l = l.Concat(_AssociatedOrderNumberList)
+            Return l.Distinct.ToList
         End Function
+
+        ''' <summary>Links the broker's order number of leg e to this root, so the broker's reports for it find the root.</summary>
+        Public Sub AddAssociatedOrderNumber(orderId As String, e As OrderBase)
+            If String.IsNullOrEmpty(orderId) Then Exit Sub
+            Dim h = If(e Is Nothing, Nothing, GetHistoricalOrderByOrderGUID(e.ItemGUID))
+            If h IsNot Nothing Then h.orderId = orderId
+            If _AssociatedOrderNumberList Is Nothing Then _AssociatedOrderNumberList = New List(Of String)
+            If Not _AssociatedOrderNumberList.Contains(orderId) Then _AssociatedOrderNumberList.Add(orderId)
+        End Sub
+
+        ''' <summary>Whether o is one of the legs this root sent: by its broker order number or as an entry of the history.</summary>
+        Public Function IsAssociated(o As OrderBase) As Boolean
+            If o Is Nothing Then Return False
+            If Not String.IsNullOrEmpty(o.orderId) AndAlso AssociatedOrderNumbers.Any(Function(n) CommonShared.StringEquals(n, o.orderId)) Then Return True
+            Return Not String.IsNullOrEmpty(o.ItemGUID) AndAlso GetHistoricalOrderByOrderGUID(o.ItemGUID) IsNot Nothing
+        End Function
+
+        ''' <summary>Whether the broker's order orderId belongs to this root and has not been completely filled yet.</summary>
+        Public Function IsAssociatedAndWaitingForFill(orderId As String) As Boolean
+            If String.IsNullOrEmpty(orderId) OrElse Not AssociatedOrderNumbers.Any(Function(n) CommonShared.StringEquals(n, orderId)) Then Return False
+            Dim h = GetHistoricalOrderByOrderID(orderId)
+            Return h Is Nothing OrElse Not h.IsCompletelyFilled
+        End Function
+
+        ''' <summary>Takes the entries of order o out of the history.</summary>
+        Public Sub RemoveHistoryItem(o As OrderBase)
+            If o Is Nothing Then Exit Sub
+            OrderHistory.RemoveAll(Function(h) CommonShared.StringEquals(h.ItemGUID, o.ItemGUID))
+        End Sub
 
         ''' <summary>Gives every leg this order's quote (and so its symbol).</summary>
         Public Sub SyncOrderSymbol()

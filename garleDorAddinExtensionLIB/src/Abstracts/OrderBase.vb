@@ -560,6 +560,11 @@ Namespace Abstracts
             Return Not (IsCancelled() OrElse IsRejected() OrElse IsCompletelyFilled() OrElse orderStatus = EnumOrderStatus.PendingCancel OrElse orderStatus = EnumOrderStatus.Cancel_Pending)
         End Function
 
+        ''' <summary>An order can be changed (cancel and replace) while it can still be cancelled.</summary>
+        Public Function CanModify() As Boolean
+            Return CanCancel()
+        End Function
+
         ''' <summary>Whether the account is one of the practice accounts (PRACTICE, PRACTICE_1 ...).</summary>
         Public Shared Function IsPracticeAccount(accountID As String) As Boolean
             Return accountID IsNot Nothing AndAlso (CommonShared.StringEquals(accountID, PracticeAccountID) OrElse accountID.StartsWith(PracticeAccountID & "_", StringComparison.OrdinalIgnoreCase))

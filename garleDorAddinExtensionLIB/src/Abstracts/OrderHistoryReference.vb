@@ -16,6 +16,36 @@ Namespace Abstracts
             Quote = e.Quote
         End Sub
 
+        ''' <summary>What an entry records besides an execution report, e.g. a position that the root order counts.</summary>
+        Public Enum EnumSpinOffType
+            None
+            AccountPositionCounter
+        End Enum
+
+        Public Property Type As EnumSpinOffType = EnumSpinOffType.None
+
+        ''' <summary>The value the entry's Type records (for AccountPositionCounter the symbol and long/short pair).</summary>
+        Public Property SpinOff As Object
+
+        Public Function GetEnumSpinOff(Of T)() As T
+            Return CType(SpinOff, T)
+        End Function
+
+        ''' <summary>The GUID of the order this entry is a copy of.</summary>
+        Public ReadOnly Property OrderGUID As String
+            Get
+                Return ItemGUID
+            End Get
+        End Property
+
+        ''' <summary>The GUID of the order that this order was sent to cancel and replace.</summary>
+        Public Property CancelReplaceID As String
+
+        ''' <summary>Cancels the order this entry records (a folder's history is cancelled with the folder).</summary>
+        Public Sub CancelOrderHistory()
+            RequestCancel()
+        End Sub
+
     End Class
 
 End Namespace

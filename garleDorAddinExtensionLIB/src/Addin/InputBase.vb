@@ -5,6 +5,7 @@ Namespace Addin
     ''' property-extension context (what reads the output), and lists the output values it offers.
     ''' </summary>
     <Serializable()> Public Class InputBase : Inherits InputSuperBase
+        Implements Interfaces.ISupportOptimizations
 
         Public Enum EnumRequestHint
             None = 0
@@ -24,6 +25,17 @@ Namespace Addin
 
         ''' <summary>Which results of this condition a weighting data miner takes in.</summary>
         <Attributes.StrategyWeightingProperty()> Public Property Addin_Weighting_Behavior As Interfaces.EnumAddin_Weighting_Behavior
+
+        ''' <summary>The back-test optimisation settings of this input's properties, by property name.</summary>
+        Public Property Optimizations As New Dictionary(Of String, Abstracts.OptimizationSetting) Implements Interfaces.ISupportOptimizations.Optimizations
+
+        Public Function OptimizationExist(PropertyName As String) As Boolean Implements Interfaces.ISupportOptimizations.OptimizationExist
+            Return Optimizations IsNot Nothing AndAlso Optimizations.ContainsKey(PropertyName)
+        End Function
+
+        Public Function OptimizationsExist() As Boolean
+            Return Optimizations IsNot Nothing AndAlso Optimizations.Count > 0
+        End Function
 
         ''' <summary>The named values this input's add-in offers to property extensions (none by default).</summary>
         Public Overridable Function GetPropertyExtensionOutputValueList() As List(Of PropertyExtensionOutputValueItem)

@@ -107,6 +107,8 @@ Namespace Data
         Public Property AppendsQuoteData As Boolean
         Public Property SaveChartToDisk As Boolean
         Public Property IgnoreRequest As Boolean
+        ''' <summary>The kind of bar history the feed is asked for (the data feed's ATBarHistoryType, e.g. intraday).</summary>
+        Public Property BarHistoryType As Integer
         ''' <summary>The bar interval (Interval).</summary>
         Public ReadOnly Property BarInterval As EnumBarInterval
             Get
@@ -173,6 +175,7 @@ Namespace Data
             UseAutoTimeSpanForEndTime = e.UseAutoTimeSpanForEndTime
             AppendsQuoteData = e.AppendsQuoteData
             SaveChartToDisk = e.SaveChartToDisk
+            BarHistoryType = e.BarHistoryType
             IsTempData = e.IsTempData
             DataOwnerKey = e.DataOwnerKey
             PriceBasis = e.PriceBasis
