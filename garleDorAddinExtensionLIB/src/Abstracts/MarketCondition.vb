@@ -297,6 +297,17 @@ Namespace Abstracts
             Return r
         End Function
 
+        ''' <summary>Writes the strategy link, as its export does, over its file (StrategyLinkLocation); False when it can't be written.</summary>
+        Public Function PublishStrategyLink() As Boolean
+            If String.IsNullOrEmpty(StrategyLinkLocation) Then Return False
+            Try
+                IO.File.WriteAllText(StrategyLinkLocation, Save().ToString)
+                Return True
+            Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
+                Return False
+            End Try
+        End Function
+
         ''' <summary>Whether a strategy link below this node points at the file of this node or of a link above it.</summary>
         Public Function HasReciprocalLinks() As Boolean
             Return HasReciprocalLinks(New List(Of String))

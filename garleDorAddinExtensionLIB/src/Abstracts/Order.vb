@@ -114,6 +114,18 @@ Namespace Abstracts
             Orders = r
         End Sub
 
+        ''' <summary>A folder holding this order's legs, so they become the next candidates once this order has gone out.</summary>
+        Public Function PackageChildOrdersIntoOrderFolder() As Order
+            Dim f As New Order With {.IsFolder = True, .ParentGUID = ParentGUID, .RootOrderGUID = RootOrderGUID, .accountID = accountID, .Quote = Quote}
+            f.Orders.AddRange(Orders)
+            Return f
+        End Function
+
+        ''' <summary>Drops the legs this order still holds (a cancelled order sends none of them).</summary>
+        Public Sub DropAllOrdersInStrategy()
+            Orders.Clear()
+        End Sub
+
         Public Sub SyncTerms()
             For Each o In Orders
                 o.orderTerm = orderTerm
@@ -240,6 +252,20 @@ Namespace Abstracts
         Public Function IsRootOrder() As Boolean
             Return String.IsNullOrEmpty(ParentGUID)
         End Function
+
+        Public Function HasParent() As Boolean
+            Return Not IsRootOrder()
+        End Function
+
+        Public Function ParentIsRoot() As Boolean
+            Return HasParent() AndAlso CommonShared.StringEquals(ParentGUID, RootOrderGUID)
+        End Function
+
+        ''' <summary>Prices a linked leg from the fill of its relative leg: the executed price plus the legs' original difference (101 and 5 give 106).</summary>
+        Public Sub ApplyLinkOffset(ExecutedPrice As Decimal, Offset As Decimal)
+            If IsLimitPriceType() Then limitPrice = ExecutedPrice + Offset
+            If IsStopPriceType() Then stopPrice = ExecutedPrice + Offset
+        End Sub
 
         Public Function OrderHistoryAnyExist() As Boolean
             Return OrderHistory.Any
