@@ -28,6 +28,8 @@ Namespace Addin
         Public Property Input As InputBase
         Public Property SignalType As SignalOutputItem.EnumSignalType
         Public Property Visible As Boolean = True
+        ''' <summary>The data route and times the trigger runs in, handed on to its add-in.</summary>
+        Public Property DataSourceContext As New Data.DataSourceContext
 
         ''' <summary>The loaded add-in instance; the host loads it again after a reload.</summary>
         Public Property AddinSolution As Object

@@ -22,6 +22,10 @@ Namespace Provider
 
         Public Property Fees As New Dictionary(Of EnumCommssionBasedAssetClass, BrokerCommissionStructure)
 
+        ''' <summary>The largest order the broker takes (10,000 shares, 1000 option lots, as OrderSetting says); larger orders are split unless the settings override it.</summary>
+        Public Property Stock_Shares_Reallocation_Limit As Integer = 10000
+        Public Property Option_Lot_Reallocation_Limit As Integer = 1000
+
         Public Overrides ReadOnly Property IsBroker As Boolean
             Get
                 Return True

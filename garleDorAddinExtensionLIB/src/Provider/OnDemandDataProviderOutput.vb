@@ -28,6 +28,29 @@ Namespace Provider
             Next
         End Sub
 
+        ''' <summary>The table's rows as bars, read from the columns SetData named after their fields; a missing column or empty cell leaves its field unset.</summary>
+        Public Function ToHistoricalData() As Global.garleDor.Data.HistoricalDataPointChain
+            Dim r As New Global.garleDor.Data.HistoricalDataPointChain
+            If Data Is Nothing Then Return r
+            For Each row As DataRow In Data.Rows
+                Dim p As New Global.garleDor.Data.HistoricalDataPoint
+                For Each f As Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields In [Enum].GetValues(GetType(Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields))
+                    If Not Data.Columns.Contains(f.ToString) OrElse IsDBNull(row(f.ToString)) Then Continue For
+                    Dim v = row(f.ToString)
+                    Select Case f
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Date : p.Date = CDate(v)
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Open : p.Open = CDbl(v)
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.High : p.High = CDbl(v)
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Low : p.Low = CDbl(v)
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Close : p.Close = CDbl(v)
+                        Case Global.garleDor.Data.HistoricalDataPoint.EnumHistoricalDatapointFields.Volume : p.Volume = CLng(v)
+                    End Select
+                Next
+                r.Data.Add(p)
+            Next
+            Return r
+        End Function
+
     End Class
 
 End Namespace
