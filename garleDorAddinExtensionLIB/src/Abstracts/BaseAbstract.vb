@@ -10,6 +10,7 @@ Namespace Abstracts
     ''' </summary>
     <Serializable()> Public Class BaseAbstract
         Inherits SuperSubBaseAbstract
+        Implements IComparable(Of BaseAbstract)
 
         Private _ItemGUID As String = Guid.NewGuid.ToString
 
@@ -84,6 +85,12 @@ Namespace Abstracts
         ''' <summary>Whether e stands for the same item as this one (by default: the same ItemGUID).</summary>
         Public Overridable Function IsTheSame(e As BaseAbstract) As Boolean
             Return e IsNot Nothing AndAlso CommonShared.StringEquals(ItemGUID, e.ItemGUID)
+        End Function
+
+        ''' <summary>The sort order of items (by default: by ItemGUID, so only the same item compares equal); a type with a natural order overrides it.</summary>
+        Public Overridable Function CompareTo(other As BaseAbstract) As Integer Implements IComparable(Of BaseAbstract).CompareTo
+            If other Is Nothing Then Return 1
+            Return String.CompareOrdinal(ItemGUID, other.ItemGUID)
         End Function
 
     End Class

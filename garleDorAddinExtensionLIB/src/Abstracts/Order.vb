@@ -15,6 +15,19 @@ Namespace Abstracts
         Public Property PriceConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property SymbolSelector As SymbolSelectorSetting
 
+        ''' <summary>Raised with the new quote when the order's quote is set.</summary>
+        <NonSerialized()> Public Event OnQuoteChange(sender As Quote)
+
+        <Xml.Serialization.XmlIgnore()> Public Overrides Property Quote As Quote
+            Get
+                Return MyBase.Quote
+            End Get
+            Set(value As Quote)
+                MyBase.Quote = value
+                RaiseEvent OnQuoteChange(value)
+            End Set
+        End Property
+
         <NonSerialized()> Private _Session As New Collections.Session
         Public ReadOnly Property Session As Collections.Session
             Get

@@ -436,7 +436,7 @@ Namespace Abstracts
         Public Property OrderHistory As New List(Of OrderHistoryReference)
 
         Private _Quote As New Quote
-        <Xml.Serialization.XmlIgnore()> Public Property Quote As Quote
+        <Xml.Serialization.XmlIgnore()> Public Overridable Property Quote As Quote
             Get
                 Return _Quote
             End Get

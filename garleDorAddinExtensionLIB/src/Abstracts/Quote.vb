@@ -96,7 +96,7 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Whether q is a quote of the same symbol.</summary>
-        Public Function CompareTo(q As Quote) As Boolean
+        Public Overloads Function CompareTo(q As Quote) As Boolean
             Return IsTheSame(q)
         End Function
 

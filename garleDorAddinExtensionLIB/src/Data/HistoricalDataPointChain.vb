@@ -19,6 +19,13 @@ Namespace Data
         End Enum
 
         Public Property Data As New List(Of HistoricalDataPoint)
+
+        ''' <summary>Raised with the streaming quote after Append starts a new bar with it.</summary>
+        <NonSerialized()> Public Event AfterQuoteAppended(q As Abstracts.Quote)
+        ''' <summary>Raised with the streaming quote after Append moves the last bar with it.</summary>
+        <NonSerialized()> Public Event AfterQuoteUpdated(q As Abstracts.Quote)
+        ''' <summary>Raised after Update has merged new bars into these.</summary>
+        <NonSerialized()> Public Event UpdateComplete()
         Public Property DataReturnedInvalid As Boolean
 
         Public Sub New()
@@ -121,6 +128,7 @@ Namespace Data
                 Next
                 Data = byDate.Values.OrderBy(Function(d) d.Date).ToList
             End SyncLock
+            RaiseEvent UpdateComplete()
         End Sub
 
         ''' <summary>Whether a streaming quote can be added to these bars: a chain that appends quotes, of the quote's symbol, with bars and a price.</summary>
@@ -137,16 +145,21 @@ Namespace Data
             Dim p As Double = q.GetPriceFromPriceType(PriceBasis)
             Dim t = If(q.DateTime = Nothing, Now, q.DateTime)
             Dim start = PeriodStart(t, Interval)
+            Dim updated, appended As Boolean
             SyncLock Data
                 Dim last = Data.LastOrDefault
                 If last IsNot Nothing AndAlso last.Date = start Then
                     last.High = Math.Max(last.High, p)
                     last.Low = Math.Min(last.Low, p)
                     last.Close = p
+                    updated = True
                 ElseIf last Is Nothing OrElse start > last.Date Then
                     Data.Add(New HistoricalDataPoint(start, p, p, p, p, 0))
+                    appended = True
                 End If
             End SyncLock
+            If updated Then RaiseEvent AfterQuoteUpdated(q)
+            If appended Then RaiseEvent AfterQuoteAppended(q)
         End Sub
 
         ''' <summary>Drops the last n bars.</summary>

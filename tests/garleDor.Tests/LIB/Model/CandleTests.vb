@@ -65,9 +65,15 @@ Namespace Model
             Dim q As New garleDor.Abstracts.Quote("ABC") With {.lastTrade = 14, .DateTime = #12/14/2026 9:37:00 AM#}
             Assert.True(c.CanAppend(q))
             Assert.False(c.CanAppend(New garleDor.Abstracts.Quote("XYZ") With {.lastTrade = 14}))
+            Dim seen As New List(Of String)
+            AddHandler c.AfterQuoteUpdated, Sub(x) seen.Add("updated")
+            AddHandler c.AfterQuoteAppended, Sub(x) seen.Add("appended")
+            AddHandler c.UpdateComplete, Sub() seen.Add("complete")
             c.Append(q)
             q.lastTrade = 9.5D : q.DateTime = #12/14/2026 9:41:00 AM#
             c.Append(q)
+            c.Update(New HistoricalDataPointChain)
+            Assert.Equal({"updated", "appended", "complete"}, seen)
             Assert.Equal({12.0, 14.0, 9.5}, c.HighValues)
             Assert.Equal({9.0, 10.0, 9.5}, c.LowValues)
             Assert.Equal(#12/14/2026 9:40:00 AM#, c.Data.Last.Date)
