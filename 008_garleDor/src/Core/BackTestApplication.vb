@@ -787,7 +787,7 @@ Public NotInheritable Class BackTestApplication
                 ChartRequestsCount = .PoolOfChartsRequest.Items.ToList.Where(Function(x As HistQuoteDataBaseRequest) x IsNot Nothing AndAlso x.DataSourceRoute = AddInDataApplication.EnumDataSourceRoute.HistoricalBackTest AndAlso Not x.MarkedForRemoval).Count
 
                 If .PoolOfCharts.Items.Count > 0 Then
-                    ChartCount = .PoolOfCharts.Items.ToList.Where(Function(x As HistoricalDataPointChain) x IsNot Nothing AndAlso x.DataSourceRoute = AddInDataApplication.EnumDataSourceRoute.HistoricalBackTest AndAlso Not x.CanUseChart).Count
+                    ChartCount = .PoolOfCharts.Items.ToList.Where(Function(x As HistoricalDataPointChain) x IsNot Nothing AndAlso x.DataSourceRoute = AddInDataApplication.EnumDataSourceRoute.HistoricalBackTest AndAlso Not x.IsDataReady).Count
                 End If
 
                 If .PoolOfQuotes.Items.Count > 0 Then

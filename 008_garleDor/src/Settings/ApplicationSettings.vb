@@ -47,10 +47,10 @@ Namespace Settings
                 .Subject = Me.Test_Message_Subject
             End With
 
-            If garleDor.Application.GetMaster.Applications.Messaging.Send(M) Then
+            If A.DD.GetMaster.Applications.Messaging.Send(M) Then
                 System.Windows.MessageBox.Show("Test email sent!")
             Else
-                System.Windows.MessageBox.Show(garleDor.Application.GetMaster.Applications.Messaging.Errors.Last.Problem)
+                System.Windows.MessageBox.Show(A.DD.GetMaster.Applications.Messaging.Errors.Last.Problem)
             End If
 
         End Sub
@@ -234,7 +234,7 @@ Namespace Settings
                     ' use, so sound files added later appear only on a new instance.
                     If ListofSoundFiles.Count = 0 Then
 
-                        Dim mList As List(Of String) = garleDor.Application.GetMaster.Applications.Media.GetSoundFileNames()
+                        Dim mList As List(Of String) = A.DD.GetMaster.Applications.Media.GetSoundFileNames()
 
                         ' "None" goes first so an event can be set to play nothing.
                         ListofSoundFiles.Add(New KeyValuePair(Of String, String)("None", "None"))
@@ -269,7 +269,7 @@ Namespace Settings
                 If mPath = Nothing Then Return
                 mArg.Media = mPath
 
-                garleDor.Application.GetMaster.Applications.Media.PlaySound(mArg)
+                A.DD.GetMaster.Applications.Media.PlaySound(mArg)
 
             Catch ex As Exception
                 Debug.Assert(False)

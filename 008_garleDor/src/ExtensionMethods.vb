@@ -1,0 +1,24 @@
+''' <summary>
+''' Extensions that 008's Core and data providers call on framework and LIB types.
+''' </summary>
+Public Module ExtensionMethods
+
+    ''' <summary>Whether the collection holds any market condition.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function HasConditions(Conditions As System.Collections.ObjectModel.ObservableCollection(Of Abstracts.MarketCondition)) As Boolean
+        Return Conditions IsNot Nothing AndAlso Conditions.Count > 0
+    End Function
+
+    ''' <summary>The element itself, so that a With block can hand on its own element.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function Self(Element As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
+        Return Element
+    End Function
+
+    ''' <summary>The price as a Decimal.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ConvertToDecimal(Value As Decimal) As Decimal
+        Return Value
+    End Function
+
+End Module
