@@ -1123,7 +1123,7 @@ Public NotInheritable Class DataForm
     ''' </summary>
     Friend Shared Function GetFilteredEnumTypeNames(ByVal e As System.Type) As String()
         If e Is GetType(HistQuoteDataBaseRequest.EnumBarInterval) Then
-            Return IODataMasterController.GetMaster.PrimaryProvider.GetFilteredEnumTypeNames(e)
+            Return DD.GetMaster.PrimaryProvider.GetFilteredEnumTypeNames(e)
         End If
 
         Return System.Enum.GetNames(e)
@@ -1185,7 +1185,7 @@ Public NotInheritable Class DataForm
                 ' else the ID.
                 thiscontrol = New ComboBox
                 CType(thiscontrol, ComboBox).Width = PreferedTextBoxWidth
-                Dim _al As List(Of AccountBase) = IODataMasterController.GetMaster.Applications.Account.GetCombinedAccountsListPerLicenseAndAvailability()
+                Dim _al As List(Of AccountBase) = DD.GetMaster.Applications.Account.GetCombinedAccountsListPerLicenseAndAvailability()
                 For Each et In _al
                     ComboitemItem = New ComboBoxItem
                     With ComboitemItem
@@ -1565,7 +1565,7 @@ Public NotInheritable Class DataForm
         If _Info IsNot Nothing Then
             Dim _PropertyName As String = CType(Attribute.GetCustomAttribute(_Info, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute).PropertyNameForControlStateManagement
             If _PropertyName <> Nothing AndAlso TypeOf _ObjectTag Is SuperBaseAbstract Then
-                CType(_ObjectTag, SuperBaseAbstract).SetPropertyByName(_PropertyName, Setting.ToString())
+                CType(_ObjectTag, SuperBaseAbstract).SetPropertyByName(_ObjectTag, _PropertyName, Setting.ToString())
             End If
         End If
     End Sub
@@ -2153,7 +2153,7 @@ Public NotInheritable Class DataForm
     End Function
 
     Public Sub MakeDefault()
-        If IODataMasterController.GetMaster.Applications.IO.SaveDefaultFormSetting(DataFormItem, GetDeafultSettingsName()) Then
+        If DD.GetMaster.Applications.IO.SaveDefaultFormSetting(DataFormItem, GetDeafultSettingsName()) Then
             If Not HideMakeDefaultSavedMessage Then Xceed.Wpf.Toolkit.MessageBox.Show("Settings saved!")
             ' Refreshes the buttons so Load appears once a default exists.
             ShowHideLoadSaveDefaultButtons()
@@ -2164,7 +2164,7 @@ Public NotInheritable Class DataForm
 
     Public Function LoadDefaultSettings() As Boolean
         If IOApplication.CanLoadSaveDefaults(DataFormItem) Then
-            Dim _obj As Object = IODataMasterController.GetMaster.Applications.IO.LoadDefaultFormSetting(DataFormItem, GetDeafultSettingsName())
+            Dim _obj As Object = DD.GetMaster.Applications.IO.LoadDefaultFormSetting(DataFormItem, GetDeafultSettingsName())
             If _obj IsNot Nothing Then
                 DataFormItem = _obj
                 Return True
@@ -2180,18 +2180,18 @@ Public NotInheritable Class DataForm
         Try
             Select Case ButtonType
                 Case ImportExportMinButtonBar.ButtonTypes.Export
-                    IODataMasterController.GetMaster.Applications.IO.Export(DataFormItem)
+                    DD.GetMaster.Applications.IO.Export(DataFormItem)
                 Case ImportExportMinButtonBar.ButtonTypes.Import
-                    If IODataMasterController.GetMaster.Applications.IO.Import(DataFormItem, "Setting") Then
+                    If DD.GetMaster.Applications.IO.Import(DataFormItem, "Setting") Then
                         Xceed.Wpf.Toolkit.MessageBox.Show("Import Complete!")
                         DataFormItem = DataFormItem
                     End If
                 Case ImportExportMinButtonBar.ButtonTypes.Copy
-                    ClipboardHelper.SetText(DataFormItem)
+                    Helpers.ClipboardHelper.SetText(DataFormItem)
                 Case ImportExportMinButtonBar.ButtonTypes.Paste
                     Try
                         If TypeOf DataFormItem Is SuperBaseAbstract Then
-                            Dim xe As XElement = IOApplication.LoadFromTextToElement(ClipboardHelper.GetClipboardItem().Data)
+                            Dim xe As XElement = IOApplication.LoadFromTextToElement(Helpers.ClipboardHelper.GetClipboardItem().Data)
                             If xe Is Nothing Then Return
                             Dim _continue As Boolean = True
                             ' The root element's local name is compared with the type's full
@@ -2273,7 +2273,7 @@ Public NotInheritable Class DataForm
     End Sub
 
     Private Sub ShowHideLoadSaveDefaultButtons()
-        With IODataMasterController.GetMaster.Applications.IO
+        With DD.GetMaster.Applications.IO
             ' Load is offered only when a saved default already exists for this item.
             ShowLoadDefaultButton = IOApplication.CanLoadSaveDefaults(DataFormItem) AndAlso .DefaultFormSettingExist(DataFormItem)
             ShowMakeDefaultButton = IOApplication.CanLoadSaveDefaults(DataFormItem)

@@ -32,7 +32,7 @@ Partial Public NotInheritable Class PropertyExtensionControl
     ''' </summary>
     Private Sub PropertyExtensionControl_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.MouseDown
         Try
-            If MouseDownAction IsNot Nothing Then MouseDownAction(Me)
+            If MouseDownAction IsNot Nothing Then MouseDownAction.Invoke(Me)
         Catch
 
         End Try

@@ -95,7 +95,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
             If TypeOf Me._Robot Is Robot Then
                 tmpOrder.PermissionRequestType = DirectCast(Me._Robot, Robot).SettingsLocal.Permission_Required
 
-                If tmpOrder.PermissionRequestType <> RobotSettings.EnumPermissionRequestTypes.None Then
+                If tmpOrder.PermissionRequestType <> PermissionRequest.EnumRequestType.NoneSet Then
 
                     ' Time stamp the order so in isn't executed out of our intended window of time.
                     tmpOrder.TimeStamp()

@@ -50,7 +50,7 @@ Partial Public NotInheritable Class ScriptFormView
         Dim xe = GetLoadByKey(xeLoad, "Parameters")
         If xe Is Nothing Then Return
 
-        For Each a In xe.Attributes()
+        For Each a As XAttribute In xe.Attributes()
             Me.SetSavedParameter(a.Name.LocalName, a.Value)
         Next
     End Sub

@@ -98,9 +98,9 @@ Partial Public NotInheritable Class gsTT_Robot
         LayoutRoot.Children.Insert(0, Rws)
 
         'managment der Robot Config Settings
-        AddHandler GetMaster.Applications.Config.Robot.OnAutoStopBecauseWindowClosed, AddressOf RobotEnabledChanged
-        ' Both events go to one handler, and both are removed in Dispose. While attached, the
-        ' event source holds a reference to this panel.
+        AddHandler GetMaster.Applications.Config.Robot.OnAutoStopBecauseWindowClosed, AddressOf ReceiveNotification
+        ' Both handlers are removed in Dispose. While attached, the event source holds a
+        ' reference to this panel.
         AddHandler GetMaster.Applications.Config.Robot.OnRobotEnabledStateChanged, AddressOf RobotEnabledChanged
         ' The handlers are attached before these two calls, so any state event the calls raise
         ' already reaches RobotEnabledChanged and sets the button label.
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class gsTT_Robot
             If disposing Then
                 ' The handlers are removed before AutoStopBecauseWindowClosed, so a state event
                 ' raised by that stop does not update the button of a panel that is closing.
-                RemoveHandler GetMaster.Applications.Config.Robot.OnAutoStopBecauseWindowClosed, AddressOf RobotEnabledChanged
+                RemoveHandler GetMaster.Applications.Config.Robot.OnAutoStopBecauseWindowClosed, AddressOf ReceiveNotification
                 RemoveHandler GetMaster.Applications.Config.Robot.OnRobotEnabledStateChanged, AddressOf RobotEnabledChanged
                 Rws.Dispose()
                 ' This is the counterpart of AutoStartBecauseWindowOpened in InitializeTabs. It

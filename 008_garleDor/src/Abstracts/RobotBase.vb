@@ -190,9 +190,9 @@ Namespace Abstracts
             RaiseEvent OnBeforePlacedOnline()
         End Sub
 
+        ''' <summary>Fills Errors. It raises no state change: the activity view validates on every state change.</summary>
         Public Sub Validate()
             IsValid()
-            NotifyObjectStateChanged()
         End Sub
 
         ''' <summary>The robots under this item (a robot is its own).</summary>

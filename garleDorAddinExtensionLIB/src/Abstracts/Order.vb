@@ -86,6 +86,12 @@ Namespace Abstracts
             Return Accounts IsNot Nothing AndAlso Accounts.Count > 0
         End Function
 
+        ''' <summary>Takes the accounts of the selected account: a group's accounts, none for a single account.</summary>
+        Public Sub LoadAccounts(e As AccountSuperBase)
+            Accounts.Clear()
+            If TypeOf e Is AccountGroup Then Accounts.AddRange(CType(e, AccountGroup).Accounts)
+        End Sub
+
         ''' <summary>An order already in the broker's own form, sent as it is.</summary>
         Public Property RawOrder As Object
 

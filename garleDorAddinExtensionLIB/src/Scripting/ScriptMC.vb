@@ -10,6 +10,13 @@ Namespace Scripting
         Public Property CodeChanged As Boolean
         Public Property LastChanged As Date
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(e As ScriptBase)
+            MyBase.New(e)
+        End Sub
+
     End Class
 
 End Namespace
