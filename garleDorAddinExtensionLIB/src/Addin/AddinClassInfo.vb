@@ -11,6 +11,8 @@ Namespace Addin
         ''' <summary>The full name of the class the host creates for this entry.</summary>
         Public Property FullNameSpaceClassName As String
         Public Property Licenses As New List(Of License.garleDorLicense)
+        ''' <summary>The group a custom window add-in is listed under in the ribbon's tools menu.</summary>
+        Public Property ToolbarGroupTitle As String
 
         ''' <summary>A copy of the entry, licences included.</summary>
         Public Overrides Function Copy() As Object
