@@ -34,7 +34,6 @@ Public NotInheritable Class RobotWorkSpace
         AddCommand("Remove", AddressOf Remove)
         AddCommand("Online", Sub(r) r.PlaceOnlineByUI())
         AddCommand("Offline", Sub(r) r.TakeOfflineByUI())
-        AddCommand("Trade Now", Sub(r) If r.IsRobot Then DD.GetMaster.Applications.Robot.PlaceRobotNow_IgnoreEntryConditions(CType(r, Robot)))
         AddCommand("Close Position", Sub(r) r.ClosePositionManually())
         AddCommand("Pause", Sub(r) r.Pause())
         AddCommand("Resume", Sub(r) r.Resume())

@@ -60,10 +60,12 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 #Region "Methods"
 
     ''' <summary>
-    ''' Fills one tab per settings group, brings the given panel to the front and raises
-    ''' On_DialogOpen, as CloseDialog raises On_DialogClose.
+    ''' Takes the program's settings (Config, which LoadSettings lists and the save writes), fills
+    ''' one tab per settings group, brings the given panel to the front and raises On_DialogOpen,
+    ''' as CloseDialog raises On_DialogClose.
     ''' </summary>
     Private Sub InitializeDialog(ByVal Panel As garleDor.Core.ConfigApplication.EnumSettingPanels)
+        Config = Master.Applications.Config
         LoadSettings(Panel)
         Master.Applications.UI.ExecuteUIEvent(Core.UIApplication.EnumUIEvent.On_DialogOpen)
     End Sub
