@@ -505,16 +505,16 @@ Partial Public NotInheritable Class OnDemandDataView
     Public Function GetExportFilters() As System.Collections.Generic.List(Of Abstracts.DialogFilter) Implements Interfaces.IExport.GetExportFilters
         Dim l As New List(Of DialogFilter)
         ' There is one filter, so the export dialog's index is always 0.
-        l.Add(New Abstracts.DialogFilter("*.ids_ScannerSetting", "garleDor Scanner Setting"))
+        l.Add(New Abstracts.DialogFilter("*.ids_OnDemandDataSetting", "garleDor On Demand Data Setting"))
         Return l
     End Function
 
     Public Function SaveExport(ByVal Index As Integer, ByVal Path As String, ByVal f As System.Collections.Generic.List(Of Abstracts.DialogFilter)) As Boolean Implements Interfaces.IExport.SaveExport
         Select Case Index
             ' Index 0 matches the only filter returned by GetExportFilters.
-            Case 0 'garleDor Scanner Setting
+            Case 0 'garleDor On Demand Data Setting, the type Load imports
 
-                Dim data As New Addin.ScannerSetting
+                Dim data As New Addin.OnDemandDataSetting
                 data.Input = CType(CType(Me.ProviderInputData, Provider.ScannerProviderInput).Copy, Provider.ScannerProviderInput)
                 data.ProviderInfo = CType(CType(Me.Providers.SelectedItem.tag, Addin.AddinClassInfo).Copy, Addin.AddinClassInfo)
                 data.Provider = CType(Me.AddinObject, garleDor.Provider.ScannerProvider)
