@@ -599,17 +599,17 @@ Partial Public NotInheritable Class BracketOrderPlusTower
 
     Private Sub FormatTriggersEnabled(ByVal Enabled As OrderBase.EnumOrderPointType, ByVal MenuList As IEnumerable(Of MenuItem))
 
-        Dim T As OrderBase.EnumTriggerType, A As TriggerBase,
-            OrderLegType As TriggerBase.EnumOrderLegType = 0
+        Dim T As OrderBase.EnumTriggerType, A As Addin.TriggerBase,
+            OrderLegType As Addin.TriggerBase.EnumOrderLegType = 0
 
         'Trigger Paramters
         Select Case Enabled
             Case OrderBase.EnumOrderPointType.EntryPrice
-                OrderLegType = TriggerBase.EnumOrderLegType.Entry
+                OrderLegType = Addin.TriggerBase.EnumOrderLegType.Entry
             Case OrderBase.EnumOrderPointType.StopLoss
-                OrderLegType = TriggerBase.EnumOrderLegType.StopLoss
+                OrderLegType = Addin.TriggerBase.EnumOrderLegType.StopLoss
             Case OrderBase.EnumOrderPointType.Target
-                OrderLegType = TriggerBase.EnumOrderLegType.Target
+                OrderLegType = Addin.TriggerBase.EnumOrderLegType.Target
         End Select
 
         For Each MenuTrigger As MenuItem In MenuList

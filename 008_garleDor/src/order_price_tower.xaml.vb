@@ -1718,12 +1718,12 @@ Public NotInheritable Class Order_Price_Tower
             Case ImportExportMinButtonBar.ButtonTypes.Copy
                 ' Paste only loads XML whose root name is this type's full name, the name Save
                 ' gives its root.
-                CB.SetText(Me)
+                Helpers.ClipboardHelper.SetText(Me)
 
             Case ImportExportMinButtonBar.ButtonTypes.Paste
 
                 Try
-                    Dim item_json = garleDor.Core.IOApplication.LoadFromTextToElement(CB.GetClipboardItem.Data)
+                    Dim item_json = garleDor.Core.IOApplication.LoadFromTextToElement(Helpers.ClipboardHelper.GetClipboardItem.Data)
                     If item_json Is Nothing Then Exit Sub
                     If item_json.Name.LocalName = Me.GetType.FullName Then
                         Load(item_json)
