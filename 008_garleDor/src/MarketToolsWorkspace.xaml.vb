@@ -218,6 +218,8 @@ Public NotInheritable Partial Class MarketToolsWorkspace
                     MessagePlusBox.Show("This tool doesn't exist yet.")
                     Exit Sub
                 End If
+                ' The modify-order request (UIApplication.ShowOrderEntry) hands its order on.
+                If Options IsNot Nothing AndAlso Options.ContainsKey("Order") AndAlso TypeOf myobj Is Interfaces.IModifyOrder Then CType(myobj, Interfaces.IModifyOrder).ModifyOrder(Options("Order"))
                 wnd.Add(myobj)
                 w = CType(myobj, IWindowsSetup).WindowSetup
                 With wnd

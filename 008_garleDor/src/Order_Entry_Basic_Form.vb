@@ -24,7 +24,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         Return CInt(se.Tag)
     End Function
     Friend Shared Sub SetRoutingID(ByVal c As ComboBox, ByVal e As OrderBase.EnumRoutingDestination)
-        SetComboIndex(c, CInt(e))
+        UIHelper.SetComboIndex(c, CInt(e))
     End Sub
     ''' <summary>
     ''' Fills a routing combo with one item per destination (Tag = the value GetRoutingID reads)
@@ -93,7 +93,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         ConditionSelector1.MinWidth = 80
         PanelConditions.Children.Add(ConditionSelector1)
 
-        MakeHitTestable(Me.LayoutRoot)
+        UIHelper.MakeHitTestable(Me.LayoutRoot)
 
         Dim Qv As QuoteView = QuoteHeader.QuoteView
 
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         End If
         OrderAction.Items.Clear()
         For Each e As OrderBase.enumOrderAction In dt
-            OrderAction.Items.Add(GetListItemByEnum(e))
+            OrderAction.Items.Add(UIHelper.GetListItemByEnum(e))
         Next
         dt = Nothing
     End Sub
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         Dim ptco As ProviderBase.EnumPriceTypesMode = If(DisplayMode = enumDisplayMode.Order_Form, ProviderBase.EnumPriceTypesMode.Normal, ProviderBase.EnumPriceTypesMode.Conditional)
         Dim pts As List(Of OrderBase.EnumPriceType) = DD.GetMaster.PrimaryProvider.GetListOfOrderPriceTypes(ptco)
         For Each pt In pts
-            PriceType.Items.Add(GetListItemByEnum(pt))
+            PriceType.Items.Add(UIHelper.GetListItemByEnum(pt))
         Next
         pts.Clear()
         pts = Nothing
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         Term.Items.Clear()
 
 
-        Dim names As FieldInfo() = GetEnumerator(OrderBase.EnumOrderTerm.None.GetType)
+        Dim names As FieldInfo() = UIHelper.GetEnumerator(OrderBase.EnumOrderTerm.None.GetType)
 
         For Each t As FieldInfo In names
 
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
             If Abstracts.Order.GetTermsPerPriceType(pt).Contains(tr) = False Then Continue For
             If tr = OrderBase.EnumOrderTerm.None Then Continue For
 
-            Term.Items.Add(GetListItemByEnum(tr))
+            Term.Items.Add(UIHelper.GetListItemByEnum(tr))
         Next
 
         ' Picks the first allowed term. Any exception from the selection is ignored.
@@ -362,8 +362,15 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
 
     End Sub
     Public Sub ModifyOrder(ByVal c As Order) Implements IModifyOrder.ModifyOrder
-
-        Exit Sub
+        ' The order built by the form starts from c (its IDs, account and legs) and takes the
+        ' form's fields over it.
+        _InheritedOrder = c
+        _ResetOrder = c IsNot Nothing
+        If c Is Nothing Then Exit Sub
+        SetupFormBasedOnOrder(c)
+        UIHelper.SetComboIndex(OrderAction, c.orderAction)
+        UIHelper.SetComboIndex(PriceType, c.priceType)
+        UIHelper.SetComboIndex(Term, c.orderTerm)
     End Sub
     ''' <summary>
     ''' Only Basic for Now
@@ -399,7 +406,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
     ''' fields.
     ''' </summary>
     Private Sub ValidatemAON()
-        AON.Visibility = ToVisibilityCollasped(Order.CanAllowAllOrNone)
+        AON.Visibility = UIHelper.ToVisibilityCollasped(Order.CanAllowAllOrNone)
         IChangedForm()
     End Sub
 
@@ -413,9 +420,9 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
 
 
             Dim pt As OrderBase.EnumPriceType = PriceType.SelectedItem.Tag
-            PanelLimitPrice.Visibility = ToVisibilityCollasped(pt = OrderBase.EnumPriceType.Limit OrElse pt = OrderBase.EnumPriceType.StopLimit)
-            PanelStopPrice.Visibility = ToVisibilityCollasped(pt = OrderBase.EnumPriceType.Stop OrElse pt = OrderBase.EnumPriceType.StopLimit)
-            PanelPriceOffsets.Visibility = ToVisibilityCollasped(OrderBase.IsVariablePriceType(pt))
+            PanelLimitPrice.Visibility = UIHelper.ToVisibilityCollasped(pt = OrderBase.EnumPriceType.Limit OrElse pt = OrderBase.EnumPriceType.StopLimit)
+            PanelStopPrice.Visibility = UIHelper.ToVisibilityCollasped(pt = OrderBase.EnumPriceType.Stop OrElse pt = OrderBase.EnumPriceType.StopLimit)
+            PanelPriceOffsets.Visibility = UIHelper.ToVisibilityCollasped(OrderBase.IsVariablePriceType(pt))
         Catch ex As Exception
 
         End Try
@@ -535,9 +542,9 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
             LimitStopPrice.Text = or1.stopPrice
 
             ' A zero value leaves the combo as it is.
-            If or1.orderAction Then SetComboIndex(OrderAction, or1.orderAction)
-            If or1.priceType Then SetComboIndex(PriceType, or1.priceType)
-            If or1.orderTerm Then SetComboIndex(Term, or1.orderTerm)
+            If or1.orderAction Then UIHelper.SetComboIndex(OrderAction, or1.orderAction)
+            If or1.priceType Then UIHelper.SetComboIndex(PriceType, or1.priceType)
+            If or1.orderTerm Then UIHelper.SetComboIndex(Term, or1.orderTerm)
 
             ConditionSelector1.ClearIndicator()
             ConditionSelector1.LoadLayout(e)

@@ -459,8 +459,8 @@ Partial Public NotInheritable Class Packaged_Order_Form
     Private Sub ShowTools(Optional OverRide As Boolean = False)
         ' The editor shows only when it is not overridden and at least one entry exists. The
         ' instructions show whenever the editor does not.
-        StackOrder.Visibility = (Not OverRide AndAlso OrderPairs.Count > 0).ToVisibilityHidden
-        StackOrderInstructions.Visibility = (OrderPairs.Count = 0 OrElse Not StackOrder.Visibility = Visibility.Visible).ToVisibilityHidden
+        StackOrder.Visibility = UIHelper.ToVisibilityHidden(Not OverRide AndAlso OrderPairs.Count > 0)
+        StackOrderInstructions.Visibility = UIHelper.ToVisibilityHidden(OrderPairs.Count = 0 OrElse Not StackOrder.Visibility = Visibility.Visible)
         ScrollViewer1.UpdateLayout()
         StackOrderWorkspace.UpdateLayout()
     End Sub
