@@ -197,7 +197,8 @@ Namespace Abstracts
             LimitEmbededCondStop
             NotSet
             Contingent_Entry
-            UserCondition
+            ''' <summary>An add-in trigger (the price tower's trigger menu lists the add-ins under value 99).</summary>
+            UserCondition = 99
             StopMarket
             None
             StopLimit
@@ -306,6 +307,12 @@ Namespace Abstracts
             Last
             Mid
             NotSpecified
+        End Enum
+
+        ''' <summary>Which order sides a form offers: the usual ones, or every side for condition (robot) orders.</summary>
+        Public Enum EnumOrderActionTypeCategory
+            Normal
+            Condition
         End Enum
 
         Public Enum EnumOrderLegType
@@ -620,6 +627,44 @@ Namespace Abstracts
         ''' <summary>The opposite side: the exit of an entry, the entry of an exit.</summary>
         Public Shared Function GetReverseActionType(a As enumOrderAction) As enumOrderAction
             Return If(IsEnteringAction(a), GetExitActionType(a), GetEntryActionType(a))
+        End Function
+
+        ''' <summary>The sides of a stock order; for condition orders Sell_to_Cover as well.</summary>
+        Public Shared Function GetStockOrderActionTypes(Optional c As EnumOrderActionTypeCategory = EnumOrderActionTypeCategory.Normal) As IEnumerable(Of Integer)
+            Dim l As New List(Of Integer) From {enumOrderAction.Buy, enumOrderAction.Sell, enumOrderAction.SellShort, enumOrderAction.Buy_to_Cover}
+            If c = EnumOrderActionTypeCategory.Condition Then l.Add(enumOrderAction.Sell_to_Cover)
+            Return l
+        End Function
+
+        ''' <summary>The sides of an option order (the same for both categories).</summary>
+        Public Shared Function GetOptionOrderActionTypes(Optional c As EnumOrderActionTypeCategory = EnumOrderActionTypeCategory.Normal) As IEnumerable(Of Integer)
+            Return New List(Of Integer) From {enumOrderAction.Buy_Open, enumOrderAction.Sell_Open, enumOrderAction.Buy_Close, enumOrderAction.Sell_Close}
+        End Function
+
+        ''' <summary>The terms an order of price type p can take: every term for limit prices, day or GTC for stops, the day for market prices.</summary>
+        Public Shared Function GetTermsPerPriceType(p As EnumPriceType) As List(Of EnumOrderTerm)
+            Select Case p
+                Case EnumPriceType.Market, EnumPriceType.MarketOnClose
+                    Return New List(Of EnumOrderTerm) From {EnumOrderTerm.Day}
+                Case EnumPriceType.Limit, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailLimit, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStopLimit
+                    Return New List(Of EnumOrderTerm) From {EnumOrderTerm.Day, EnumOrderTerm.GTC, EnumOrderTerm.Good_till_Extended_Day, EnumOrderTerm.AllOrNone, EnumOrderTerm.FillOrKill, EnumOrderTerm.ImmediateOrCancel}
+                Case Else
+                    Return New List(Of EnumOrderTerm) From {EnumOrderTerm.Day, EnumOrderTerm.GTC}
+            End Select
+        End Function
+
+        ''' <summary>All-or-none applies to limit prices whose term does not already fill all at once.</summary>
+        Public Function CanAllowAllOrNone() As Boolean
+            Return IsLimitPriceType() AndAlso orderTerm <> EnumOrderTerm.FillOrKill AndAlso orderTerm <> EnumOrderTerm.AllOrNone
+        End Function
+
+        ''' <summary>The price type of a leg whose trigger is a plain stop: stop limit or stop (market).</summary>
+        Public Shared Function ConvertToEnumPriceType(t As EnumTriggerType) As EnumPriceType
+            Select Case t
+                Case EnumTriggerType.StopLimit : Return EnumPriceType.StopLimit
+                Case EnumTriggerType.StopMarket : Return EnumPriceType.STOP
+                Case Else : Return EnumPriceType.Limit
+            End Select
         End Function
 
         Public Shared Function GetSharesLotsTitle(a As enumOrderAction) As String

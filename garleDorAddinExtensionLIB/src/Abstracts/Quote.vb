@@ -121,6 +121,11 @@ Namespace Abstracts
         Public Sub New()
         End Sub
 
+        ''' <summary>A quote read back from its saved element (Save or SaveMinimum).</summary>
+        Public Sub New(e As XElement)
+            Load(e)
+        End Sub
+
         Public Sub New(symbol As String)
             Me.symbol = symbol
         End Sub
