@@ -1,34 +1,89 @@
+Imports garleDor.Abstracts
 Imports garleDor.Interfaces
 
 ''' <summary>
-''' Tool host of BracketOrderPlusTower (UIApplication.EnumTools.Order_Bracketed): MarketToolsWorkspace creates it by
-''' name and puts it into a gsWindow; the layout is the view's own.
+''' Tool host of the bracketed order (UIApplication.EnumTools.Order_Bracketed): the price tower
+''' form Order_Price_Tower (OrderFormSelector's Bracketed form), with the account and routing
+''' handed into the form's own panels, and Place Order / Preview below it.
 ''' </summary>
 Partial Public NotInheritable Class gsTT_Order_Bracketed
     Inherits UserControl
-    Implements ILayout, IWindowsSetup, ISubscribe, IDisposable
+    Implements IPreviewOrder, ILayout, IWindowsSetup, ISubscribe, IDisposable
 
     Public Property ItemGUID As String = Guid.NewGuid.ToString Implements ISubscribe.ItemGUID
 
+    Private WithEvents AccountSelector1 As AccountSelector
+    Private ReadOnly Routing As New ComboBox With {.MinWidth = 80}
+    Private isDisposing As Boolean
+
     Public Sub New()
         InitializeComponent()
+        AccountSelector1 = New AccountSelector(True, True)
+        With AccountSelector1
+            .SelectFirstAccountOnLoad = False
+            .LoadAccountsList()
+        End With
+        Order_Price_Tower1.AddAccountSelector(AccountSelector1)
+        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then
+            Order_Entry_Basic_Form.LoadRouting(Routing)
+            Order_Price_Tower1.AddRouting(Routing)
+        End If
     End Sub
 
-    Public ReadOnly Property WindowSetup As Abstracts.WindowsSetup Implements IWindowsSetup.WindowSetup
+    Private Sub btnPlaceOrder_Click(sender As Object, e As RoutedEventArgs) Handles btnPlaceOrder.Click
+        Dim oOrder As Order = Order_Price_Tower1.Order
+        Dim Account = AccountSelector1.GetSelectedAccount
+        With oOrder
+            .OrderOrigin = OrderBaseSupersub.EnumOrderOrigin.UI
+            If Routing.SelectedItem IsNot Nothing Then .routingDestination = Order_Entry_Basic_Form.GetRoutingID(Routing)
+            .LoadAccounts(Account)
+            If Account IsNot Nothing Then
+                .accountID = Account.accountID
+                .BrokerID = Account.BrokerID
+            End If
+            .AccountName = AccountSelector1.GetSelectedTitle
+        End With
+        oOrder.SyncIDInfo()
+        oOrder.SyncTerms()
+        oOrder.SyncRouting()
+        If oOrder.IsValid Then
+            If Preview.IsChecked Then
+                DD.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
+            Else
+                DD.GetMaster.Applications.Order.PlaceOrder(oOrder)
+            End If
+        Else
+            MessagePlusBox.Show(oOrder.Errors(0).Problem, "Order Issue", MessageBoxButton.OK)
+        End If
+    End Sub
+
+    Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete
+        If e.Continue Then DD.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
+    End Sub
+
+    Public ReadOnly Property WindowSetup As WindowsSetup Implements IWindowsSetup.WindowSetup
         Get
-            Return New Abstracts.WindowsSetup With {.Width = 450, .Height = 600, .MinWidth = 200, .MinHeight = 150, .CanResize = True, .SavesToLayout = True, .Title = "Bracketed Order"}
+            Return New WindowsSetup With {.Width = 700, .Height = 600, .MinWidth = 400, .MinHeight = 300, .CanResize = True, .SavesToLayout = True, .Title = "Bracketed Order"}
         End Get
     End Property
 
     Public Sub LoadLayout(e As XElement) Implements ILayout.LoadLayout
-        BracketOrderPlusTower1.LoadLayout(e)
+        Order_Price_Tower1.LoadLayout(e)
+        AccountSelector1.LoadLayout(e)
+        Preview.IsChecked = SuperSubBaseAbstract.LoadAttributeShared(e, "Preview", False)
     End Sub
 
     Public Sub SaveLayout(e As XElement) Implements ILayout.SaveLayout
-        BracketOrderPlusTower1.SaveLayout(e)
+        Order_Price_Tower1.SaveLayout(e)
+        AccountSelector1.SaveLayout(e)
+        SuperSubBaseAbstract.SaveAttributeShared(e, "Preview", Preview.IsChecked.Value)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        BracketOrderPlusTower1.Dispose()
+        If isDisposing Then Return
+        isDisposing = True
+        Order_Price_Tower1.Dispose()
+        AccountSelector1.Dispose()
+        AccountSelector1 = Nothing
     End Sub
 End Class

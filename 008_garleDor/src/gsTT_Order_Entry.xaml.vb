@@ -48,6 +48,10 @@ Partial Public NotInheritable Class gsTT_Order_Entry
             If Routing.SelectedItem IsNot Nothing Then .routingDestination = Order_Entry_Basic_Form.GetRoutingID(Routing)
             If _ModifiedOrder Is Nothing Then
                 .LoadAccounts(AccountSelector1.GetSelectedAccount)
+                If AccountSelector1.GetSelectedAccount IsNot Nothing Then
+                    .accountID = AccountSelector1.GetSelectedAccount.accountID
+                    .BrokerID = AccountSelector1.GetSelectedAccount.BrokerID
+                End If
                 .AccountName = AccountSelector1.GetSelectedTitle
             Else
                 .IsModifedOrder = True
