@@ -169,7 +169,7 @@ Public NotInheritable Class PriceTowerControl
         LadderMenu.IsOpen = True
     End Sub
 
-    ''' <summary>Moves the first leg of the group to Price, showing it if it had no price.</summary>
+    ''' <summary>Moves the first leg of the group to Price, showing it if it had no price, and selects it.</summary>
     Private Sub PlacePrimary(ByVal Group As OrderBase.EnumOrderPointType, ByVal Price As Decimal)
         Dim p = PricePoints.GetFirstPrimaryPricePoint(Group)
         If p Is Nothing Then
@@ -178,6 +178,13 @@ Public NotInheritable Class PriceTowerControl
         End If
         p.Price = Price
         PlusTower.SyncOrderInformation(PricePoints)
+        ' The placed leg becomes the selected one, so the form's quantity and strategies apply to it.
+        Dim b = PlusTower.GetPoint(p.ItemGUID)
+        If b IsNot Nothing AndAlso Not b.Selected Then
+            PlusTower.UnSelectAll()
+            b.Selected = True
+            PlusTower.SelectionChange(b)
+        End If
         RaiseEvent OnPriceSelection(p)
     End Sub
 
