@@ -111,7 +111,7 @@ Public NotInheritable Class PriceTowerControl
 
     ''' <summary>
     ''' The rows, highest price first, from BasePrice + PriceScale down to BasePrice - PriceScale,
-    ''' widened to every leg's price and kept above zero. No base price and no legs: no rows.
+    ''' widened to the price of every order leg and kept above zero. No base price and no legs: no rows.
     ''' </summary>
     Private Function BuildLadder() As List(Of PriceTowerItem)
         Dim l As New List(Of PriceTowerItem)
