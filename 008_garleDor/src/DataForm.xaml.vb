@@ -707,7 +707,7 @@ Public NotInheritable Class DataForm
                                 With _DataFormImage
                                     .Width = 16
                                     .Height = 16
-                                    .Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,/Resources/Graphics/{0}", "Info_16.png"))
+                                    .Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,,/Resources/Graphics/{0}", "Info_16.png"))
                                     .ToolTip = New ToolTip
                                     .Cursor = Cursors.Help
 

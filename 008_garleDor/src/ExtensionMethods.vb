@@ -21,4 +21,10 @@ Public Module ExtensionMethods
         Return Value
     End Function
 
+    ''' <summary>Visible when True, else Collapsed (as UIHelper.ToVisibilityCollasped).</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ToVisibilityCollasped(Value As Boolean) As Visibility
+        Return UIHelper.ToVisibilityCollasped(Value)
+    End Function
+
 End Module

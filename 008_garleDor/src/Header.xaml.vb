@@ -58,7 +58,7 @@ Partial Public NotInheritable Class Header
 
 
     Private Function ImageFromResources(fileName As String) As ImageSource
-        Return New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,/Resources/Graphics/{0}", fileName))
+        Return New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,,/Resources/Graphics/{0}", fileName))
     End Function
 
 

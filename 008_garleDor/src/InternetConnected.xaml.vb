@@ -25,12 +25,12 @@ Public NotInheritable Class InternetConnected
 
     Private Sub RefreshConnectionStatus()
         If My.Computer.Network.IsAvailable Then
-            InternetConnectedImage.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,/Resources/Graphics/{0}", "greenlight_16.png"))
+            InternetConnectedImage.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,,/Resources/Graphics/{0}", "greenlight_16.png"))
             InternetConnectedToolTip.Content = "Internet Connected!"
             GetMaster.Applications.Messaging.AlertActivity(garleDor.Abstracts.ActivityEvent.EnumActivityEventType.EMResourceAvailable)
             RaiseEvent OnInternetRunning()
         Else
-            InternetConnectedImage.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,/Resources/Graphics/{0}", "redlight_16.png"))
+            InternetConnectedImage.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,,/Resources/Graphics/{0}", "redlight_16.png"))
             InternetConnectedToolTip.Content = "Internet Disconnected!"
             GetMaster.Applications.Messaging.AlertActivity(garleDor.Abstracts.ActivityEvent.EnumActivityEventType.EMResourceUnavailable)
             RaiseEvent OnInternetStopped()

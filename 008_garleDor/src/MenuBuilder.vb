@@ -150,7 +150,7 @@ Public NotInheritable Class MenuBuilder
         If e.Attribute("Image") IsNot Nothing Then
             ' Image names are resolved relative to Resources/Graphics in the application's
             ' resources.
-            Dim path = "pack://application:,,/Resources/Graphics/"
+            Dim path = "pack://application:,,,/Resources/Graphics/"
             mbr.ImageSource = New ImageSourceConverter().ConvertFromString(path & e.Attribute("Image").Value)
         End If
         If Not mbr.Tag = "UserControl" Then

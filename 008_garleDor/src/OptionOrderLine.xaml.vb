@@ -289,7 +289,7 @@ Partial Public NotInheritable Class OptionOrderLine
         Next
         If config.ShowHeader Then
             LabelTitle.Content = "Stock"
-            imageIcon.Source = New ImageSourceConverter().ConvertFromString("pack://application:,,/Resources/Graphics/OptionConfiguration_Stock_Leg_32.png")
+            imageIcon.Source = New ImageSourceConverter().ConvertFromString("pack://application:,,,/Resources/Graphics/OptionConfiguration_Stock_Leg_32.png")
         Else
             imageIcon.Source = Nothing
         End If
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class OptionOrderLine
 
         If config.ShowHeader Then
             LabelTitle.Content = "Options"
-            imageIcon.Source = New ImageSourceConverter().ConvertFromString("pack://application:,,/Resources/Graphics/OptionConfiguration_Option_Leg_32.png")
+            imageIcon.Source = New ImageSourceConverter().ConvertFromString("pack://application:,,,/Resources/Graphics/OptionConfiguration_Option_Leg_32.png")
         Else
             imageIcon.Source = Nothing
         End If

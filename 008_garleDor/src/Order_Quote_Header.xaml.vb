@@ -219,7 +219,7 @@ Public NotInheritable Class BrokerTypeToImage
     Implements IValueConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As Global.System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
-        Dim s As String = String.Format("pack://application:,,/Resources/Graphics/BROKER_{0}_16.png", "garleDor")
+        Dim s As String = String.Format("pack://application:,,,/Resources/Graphics/BROKER_{0}_16.png", "garleDor")
         Return New ImageSourceConverter().ConvertFromString(value)
     End Function
 

@@ -306,7 +306,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         ' list.
         AddHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
 
-        DD.GetMaster().DataManager.Pools(DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(request, ItemGUID)
+        DD.GetMaster.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(request, ItemGUID)
 
     End Sub
     Private Sub FindProducts()

@@ -99,7 +99,7 @@ Public NotInheritable Class SymbolSelectorDialog
         Me._IsLoading = True
         Me._FinalFilterType.Items.Clear()
 
-        [Enum].GetNames(Addin.SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.GetType).ToList().ForEach(Sub(et)
+        [Enum].GetNames(GetType(Addin.SymbolSelectorInput.EnumFinalSymbolSelectionFilterType)).ToList().ForEach(Sub(et)
                                                                                                                   Dim M As New ComboBoxItem
                                                                                                                   Text = et
                                                                                                                   If Text <> Nothing Then
@@ -107,7 +107,7 @@ Public NotInheritable Class SymbolSelectorDialog
                                                                                                                   End If
                                                                                                                   M.Content = Text
                                                                                                                   Try
-                                                                                                                      M.Tag = CInt([Enum].Parse(Addin.SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.GetType, et, True))
+                                                                                                                      M.Tag = CInt([Enum].Parse(GetType(Addin.SymbolSelectorInput.EnumFinalSymbolSelectionFilterType), et, True))
                                                                                                                   Catch ex As Exception
 
                                                                                                                   End Try

@@ -20,7 +20,7 @@ Partial Public NotInheritable Class garleDorBackTester
 
     Public Overrides ReadOnly Property Icon As System.Windows.Media.ImageSource
         Get
-            Return CType(New System.Windows.Media.ImageSourceConverter().ConvertFromString("pack://application:,,/Resources/Graphics/BackTest_48.png"), System.Windows.Media.ImageSource)
+            Return CType(New System.Windows.Media.ImageSourceConverter().ConvertFromString("pack://application:,,,/Resources/Graphics/BackTest_48.png"), System.Windows.Media.ImageSource)
         End Get
     End Property
     Private WithEvents _WorkSpace As BT_Workspace

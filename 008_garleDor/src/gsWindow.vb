@@ -52,7 +52,7 @@ Partial Public NotInheritable Class gsWindow
         With NativeWindowImage
             .Width = 17
             .Height = 9
-            .Source = New ImageSourceConverter().ConvertFromString("pack://application:,,/Resources/Graphics/NativeWindow.png")
+            .Source = New ImageSourceConverter().ConvertFromString("pack://application:,,,/Resources/Graphics/NativeWindow.png")
             .HorizontalAlignment = HorizontalAlignment.Center
             .VerticalAlignment = VerticalAlignment.Center
             .Cursor = Cursors.Hand

@@ -66,7 +66,7 @@ Partial Public NotInheritable Class gsTT_Robot
         Dim myimg As New Image
         Dim mylbl As New Label
 
-        myimg.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,/Resources/Graphics/{0}", picture))
+        myimg.Source = New ImageSourceConverter().ConvertFromString(String.Format("pack://application:,,,/Resources/Graphics/{0}", picture))
         myimg.Width = 32
         myimg.Height = 32
         mylbl.Content = headerName

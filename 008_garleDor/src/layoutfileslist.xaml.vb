@@ -35,7 +35,7 @@ Public NotInheritable Class FilesList
     End Sub
     Friend Function ItemFromFile(ByVal file As FileInfo) As MenuItemEx
         Dim item As New MenuItemEx
-        Dim PackPath As String = "pack://application:,,/Resources/Graphics/garleDor_Document_32.png"
+        Dim PackPath As String = "pack://application:,,,/Resources/Graphics/garleDor_Document_32.png"
         With item
             .ImageSource = New Windows.Media.ImageSourceConverter().ConvertFromString(PackPath)
             ' Underscores are shown as spaces, and the extension is kept: "My_Desk.iwl" is shown

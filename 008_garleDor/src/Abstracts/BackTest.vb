@@ -155,13 +155,13 @@ Public NotInheritable Class BackTestRun : Inherits BaseAbstract
       Get
          ' The image name uses the enum member name, for example Arrow_Increasing_16.png, so
          ' renaming a member breaks the image path.
-         Return String.Format("pack://application:,,/Resources/Graphics/Arrow_{0}_16.png", GetChangeState)
+         Return String.Format("pack://application:,,,/Resources/Graphics/Arrow_{0}_16.png", GetChangeState)
       End Get
    End Property
    <Display(AutoGenerateField:=False)>
    Public ReadOnly Property CloseStyle() As String
       Get
-         Return String.Format("pack://application:,,/Resources/Graphics/CloseStyle_{0}_16.png", CInt(ClosedDay))
+         Return String.Format("pack://application:,,,/Resources/Graphics/CloseStyle_{0}_16.png", CInt(ClosedDay))
       End Get
    End Property
    ''' <summary>

@@ -1059,7 +1059,7 @@ Public NotInheritable Class IOApplication
         Return loadInternalFileXML(e.ToString, s)
     End Function
     Friend Function loadInternalFileXML(StoreBaseName As String, s As Addin.AddInSystemInfoApplication.EnumSubDirectory) As XDocument
-        Return LoadResourceFileToXML(String.Format("pack://application:,,/Resources/{1}/{0}.xml", StoreBaseName, s.ToString))
+        Return LoadResourceFileToXML(String.Format("pack://application:,,,/Resources/{1}/{0}.xml", StoreBaseName, s.ToString))
     End Function
     Friend Function loadStoreAsXML(e As FileInfo) As XDocument
         Dim l As String = LoadStore(e)

@@ -232,7 +232,7 @@ Namespace Core
 
     Private Shared ReadOnly Property IconAccountGroupTemplate16 As System.Windows.Media.ImageSource
         Get
-            Dim ImageString = String.Format("pack://application:,,/Resources/Graphics/Account_Group_Template_16.png")
+            Dim ImageString = String.Format("pack://application:,,,/Resources/Graphics/Account_Group_Template_16.png")
 
             Try
 

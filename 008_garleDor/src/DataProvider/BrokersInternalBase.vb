@@ -139,7 +139,7 @@ Public MustInherit Class BrokersInternalBase
         Get
             ' The image name is built from KeyName. A missing resource or a failed conversion
             ' returns Nothing instead of throwing.
-            Dim uriSource = $"pack://application:,,/Resources/Graphics/BROKER_{KeyName}_16.png"
+            Dim uriSource = $"pack://application:,,,/Resources/Graphics/BROKER_{KeyName}_16.png"
             Try
                 Return New ImageSourceConverter().ConvertFromString(uriSource)
             Catch
@@ -150,7 +150,7 @@ Public MustInherit Class BrokersInternalBase
 
     Overrides ReadOnly Property IconBanner As ImageSource
         Get
-            Dim uriSource = $"pack://application:,,/Resources/Graphics/BROKER_{KeyName}.png"
+            Dim uriSource = $"pack://application:,,,/Resources/Graphics/BROKER_{KeyName}.png"
             Try
                 Return New ImageSourceConverter().ConvertFromString(uriSource)
             Catch

@@ -26,6 +26,29 @@ Namespace Abstracts
             If e IsNot Nothing Then Items.Add(e)
         End Sub
 
+        ''' <summary>This node or the first node below it whose ItemGUID is ItemGUID; Nothing when none is.</summary>
+        Public Function Find(ItemGUID As String) As NewsSourceNavigation
+            If CommonShared.StringEquals(Me.ItemGUID, ItemGUID) Then Return Me
+            For Each child In Items
+                Dim found = If(child Is Nothing, Nothing, child.Find(ItemGUID))
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>The node at or below Root whose Items hold the child with ItemGUID; Nothing when no node does.</summary>
+        Public Function FindParent(Root As NewsSourceNavigation, ItemGUID As String) As NewsSourceNavigation
+            If Root Is Nothing Then Return Nothing
+            For Each child In Root.Items
+                If child IsNot Nothing AndAlso CommonShared.StringEquals(child.ItemGUID, ItemGUID) Then Return Root
+            Next
+            For Each child In Root.Items
+                Dim found = FindParent(child, ItemGUID)
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
+        End Function
+
     End Class
 
 End Namespace

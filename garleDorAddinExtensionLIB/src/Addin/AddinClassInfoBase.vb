@@ -128,6 +128,8 @@ Namespace Addin
         Public Property ChartType As EnumChartType
         Public Property ChartsMultipleSeries As Boolean
         Public Property Tag As String
+        ''' <summary>The group (category) the Tools menu files a custom window add-in under.</summary>
+        Public Property ToolbarGroupTitle As String
         Public Property Version As String
         Public Property Released As Date
         Public Property Updated As Date

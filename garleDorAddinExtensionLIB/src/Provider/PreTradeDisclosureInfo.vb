@@ -8,7 +8,7 @@ Namespace Provider
         Public Property HTML As String
         Public Property Url As String
 
-        Public ReadOnly Property HasDisclosure As Boolean
+        Public ReadOnly Property RequiresCompliance As Boolean
             Get
                 Return Not String.IsNullOrEmpty(HTML) OrElse Not String.IsNullOrEmpty(Url)
             End Get
