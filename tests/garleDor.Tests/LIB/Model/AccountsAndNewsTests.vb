@@ -1,0 +1,52 @@
+Imports garleDor.Abstracts
+Imports Xunit
+
+Namespace Model
+
+    Public Class AccountsAndNewsTests
+
+        ' AccountGroupRelation splits the offered accounts into "in the group" and "available" with
+        ' Intersect/Except and New Account as comparer, while the group holds copies.
+        <Fact>
+        Public Sub GroupMembershipMatchesCopiesByBrokerAndNumber()
+            Dim a1 As New Account("A1", "7"), a2 As New Account("A2", "7"), other As New Account("A1", "9")
+            Dim group As New AccountGroup("Desk")
+            group.Accounts.Add(CType(a1.Copy, Account))
+            Dim offered As New List(Of Account) From {a1, a2, other}
+            Dim inGroup = offered.Intersect(group.Accounts, New Account).ToList
+            Dim outOfGroup = offered.Except(inGroup, New Account).ToList
+            Assert.Equal({a1}, inGroup)
+            Assert.Equal({a2, other}, outOfGroup)
+            Assert.Equal(AccountSuperBase.EnumTradingContextType.AccountGroup, group.TradingContextType)
+        End Sub
+
+        ' A saved account selection (AccountSelector.SaveLayout) finds the account again in a list
+        ' fetched anew; a group is found by its stored GUID.
+        <Fact>
+        Public Sub RowIDSurvivesANewAccountList()
+            Dim saved = New Account("A1", "7").RowID
+            Assert.Equal(saved, New Account("A1", "7").RowID)
+            Assert.NotEqual(saved, New Account("A1", "9").RowID)
+            Dim group As New AccountGroup("Desk")
+            Assert.Equal(group.ItemGUID, group.RowID)
+        End Sub
+
+        ' gsTT_News_Plus restores the last node by GUID and removes a node from whichever parent holds it.
+        <Fact>
+        Public Sub NewsTreeFindsNodesAndTheirParents()
+            Dim root As New NewsSourceNavigation With {.Title = "ROOT"}
+            Dim category As New NewsSourceNavigation With {.Title = "Markets"}
+            Dim source As New NewsSourceNavigation With {.Title = "Feed"}
+            root.Add(category)
+            category.Add(source)
+            Assert.Same(source, root.Find(source.ItemGUID))
+            Assert.Same(root, root.Find(root.ItemGUID))
+            Assert.Null(root.Find("missing"))
+            Assert.Same(category, root.FindParent(root, source.ItemGUID))
+            Assert.Same(root, root.FindParent(root, category.ItemGUID))
+            Assert.Null(root.FindParent(root, root.ItemGUID))
+        End Sub
+
+    End Class
+
+End Namespace
