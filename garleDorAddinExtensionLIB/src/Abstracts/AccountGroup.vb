@@ -6,6 +6,13 @@ Namespace Abstracts
 
         Public Property Accounts As New List(Of Account)
 
+        ''' <summary>How many accounts the group holds (the read-only column of the groups grid).</summary>
+        Public ReadOnly Property AccountsInGroup As Integer
+            Get
+                Return If(Accounts Is Nothing, 0, Accounts.Count)
+            End Get
+        End Property
+
         Public Sub New()
             TradingContextType = EnumTradingContextType.AccountGroup
         End Sub
@@ -25,6 +32,33 @@ Namespace Abstracts
         ''' <summary>Tells every binding on this group that all of its properties may have changed (an empty property name).</summary>
         Public Sub NotifyGlobalChange()
             NotifyChange(String.Empty)
+        End Sub
+
+        ''' <summary>The groups grid shows a group's title and its number of accounts, not the account fields it inherits.</summary>
+        Public Overrides Function GetDefaultColumns() As List(Of String)
+            Return New List(Of String) From {"Title", "AccountsInGroup"}
+        End Function
+
+        ''' <summary>Saved with its accounts, so the groups store keeps which accounts each group holds.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            Dim c = CreateNewXElement("Accounts")
+            For Each a In Accounts
+                c.Add(a.Save)
+            Next
+            x.Add(c)
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            Accounts = New List(Of Account)
+            If e.Element("Accounts") Is Nothing Then Exit Sub
+            For Each a In e.Element("Accounts").Elements
+                Dim acc As New Account
+                acc.Load(a)
+                Accounts.Add(acc)
+            Next
         End Sub
 
         Public Function HasAccounts() As Boolean

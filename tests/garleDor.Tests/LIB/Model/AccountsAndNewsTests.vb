@@ -20,6 +20,20 @@ Namespace Model
             Assert.Equal(AccountSuperBase.EnumTradingContextType.AccountGroup, group.TradingContextType)
         End Sub
 
+        ' The groups store (AccountApplication.SaveData / LoadAndStoreData) keeps each group's accounts.
+        <Fact>
+        Public Sub AGroupComesBackFromItsStoreWithItsAccounts()
+            Dim group As New AccountGroup("Desk")
+            group.Accounts.Add(New Account("A1", "7"))
+            group.Accounts.Add(New Account("A2", "9"))
+            Dim loaded As New AccountGroup()
+            loaded.Load(group.Save)
+            Assert.Equal("Desk", loaded.Title)
+            Assert.Equal(group.ItemGUID, loaded.ItemGUID)
+            Assert.Equal(2, loaded.AccountsInGroup)
+            Assert.Equal({"A1|7", "A2|9"}, loaded.Accounts.Select(Function(a) a.accountID & "|" & a.BrokerID))
+        End Sub
+
         ' A saved account selection (AccountSelector.SaveLayout) finds the account again in a list
         ' fetched anew; a group is found by its stored GUID.
         <Fact>
