@@ -348,7 +348,7 @@ Partial Public NotInheritable Class ScreenerView
                 Try
                     ' SymbolColumnIndex comes from the last provider output, so the symbol is read
                     ' from the column the provider names.
-                    q = New Abstracts.Quote(row(SymbolColumnIndex))
+                    q = New Abstracts.Quote(CStr(row(SymbolColumnIndex)))
                     If q IsNot Nothing Then
                         SymbolLinkHeader1.SendLink(q)
 
