@@ -32,7 +32,7 @@ Partial Public NotInheritable Class BT_StartUp
     End Sub
 
     Private Sub ImportBackTest()
-        Dim ofd As OpenFileDialog = New OpenFileDialog()
+        Dim ofd As Forms.OpenFileDialog = New Forms.OpenFileDialog()
         Dim path As String = Reflection.Assembly.GetExecutingAssembly.Location
         ' The folder sits beside the executing assembly, e.g. C:\App\bin\app.dll gives
         ' C:\App\bin\Data\Common\BackTest\; if creating it fails, the dialog still opens.

@@ -81,7 +81,7 @@ Public NotInheritable Class BT_Workspace
         Dim objXmlDoc1 As XDocument = XDocument.Load(New StringReader(OrderXML))
         Me.OrderFormSelector1.LoadLayout(CType(objXmlDoc1.Root, XElement))
         Dim newOrder As Abstracts.Order = Me.OrderFormSelector1.Order
-        Dim loopState As New ZB
+        Dim loopState As New Global.A.OptimizationManager
         Me._BacktestApp.LoadOptimizations(newOrder, loopState)
         loopState.CurrentExperiment = Experiment
         loopState.SetStateFromLoopState(OptimizeState)

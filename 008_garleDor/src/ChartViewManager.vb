@@ -22,10 +22,49 @@ Public NotInheritable Class ChartViewManager
     <NonSerialized()> Public Event OnLoadChart()
     <NonSerialized()> Public Event OnConfigurationChanged()
     <NonSerialized()> Public Event OnChartTypeChanged(value As Data.HistQuoteDataBaseRequest.EnumChartTypes)
+    <NonSerialized()> Public Event OnChartTimeSpanChanged(value As Data.HistQuoteDataBaseRequest.EnumBarTimeSpan)
+    <NonSerialized()> Public Event OnIntervalChange(value As Data.HistQuoteDataBaseRequest.EnumBarInterval)
 #End Region
 
     Public Sub New()
+        RememberIntervalAndTimeSpan()
+    End Sub
 
+    ''' <summary>
+    ''' The interval and time span the chart was built or last normalized with; NormalizeIntervalAndTimeSpan
+    ''' raises OnIntervalChange and OnChartTimeSpanChanged against them.
+    ''' </summary>
+    <NonSerialized()> Private _NormalizedInterval As Data.HistQuoteDataBaseRequest.EnumBarInterval
+    <NonSerialized()> Private _NormalizedTimeSpan As Data.HistQuoteDataBaseRequest.EnumBarTimeSpan
+
+    Private Sub RememberIntervalAndTimeSpan()
+        _NormalizedInterval = Interval
+        _NormalizedTimeSpan = Time_Span
+    End Sub
+
+    ''' <summary>
+    ''' Fits the interval to the time span, then tells the listeners which of the two changed
+    ''' since the last call: a year of intraday bars becomes daily bars, and bars of a day or
+    ''' longer over a one-day span become 5-minute bars.
+    ''' </summary>
+    Friend Sub NormalizeIntervalAndTimeSpan()
+        Dim isDailyOrLonger As Boolean = Not IsIntradayRequest()
+        Select Case Time_Span
+            Case Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01
+                If Not isDailyOrLonger Then Interval = Data.HistQuoteDataBaseRequest.EnumBarInterval.Daily_1
+            Case Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Today, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Day,
+                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Regular_Market_Hours_Only, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.CustomDates_Intraday,
+                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.LiveCharting, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day,
+                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Seconds, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Minutes,
+                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Hours, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Previous_Day_25000
+                If isDailyOrLonger Then Interval = Data.HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5
+        End Select
+
+        Dim timeSpanChanged As Boolean = Time_Span <> _NormalizedTimeSpan
+        Dim intervalChanged As Boolean = Interval <> _NormalizedInterval
+        RememberIntervalAndTimeSpan()
+        If timeSpanChanged Then RaiseEvent OnChartTimeSpanChanged(Time_Span)
+        If intervalChanged Then RaiseEvent OnIntervalChange(Interval)
     End Sub
 
     Public Overrides Function Copy() As Object
@@ -111,6 +150,7 @@ Public NotInheritable Class ChartViewManager
 
     Public Overrides Sub Load(e As Xml.Linq.XElement)
         MyBase.Load(e)
+        RememberIntervalAndTimeSpan()
         ' Clear runs after the base request is loaded and before the configuration is read, so
         ' listeners are cleared before any reload event fires.
         Clear()

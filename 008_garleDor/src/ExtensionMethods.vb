@@ -21,4 +21,10 @@ Public Module ExtensionMethods
         Return Value
     End Function
 
+    ''' <summary>Gives the row the height Shown while the value is Visible, else the height Hidden.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Sub ShowHideRowDefinition(Row As RowDefinition, Value As Visibility, Shown As GridLength, Hidden As GridLength)
+        Row.Height = If(Value = Visibility.Visible, Shown, Hidden)
+    End Sub
+
 End Module

@@ -289,6 +289,30 @@ Partial Public Class GSChart
         Me.MainChartPrice.FitToView()
     End Sub
 
+    ''' <summary>
+    ''' A check item under the Orders menu, drawn in the pen's brush, that shows or hides the
+    ''' overlay graph whose Uid is the name. It is made once per overlay; later calls set its
+    ''' check to the graph's visibility.
+    ''' </summary>
+    Private Sub CreateViewOverlaysMenus(name As String, title As String, p As Pen, visible As Boolean)
+        Dim chk As CheckBox = MenuOrders.Items.OfType(Of MenuItemExtended).Select(Function(m) TryCast(m.Content, CheckBox)).FirstOrDefault(Function(c) c IsNot Nothing AndAlso CStr(c.Tag) = name)
+        If chk Is Nothing Then
+            chk = New CheckBox With {.Content = title, .Tag = name, .Foreground = p.Brush}
+            AddHandler chk.Checked, AddressOf OverlayMenuChecked
+            AddHandler chk.Unchecked, AddressOf OverlayMenuChecked
+            ' The tag matches no branch of the menu's click handler.
+            MenuOrders.Add(New MenuItemExtended(chk, "NOTHING.Nothing"))
+        End If
+        chk.IsChecked = visible
+    End Sub
+
+    Private Sub OverlayMenuChecked(sender As Object, e As RoutedEventArgs)
+        Dim chk As CheckBox = CType(sender, CheckBox)
+        For Each g In MainChartPrice.Children.OfType(Of FrameworkElement).Where(Function(u) u.Uid = CStr(chk.Tag))
+            g.Visibility = If(chk.IsChecked, Visibility.Visible, Visibility.Hidden)
+        Next
+    End Sub
+
     Friend Sub AddChart(ByVal q As Quote)
         AddChart(q, False)
     End Sub
@@ -309,7 +333,7 @@ Partial Public Class GSChart
         SaveToSettings() ' or do this when you unload a chart instead!
 
         ' HERE IS WHERE WE SET TO CHANGE QUOTES
-        Me.SymbolLabel.Text = GetDisplaySymbol(q)
+        Me.SymbolLabel.Text = GetDisplayName(q)
         Me.SymbolLabelDescription.Text = q.companyName
 
         _QuoteChanged = False
@@ -359,35 +383,35 @@ Partial Public Class GSChart
 
     Public Property VolumeDS As EnumerableDataSource(Of HistoricalDataPoint)
         Get
-            Return _VolumeDS
+            Return _HistoricalVolumePoints
         End Get
         Set(ByVal x As EnumerableDataSource(Of HistoricalDataPoint))
-            ReleaseEnumerableDataSource(x)
+            SetHistoricalPricePoints(x)
             x.SetYMapping(Function(k) k.Volume)
             ' Each bar's fill depends on its volume and the net price change. The outline always
             ' uses the window brush.
             x.AddMapping(BarChart.FillProperty, Function(k) GetPositiveNegativeDayBrush(k.Volume, k.Price_Net(True)))
             x.AddMapping(BarChart.StrokeProperty, Function(k) SystemColors.WindowBrush)
-            _VolumeDS = x
+            _HistoricalVolumePoints = x
             NotifyChange(NameOf(VolumeDS))
         End Set
     End Property
 
     Public Property PriceDS As EnumerableDataSource(Of HistoricalDataPoint)
         Get
-            Return _PriceDS
+            Return _HistoricalDataPoints
         End Get
         Set(ByVal x As EnumerableDataSource(Of HistoricalDataPoint))
 
             If x IsNot Nothing Then
-                ReleaseEnumerableDataSource(x)
+                SetHistoricalPricePoints(x)
                 x.SetYMapping(Function(k) k.Close)
                 x.AddMapping(PointMarkers.CandleStickPointMarker.OpenProperty, Function(k) k.Open)
                 x.AddMapping(PointMarkers.CandleStickPointMarker.HighProperty, Function(k) k.High)
                 x.AddMapping(PointMarkers.CandleStickPointMarker.LowProperty, Function(k) k.Low)
             End If
 
-            _PriceDS = x
+            _HistoricalDataPoints = x
             NotifyChange(NameOf(PriceDS))
 
         End Set
@@ -395,11 +419,11 @@ Partial Public Class GSChart
 
     Public Property PriceLineDS As EnumerableDataSource(Of HistoricalDataPoint)
         Get
-            Return _PriceLineDS
+            Return _HistoricalPriceLinePoints
         End Get
         Set(ByVal x As EnumerableDataSource(Of HistoricalDataPoint))
             If x IsNot Nothing Then
-                ReleaseEnumerableDataSource(x)
+                SetHistoricalPricePoints(x)
                 ' Candle and Line both plot Close. A chart type not listed leaves the Y mapping
                 ' unset.
                 Select Case Charts.MainChartType
@@ -417,13 +441,13 @@ Partial Public Class GSChart
 
             End If
 
-            _PriceLineDS = x
+            _HistoricalPriceLinePoints = x
             NotifyChange(NameOf(PriceLineDS))
 
         End Set
     End Property
 
-    Private Sub UpdateDateRange()
+    Private Sub UpdateChartFromServer()
         Charts.NormalizeIntervalAndTimeSpan()
 
         ' ForceReload makes the same quote reload after the interval and span are normalized.
@@ -442,9 +466,9 @@ Partial Public Class GSChart
     ''' Data chain and chart setting events are posted to the UI thread with BeginInvoke at DataBind
     ''' priority, so the raiser does not wait for the redraw.
     ''' </summary>
-    Private Sub OnHistDataSentLocal(q As Quote) Handles ChartData.AfterQuoteAppended, Charts.OnChartTimeSpanChanged, Charts.OnChartTypeChanged, Charts.OnIntervalChange
+    Private Sub OnHistDataSentLocal(q As Object) Handles ChartData.AfterQuoteAppended, Charts.OnChartTimeSpanChanged, Charts.OnChartTypeChanged, Charts.OnIntervalChange
         If ShutDownCalled() OrElse Not IsWeekday() Then Exit Sub
-        Dispatcher.BeginInvoke(New Action(Of Quote)(AddressOf OnLastHistDataSent), DispatcherPriority.DataBind, q)
+        Dispatcher.BeginInvoke(New Action(Of Quote)(AddressOf OnLastHistDataSent), DispatcherPriority.DataBind, TryCast(q, Quote))
     End Sub
 
 
@@ -460,6 +484,70 @@ Partial Public Class GSChart
         If ShutDownCalled() Then Exit Sub
         Dispatcher.BeginInvoke(New Action(AddressOf OnChartDataLoaded))
     End Sub
+
+    ''' <summary>
+    ''' True once the chart is disposed: the data events posted before then draw nothing.
+    ''' </summary>
+    Private Function ShutDownCalled() As Boolean
+        Return DisposedValue OrElse Charts Is Nothing
+    End Function
+
+    ''' <summary>
+    ''' The requested bars are all in: the chart is drawn anew with its indicators, the account's
+    ''' orders and the menu label.
+    ''' </summary>
+    Private Sub OnChartDataLoaded()
+        If ShutDownCalled() Then Exit Sub
+        DrawNewChart()
+        LoadAccountOrders()
+        UpdateChartMenuLabelText()
+    End Sub
+
+    ''' <summary>
+    ''' A bar was appended (q) or a chart setting changed (q is Nothing): the chart is redrawn from
+    ''' its data.
+    ''' </summary>
+    Private Sub OnLastHistDataSent(q As Quote)
+        If ShutDownCalled() Then Exit Sub
+        DrawChart(False)
+    End Sub
+
+    ''' <summary>
+    ''' The last bar took a new quote: the chart is redrawn from its data.
+    ''' </summary>
+    Private Sub OnLastNewDataSent(q As Quote)
+        If ShutDownCalled() Then Exit Sub
+        DrawChart(False)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected account's orders on the chart once there is chart data.
+    ''' </summary>
+    Private Sub LoadAccountOrders()
+        If ChartData IsNot Nothing Then LoadOverlays()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the chart's layout as the user's saved chart of its symbol (Config folder,
+    ''' "SYMBOL.ids_GSChart"), which "Load Charts..." lists. A chart without a symbol writes nothing.
+    ''' </summary>
+    Private Sub SaveToSettings()
+        If Charts.Quote Is Nothing OrElse Charts.Quote.symbol = Nothing Then Exit Sub
+        Try
+            Dim folder As String = Master.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Config)
+            File.WriteAllText(folder & Charts.Quote.symbol & ".ids_GSChart", Save.ToString)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The volume bar's fill: the up colour after a rise (net above 0), the down colour after a
+    ''' fall, the volume colour for an unchanged bar or one without volume.
+    ''' </summary>
+    Private Function GetPositiveNegativeDayBrush(volume As Long, net As Double) As Brush
+        If volume = 0 OrElse net = 0 Then Return Config.VolumeBarColor
+        Return If(net > 0, Config.CandleUpColor, Config.CandleDownColor)
+    End Function
 
 #End Region
 

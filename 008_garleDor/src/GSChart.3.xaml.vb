@@ -44,7 +44,7 @@ Partial Public Class GSChart
     Private _Config As MasterApplication
     Private _ChartWorkStatus As EnumChartWorkStatus
 
-    Private _PositionLastChart As Integer
+    Private _LastPositionOptionSelected As Integer
     Private _CombineSignals As Boolean
     Private _UseChartInterval As Boolean
     Private _LookedForOverlays As Boolean
@@ -140,9 +140,9 @@ Partial Public Class GSChart
 
         If ChartData Is Nothing Then Exit Sub
 
-        DrawChart(True)
-
         ResetDateBarsToRedraw()
+
+        DrawChart(True)
 
         ' Fit failures are ignored, so one pane failing to fit does not stop the draw.
         Try
@@ -215,9 +215,9 @@ Partial Public Class GSChart
                 _HistoricalPriceLinePoints = Nothing
                 _HistoricalVolumePoints = Nothing
 
-                SetChartLayer(MainChartPrice, False)
-                SetChartLayer(MainChartVolume, False)
-                SetChartLayer(MainChartTechnical, False)
+                SyncChartsEvent(MainChartPrice, False)
+                SyncChartsEvent(MainChartVolume, False)
+                SyncChartsEvent(MainChartTechnical, False)
 
                 MainChartPrice.Children.Clear()
                 MainChartVolume.Children.Clear()
@@ -371,7 +371,7 @@ Partial Public Class GSChart
 
         _CombineSignals = window.Form.CombineSignals
         _UseChartInterval = window.Form.UseChartInterval
-        _PositionLastChart = window.Form.LastPositionOptionSelected
+        _LastPositionOptionSelected = window.Form.LastPositionOptionSelected
 
         LoadStrategy(StrategyPatterns, window.Form.StrategyPatterns)
         LoadStrategy(StrategySignals, window.Form.StrategySignals)
@@ -385,7 +385,7 @@ Partial Public Class GSChart
     ''' <summary>
     ''' An empty collection writes no element at all.
     ''' </summary>
-    Private Sub SaveStrategies(CollectionName As XElement, FromCollection As ObservableCollection(Of InputAndAddinReference), ByVal CollectionItemName As String)
+    Private Sub SaveStrategyLayout(CollectionName As XElement, FromCollection As ObservableCollection(Of InputAndAddinReference), ByVal CollectionItemName As String)
         If FromCollection.Count > 0 Then
             Dim NewCollection = SuperSubBaseAbstract.CreateNewByName(CollectionItemName)
             For Each item In FromCollection
@@ -399,7 +399,7 @@ Partial Public Class GSChart
     ''' The target is cleared even when the element is missing, so a missing or empty section
     ''' loads as an empty collection.
     ''' </summary>
-    Private Sub LoadStrategies(CollectionName As XElement, IntoCollection As ObservableCollection(Of InputAndAddinReference), ByVal CollectionItemName As String)
+    Private Sub LoadStrategyLayout(CollectionName As XElement, IntoCollection As ObservableCollection(Of InputAndAddinReference), ByVal CollectionItemName As String)
 
         IntoCollection.Clear()
 
@@ -440,13 +440,13 @@ Partial Public Class GSChart
 
         ' The overlay data sources are cleared after their graphs are removed, so no
         ' dictionary entry is left pointing at a removed graph.
-        _TechnicalDataSources.Clear()
-        _SignalDataSources.Clear()
-        _PatternDataSources.Clear()
+        _ChartTechnicalOutputItem.Clear()
+        _ChartSignalOutputItem.Clear()
+        _ChartPatternOutputItem.Clear()
 
-        _PriceLevelDataSources.Clear()
-        _OrderDataSources.Clear()
-        _ProfitStudyDataSources.Clear()
+        _ChartPriceLevelOutputItem.Clear()
+        _ChartOrders.Clear()
+        _ChartProfitStudyItems.Clear()
 
     End Sub
 
@@ -461,6 +461,66 @@ Partial Public Class GSChart
         LoadingTechnical.OnNext(0)
 
     End Sub
+
+    ''' <summary>
+    ''' Draws the chart's indicators: the legend is built anew, and each group (technicals, price
+    ''' levels, signals, patterns) is computed and plotted.
+    ''' </summary>
+    Private Sub ProcessTechnicalData(value As Integer)
+        ClearAllIndicators()
+        LoadTechnicalOnChart(StrategyTechnicals)
+        LoadTechnicalOnChart(StrategyPriceLevels)
+        LoadTechnicalOnChart(StrategySignals)
+        LoadTechnicalOnChart(StrategyPatterns)
+    End Sub
+
+    ''' <summary>
+    ''' Whether a redraw recomputes the indicators: the chart has some, and the last computation
+    ''' is over 30 seconds old (IsRedrawAllowed).
+    ''' </summary>
+    Private Function TechnicalOverlayEnabled() As Boolean
+        If StrategyTechnicals.Count + StrategyPriceLevels.Count + StrategySignals.Count + StrategyPatterns.Count = 0 Then Return False
+        Return IsRedrawAllowed()
+    End Function
+
+    ''' <summary>
+    ''' Removes the indicator, order and profit-study graphs and the legend.
+    ''' </summary>
+    Private Sub ClearTechnicalData()
+        ClearAllIndicators()
+        ResetDateBarsToRedraw()
+    End Sub
+
+    Private Sub RemoveObjectFromPlotter(element As IPlotterElement)
+        MainChartPrice.Children.Remove(element)
+    End Sub
+
+    ''' <summary>
+    ''' The bar's place on the date axis.
+    ''' </summary>
+    Private Function GetXDate(point As HistoricalDataPoint) As Double
+        Return XAxisPrice.ConvertToDouble(point.Date)
+    End Function
+
+    ''' <summary>
+    ''' Applies a loaded configuration: the candle and volume colours and the menu label.
+    ''' </summary>
+    Private Sub LoadNewTemplate()
+        LoadDefaultFillStrokeStyles()
+        UpdateChartMenuLabelText()
+    End Sub
+
+    ''' <summary>
+    ''' What the chart is busy with; the indicator dialog sets DiaologOpen while it is up.
+    ''' </summary>
+    Friend Property CurrentWorkStatus As EnumChartWorkStatus
+        Get
+            Return _ChartWorkStatus
+        End Get
+        Set(value As EnumChartWorkStatus)
+            _ChartWorkStatus = value
+        End Set
+    End Property
 
 #End Region
 

@@ -26,12 +26,12 @@ Partial Public Class GSChart
     Private USE_CHART_INTERVAL As Boolean
     Private AddingTechnicalRunning As Boolean
 
-    Private _ChartPriceLevelOutputItem As Dictionary(Of String, EnumerableDataSource(Of PriceLevelOutputItem))
-    Private _ChartTechnicalOutputItem As Dictionary(Of String, EnumerableDataSource(Of TechnicalOutputItem))
-    Private _ChartSignalOutputItem As Dictionary(Of String, EnumerableDataSource(Of SignalOutputItem))
-    Private _ChartOrders As Dictionary(Of String, EnumerableDataSource(Of OrderList))
-    Private _ChartProfitStudyItems As Dictionary(Of String, EnumerableDataSource(Of ProfitStudyItem))
-    Private _ChartPatternOutputItem As Dictionary(Of String, EnumerableDataSource(Of CandleStickPatternOutputItem))
+    Private _ChartPriceLevelOutputItem As New Dictionary(Of String, EnumerableDataSource(Of PriceLevelOutputItem))
+    Private _ChartTechnicalOutputItem As New Dictionary(Of String, EnumerableDataSource(Of TechnicalOutputItem))
+    Private _ChartSignalOutputItem As New Dictionary(Of String, EnumerableDataSource(Of SignalOutputItem))
+    Private _ChartOrders As New Dictionary(Of String, EnumerableDataSource(Of OrderList))
+    Private _ChartProfitStudyItems As New Dictionary(Of String, EnumerableDataSource(Of ProfitStudyItem))
+    Private _ChartPatternOutputItem As New Dictionary(Of String, EnumerableDataSource(Of CandleStickPatternOutputItem))
 
     Friend Sub LoadTechnicalOnChart(d As ObservableCollection(Of InputAndAddinReference))
         If Charts.Quote.symbol = Nothing Then Return
@@ -72,7 +72,7 @@ Partial Public Class GSChart
                     With CType(item.Input, InputIndicatorBase)
                         .Symbol = Charts.Quote.symbol
                         ' When this flag is off, the input keeps its own interval.
-                        If USE_CHART_INTERVAL Then .Interval = Charts.Interval
+                        If _UseChartInterval Then .Interval = Charts.Interval
                         .Time_Span = Charts.Time_Span
                         ' Only for this time span are the chart's start and end dates passed to
                         ' the input.
@@ -136,7 +136,7 @@ Partial Public Class GSChart
                                         .Visibility = If(item.Visible = True, Visibility.Visible, Visibility.Hidden)
                                     End With
                                 End If
-                                Legend_add(item, TechData.Pen, item.Visible)
+                                PrepareIndicator(item, TechData.Pen, item.Visible)
 
 
                             ElseIf TypeOf (TechnicalData) Is SignalOutput Then
@@ -144,7 +144,7 @@ Partial Public Class GSChart
                                 Dim TechData = CType(TechnicalData, SignalOutput)
                                 ' In combined mode, signal outputs get no graph or legend of their
                                 ' own; they are merged after the loop.
-                                If StrategySignalCombined Then
+                                If _CombineSignals Then
                                     StrategySignals.Add(TechData)
                                     Continue For
                                 End If
@@ -169,7 +169,7 @@ Partial Public Class GSChart
                                         .Visibility = If(item.Visible = True, Visibility.Visible, Visibility.Hidden)
                                     End With
                                 End If
-                                Legend_add(item, TechData.Flag_Color, item.Visible)
+                                PrepareIndicator(item, TechData.Flag_Color, item.Visible)
 
                             ElseIf TypeOf (TechnicalData) Is CandleStickPatternOutput Then
 
@@ -195,7 +195,7 @@ Partial Public Class GSChart
                                         .Visibility = If(item.Visible = True, Visibility.Visible, Visibility.Hidden)
                                     End With
                                 End If
-                                Legend_add(item, TechData.Flag_Color, item.Visible)
+                                PrepareIndicator(item, TechData.Flag_Color, item.Visible)
 
                             End If
 
@@ -433,6 +433,51 @@ Partial Public Class GSChart
     ''' </summary>
     Private Function GetChartSeries(item As InputAndAddinReference, Visible As Boolean) As StackPanel
         Return GetChartSeries(item.ItemGUID, Visible)
+    End Function
+
+    ''' <summary>
+    ''' The legend row whose check box carries the ID; a new row when there is none.
+    ''' </summary>
+    Private Function GetChartSeries(IndicatorID As String, Visible As Boolean) As StackPanel
+        For Each row In ChartTechicalsList.Children.OfType(Of StackPanel)()
+            Dim chk = row.Children.OfType(Of CheckBox)().FirstOrDefault
+            If chk IsNot Nothing AndAlso CStr(chk.Tag) = IndicatorID Then Return row
+        Next
+        Return PrepareNewIndicator(IndicatorID, Visible)
+    End Function
+
+    ''' <summary>
+    ''' The place of an indicator point, order or study on the date axis the bars use (GetXDate).
+    ''' </summary>
+    Private Function GetChartXValue(k As PriceLevelOutputItem) As Double
+        Return XAxisPrice.ConvertToDouble(k.Date)
+    End Function
+
+    Private Function GetChartXValue(k As TechnicalOutputItem) As Double
+        Return XAxisPrice.ConvertToDouble(k.Date)
+    End Function
+
+    Private Function GetChartXValue(k As SignalOutputItem) As Double
+        Return XAxisPrice.ConvertToDouble(k.Date)
+    End Function
+
+    Private Function GetChartXValue(k As OrderList) As Double
+        Return XAxisPrice.ConvertToDouble(k.TimeFrame)
+    End Function
+
+    ''' <summary>A profit study stands at its entry order.</summary>
+    Private Function GetChartXValue(k As ProfitStudyItem) As Double
+        Return XAxisPrice.ConvertToDouble(k.EntryOrder.TimeFrame)
+    End Function
+
+    ''' <summary>A pattern stands at its last bar.</summary>
+    Private Function GetChartXValue(k As CandleStickPatternOutputItem) As Double
+        Return XAxisPrice.ConvertToDouble(k.EndPoint.Date)
+    End Function
+
+    ''' <summary>The profit-study marker is handed the whole study.</summary>
+    Private Function GetProfitStudyMarkerValue(k As ProfitStudyItem) As Object
+        Return k
     End Function
 
 End Class

@@ -132,19 +132,19 @@ Partial Public Class GSChart
     ''' collections.
     ''' </summary>
     Public Sub Clear()
-        ClearChartPlotters()
+        ClearTechnicalData()
 
         MarkerPointsGraph1.DataSource = Nothing
         VolumeChart.DataSource = Nothing
         MainChartPriceLine.DataSource = Nothing
 
-        _PriceDataCache = Nothing
-        _LineDataCache = Nothing
-        _VolumeDataCache = Nothing
+        _HistoricalDataPoints = Nothing
+        _HistoricalPriceLinePoints = Nothing
+        _HistoricalVolumePoints = Nothing
 
-        DataSourceCandles.Clear()
-        DataSource.Clear()
-        DataSourceVolume.Clear()
+        PriceDataSource = Nothing
+        TechnicalDataSource = Nothing
+        VolumeDataSource = Nothing
     End Sub
 
     Public Sub SetChartData(ByVal h As garleDor.Data.HistoricalDataPointChain)
@@ -234,6 +234,44 @@ Partial Public Class GSChart
         Charts.RefreshChart()
     End Sub
 
+    ''' <summary>
+    ''' Redraws the chart from its data; with new data the indicators are computed again and the
+    ''' view is fitted to the bars.
+    ''' </summary>
+    Private Sub RefreshChart(Optional useNewData As Boolean = False)
+        If useNewData Then
+            DrawNewChart()
+        Else
+            DrawChart(False)
+        End If
+        UpdateChartMenuLabelText()
+    End Sub
+
+    ''' <summary>
+    ''' A custom day not yet chosen is today's session.
+    ''' </summary>
+    Private Sub PopulateCustomDateTime()
+        If _CustomDayDateStart = Nothing Then _CustomDayDateStart = IntraDayStartTime()
+        If _CustomDayDateEnd = Nothing Then _CustomDayDateEnd = IntraDayEndTime()
+        UpdateCustomDayMenuText()
+    End Sub
+
+    ''' <summary>
+    ''' Builds the chart menu (time spans, intervals, chart types ...) and shows the current choice.
+    ''' </summary>
+    Private Sub PopulateDateTimeFrames()
+        LoadChartMenu()
+        UpdateChartMenuLabelText()
+    End Sub
+
+    ''' <summary>
+    ''' The date of a place on the date axis: date and time for intraday bars, the date otherwise.
+    ''' </summary>
+    Private Function TimestampToString(x As Double) As String
+        Dim d As Date = XAxisPrice.ConvertFromDouble(x)
+        Return If(Charts.IsIntradayRequest, d.ToString("g"), d.ToShortDateString)
+    End Function
+
     Private Function GetDisplayName(ByVal q As Abstracts.Quote) As String
         If q.IsOption Then Return q.GetOptionDisplayName Else Return q.symbol
     End Function
@@ -267,12 +305,12 @@ Partial Public Class GSChart
     Private Sub UpdateCustomDayMenuText()
         If Charts.Time_Span = Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day Then
             ' Either control may be absent, and then its update is skipped.
-            If Not CustomDayMenuButton Is Nothing Then CustomDayMenuButton.Content = GetCustomDayTitle()
+            If Not TmniCustomDay Is Nothing Then TmniCustomDay.Content = GetCustomDayTitle()
             If Not CustomDayCalendar Is Nothing Then
                 CustomDayCalendar.DisplayDate = _CustomDayDateStart
             End If
         Else
-            If Not CustomDayMenuButton Is Nothing Then CustomDayMenuButton.Content = "Custom Day"
+            If Not TmniCustomDay Is Nothing Then TmniCustomDay.Content = "Custom Day"
         End If
     End Sub
 
@@ -371,7 +409,7 @@ Partial Public Class GSChart
                 End Try
 
             Case 2
-                Dim mc As MarketCondition = GetMarketCondition()
+                Dim mc As MarketCondition = GetMarketConditionsInput()
                 If mc.HasConditions Then
                     Try
                         If System.IO.File.Exists(Path) Then System.IO.File.Delete(Path)

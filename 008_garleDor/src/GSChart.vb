@@ -24,7 +24,7 @@ Partial Public Class GSChart
         Get
             ' The master is fetched once and then cached.
             If _Master Is Nothing Then
-                _Master = M.GetMaster
+                _Master = DD.GetMaster
             End If
             Return _Master
         End Get
@@ -56,7 +56,7 @@ Partial Public Class GSChart
 
     End Sub
 
-    Protected MenuOrders As MenuItemExtended
+    Protected MenuOrders As New MenuItemExtended
 
 
 #Region "Orders"
@@ -121,16 +121,16 @@ Partial Public Class GSChart
                 ' CInt throws if the second part of the tag is not numeric, so enum tags must keep
                 ' the numeric value after the dot.
                 Charts.Time_Span = CType(CInt(tagParts(1)), HistQuoteDataBaseRequest.EnumBarTimeSpan)
-                RaiseEvent OnChartTimeSpanChanged(Charts.Time_Span)
+                RaiseEvent OnChartTimeSpanChange(Charts.Time_Span)
 
             Case "EnumChartTypes"
 
                 Charts.MainChartType = CType(CInt(tagParts(1)), HistQuoteDataBaseRequest.EnumChartTypes)
-                RaiseEvent OnChartTypeChanged(Charts.MainChartType)
+                RaiseEvent OnChartTypeChange(Charts.MainChartType)
 
             Case "EnumBarInterval"
                 Charts.Interval = CType(CInt(tagParts(1)), HistQuoteDataBaseRequest.EnumBarInterval)
-                RaiseEvent OnChartIntervalChanged(Charts.Interval)
+                RaiseEvent OnChartIntervalChange(Charts.Interval)
 
             Case "ioLoadChartsOnFile"
                 ' The file name is the clicked item's Content with ".ids_GSChart" appended, so the
@@ -139,7 +139,7 @@ Partial Public Class GSChart
                 LoadLayoutFromFile(_folderName)
 
             Case "LoadAs"
-                Dim e1 As XElement = Master.Applications.IO.ImportXML(DialogFilterFromObject(Me))
+                Dim e1 As XElement = Master.Applications.IO.ImportXML(ToolSet.DialogFilterFromObject(Me))
                 If Not e1 Is Nothing Then LoadLayout(e1)
 
             Case "SaveAs"
@@ -154,11 +154,11 @@ Partial Public Class GSChart
                     .MinWidth = 650
                     .MinHeight = 500
                     .WindowStyle = WindowStyle.ToolWindow
-                    .Form.Master = M.GetMaster
+                    .Form.Master = DD.GetMaster
                     .ResizeMode = ResizeMode.CanResizeWithGrip
-                    .Form.CombineSignals = StrategyCombine1
-                    .Form.UseChartInterval = OnChartsIntervalTimespanBaseForIndicatorCalculation
-                    .Form.LastPositionOptionSelected = IndicatorEntriesPostioning
+                    .Form.CombineSignals = _CombineSignals
+                    .Form.UseChartInterval = _UseChartInterval
+                    .Form.LastPositionOptionSelected = _LastPositionOptionSelected
 
                 ' A malformed bounds string is ignored. Any values assigned before the failing
                 ' part stay set.
@@ -183,10 +183,10 @@ Partial Public Class GSChart
 
 
                 ' The form gets the chart's current strategy lists before it is shown.
-                CopyObjects(frmChartConfigurationWindow.Form.StrategyPatterns, StrategyPatterns)
-                CopyObjects(frmChartConfigurationWindow.Form.StrategySignals, StrategySignals)
-                CopyObjects(frmChartConfigurationWindow.Form.StrategyTechnicals, StrategyTechnicals)
-                CopyObjects(frmChartConfigurationWindow.Form.StrategyPriceLevels, StrategyPriceLevels)
+                LoadStrategy(frmChartConfigurationWindow.Form.StrategyPatterns, StrategyPatterns)
+                LoadStrategy(frmChartConfigurationWindow.Form.StrategySignals, StrategySignals)
+                LoadStrategy(frmChartConfigurationWindow.Form.StrategyTechnicals, StrategyTechnicals)
+                LoadStrategy(frmChartConfigurationWindow.Form.StrategyPriceLevels, StrategyPriceLevels)
 
                 ' ShowDialog returns a nullable Boolean. Only True, the accepted case, applies the
                 ' changes.
@@ -198,7 +198,7 @@ Partial Public Class GSChart
                     ' Old technicals are cleared before the form's settings are applied and
                     ' reloaded. The event is raised only once the new data is loaded.
                     ClearTechnicalData()
-                    SetDataForm(frmChartConfigurationWindow)
+                    ReadChartOptions(frmChartConfigurationWindow)
                     LoadTechnicalData()
                     RaiseEvent OnIndicatorsChanged()
                 End If
@@ -231,7 +231,7 @@ Partial Public Class GSChart
 
         ' The folder path and file name are joined with no separator, so the folder path must
         ' already end with one.
-        Dim filePath As String = Master.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Charts) & fileName
+        Dim filePath As String = Master.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Config) & fileName
         ' Only the first node of the loaded document is used as the layout. An empty document
         ' gives Nothing and is skipped, and a first node that is not an element makes CType throw.
         Dim layout As XElement = CType(Master.Applications.IO.loadXML(filePath).FirstNode, XElement)
@@ -241,7 +241,7 @@ Partial Public Class GSChart
 
 #Region "Print / Image Save"
 
-    Private Sub SaveChartAsImage() Handles ChartData.AfterQuoteAppended
+    Private Sub SaveChartAsImage()
 
         Dim myDialogFilter As String
         Dim dlgSave As New Forms.SaveFileDialog
@@ -249,21 +249,21 @@ Partial Public Class GSChart
 
         ' A name such as "jpg" becomes "JPG(*.jpg)|*.jpg". Starting from Nothing keeps a "|" from
         ' leading the first entry.
-        System.Enum.GetNames(EnumImageType.jpg.GetType).ToList.ForEach(Sub(nextImagetype)
+        System.Enum.GetNames(ToolSet.EnumImageType.jpg.GetType).ToList.ForEach(Sub(nextImagetype)
                                                                              myDialogFilter &= If(myDialogFilter Is Nothing, "", "|") & nextImagetype.ToUpper & "(*." & LCase(nextImagetype) & ")|*." & LCase(nextImagetype)
                                                                          End Sub)
         dlgSave.Filter = myDialogFilter
 
         ' The image type comes from the chosen file's extension. Enum.Parse is called without
         ' ignoreCase, so the extension must match an EnumImageType name exactly, or it throws.
-        If dlgSave.ShowDialog = Forms.DialogResult.OK Then SaveToImage(Me, dlgSave.FileName, CType(System.Enum.Parse(EnumImageType.jpg.GetType, dlgSave.FileName.Substring(dlgSave.FileName.LastIndexOf(".")).Replace(".", "")), EnumImageType))
+        If dlgSave.ShowDialog = Forms.DialogResult.OK Then ToolSet.SaveToImage(Me, dlgSave.FileName, CType(System.Enum.Parse(ToolSet.EnumImageType.jpg.GetType, dlgSave.FileName.Substring(dlgSave.FileName.LastIndexOf(".")).Replace(".", "")), ToolSet.EnumImageType))
 
         dlgSave.Dispose()
         dlgSave = Nothing
 
     End Sub
 
-    Private Sub PrintElements() Handles ChartData.AfterQuoteUpdated
+    Private Sub PrintElements()
 
         Dim dlg As New PrintDialog
 
@@ -315,7 +315,7 @@ Partial Public Class GSChart
         CheckAllMainMenu_Recur(SetChartTypeMenu, CInt(Charts.MainChartType))
         CheckAllMainMenu_Recur(SetChartIntervalMenu, CInt(Charts.Interval))
 
-        LoadDynamicCalendarMenu()
+        UpdateCustomDayMenuText()
 
     End Sub
 
@@ -332,9 +332,9 @@ Partial Public Class GSChart
 
     End Sub
 
-    Protected SetChartTimeSpanMenu As MenuItemExtended
-    Protected SetChartTypeMenu As MenuItemExtended
-    Protected SetChartIntervalMenu As MenuItemExtended
+    Protected SetChartTimeSpanMenu As New MenuItemExtended
+    Protected SetChartTypeMenu As New MenuItemExtended
+    Protected SetChartIntervalMenu As New MenuItemExtended
 
     ''' <summary>
     ''' Loads main chart menu and submenus
@@ -392,6 +392,7 @@ Partial Public Class GSChart
         ioLoadChartsOnFile.Add(MenuOnDiskChart)
 
         menu.Add(MenuSaveImage)
+        menu.Add(MenuPrintChart)
         menu.AddSeparator()
         menu.Add(MenuRefreshChart)
 
@@ -541,10 +542,10 @@ Partial Public Class GSChart
 
     Private TmniCustomDay As MenuItemExtended
 
-    Private MenuPrintChart As MenuItemExtended
-    Private MenuSaveImage As MenuItemExtended
-    Private MenuOnDiskChart As MenuItemExtended
-    Private MenuRefreshChart As MenuItemExtended
+    Private MenuPrintChart As New MenuItemExtended
+    Private MenuSaveImage As New MenuItemExtended
+    Private MenuOnDiskChart As New MenuItemExtended
+    Private MenuRefreshChart As New MenuItemExtended
 
 #End Region ' Transaction
 

@@ -56,7 +56,20 @@ Partial Public Class GSChart
     Private _isLoading As Boolean = False
     Private _showVolume As Boolean = True
 
-    Private _account As AccountBase
+    Private _SelectedAccount As AccountBase
+
+    Private _Master As MasterApplication
+    ''' <summary>The indicator dialog's last "Width,Height,Top,Left", so the next opening restores it.</summary>
+    Private strCHBounds As String
+    ''' <summary>Saved and restored with the layout.</summary>
+    Private _LastPosition As String
+    ''' <summary>Set while an order or profit-study overlay is rebuilt, so the rebuild is not entered twice.</summary>
+    Private _LoadingOrdersOverlay As Boolean
+    Private _LoadingProfitStudyOverlay As Boolean
+    ''' <summary>True when the last AddChart switched to another symbol.</summary>
+    Private _QuoteChanged As Boolean
+    ''' <summary>The user's answer to restoring the saved indicators; None until asked.</summary>
+    Private RestoreSavedIndicators As MessageBoxResult
 
 #End Region
 

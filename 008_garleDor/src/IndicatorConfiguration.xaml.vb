@@ -170,7 +170,7 @@ Partial Public NotInheritable Class IndicatorConfiguration
             End Select
 
             ' Combine signals is shown only for the Signals group.
-            chkCombineSignals.Visibility = ToVisibilityHidden(StrategyType = StrategyApplication.EnumStrategyTypes.Signals)
+            chkCombineSignals.Visibility = UIHelper.ToVisibilityHidden(StrategyType = StrategyApplication.EnumStrategyTypes.Signals)
 
 
         Catch ex As Exception

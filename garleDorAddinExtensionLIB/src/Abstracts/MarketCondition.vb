@@ -158,6 +158,11 @@ Namespace Abstracts
             Load(e)
         End Sub
 
+        ''' <summary>The file type a saved condition is written as.</summary>
+        Public Function GetSaveDialogFilter() As List(Of DialogFilter)
+            Return New List(Of DialogFilter) From {New DialogFilter("*.ids_MarketCondition", "garleDor Market Condition")}
+        End Function
+
         ''' <summary>Saves the node with its add-in, its input and its children.</summary>
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()

@@ -395,6 +395,16 @@ Namespace Abstracts
         Public Property IsModifiedOrder As Boolean
         Public Property Message As String
         Public Property AccountName As String
+
+        ''' <summary>
+        ''' Places the order for the account: its ID and broker, and its name when it has one.
+        ''' </summary>
+        Public Sub AlignAccountInfo(e As AccountBase)
+            accountID = e.accountID
+            BrokerID = e.BrokerID
+            If e.accountName <> Nothing Then AccountName = e.accountName
+        End Sub
+
         Public Property PlacementAttempt As Integer
 
         ''' <summary>The order's quote.</summary>

@@ -24,6 +24,11 @@ Namespace Addin
             Me.Input = Input
         End Sub
 
+        ''' <summary>A reference read back from the XML that Save wrote.</summary>
+        Public Sub New(e As XElement)
+            Load(e)
+        End Sub
+
         Public Property Addin As AddinClassInfo
         Public Property Input As InputBase
         Public Property SignalType As SignalOutputItem.EnumSignalType

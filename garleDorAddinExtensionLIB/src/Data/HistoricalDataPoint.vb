@@ -105,6 +105,16 @@ Namespace Data
             Return Close = Open
         End Function
 
+        ''' <summary>
+        ''' The bar's net move, close - open: above 0 for a rise, below 0 for a fall; as a percentage
+        ''' of the open when AsPercentage is set (0 for a bar without an open).
+        ''' </summary>
+        Public Function Price_Net(AsPercentage As Boolean) As Double
+            If Not AsPercentage Then Return Close - Open
+            If Open = 0 Then Return 0
+            Return (Close - Open) / Open * 100
+        End Function
+
         ''' <summary>The size of the body, |close - open|.</summary>
         Public ReadOnly Property BodySize As Double
             Get

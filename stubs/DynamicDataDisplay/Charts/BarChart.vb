@@ -16,6 +16,15 @@ Namespace Charts
             End Set
         End Property
 
+        Public Property Stroke As Brush
+            Get
+                Return DirectCast(GetValue(StrokeProperty), Brush)
+            End Get
+            Set(value As Brush)
+                SetValue(StrokeProperty, value)
+            End Set
+        End Property
+
         Protected Overrides Sub OnRender(dc As DrawingContext)
             MyBase.OnRender(dc)
             Dim transform = GetTransform()
@@ -27,7 +36,7 @@ Namespace Charts
             For i = 0 To points.Count - 1
                 DataSource.ApplyMappings(Me, i)
                 Dim top = points(i).DataToScreen(transform)
-                dc.DrawRectangle(Fill, New Pen(DirectCast(GetValue(StrokeProperty), Brush), 1),
+                dc.DrawRectangle(Fill, If(Stroke Is Nothing, Nothing, New Pen(Stroke, 1)),
                                  New Rect(top.X - barWidth / 2, Math.Min(top.Y, zero), barWidth, Math.Abs(zero - top.Y)))
             Next
         End Sub
