@@ -105,6 +105,21 @@ Partial Public Class GSChart
 
                                 CType(TechnicalData, TechnicalOutput).Data.Where(Function(e) e.DoNotDisplayOnChart = False).ToList.ForEach(
                                     Sub(j)
+                                        ' One line graph per displayed line, keyed and found again
+                                        ' like the other outputs; DataContext ties it to the
+                                        ' legend row of the item.
+                                        Technical_Count += 1
+                                        Dim LineKey As String = PreviousGUID & "_" & Technical_Count
+                                        Dim LineObj As LineGraph = MainChartPrice.Children.OfType(Of LineGraph).FirstOrDefault(Function(k) k.Uid = LineKey)
+                                        If LineObj Is Nothing Then
+                                            LineObj = New LineGraph With {.Tag = "garleDor", .Uid = LineKey, .DataContext = PreviousGUID}
+                                            MainChartPrice.Children.Add(LineObj)
+                                        End If
+                                        If j.Pen IsNot Nothing Then LineObj.LinePen = j.Pen
+                                        Me.ChartTechnicalOutputItem(LineKey) = New EnumerableDataSource(Of TechnicalOutputItem)(j.Data)
+                                        LineObj.DataSource = Me.ChartTechnicalOutputItem(LineKey)
+                                        LineObj.Visibility = If(item.Visible = True, Visibility.Visible, Visibility.Hidden)
+                                        If j.Pen IsNot Nothing Then PrepareIndicator(item, j.Pen, item.Visible)
                                     End Sub)
 
                             ElseIf TypeOf (TechnicalData) Is PriceLevelOutput Then
