@@ -392,9 +392,10 @@ Partial Public Class GSChart
         ioLoadChartsOnFile.Add(MenuOnDiskChart)
 
         menu.Add(MenuSaveImage)
-        menu.Add(MenuPrintChart)
         menu.AddSeparator()
         menu.Add(MenuRefreshChart)
+        ' Last, so the root indexes that hosts hide by (BackTestingStatus.FixMenus) stay as they are.
+        menu.Add(MenuPrintChart)
 
     End Sub
 

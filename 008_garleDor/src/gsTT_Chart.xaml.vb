@@ -2,7 +2,8 @@ Imports garleDor.Interfaces
 
 ''' <summary>
 ''' Tool host of ChartView (UIApplication.EnumTools.Chart): MarketToolsWorkspace creates it by
-''' name and puts it into a gsWindow; the layout is the view's own.
+''' name and puts it into a gsWindow; the layout is the view's own. The symbol entry above the
+''' chart hands the typed symbol to ChartView.SetQuote.
 ''' </summary>
 Partial Public NotInheritable Class gsTT_Chart
     Inherits UserControl
@@ -27,6 +28,11 @@ Partial Public NotInheritable Class gsTT_Chart
 
     Public Sub SaveLayout(e As XElement) Implements ILayout.SaveLayout
         ChartView1.SaveLayout(e)
+    End Sub
+
+    ''' <summary>The symbol typed in the entry box is charted.</summary>
+    Private Sub QuoteEntry1_OnSymbolChange(q As Abstracts.Quote) Handles QuoteEntry1.OnSymbolChange
+        If q IsNot Nothing Then ChartView1.SetQuote(q)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
