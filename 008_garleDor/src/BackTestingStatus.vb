@@ -491,7 +491,7 @@ Public NotInheritable Class BackTestingStatus
 #Region " Detail Report "
     Public Property Items_DetailedReport As New GSObservableCollection
     Public Function GetReportsPath() As String
-        Return Core.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Reports)
+        Return DD.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Reports)
     End Function
 
     Private Sub LoadDetailData(selectedRun As BackTestRun)

@@ -621,7 +621,7 @@ Partial Public NotInheritable Class gsWindow
         ' The band within 10 pixels of each side counts as the border. Points inside the inner
         ' rectangle get the arrow cursor and cannot start a resize.
         Dim intExitRange As Integer = 10
-        Dim SmallerRectangle As New Drawing.Rectangle(X + intExitRange, Y + intExitRange, Width - (intExitRange * 2), Height - (intExitRange * 2))
+        Dim SmallerRectangle As New System.Drawing.Rectangle(X + intExitRange, Y + intExitRange, Width - (intExitRange * 2), Height - (intExitRange * 2))
         If Not SmallerRectangle.Contains(LocalPoint) Then
             Dim conditioncheck As Boolean = True
             ' Select Case True takes the first matching case, so corners are tested before plain

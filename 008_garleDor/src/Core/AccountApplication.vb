@@ -88,7 +88,7 @@ Public NotInheritable Class AccountApplication
         End Select
         Dim xml As New XDocument
         Dim config As XElement = SuperSubBaseAbstract.CreateNewXElement(Me)
-        For Each a In Master.DataManager.AppPools.Item(appData).ToList
+        For Each a As BaseAbstract In Master.DataManager.AppPools.Item(appData).ToList
             config.Add(DirectCast(a, SuperSubBaseAbstract).Save)
             ' Dirty flags are cleared as each item is serialised, before SaveStore runs.
             a.IsDirty = False

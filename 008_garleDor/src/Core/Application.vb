@@ -273,7 +273,7 @@ Namespace Core
         Private Sub CurrentLayoutTitleChange() Handles CurrentLayout.OnTitleChange
             Me.SetTitle()
             With Me.Applications.IO
-                .Item("LastOpenLayout") = Me.CurrentLayout.Title
+                .AppSetting("LastOpenLayout") = Me.CurrentLayout.Title
             End With
         End Sub
 

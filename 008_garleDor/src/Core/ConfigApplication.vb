@@ -182,7 +182,7 @@ Namespace Core
 
                 nAllAppSettingDoc.Add(xApp)
 
-                Master.Applications.IO.SaveStore(itemSetting, 1, nAllAppSettingDoc.ToString())
+                Master.Applications.IO.SaveStore(itemSetting, CType(1, Addin.AddInSystemInfoApplication.EnumSubDirectory), nAllAppSettingDoc.ToString())
 
                 nAllAppSettingDoc = Nothing
                 xApp = Nothing

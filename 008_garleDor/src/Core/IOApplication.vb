@@ -919,7 +919,7 @@ Public NotInheritable Class IOApplication
     Friend Function WriteManifestResourceNamesTopath(ResourcePath As String, TargetPathToFile As String) As Response.BasicResponse
         Dim R As New Response.BasicResponse
         Try
-            Dim resourceInfo As Resources.StreamResourceInfo = Application.GetResourceStream(New Uri(ResourcePath, UriKind.Absolute))
+            Dim resourceInfo As System.Windows.Resources.StreamResourceInfo = Application.GetResourceStream(New Uri(ResourcePath, UriKind.Absolute))
             ' The resource is read as UTF-16. Errors are collected in the response instead of
             ' being thrown.
             Dim reader As StreamReader = New StreamReader(resourceInfo.Stream, System.Text.Encoding.Unicode)
@@ -932,8 +932,8 @@ Public NotInheritable Class IOApplication
     End Function
 
     Friend Function LoadResourceFileToXML(path As String) As XDocument
-        Dim resourceInfo As Resources.StreamResourceInfo = Application.GetResourceStream(New Uri(path, UriKind.Relative))
-        Dim D As XDocument = Xml.Linq.XDocument.Load(Xml.XmlReader.Create(resourceInfo.Stream))
+        Dim resourceInfo As System.Windows.Resources.StreamResourceInfo = Application.GetResourceStream(New Uri(path, UriKind.Relative))
+        Dim D As XDocument = System.Xml.Linq.XDocument.Load(System.Xml.XmlReader.Create(resourceInfo.Stream))
         resourceInfo.Stream.Close()
         resourceInfo = Nothing
         Return D

@@ -246,7 +246,7 @@ Public NotInheritable Class UIApplication
             .MinWidth = 650
             .MinHeight = 500
             .WindowStyle = Windows.WindowStyle.ToolWindow
-            .Form.Master = IDESK.GetMaster
+            .Form.Master = DD.GetMaster
             .ResizeMode = Windows.ResizeMode.CanResizeWithGrip
             .Form.CombineSignals = False
             .Form.UseChartInterval = False

@@ -189,12 +189,12 @@ Public MustInherit Class DataProviderBaseExtension
             PlaceOrder.Data = o.RawOrder
         Else
             o.ApplyRulesJustBeforeOrderPlacement()
-            PlaceOrder.Data = A.VC.CreatePlaceOrder(o)
+            PlaceOrder.Data = A.FixOrderConverter.CreatePlaceOrder(o)
         End If
     End Function
     Friend Overridable Function CancelOrder(o As OrderBase) As OrderProcessParameters
         CancelOrder = New OrderProcessParameters
-        CancelOrder.Data = A.VC.CreateCancelOrder(o)
+        CancelOrder.Data = A.FixOrderConverter.CreateCancelOrder(o)
     End Function
     Friend Overridable Function GetOptionChains(underlyingSymbol As String, skipAdjusted As String, chainType As String, expirationYear As String, expirationMonth As String) As String
         Return GetOptionChains(OAuth_Token, OAuth_Token_Secret, underlyingSymbol, skipAdjusted, chainType, expirationYear, expirationMonth)

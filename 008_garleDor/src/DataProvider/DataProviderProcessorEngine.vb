@@ -183,7 +183,7 @@ Namespace DataProvider
                         ' The account pool chosen is the one whose lowest PlacementAttempt, over
                         ' all its items, is smallest. This lets orders that failed less often go
                         ' before retried ones.
-                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Min(Function(oo As Order) oo.PlacementAttempt)).FirstOrDefault
+                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of Order).Min(Function(oo As Order) oo.PlacementAttempt)).FirstOrDefault
 
                         Dim DataAfterWhere As Order = Nothing
 
@@ -385,7 +385,7 @@ Namespace DataProvider
                         Dim GetActiveOrderQue = From cc In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
                                                 Where cc.Value.Items.Any(Function(o As OrderList) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval)
 
-                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Min(Function(oo As OrderList) oo.PlacementAttempt)).FirstOrDefault
+                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of OrderList).Min(Function(oo As OrderList) oo.PlacementAttempt)).FirstOrDefault
 
                         Dim DataAfterWhere As OrderList = Nothing
 

@@ -83,7 +83,7 @@ Public NotInheritable Class EtradeDataProvider
 
     Public Overrides ReadOnly Property Authentication As Provider.Security.AuthenticationInfo
         Get
-            Return New Security.Authentication_OAuthV2 With {.AuthenticationMethod = Security.AuthenticationInfo.EnumAuthenticationMethod.OAuthVersion2}
+            Return New Provider.Security.Authentication_OAuthV2 With {.AuthenticationMethod = Provider.Security.AuthenticationInfo.EnumAuthenticationMethod.OAuthVersion2}
         End Get
     End Property
 
@@ -307,7 +307,7 @@ Public NotInheritable Class EtradeDataProvider
                 ' Matching "uccessful" accepts both "Successful" and "successful". Any other reply
                 ' returns Nothing, not an error router.
                 If xdoc.ToString.Contains("uccessful") Then
-                    Dim ret1 As New DataRouter(dr.ServicePath,, dr.DataRouterType)
+                    Dim ret1 As New DataRouter(dr.ServicePath, Nothing, dr.DataRouterType)
                     ret1.OriginalRequestObject = dr.OriginalRequestObject
                     Dim cancelled As New OrderList
                     With cancelled
@@ -321,7 +321,7 @@ Public NotInheritable Class EtradeDataProvider
                 End If
                 Return Nothing
             Case DataPoolManager.EnumServicesSubTypes.Order_Que
-                Dim ret1 As New DataRouter(dr.ServicePath,, dr.DataRouterType)
+                Dim ret1 As New DataRouter(dr.ServicePath, Nothing, dr.DataRouterType)
 
                 ' The reply router carries the placed order as its original request object.
                 ret1.OriginalRequestObject = DirectCast(dr.OriginalRequestObject, Order).Copy
@@ -759,7 +759,7 @@ Public NotInheritable Class EtradeDataProvider
 
 
                 ' Runs even if loading threw, since the exception above is swallowed.
-                q1.ApplyFinalSettings()
+                CType(q1, Quote).ApplyFinalSettings()
 
             Case Else
                 q1 = Nothing

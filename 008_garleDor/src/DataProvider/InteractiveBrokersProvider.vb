@@ -584,7 +584,7 @@ Namespace DataProvider
             dc = FilterKeys(dc, "class,symbol,duration,type" & If(Q.IsMarketPriceType = False, ",price", ""))
             t1.Append(ToQP(dc))
 
-            For Each iO In Q.Orders
+            For Each iO As Abstracts.Order In Q.Orders
                 dc2 = FilterKeys(ToAPIBasic(iO), "side,quantity,option_symbol")
                 t1.Append("&" & ToQP(dc2).Replace("=", String.Format("[{0}]=", i2)))
                 i2 += 1

@@ -768,7 +768,7 @@ Namespace DataProvider
             Try
 
                 Select Case sourceQuote.type
-                    Case Quote.Enumtype.Option_
+                    Case Abstracts.Quote.EnumType.Option_
 
                         If sourceQuote.OptionIsExpired Then
 
@@ -785,7 +785,7 @@ Namespace DataProvider
                             id = sourceQuote.ToOptionSymbology
 
                         End If
-                    Case Quote.Enumtype.Index
+                    Case Abstracts.Quote.EnumType.Index
 
                         id = If(sourceQuote.symbol.StartsWith("$"), sourceQuote.symbol, "$" + sourceQuote.symbol)
 

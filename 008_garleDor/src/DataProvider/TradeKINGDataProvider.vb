@@ -264,9 +264,9 @@ Namespace DataProvider
 
                 Case EnumServicesSubTypes.AccountBalanceRequest
 
-                    super = New List(Of AccountBalance)
+                    super = New List(Of Abstracts.AccountBalance)
 
-                    Dim nb As New AccountBalance
+                    Dim nb As New Abstracts.AccountBalance
 
                     Dim ACCTID As String = CStr(dr.AdditionalParameters("ACCTID"))
 
@@ -286,7 +286,7 @@ Namespace DataProvider
                     With nb
                         .BrokerID = MyBase.ProviderID
                         .accountID = ACCTID
-                        .AccountBalanceType = If(ax.Money.marginbalance > 0, AccountBalance.EnumAccountBalanceType.stock_margin, AccountBalance.EnumAccountBalanceType.cash_account)
+                        .AccountBalanceType = If(ax.Money.marginbalance > 0, Abstracts.AccountBalance.EnumAccountBalanceType.stock_margin, Abstracts.AccountBalance.EnumAccountBalanceType.cash_account)
                         .cashAvailableForInvestment = ax.Money.cashavailable
                         .cashAvailableForWithdrawal = ax.BuyingPower.cashavailableforwithdrawal
                         .cashBalance = ax.cashbalance
@@ -1221,7 +1221,7 @@ Namespace DataProvider
                     Return ProcessXML(xf, e, New ProductLookUp)
 
                 Case EnumServicesSubTypes.AccountBalanceRequest
-                    Return ProcessXML(xf, e, New AccountBalance)
+                    Return ProcessXML(xf, e, New Abstracts.AccountBalance)
 
                 Case EnumServicesSubTypes.AccountList
                     Return ProcessXML(xf, e, New Account)

@@ -1153,7 +1153,7 @@ Public NotInheritable Class TradierDataProvider
             Dim m As New AddinClassInfo
             With m
                 .Title = "Tradier"
-                .UniqueGUID = EnumProviders.Tradier
+                .UniqueGUID = Constants.EnumBrokerType.Tradier
             End With
             Return m
         End Get

@@ -48,7 +48,7 @@ Namespace DataProvider
 
         Public Overrides ReadOnly Property Authentication As AuthenticationInfo
             Get
-                Dim v = New Authentication_OAuthV2 With {.AuthenticationMethod = Security.AuthenticationInfo.EnumAuthenticationMethod.OAuth}
+                Dim v = New Authentication_OAuthV2 With {.AuthenticationMethod = Provider.Security.AuthenticationInfo.EnumAuthenticationMethod.OAuth}
 
                 Return v
             End Get

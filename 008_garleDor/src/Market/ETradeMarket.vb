@@ -94,7 +94,7 @@ Namespace Market
             With sb
                 .Append("<cancelOrder xmlns='http://order.etws.etrade.com'>")
                 .Append("<cancelOrderRequest>")
-                .Append("<accountId>" & CType(order, Abstracts.AccountBase).accountID & "</accountId>")
+                .Append("<accountId>" & CType(order, Abstracts.OrderBase).accountID & "</accountId>")
                 .Append(
                     "<orderNum>" & CType(order, Abstracts.OrderBaseSupersub).orderId &
                     "</orderNum>")
@@ -272,7 +272,7 @@ Namespace Market
                 strXML.Append("<OptionOrderRequest>")
             End If
 
-            strXML.Append("<accountId>" & CType(ionOrder, Abstracts.AccountBase).accountID & "</accountId>")
+            strXML.Append("<accountId>" & CType(ionOrder, Abstracts.OrderBase).accountID & "</accountId>")
 
             If ionOrder.IsModifiedOrder Then
                 ' A change request must name the existing order; a new order carries no order
@@ -390,7 +390,7 @@ Namespace Market
                 strXML.Append("<EquityOrderRequest>")
             End If
 
-            strXML.Append("<accountId>" & CType(ionOrder, Abstracts.AccountBase).accountID & "</accountId>")
+            strXML.Append("<accountId>" & CType(ionOrder, Abstracts.OrderBase).accountID & "</accountId>")
 
             If CType(ionOrder, Abstracts.OrderBase).IsModifiedOrder Then
                 strXML.Append("<orderNum>" & CType(ionOrder, Abstracts.OrderBaseSupersub).orderId & "</orderNum>")

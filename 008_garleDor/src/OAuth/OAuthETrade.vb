@@ -72,7 +72,7 @@ Namespace OAuth
         ''' </summary>
         ''' <param name="e"></param>
         ''' <returns></returns>
-        Public Function GenerateSignatureBase(ByRef e As SignatureBaseOptions) As String
+        Public Overloads Function GenerateSignatureBase(ByRef e As SignatureBaseOptions) As String
             ' This clears httpMethod on the caller's object, since that object is shared by
             ' reference. The base string is therefore built with an empty method, whatever the
             ' caller set.

@@ -2,7 +2,7 @@ Namespace Abstracts
 
     ''' <summary>A request to the broker for an account's balances.</summary>
     <Serializable()> Public Class AccountBalanceRequest
-        Inherits BaseAbstract
+        Inherits SubscriptionObject
 
         Public Property Account As Account
 

@@ -95,16 +95,24 @@ Namespace Abstracts
             End Get
         End Property
 
-        Public ReadOnly Property callPut As OptionChainBase.EnumchainType
+        Public Property callPut As OptionChainBase.EnumchainType
             Get
                 Return If(Quote Is Nothing, Nothing, Quote.OptionType)
             End Get
+            Set(value As OptionChainBase.EnumchainType)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.OptionType = value
+            End Set
         End Property
 
-        Public ReadOnly Property strikePrice As Decimal
+        Public Property strikePrice As Decimal
             Get
                 Return If(Quote Is Nothing, 0D, Quote.strikePrice)
             End Get
+            Set(value As Decimal)
+                If Quote Is Nothing Then Quote = New Quote
+                Quote.strikePrice = value
+            End Set
         End Property
 
         Public Property LongShort As EnumLongShort

@@ -17,6 +17,14 @@ Namespace Abstracts
 
         Public Property Received As DateTime = Now
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A snapshot of the quote q's values, received now.</summary>
+        Public Sub New(q As Quote)
+            If q IsNot Nothing Then CopyFrom(q)
+        End Sub
+
         ''' <summary>When the snapshot was taken (Received).</summary>
         Public Property Created As DateTime
             Get

@@ -82,6 +82,12 @@ Namespace Abstracts
             CheckWhenDoneWithIdea
         End Enum
 
+        ''' <summary>What a node's passing does to its group: Parent_Disable_Sibling disables its siblings and decides the group alone.</summary>
+        Public Enum EnumValidationBehavior
+            None
+            Parent_Disable_Sibling
+        End Enum
+
         Public Property Title As String
         Public Property IsEnabled As Boolean = True
         Public Property ConditionType As EnumConditionTypes
@@ -98,6 +104,9 @@ Namespace Abstracts
         Public Property StrategyLinkLocation As String
         ''' <summary>Whether a strategy link is published when its editor closes.</summary>
         Public Property StrategyLinkPublishOnExit As Boolean
+        ''' <summary>The last write time (UTC) of the strategy link's file when its children were last taken from it.</summary>
+        Public Property StrategyLinkModified As DateTime
+        Public Property ConditionValidateBehavior As EnumValidationBehavior
         Public Property LastProcessed As DateTime
         Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
         Public Property Quote As Quote
@@ -125,6 +134,8 @@ Namespace Abstracts
         ''' <summary>The condition's values as entered (a price, a time ...).</summary>
         Public Property Value1 As String
         Public Property Value2 As String
+        ''' <summary>How a number (a formula's result, a news source's rank) is compared with Value1 (and Value2).</summary>
+        Public Property [Operator] As CommonShared.EnumOperatorTypes
 
         <NonSerialized()> Private _Parent As MarketCondition
         ''' <summary>The node that holds this one (set by Add and Load), or Nothing for a root.</summary>
@@ -275,12 +286,15 @@ Namespace Abstracts
                 Case OrderBase.EnumConditionFollowPrice.Mid : price = q.mid
                 Case Else : price = q.lastTrade
             End Select
+            Dim holds As Boolean
             Select Case ConditionType
-                Case EnumConditionTypes.QuoteAbove : r.Valid = price >= target
-                Case EnumConditionTypes.QuoteBelow : r.Valid = price <= target
-                Case Else : r.AddError(ConditionType.ToString & " is not a price condition.")
+                Case EnumConditionTypes.QuoteAbove : holds = price >= target
+                Case EnumConditionTypes.QuoteBelow : holds = price <= target
+                Case Else
+                    r.AddError(ConditionType.ToString & " is not a price condition.")
+                    Return r
             End Select
-            If Not r.Valid AndAlso Not r.HasErrors Then r.AddError(String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} has not reached {2}.", conditionFollowPrice, price, target))
+            If Not holds Then r.AddError(String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} has not reached {2}.", conditionFollowPrice, price, target))
             Return r
         End Function
 
@@ -292,10 +306,90 @@ Namespace Abstracts
                 r.AddError("No time to compare.")
                 Return r
             End If
-            r.Valid = d.TimeOfDay >= t1.TimeOfDay AndAlso (Not DateTime.TryParse(Value2, t2) OrElse d.TimeOfDay <= t2.TimeOfDay)
-            If Not r.Valid Then r.AddError(String.Format("{0:T} is outside the condition's time.", d))
+            If Not (d.TimeOfDay >= t1.TimeOfDay AndAlso (Not DateTime.TryParse(Value2, t2) OrElse d.TimeOfDay <= t2.TimeOfDay)) Then r.AddError(String.Format("{0:T} is outside the condition's time.", d))
             Return r
         End Function
+
+        ''' <summary>A NewsLastFound condition: the rank the news source n was last found with, compared by Operator with Value1 (and Value2).</summary>
+        Public Function GetConditionStatus(n As NewsSource) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            If Not CompareNumbers(n.Rank) Then r.AddError(String.Format(Globalization.CultureInfo.InvariantCulture, "The rank {0} of {1} does not meet the condition.", n.Rank, n.Title))
+            Return r
+        End Function
+
+        ''' <summary>
+        ''' A RunScript condition: the script (in the language of CodeType) is run by the program's
+        ''' scripting application (Master.Applications.Scripting) for the request e; it holds when
+        ''' the run has no errors and the script answers True.
+        ''' </summary>
+        Public Function GetConditionStatus(Script As String, Master As Object, e As MarketConditonRequestArgument) As MarketConditionStatus
+            Dim r As New MarketConditionStatus
+            Dim s As New Scripting.ScriptBase With {.Code = Script}
+            Select Case CodeType
+                Case EnumCodeType.CSharp : s.CodeType = Scripting.ScriptBase.EnumScriptingCodeType.CSharp
+                Case EnumCodeType.VisualBasic : s.CodeType = Scripting.ScriptBase.EnumScriptingCodeType.VisualBasic
+            End Select
+            Dim done As Scripting.ScriptBase = Master.Applications.Scripting.GetConditionResult(s, e)
+            r.DataResult = done.ReturnValue
+            If done.Errors.HasErrors Then
+                r.Errors.Add(done.Errors)
+            ElseIf Not (TypeOf done.ReturnValue Is Boolean AndAlso CBool(done.ReturnValue)) Then
+                r.AddError("The script did not answer True.")
+            End If
+            Return r
+        End Function
+
+        ''' <summary>Whether the number v meets the condition: v compared by Operator with Value1 (and Value2, for a range); False when Value1 is no number.</summary>
+        Public Function CompareNumbers(v As Decimal) As Boolean
+            Dim v1, v2 As Decimal
+            If Not Decimal.TryParse(Value1, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, v1) Then Return False
+            If CommonShared.RequiresSecondValue([Operator]) AndAlso Not Decimal.TryParse(Value2, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, v2) Then Return False
+            Return CommonShared.CompareValues(v, [Operator], v1, v2)
+        End Function
+
+        ''' <summary>
+        ''' After this node passed (m valid) under Parent_Disable_Sibling: its siblings are disabled
+        ''' and the results gathered before its own (the last one) are dropped, so it decides the
+        ''' group alone.
+        ''' </summary>
+        Public Sub ApplyDisableSiblingBehaviorRule(Siblings As ObjectModel.ObservableCollection(Of MarketCondition), m As MarketConditionStatus, Results As List(Of KeyValuePair(Of CommonShared.EnumBooleanOperatorTypes, Boolean)))
+            If m Is Nothing OrElse Not m.Valid Then Return
+            For Each c In Siblings
+                If c IsNot Me Then c.IsEnabled = False
+            Next
+            If Results.Count > 1 Then Results.RemoveRange(0, Results.Count - 1)
+        End Sub
+
+        ''' <summary>Records the current write time of the strategy link's file (once its children were taken from it).</summary>
+        Public Sub UpdateStrategyLinkModifed()
+            If Not String.IsNullOrEmpty(StrategyLinkLocation) AndAlso IO.File.Exists(StrategyLinkLocation) Then StrategyLinkModified = IO.File.GetLastWriteTimeUtc(StrategyLinkLocation)
+        End Sub
+
+        ''' <summary>Takes again, from their files, the children of every strategy link of this tree.</summary>
+        Public Sub UpdateStrategyLinks()
+            UpdateStrategyLinks(False)
+        End Sub
+
+        ''' <summary>Takes again the children of the strategy links of this tree whose file was written since they were last taken.</summary>
+        Public Sub UpdateStrategyLinkOnceOnlyIfRequired()
+            UpdateStrategyLinks(True)
+        End Sub
+
+        Private Sub UpdateStrategyLinks(OnlyIfModified As Boolean)
+            If ConditionType = EnumConditionTypes.StrategyLink AndAlso Not String.IsNullOrEmpty(StrategyLinkLocation) AndAlso IO.File.Exists(StrategyLinkLocation) Then
+                If Not OnlyIfModified OrElse IO.File.GetLastWriteTimeUtc(StrategyLinkLocation) <> StrategyLinkModified Then
+                    Dim f As New MarketCondition(XElement.Load(StrategyLinkLocation))
+                    Clear()
+                    For Each c In f.Items.ToList
+                        Add(c)
+                    Next
+                    UpdateStrategyLinkModifed()
+                End If
+            End If
+            For Each c In Items.ToList
+                c.UpdateStrategyLinks(OnlyIfModified)
+            Next
+        End Sub
 
         ''' <summary>Writes the strategy link, as its export does, over its file (StrategyLinkLocation); False when it can't be written.</summary>
         Public Function PublishStrategyLink() As Boolean

@@ -7,16 +7,18 @@ Namespace Abstracts
     Public Class MarketConditionStatus
         Inherits BaseAbstract
 
-        Public Property Valid As Boolean
         Public Property DataResult As Object
         Public Property IgnoreProcessing As Boolean
 
         Public Sub New()
         End Sub
 
-        Public Sub New(Valid As Boolean)
-            Me.Valid = Valid
-        End Sub
+        ''' <summary>Whether the condition holds: its evaluation added no errors.</summary>
+        Public ReadOnly Property Valid As Boolean
+            Get
+                Return Not Errors.HasErrors
+            End Get
+        End Property
 
         Public ReadOnly Property HasErrors As Boolean
             Get

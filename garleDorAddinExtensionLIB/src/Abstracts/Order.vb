@@ -320,6 +320,16 @@ Namespace Abstracts
             stopPrice = Math.Round(stopPrice / MinTick) * MinTick
         End Sub
 
+        ''' <summary>The rules applied as the order is handed to a broker: its prices on its quote's tick (MinTick).</summary>
+        Public Sub ApplyRulesJustBeforeOrderPlacement()
+            If Quote IsNot Nothing Then CorrectPrices(Quote.MinTick)
+        End Sub
+
+        ''' <summary>Readies the order for the queue once its account and broker are set: every leg takes them and its root (SyncIDInfo).</summary>
+        Public Sub ProcessPreOrderTask()
+            SyncIDInfo()
+        End Sub
+
         Public Function HasFilledOrders() As Boolean
             Return OrderHistory.Any(Function(h) h.IsCompletelyFilled) OrElse Orders.Any(Function(o) o.IsCompletelyFilled OrElse o.HasFilledOrders)
         End Function

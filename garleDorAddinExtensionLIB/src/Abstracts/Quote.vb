@@ -110,6 +110,12 @@ Namespace Abstracts
         Public Property MinTick As Decimal = 0.01D
         Public Property Multiplier As Decimal = 1D
         Public Property PendingApproval As Boolean
+        ''' <summary>Whether the quote came through a provider's update at least once.</summary>
+        Public Property ProcessedOnce As Boolean
+
+        Public Sub SetProcessedOnce(Value As Boolean)
+            ProcessedOnce = Value
+        End Sub
 
         Public Property optionUnderlier As String
         Public Property strikePrice As Decimal
@@ -128,6 +134,11 @@ Namespace Abstracts
         Public Sub New(symbol As String, type As EnumType)
             Me.symbol = symbol
             Me.type = type
+        End Sub
+
+        ''' <summary>A standard quote of the data route that the asking context (the master) runs on.</summary>
+        Public Sub New(symbol As String, e As Interfaces.IDataSourceContext)
+            Me.New(symbol, EnumType.Standard, e)
         End Sub
 
         ''' <summary>A quote of the data route (live, simulation ...) that the asking context runs on.</summary>
@@ -258,6 +269,13 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Quotes are the same when their symbols are.</summary>
+        ''' <summary>The symbol, as IsTheSame compares quotes.</summary>
+        Public Overrides ReadOnly Property RowID As String
+            Get
+                Return symbol
+            End Get
+        End Property
+
         Public Overrides Function IsTheSame(e As BaseAbstract) As Boolean
             Dim q = TryCast(e, Quote)
             Return q IsNot Nothing AndAlso CommonShared.StringEquals(q.symbol, symbol)

@@ -295,6 +295,11 @@ Namespace Abstracts
             Return GetPropertyDisplayName(Me, MemberName, True)
         End Function
 
+        ''' <summary>The name shown to the user for the property p of this object.</summary>
+        Function GetPropertyDisplayName(p As PropertyInfo) As String
+            Return GetPropertyDisplayName(Me, p.Name, True)
+        End Function
+
         ''' <summary>
         ''' Returns the name of this member that can be visible to the end user found the object passed in
         ''' </summary>

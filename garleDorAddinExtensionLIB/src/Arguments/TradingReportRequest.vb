@@ -4,7 +4,8 @@ Namespace Arguments
     Public Class TradingReportRequest
 
         Public Property Subject As String
-        Public Property Accounts As New List(Of Abstracts.Account)
+        ''' <summary>The IDs of the accounts covered.</summary>
+        Public Property Accounts As New List(Of String)
         Public Property MailAddresses As New List(Of System.Net.Mail.MailAddress)
 
     End Class

@@ -162,6 +162,40 @@ Namespace Data
             Return Interval < EnumBarInterval.Daily_1 OrElse Interval > SecondsBase
         End Function
 
+        ''' <summary>
+        ''' Whether the request is done with: the engine served it or gave up on it (IgnoreRequest)
+        ''' or it is marked for removal. Such a request no longer stands for data on its way, so
+        ''' it is purged and a new one may be made.
+        ''' </summary>
+        Public Function IsExpired() As Boolean
+            Return IgnoreRequest OrElse MarkedForRemoval
+        End Function
+
+        ''' <summary>
+        ''' Makes the interval and the time span fit each other, then sets the automatic times:
+        ''' a year's span takes daily bars, daily (or longer) bars take a year's span instead of a
+        ''' day's; the end becomes now (EST) and the start follows the span. Custom spans keep
+        ''' their times.
+        ''' </summary>
+        Public Sub NormalizeIntervalAndTimeSpan()
+            Select Case Time_Span
+                Case EnumBarTimeSpan.None, EnumBarTimeSpan.Custom_Day, EnumBarTimeSpan.CustomDates_Intraday
+                    Exit Sub
+                Case EnumBarTimeSpan.Year01
+                    If IsIntradayRequest() Then Interval = EnumBarInterval.Daily_1
+                Case Else
+                    If Not IsIntradayRequest() Then Time_Span = EnumBarTimeSpan.Year01
+            End Select
+            If UseAutoTimeSpanForEndTime Then EndTime = Abstracts.MarketMath.TimeEST
+            If UseAutoTimeSpanForStartTime Then
+                Select Case Time_Span
+                    Case EnumBarTimeSpan.Year01 : StartTime = EndTime.Date.AddYears(-1)
+                    Case EnumBarTimeSpan.Previous_Day_25000 : StartTime = Abstracts.MarketMath.IntraDayStartTime(EndTime.AddDays(-1))
+                    Case Else : StartTime = Abstracts.MarketMath.IntraDayStartTime(EndTime)
+                End Select
+            End If
+        End Sub
+
         ''' <summary>Copies the request's own settings from another request.</summary>
         Public Sub CopyRequestFrom(e As HistQuoteDataBaseRequest)
             If e Is Nothing Then Exit Sub

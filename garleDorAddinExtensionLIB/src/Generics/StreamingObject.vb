@@ -2,6 +2,7 @@ Namespace Generics
 
     ''' <summary>An item that arrived on a data stream (Source) and when it arrived.</summary>
     <Serializable()> Public Class StreamingObject(Of T)
+        Inherits Abstracts.SuperBaseAbstract
 
         Public Property Source As T
         Public Property Received As DateTime = Now

@@ -29,6 +29,7 @@ Public NotInheritable Class DataPoolManager
 
     Public Enum EnumServicesSubTypes
         Alerts = 100
+        InstructionsRequest = 101
         Quote = 200
         Quote_Pending_Approval = 201
         ProductLookup = 202
@@ -39,16 +40,22 @@ Public NotInheritable Class DataPoolManager
         OptionExpiredatesRequest = 207
         Equity_Top_List = 208
         Equity_Top_List_Request = 209
+        NewsRequest = 210
+        NewsStoryRequest = 211
+        GetSymbolLookupRequest = 212
         OrderList = 300
         OrderListRequest = 301
         Order_Que = 302
         Order_Que_Cancel = 303
         Prepared_Orders = 304
+        Order_Que_Delete = 305
         AccountList = 400
         AccountPositions = 401
         AccountPositionsRequest = 402
         AccountBalance = 403
         AccountBalanceRequest = 404
+        PortfolioRequest = 405
+        TransactionHistoryRequest = 406
         Charts = 410
         ChartsRequest = 411
         LimitOrderBook = 412
@@ -512,7 +519,7 @@ Public NotInheritable Class DataPoolManager
                                 lastL = 3
                             End If
 
-                            .ProcessOrderResponse(CType(dr.Data, OrderList), CType(dr.OriginalRequestObject, OrderBase))
+                            Master.Applications.Order.ProcessOrderResponse(CType(dr.Data, OrderList), CType(dr.OriginalRequestObject, OrderBase), tOrder)
 
                             lastL = 4
                         End With
@@ -1080,8 +1087,7 @@ Public NotInheritable Class DataPoolManager
                 PoolOfQuotes.Items.Add(eo.Source.Copy)
             Else
                 With tBaseQuote
-                    ' CopyFrom receives the streaming wrapper, not its Source.
-                    .CopyFrom(eo)
+                    .CopyFrom(eo.Source)
                 End With
             End If
         Next

@@ -1,0 +1,16 @@
+Namespace Global.A
+''' <summary>
+''' A holding of an account (accountholdings/holding): its figures, read from the child elements of
+''' the same names, and its instrument.
+''' </summary>
+Friend Class PC
+    Inherits NC
+
+    Public Property costbasis As Decimal
+    Public Property marketvalue As Decimal
+    Public Property purchaseprice As Decimal
+    Public Property qty As Decimal
+    Public Property instrument As New QC
+
+End Class
+End Namespace
