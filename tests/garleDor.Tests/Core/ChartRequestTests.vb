@@ -1,0 +1,33 @@
+Imports garleDor.Data
+Imports Xunit
+
+' A chart request is made to fit before the provider builds its address (and when the chart's
+' span changes), and a request the engine is done with no longer stands for data on its way.
+Public Class ChartRequestTests
+    <Fact>
+    Public Sub IntervalAndSpanAreMadeToFitAndTheAutomaticTimesFollowTheSpan()
+        Dim year As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01}
+        year.NormalizeIntervalAndTimeSpan()
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, year.Interval)
+        Assert.Equal(year.EndTime.Date.AddYears(-1), year.StartTime)
+
+        Dim today As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Today}
+        today.NormalizeIntervalAndTimeSpan()
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01, today.Time_Span)
+
+        Dim start As New Date(2026, 12, 14, 9, 30, 0), [end] As New Date(2026, 12, 14, 16, 0, 0)
+        Dim custom As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day, .StartTime = start, .EndTime = [end]}
+        custom.NormalizeIntervalAndTimeSpan()
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, custom.Interval)
+        Assert.Equal(start, custom.StartTime)
+        Assert.Equal([end], custom.EndTime)
+    End Sub
+
+    <Fact>
+    Public Sub ARequestExpiresOnceTheEngineIsDoneWithIt()
+        Dim pending As New HistQuoteDataBaseRequest
+        Assert.False(pending.IsExpired)
+        pending.IgnoreRequest = True
+        Assert.True(pending.IsExpired)
+    End Sub
+End Class
