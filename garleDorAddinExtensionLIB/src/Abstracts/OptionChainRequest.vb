@@ -1,10 +1,15 @@
 Namespace Abstracts
 
-    ''' <summary>A request for the option chain of an underlier (optionUnderlier) for one expiration and side (OptionType); with RequiresStrikesOnly just the strikes.</summary>
+    ''' <summary>A request for the option chain of an underlier (symbol) for one expiration and side (OptionType); with RequiresStrikesOnly just the strikes.</summary>
     <Serializable()> Public Class OptionChainRequest
-        Inherits Quote
+        Inherits OptionChainBase
 
-        Public Property RequiresStrikesOnly As Boolean
+        ''' <summary>The underlier whose chain is asked for (symbol).</summary>
+        Public ReadOnly Property optionUnderlier As String
+            Get
+                Return symbol
+            End Get
+        End Property
 
         ''' <summary>Requests for the same underlier, expiration and side are the same.</summary>
         Public Overrides Function IsTheSame(e As BaseAbstract) As Boolean
