@@ -16,6 +16,13 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>An account's row is its broker and number, which stay the same when the broker's list is fetched again or a layout is opened in a later session.</summary>
+        Public Overrides ReadOnly Property RowID As String
+            Get
+                Return BrokerID & "|" & accountID
+            End Get
+        End Property
+
         Public Function IsPracticeAccount() As Boolean
             Return OrderBase.IsPracticeAccount(accountID)
         End Function

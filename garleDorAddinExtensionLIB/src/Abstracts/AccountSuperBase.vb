@@ -13,13 +13,6 @@ Namespace Abstracts
         Public Property BrokerID As String
         Public Property TradingContextType As EnumTradingContextType
 
-        ''' <summary>The broker and the account number, which stay the same from one session to the next.</summary>
-        Public Overrides ReadOnly Property RowID As String
-            Get
-                Return BrokerID & "|" & accountID
-            End Get
-        End Property
-
     End Class
 
 End Namespace

@@ -24,14 +24,14 @@ Namespace Abstracts
             End Set
         End Property
 
-        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Key As String
-
-        ''' <summary>What identifies the object as a row of a pool or a list (its GUID, unless the type has a natural key).</summary>
+        ''' <summary>Which row of a pool or list this item is, for finding it again (DataPool.GetByRowID, a saved selection): by default its ItemGUID.</summary>
         <Display(AutoGenerateField:=False), Bindable(False)> Public Overridable ReadOnly Property RowID As String
             Get
                 Return ItemGUID
             End Get
         End Property
+
+        <Display(AutoGenerateField:=False), Bindable(False)> Public Property Key As String
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property IsDirty As Boolean
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property MarkedForRemoval As Boolean
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property DataSourceRoute As Addin.AddInDataApplication.EnumDataSourceRoute

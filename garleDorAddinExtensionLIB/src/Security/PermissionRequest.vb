@@ -6,6 +6,7 @@ Namespace Security
     ''' AlertBox only on screen. The host (PermissionsApplication) sends it and records the answer.
     ''' </summary>
     <Serializable()> Public Class PermissionRequest : Inherits Abstracts.BaseAbstract
+        Implements Interfaces.IAlert
 
         Public Enum EnumRequestType
             NoneSet = 0
@@ -41,7 +42,7 @@ Namespace Security
         Public Property PermissionRequestType As EnumRequestType
         Public Property PermissionState As EnumPermissionState
         Public Property Origin As EnumOrigin = EnumOrigin.Trading_Order
-        Public Property AlertSourceID As String
+        Public Property AlertSourceID As String Implements Interfaces.IAlert.AlertSourceID
         Public Property AlertTitle As String
         Public Property AccountID As String
 
