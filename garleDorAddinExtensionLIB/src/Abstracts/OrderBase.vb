@@ -336,7 +336,12 @@ Namespace Abstracts
         Public Property ProcessedQuantity As Decimal
 
         Public Function IsExpired() As Boolean
-            Return UseExpires AndAlso Now > Expires
+            Return IsExpired(Now)
+        End Function
+
+        ''' <summary>Whether the order has expired at the time d (the program's current time, a back-test's clock on its route).</summary>
+        Public Function IsExpired(d As DateTime) As Boolean
+            Return UseExpires AndAlso d > Expires
         End Function
 
         Public Function IsMarketPriceType() As Boolean

@@ -49,6 +49,15 @@ Public NotInheritable Class DataPool
         End Try
     End Function
 
+    ''' <summary>The items for which the condition holds, in a new collection (the pool is left as it is).</summary>
+    Public Function GetAllByInCondition(f As Func(Of BaseAbstract, Boolean)) As GSObservableCollection
+        Dim r As New GSObservableCollection
+        For Each x In Me.Items.ToList
+            If x IsNot Nothing AndAlso f(x) Then r.Add(x)
+        Next
+        Return r
+    End Function
+
 #Region "RemoveByDataOwnerKey"
 
     ''' <summary>
