@@ -91,7 +91,7 @@ Namespace Core
         ''' </summary>
         Private Function ProcessAlert(ByVal A As AlertItem, ByVal B As AddInDataApplication.EnumDataSourceRoute) As Boolean
             If A.MarketConditions.HasConditions Then
-                Return Master.Applications.Conditions.GetConditionStatus(New MarketConditonRequestArgument(A.MarketConditions, Nothing, B, Nothing, A.ItemGUID)).Valid
+                Return Master.Applications.Conditions.GetConditionStatusDirect(A.MarketConditions, Nothing, B, New MarketConditonRequestArgument({A.MarketConditions}, Nothing, B, Nothing, A.ItemGUID)).Valid
             End If
         End Function
 

@@ -36,7 +36,8 @@ Namespace Abstracts
         Public Property IsOnline As Boolean = True
         Public Property IsProcessing As Boolean
         Public Property LastUpdated As DateTime
-        Public Property MarketConditions As New ObjectModel.ObservableCollection(Of MarketCondition)
+        ''' <summary>The root of the alert's condition tree (as the condition form edits it).</summary>
+        Public Property MarketConditions As New MarketCondition
         ''' <summary>A message given by the program (an order fill) instead of the one made from the conditions.</summary>
         Public Property EmailMessage As String
 
@@ -66,7 +67,7 @@ Namespace Abstracts
             Dim sb As New Text.StringBuilder
             sb.AppendLine("Alert: " & Title)
             sb.AppendLine("Time: " & Now.ToString("G", Globalization.CultureInfo.InvariantCulture))
-            For Each c In MarketConditions
+            For Each c In MarketConditions.Items
                 sb.AppendLine(" - " & c.Title)
             Next
             Return sb.ToString
@@ -109,21 +110,15 @@ Namespace Abstracts
 
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
-            Dim c = CreateNewXElement("MarketConditions")
-            For Each m In MarketConditions
-                c.Add(m.Save)
-            Next
-            x.Add(c)
+            SaveToByKey(x, "MarketConditions", MarketConditions.Save)
             Return x
         End Function
 
         Public Overrides Sub Load(e As XElement)
             MyBase.Load(e)
-            MarketConditions = New ObjectModel.ObservableCollection(Of MarketCondition)
-            If e.Element("MarketConditions") Is Nothing Then Exit Sub
-            For Each m In e.Element("MarketConditions").Elements
-                MarketConditions.Add(New MarketCondition(m))
-            Next
+            MarketConditions = New MarketCondition
+            Dim m = GetLoadByKey(e, "MarketConditions")
+            If m IsNot Nothing Then MarketConditions.Load(m)
         End Sub
 
     End Class
