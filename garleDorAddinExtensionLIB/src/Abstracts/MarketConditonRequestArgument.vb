@@ -8,7 +8,7 @@ Namespace Abstracts
     Public Class MarketConditonRequestArgument
         Inherits BaseAbstract
 
-        Public Property Items As IList(Of MarketCondition) = New List(Of MarketCondition)
+        Public Property Items As IList(Of MarketCondition) = New ObjectModel.ObservableCollection(Of MarketCondition)
         Public Property Quote As Quote
         Public Property ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute
         Public Property Order As Order
@@ -45,7 +45,7 @@ Namespace Abstracts
         End Sub
 
         Public Sub New(Items As IEnumerable(Of MarketCondition), Quote As Quote, ContextRoute As Addin.AddInDataApplication.EnumDataSourceRoute, Order As Order, StrategyGUID As String, Optional ValueOverrides As Object = Nothing)
-            If Items IsNot Nothing Then Me.Items = Items.ToList
+            If Items IsNot Nothing Then Me.Items = New ObjectModel.ObservableCollection(Of MarketCondition)(Items)
             Me.Quote = Quote
             Me.ContextRoute = ContextRoute
             Me.Order = Order
