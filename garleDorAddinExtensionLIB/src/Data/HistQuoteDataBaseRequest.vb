@@ -172,19 +172,23 @@ Namespace Data
         End Function
 
         ''' <summary>
-        ''' Makes the interval and the time span fit each other, then sets the automatic times:
-        ''' a year's span takes daily bars, daily (or longer) bars take a year's span instead of a
-        ''' day's; the end becomes now (EST) and the start follows the span. Custom spans keep
-        ''' their times.
+        ''' Makes the interval fit the time span, then sets the automatic times: a year of
+        ''' intraday bars becomes daily bars, bars of a day or longer over a span of a day (or
+        ''' less) become 5-minute bars; the end becomes now (EST) and the start follows the span.
+        ''' Custom spans keep their times.
         ''' </summary>
         Public Sub NormalizeIntervalAndTimeSpan()
             Select Case Time_Span
-                Case EnumBarTimeSpan.None, EnumBarTimeSpan.Custom_Day, EnumBarTimeSpan.CustomDates_Intraday
-                    Exit Sub
                 Case EnumBarTimeSpan.Year01
                     If IsIntradayRequest() Then Interval = EnumBarInterval.Daily_1
-                Case Else
-                    If Not IsIntradayRequest() Then Time_Span = EnumBarTimeSpan.Year01
+                Case EnumBarTimeSpan.Today, EnumBarTimeSpan.Day, EnumBarTimeSpan.Regular_Market_Hours_Only, EnumBarTimeSpan.CustomDates_Intraday,
+                     EnumBarTimeSpan.LiveCharting, EnumBarTimeSpan.Custom_Day, EnumBarTimeSpan.Seconds, EnumBarTimeSpan.Minutes,
+                     EnumBarTimeSpan.Hours, EnumBarTimeSpan.Previous_Day_25000
+                    If Not IsIntradayRequest() Then Interval = EnumBarInterval.MiniTick_5
+            End Select
+            Select Case Time_Span
+                Case EnumBarTimeSpan.None, EnumBarTimeSpan.Custom_Day, EnumBarTimeSpan.CustomDates_Intraday, EnumBarTimeSpan.Special_Defined_Period
+                    Exit Sub
             End Select
             If UseAutoTimeSpanForEndTime Then EndTime = Abstracts.MarketMath.TimeEST
             If UseAutoTimeSpanForStartTime Then

@@ -13,12 +13,13 @@ Public Class ChartRequestTests
 
         Dim today As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Today}
         today.NormalizeIntervalAndTimeSpan()
-        Assert.Equal(HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01, today.Time_Span)
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5, today.Interval)
+        Assert.Equal(today.EndTime.Date.AddHours(9.5), today.StartTime)
 
         Dim start As New Date(2026, 12, 14, 9, 30, 0), [end] As New Date(2026, 12, 14, 16, 0, 0)
-        Dim custom As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day, .StartTime = start, .EndTime = [end]}
+        Dim custom As New HistQuoteDataBaseRequest With {.Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_1, .Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day, .StartTime = start, .EndTime = [end]}
         custom.NormalizeIntervalAndTimeSpan()
-        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.Daily_1, custom.Interval)
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_1, custom.Interval)
         Assert.Equal(start, custom.StartTime)
         Assert.Equal([end], custom.EndTime)
     End Sub
