@@ -39,6 +39,17 @@ Public Class ConditionRulesTests
     End Sub
 
     <Fact>
+    Public Sub AnAlertKeepsItsConditionTreeInItsStore()
+        Dim alert As New AlertItem With {.Title = "Gap"}
+        alert.MarketConditions.Add(New MarketCondition With {.Title = "Above 10", .ConditionType = MarketCondition.EnumConditionTypes.QuoteAbove, .Value1 = "10"})
+        Dim back As New AlertItem
+        back.Load(alert.Save)
+        Assert.True(back.MarketConditions.HasConditions)
+        Assert.Equal("Above 10", back.MarketConditions.Items.Single.Title)
+        Assert.Contains("Above 10", back.GetEmailMessage)
+    End Sub
+
+    <Fact>
     Public Sub AStrategyLinkTakesItsFilesChildrenAgainOnlyOnceTheFileChanged()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xml")
         Try
