@@ -243,7 +243,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 
     Friend ReadOnly Property Master() As Core.MasterApplication
         Get
-            Return AppDesk.GetMaster
+            Return DD.GetMaster
         End Get
     End Property
 
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
             ' Items are cleared on the copy rather than on the tree's condition, so only the node
             ' itself goes to the clipboard.
             s.Items.Clear()
-            ClipboardManager.SetText(s)
+            Helpers.ClipboardHelper.SetText(s)
         Catch ex As Exception
 
         End Try
@@ -919,12 +919,12 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 #Region "Save and Load Conditions"
 
     Private Sub btnSaveCondition_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveCondition.Click
-        AppDesk.GetMaster.Applications.IO.Export(Me._SelectedMarketCondition)
+        DD.GetMaster.Applications.IO.Export(Me._SelectedMarketCondition)
     End Sub
 
     Private Sub btnLoadCondition_Click(sender As Object, e As RoutedEventArgs) Handles btnLoadCondition.Click
         Dim c As New MarketCondition
-        If AppDesk.GetMaster.Applications.IO.Import(c) = True Then
+        If DD.GetMaster.Applications.IO.Import(c) = True Then
             ImportCondition(c)
         End If
     End Sub

@@ -513,7 +513,7 @@ Partial Public NotInheritable Class OptionOrderLine
                             Case Abstracts.OptionConfigurationLegRuleBase.EnumSourceDependency.Global
 
                             Case Abstracts.OptionConfigurationLegRuleBase.EnumSourceDependency.Dependent
-                                If _oLine._OptionConfiguration.OrderIndex = _edep.Order_Type_Dependency_Index Then SetupPutCallType(_edep.Order_Type_Behavior, _oLine)
+                                If _oLine._OptionConfiguration.OrderIndex = _edep.Options_Type_Dependency_Index Then SetupPutCallType(_edep.Options_Type_Behavior, _oLine)
                         End Select
                     End If
                     UpdateOption()

@@ -78,6 +78,9 @@ Namespace Abstracts
             Inverse_Action_Same_Type
             Inverse_Action_Inverse_Type
             Equidistant
+            Same_Type_Inverse_Position
+            Same_Type_Same_Position
+            Same_Type_Important_Lot_Same_Position
         End Enum
 
         <Display(Description:="Specifies how the leg will behave/set when the dependant source is changed.")>

@@ -207,6 +207,47 @@ Namespace Abstracts
             Items.Clear()
         End Sub
 
+        ''' <summary>A root the program builds for a form (IsRootSystemType) is never removed.</summary>
+        Public Function CanDelete() As Boolean
+            Return Not IsRootSystemType
+        End Function
+
+        Public Overrides Function IsValid() As Boolean
+            Return IsValid(True)
+        End Function
+
+        ''' <summary>
+        ''' Whether the node (with Deep, its enabled children too) can be run: an add-in condition
+        ''' needs its add-in and input, a price or time condition its value, a script its code, and a
+        ''' strategy link no link back to a file above it. The problems found are in Errors.
+        ''' </summary>
+        Public Overloads Function IsValid(Deep As Boolean) As Boolean
+            Errors.Clear()
+            Select Case ConditionType
+                Case EnumConditionTypes.ScriptStrategyType, EnumConditionTypes.Data_Mining, EnumConditionTypes.AddinStrategy,
+                     EnumConditionTypes.IndicatorTDI, EnumConditionTypes.IndicatorMACD, EnumConditionTypes.IndicatorRSI, EnumConditionTypes.IndicatorStochastic,
+                     EnumConditionTypes.DynamicStrategyTDIBoundries, EnumConditionTypes.IndicatorDMITrend, EnumConditionTypes.FXPowerTrend,
+                     EnumConditionTypes.ATRIndicator, EnumConditionTypes.NumericConditions
+                    If Addin Is Nothing Then
+                        Errors.Add(String.Format("{0}: there is no addin associated with condition.", Title))
+                    ElseIf Input Is Nothing Then
+                        Errors.Add(String.Format("{0}: the addin has no input.", Title))
+                    End If
+                Case EnumConditionTypes.QuoteAbove, EnumConditionTypes.QuoteBelow, EnumConditionTypes.TimeNow
+                    If String.IsNullOrWhiteSpace(Value1) Then Errors.Add(String.Format("{0}: no value to compare.", Title))
+                Case EnumConditionTypes.RunScript
+                    If String.IsNullOrWhiteSpace(Code) Then Errors.Add(String.Format("{0}: no script to run.", Title))
+                Case EnumConditionTypes.StrategyLink
+                    If HasReciprocalLinks() Then Errors.Add(String.Format("{0}: a child links to the file of a strategy link above it.", Title))
+            End Select
+            If Deep Then
+                For Each c In Items.Where(Function(i) i.IsEnabled)
+                    If Not c.IsValid(True) Then Errors.Add(c.Errors)
+                Next
+            End If
+            Return Not Errors.HasErrors
+        End Function
+
         Public Function HasConditions() As Boolean
             Return Items IsNot Nothing AndAlso Items.Count > 0
         End Function
