@@ -10,8 +10,18 @@ Partial Public NotInheritable Class gsTT_Conditions_Manager
 
     Public Property ItemGUID As String = Guid.NewGuid.ToString Implements ISubscribe.ItemGUID
 
+    ''' <summary>The view shows copies of the program's global and custom conditions; its changes are written back to them.</summary>
     Public Sub New()
         InitializeComponent()
+        ConditionForm_Advanced1.LoadConditionsFromMaster()
+    End Sub
+
+    Private Sub ConditionForm_Advanced1_OnSave() Handles ConditionForm_Advanced1.OnSave, ConditionForm_Advanced1.OnConditionChanged
+        With DD.GetMaster.Applications.Conditions
+            .ConditionRoot = CType(ConditionForm_Advanced1.RootCondition.Copy, Abstracts.MarketCondition)
+            .SyncGlobalConditions()
+            .SaveChanges()
+        End With
     End Sub
 
     Public ReadOnly Property WindowSetup As Abstracts.WindowsSetup Implements IWindowsSetup.WindowSetup
