@@ -18,11 +18,11 @@ Namespace Abstracts
             MyBase.New(e)
         End Sub
 
-        Public Property Title As String
-        Public Property Description As String
-        Public Property Icon_Image As String
-        Public Property StrategySummary As String
-        Public Property Warning As String
+        <Bindable(True)> Public Property Title As String
+        <Bindable(True)> Public Property Description As String
+        <Bindable(True)> Public Property Icon_Image As String
+        <Bindable(True)> Public Property StrategySummary As String
+        <Bindable(True)> Public Property Warning As String
 
         Public Function HasDescription() As Boolean
             Return Description <> Nothing

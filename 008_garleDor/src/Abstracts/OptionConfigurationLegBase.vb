@@ -10,12 +10,12 @@ Namespace Abstracts
     Public Class OptionConfigurationLegBase
         Inherits OptionConfigurationBase
 
-        Public Property Use_Global_Symbol As Boolean = True
-        Public Property Replicate_Order_Leg As Boolean
-        Public Property Replicate_Count As Integer = 1
+        <Bindable(True)> Public Property Use_Global_Symbol As Boolean = True
+        <Bindable(True)> Public Property Replicate_Order_Leg As Boolean
+        <Bindable(True)> Public Property Replicate_Count As Integer = 1
         ''' <summary>Whether the order line of this leg shows its title row and the quote grid's column header.</summary>
-        Public Property ShowHeader As Boolean = True
-        Public Property HideSymbolColumn As Boolean
+        <Bindable(True)> Public Property ShowHeader As Boolean = True
+        <Bindable(True)> Public Property HideSymbolColumn As Boolean
 
         Public Function IsOption() As Boolean
             Return ConditionGroup = EnumOptionConfigurationType.enum_OptionConfiguration_Option_Leg
