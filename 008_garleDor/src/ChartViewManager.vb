@@ -43,22 +43,11 @@ Public NotInheritable Class ChartViewManager
     End Sub
 
     ''' <summary>
-    ''' Fits the interval to the time span, then tells the listeners which of the two changed
-    ''' since the last call: a year of intraday bars becomes daily bars, and bars of a day or
-    ''' longer over a one-day span become 5-minute bars.
+    ''' Fits the interval to the time span (the request's own rule), then tells the listeners which
+    ''' of the two changed since the last call.
     ''' </summary>
-    Friend Sub NormalizeIntervalAndTimeSpan()
-        Dim isDailyOrLonger As Boolean = Not IsIntradayRequest()
-        Select Case Time_Span
-            Case Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Year01
-                If Not isDailyOrLonger Then Interval = Data.HistQuoteDataBaseRequest.EnumBarInterval.Daily_1
-            Case Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Today, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Day,
-                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Regular_Market_Hours_Only, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.CustomDates_Intraday,
-                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.LiveCharting, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Custom_Day,
-                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Seconds, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Minutes,
-                 Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Hours, Data.HistQuoteDataBaseRequest.EnumBarTimeSpan.Previous_Day_25000
-                If isDailyOrLonger Then Interval = Data.HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5
-        End Select
+    Public Overrides Sub NormalizeIntervalAndTimeSpan()
+        MyBase.NormalizeIntervalAndTimeSpan()
 
         Dim timeSpanChanged As Boolean = Time_Span <> _NormalizedTimeSpan
         Dim intervalChanged As Boolean = Interval <> _NormalizedInterval

@@ -177,7 +177,7 @@ Namespace Data
         ''' less) become 5-minute bars; the end becomes now (EST) and the start follows the span.
         ''' Custom spans keep their times.
         ''' </summary>
-        Public Sub NormalizeIntervalAndTimeSpan()
+        Public Overridable Sub NormalizeIntervalAndTimeSpan()
             Select Case Time_Span
                 Case EnumBarTimeSpan.Year01
                     If IsIntradayRequest() Then Interval = EnumBarInterval.Daily_1
