@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The kinds of order event the program tracks for Linx clients. The order application sends
-''' OrderCancelled, OrderRejected and OrderPlaced to the subscribed clients and ignores the others.
+''' OrderCancelled, OrderRejected and OrderPlaced to the subscribed clients; the LinxClientCallBackEvent*
+''' names are the same three events under the names the order responses use.
 ''' </summary>
 Public NotInheritable Class LinxClientCallBackEvent
 
@@ -8,9 +9,9 @@ Public NotInheritable Class LinxClientCallBackEvent
         OrderCancelled
         OrderRejected
         OrderPlaced
-        LinxClientCallBackEventRejected
-        LinxClientCallBackEventCancel
-        LinxClientCallBackEventSuccess
+        LinxClientCallBackEventRejected = OrderRejected
+        LinxClientCallBackEventCancel = OrderCancelled
+        LinxClientCallBackEventSuccess = OrderPlaced
     End Enum
 
 End Class

@@ -182,7 +182,7 @@ Partial Public NotInheritable Class OrderApplication
 
         If o IsNot Nothing Then
 
-            o.Items.Where(Function(a) TryCast(a, AccountBase)?.IsPracticeAccount).ToList.ForEach(Sub(x) o.Items.Remove(x, True))
+            o.Items.Where(Function(a) TryCast(a, AccountBase)?.IsPracticeAccount).ToList.ForEach(Sub(x) o.Items.Remove(x))
 
         End If
     End Sub
@@ -243,9 +243,8 @@ Partial Public NotInheritable Class OrderApplication
 
             Dim dtl As New List(Of Integer)
             With dtl
-                .Add(DataPoolManager.EnumServicesSubTypes.NDR_Order_Queued)
-                .Add(DataPoolManager.EnumServicesSubTypes.NDR_OrderList_Executed)
-                .Add(DataPoolManager.EnumServicesSubTypes.NDR_OrderList_Cancelled)
+                .Add(DataPoolManager.EnumServicesSubTypes.Order_Que)
+                .Add(DataPoolManager.EnumServicesSubTypes.OrderList)
             End With
 
 
@@ -255,7 +254,7 @@ Partial Public NotInheritable Class OrderApplication
 
                     For Each x In dtl
 
-                        Dim _DataPool As DataPool = Master.DataManager(CType(x, DataPoolManager.EnumServicesSubTypes)).Where(Function(k As KeyValuePair(Of String, DataPool)) TryCast(k.Value?.SourceObject, AccountBase)?.accountID = o.accountID).FirstOrDefault.Value
+                        Dim _DataPool As DataPool = Master.DataManager(CType(x, DataPoolManager.EnumServicesSubTypes)).Where(Function(k As KeyValuePair(Of String, DataPool)) k.Key = o.accountID).FirstOrDefault.Value
 
                         If _DataPool IsNot Nothing Then
                             RemovePracticeListData(_DataPool)
@@ -348,7 +347,7 @@ Partial Public NotInheritable Class OrderApplication
                                             ProcessNewOrderData(o)
 
                                             'Place A reject status on the main record
-                                            o.RequestCancel()
+                                            .RequestCancel()
                                             o.MarkForRemoval()
                                             o.MarkIsDirty()
                                             ProcessAccountGroupedOrders = True
@@ -526,6 +525,7 @@ Partial Public NotInheritable Class OrderApplication
 
                                                                                                                  .DropAllOrdersInStrategy()
                                                                                                                  .DropAllConditions()
+                                                                                                                 .LastAssociatedOrderStatus = OrderBase.EnumOrderStatus.AllOrdersCancelledByConditions
 
 
                                                                                                              End With
@@ -623,7 +623,7 @@ Partial Public NotInheritable Class OrderApplication
             Select Case t
 
                 Case OrderCommand.EnumOrderCommands.Cancel, OrderCommand.EnumOrderCommands.CancelAll
-                    CancelOrder(o, s)
+                    CancelOrder(CType(o, OrderBase), s)
 
                 Case OrderCommand.EnumOrderCommands.Modify
 

@@ -30,7 +30,7 @@ Namespace Core
             If (o.UseExpires AndAlso o.IsExpired(Master.GetCurrentTime) AndAlso o.CanCancel) Then
 
                 '//dont kill all children, let on raice cancel decide
-                If (Not o.IsFolder OrElse o.LastAssociatedOrderStatus <> Data.DataContainers.DataPoolManager.AssociatedOrderStatus.AllOrdersCancelledByConditions) _
+                If (Not o.IsFolder OrElse o.LastAssociatedOrderStatus <> OrderBase.EnumOrderStatus.AllOrdersCancelledByConditions) _
                     Then
 
                     '//DEV-3723 unable to replace order because the order automatically cancels after a certain period of time
@@ -56,7 +56,7 @@ Namespace Core
             If o.HasSelectionSymbols Then
                 ' A failed symbol condition stops evaluation before cancel conditions are looked
                 ' at.
-                Dim res2 As MarketConditionStatus = GetIsThisSymbolWhatSymbolConditionStatus(o)
+                Dim res2 As MarketConditionStatus = SymbolSelector(o)
                 canConvert = res2.Valid
                 If Not canConvert Then Return canConvert
             End If
@@ -378,7 +378,7 @@ Namespace Core
                 res.Errors.Add(String.Format("No Order found with ACCT# {0} & ItemGUID {1}.", AccountID, ItemGUID))
                 Return res
             End If
-            Return CancelOrder(queued)
+            Return CancelOrder(CType(queued, OrderBase))
         End Function
 
         Public Function CancelOrder(o As OrderBase) As BasicResponse
@@ -478,7 +478,7 @@ Namespace Core
                                 request.CancelledOrderBehavior = OrderBase.EnumCancelledOrderBehavior.Repeat
                             End If
                             'send a request to CancelOrder
-                            SaveToDataManagerPool(request,
+                            AddToPool(request,
                                                   Data.DataContainers.DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
                         End If
                     End If
@@ -771,7 +771,7 @@ Namespace Core
 
         Friend Function GetCounterAccountPositions(o As Abstracts.OrderBase) As IEnumerable(Of BaseAbstract)
             Try
-                Return ToList(Master.DataManager.PoolOfAccountPositions(o.accountID).Items.Where(AddressOf FindRootCounterPosition))
+                Return ToList(Master.DataManager.PoolOfAccountPositions(o.accountID).Items.Where(Function(p) FindRootCounterPosition(p, o)))
             Catch
                 ' Failure returns Nothing here, not an empty list, so callers must check for
                 ' Nothing.

@@ -114,7 +114,7 @@ Namespace Core
                     Else
                         'here we must check any possibility of a syymbol selector
                         If o.HasSelectionSymbols AndAlso o.SymbolSelector.Filter = SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.SelectorCurrentSymbol Then
-                            Dim nSymbols = GetResolvedSymbolsFromSymbolSelectors(o.SymbolSelector)
+                            Dim nSymbols = GetPriceFromSymbolSelector(o.SymbolSelector)
                             If nSymbols IsNot Nothing And nSymbols.Any Then
                                 ' The selector is dropped before copying, so the per-symbol clones
                                 ' carry no selector and are not expanded again. The original order
@@ -163,7 +163,7 @@ Namespace Core
         End Function
 
         Public Overrides Sub [Start]()
-            OrderProccess()
+            LoadAllData()
         End Sub
 
         ''' <summary>
@@ -255,9 +255,9 @@ Namespace Core
                         RemoveOrderbaseFromPendingBuffer(Response)
                         If OriginalOrder.IsRobotOrder Then Master.Applications.Robot.ProcessOrderResponse(Response, OriginalOrder, False)
                         If Response.IsRejected Then
-                            SendCallBack(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventRejected)
+                            ExecuteApplicationEventTracking(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventRejected)
                         Else
-                            SendCallBack(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventCancel)
+                            ExecuteApplicationEventTracking(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventCancel)
                         End If
                         Exit Sub
                     End If
@@ -323,7 +323,7 @@ Namespace Core
 
                 ' Sent for fills, partial fills and silent rejects or cancels alike. If anything
                 ' above throws, the empty Catch means no callback is sent.
-                SendCallBack(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventSuccess)
+                ExecuteApplicationEventTracking(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventSuccess)
             Catch
             End Try
 
@@ -344,8 +344,8 @@ Namespace Core
             Dim l As List(Of BaseAbstract)
             ' ToList snapshots the pools so processing can alter them during the loop.
             For Each kvp In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que).ToList
-                l = (From om As BaseAbstract In kvp.Value.Items Where om IsNot Nothing AndAlso om.IsPracticeAccount = True).ToList
-                l.ForEach(AddressOf ProcessPracticeOrder)
+                l = (From om As BaseAbstract In kvp.Value.Items Where om IsNot Nothing AndAlso CType(om, AccountBase).IsPracticeAccount = True).ToList
+                l.ForEach(AddressOf ProcessNonFolderPracticeOrdersInQue)
             Next
         End Sub
 
@@ -358,7 +358,7 @@ Namespace Core
                 Try
                     Dim l = p.Items.Where(Function(o As Order) o IsNot Nothing AndAlso o.IsPracticeAccount).ToList
 
-                    l.ForEach(AddressOf ProcessPracticeOrder)
+                    l.ForEach(AddressOf ProcessNonFolderPracticeOrdersInQue)
                 Catch ex As Exception
 
                 End Try
@@ -407,7 +407,7 @@ Namespace Core
                 ' Null positions are skipped. An exception stops the remaining closes and is
                 ' returned as an error.
                 Dim l = (From pp As BaseAbstract In Master.DataManager.PoolOfAccountPositions(accountID).Items Where pp IsNot Nothing).ToList
-                l.ForEach(AddressOf ProcessClosingPositionOrder)
+                l.ForEach(AddressOf SetPositionToZero)
             Catch ex As Exception
                 rsp.AddError(ex)
             End Try

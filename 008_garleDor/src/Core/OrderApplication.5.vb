@@ -232,7 +232,7 @@ Partial Public NotInheritable Class OrderApplication
                 If addin.SupportsSymbolAvoidance AndAlso .AvoidOrdersInQueueWithSameSymbol Then
                     ' Only other queued orders count, with the current order excluded by GUID, and
                     ' only those whose symbol equals this order's current symbol.
-                    avoidSymbols.AddRange(Master.DataManager.PoolOfOrderQue(A.accountID).Items.Where(Function(a1 As BaseAbstract) StringNotEquals(a1.ItemGUID, A.ItemGUID) AndAlso StringEquals(A.symbol, DirectCast(a1, Order).symbol)).Select(Function(u As Order) u.symbol).Distinct().ToList())
+                    avoidSymbols.AddRange(Master.DataManager.PoolOfOrderQue(A.accountID).Items.Where(Function(a1 As BaseAbstract) Not StringEquals(a1.ItemGUID, A.ItemGUID) AndAlso StringEquals(A.symbol, DirectCast(a1, Order).symbol)).Select(Function(u As Order) u.symbol).Distinct().ToList())
                 End If
             Catch ex As Exception
                 status.Errors.Add("Collection is use")

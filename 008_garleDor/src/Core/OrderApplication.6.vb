@@ -120,7 +120,7 @@ Partial Public NotInheritable Class OrderApplication
     Function RemoveCancelledOrders() As BasicResponse Implements IAddInOrderApplicationInterface.RemoveCancelledOrders
         Dim Response As New BasicResponse
         Try
-            For Each pool In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.OrderList)
+            For Each pool In Master.DataManager(DataPoolManager.EnumServicesSubTypes.OrderList)
                 ' Orders are only marked inside the loop. Removal happens once per pool after the
                 ' pass is done.
                 pool.Value.Items.ForLoopSafeForRemoval(Sub(o As Abstracts.OrderList)

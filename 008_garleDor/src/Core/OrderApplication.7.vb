@@ -65,7 +65,7 @@ Partial Public NotInheritable Class OrderApplication
 
                 Case EnumOrderDatPointType.LINKED_ORDERS_COUNT
 
-                    Dim linkedRootOrder = GetLinkedRootOrder(e.AssociatedOrder)
+                    Dim linkedRootOrder = GetRootOrderPerAssociatedOrder(e.AssociatedOrder)
 
                     ' Orders are linked when their associatedRootOrderId equals the root order's
                     ' orderId.
@@ -73,13 +73,13 @@ Partial Public NotInheritable Class OrderApplication
 
                 Case EnumOrderDatPointType.LINKED_OPEN_ORDERS_COUNT
 
-                    Dim linkedRootOrder = GetLinkedRootOrder(e.AssociatedOrder)
+                    Dim linkedRootOrder = GetRootOrderPerAssociatedOrder(e.AssociatedOrder)
 
                     response.Data = CDec(Master.DataManager.PoolOfOrderList(e.accountID).Items.Where(Function(a) CType(a, OrderList).associatedRootOrderId = linkedRootOrder.orderId AndAlso CType(a, OrderList).orderStatus = EnumOrderStatus.AtExchange).Count())
 
                 Case EnumOrderDatPointType.LINKED_OPEN_ORDERS_COUNT_ENTERING
 
-                    Dim linkedRootOrder = GetLinkedRootOrder(e.AssociatedOrder)
+                    Dim linkedRootOrder = GetRootOrderPerAssociatedOrder(e.AssociatedOrder)
 
                     response.Data = CDec(Master.DataManager.PoolOfOrderList(e.accountID).Items.Where(Function(a) CType(a, OrderList).associatedRootOrderId = linkedRootOrder.orderId AndAlso CType(a, OrderList).orderStatus = EnumOrderStatus.AtExchange AndAlso CType(a, OrderList).IsEnteringTrade()).Count())
 
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class OrderApplication
 
                 Case EnumOrderDatPointType.LINKED_POSITION_COUNT
 
-                    Dim linkedRootOrder = GetLinkedRootOrder(e.AssociatedOrder)
+                    Dim linkedRootOrder = GetRootOrderPerAssociatedOrder(e.AssociatedOrder)
 
                     ' A position counts as linked when it has the same symbol as the linked root
                     ' order.

@@ -60,7 +60,7 @@ Namespace Core
         Public Function GetQueuedOrderByGUIDDirect(GUID As String, AccountId As String) As Order
             Try
                 ' Any failure in the lookup returns Nothing.
-                Return CType(Master.DataManager.PoolOfOrderQue(AccountId).Items.FirstOrDefault(Function(p) p.GUID = GUID), Order)
+                Return CType(Master.DataManager.PoolOfOrderQue(AccountId).Items.FirstOrDefault(Function(p) p.ItemGUID = GUID), Order)
             Catch ex As Exception
                 Return Nothing
             End Try
@@ -191,7 +191,7 @@ Namespace Core
                 Else
                     'Clear permissions for entry
                     If CheckOrder.IsEnteringTrade AndAlso Not QueOrder.HasPermission Then
-                        ClearPermissions(QueOrder, CheckOrder)
+                        PermissionCheck(QueOrder, CheckOrder)
                         If Not QueOrder.HasPermission Then
                             'Parent of the OCO is not allowed, because entering trade is not allowed
                             Return
@@ -224,7 +224,7 @@ Namespace Core
                         ' unless it is a linked order with condition.
                         childOrderCopy.orderId = GetNextPracticeOrderID() 'Yes, this one we do take here.
 
-                        If childOrderCopy.priceType <> Abstracts.Order.EnumPriceTypes.Linked_Order_With_Condition Then
+                        If childOrderCopy.priceType <> Abstracts.Order.EnumPriceType.Linked_Order_With_Condition Then
                             QueOrder.AddAssociatedOrderNumber(childOrderCopy.orderId, childOrderCopy)
                         End If
                         QueOrder.IgnoreAssociatedOrderNumber = False
@@ -253,7 +253,7 @@ Namespace Core
                     ' Linked orders with condition are neither recorded in history nor queued.
                     ' Instead the folders are unpacked so their inner orders become the next
                     ' candidates.
-                    If childOrderCopy.priceType <> Abstracts.Order.EnumPriceTypes.Linked_Order_With_Condition Then
+                    If childOrderCopy.priceType <> Abstracts.Order.EnumPriceType.Linked_Order_With_Condition Then
                         QueOrder.AddOrderHistory(childOrderCopy)
                     End If
 
@@ -265,7 +265,7 @@ Namespace Core
                             Case Abstracts.OrderBase.EnumPendingOrderBehavior.KeepPending
                                 QueOrder.LastAssociatedOrderStatus = Abstracts.OrderBase.EnumOrderStatus.Pending
                         End Select
-                        If childOrderCopy.priceType = Abstracts.Order.EnumPriceTypes.Linked_Order_With_Condition Then
+                        If childOrderCopy.priceType = Abstracts.Order.EnumPriceType.Linked_Order_With_Condition Then
                             QueOrder.LastAssociatedOrderStatus = Abstracts.OrderBase.EnumOrderStatus.NotSet
                             QueOrder.UnpackInnerFolderOrders()
                         Else
@@ -317,26 +317,26 @@ Namespace Core
                                 ' every flatten case acts only within that symbol. Flatten_Symbol
                                 ' flattens nothing when the command symbol differs from it.
                                 Dim accountPositions = Master.DataManager.PoolOfAccountPositions(childOrderCopy.accountID).Items.
-                                                       Where(Function(p) p.symbol = QueOrder.symbol).ToList
+                                                       Where(Function(p As AccountPosition) p.symbol = QueOrder.symbol).ToList
                                 Select Case c
                                     Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.Flatten_All
                                         If accountPositions IsNot Nothing AndAlso accountPositions.Any Then
-                                            accountPositions.ForEach(AddressOf Flatten)
+                                            accountPositions.ForEach(AddressOf SetPositionToZero)
                                         End If
                                     Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.Flatten_Symbol
                                         If accountPositions IsNot Nothing AndAlso accountPositions.Any Then
-                                            accountPositions.Where(Function(p) p.symbol = updateCommand.Symbol).ToList().ForEach(AddressOf Flatten)
+                                            accountPositions.Where(Function(p As AccountPosition) p.symbol = updateCommand.Symbol).ToList().ForEach(AddressOf SetPositionToZero)
                                         End If
                                     Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.Flatten_Winners
                                         If accountPositions IsNot Nothing AndAlso accountPositions.Any Then
                                             ' Positions with a gain of exactly zero are neither
                                             ' winners nor losers.
-                                            accountPositions.Where(Function(p As AccountPosition) p IsNot Nothing AndAlso p.Gain > 0).ToList().ForEach(AddressOf Flatten)
+                                            accountPositions.Where(Function(p As AccountPosition) p IsNot Nothing AndAlso p.Gain > 0).ToList().ForEach(AddressOf SetPositionToZero)
                                         End If
 
                                     Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.Flatten_Losers
                                         If accountPositions IsNot Nothing AndAlso accountPositions.Any Then
-                                            accountPositions.Where(Function(p As AccountPosition) p IsNot Nothing AndAlso p.Gain < 0).ToList().ForEach(AddressOf Flatten)
+                                            accountPositions.Where(Function(p As AccountPosition) p IsNot Nothing AndAlso p.Gain < 0).ToList().ForEach(AddressOf SetPositionToZero)
                                         End If
                                     ' NotDefined does nothing.
                                     Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.NotDefined
@@ -457,7 +457,7 @@ Namespace Core
                             Exit For
                         End If
 
-                        If CanProcessWorkingOrder(checkOrder) Then
+                        If PriceMeetsCondition(checkOrder) Then
                             TransformOrderToGroupAndConvertToPartialor(QueOrder, checkOrder)
                         End If
                     End If

@@ -21,9 +21,9 @@ Namespace Core
 			Try
 
 				' ToList takes a snapshot of every matching position before the first
-				' ClosePosition runs. The first exception stops the loop and is recorded in resp.
+				' SetPositionToZero runs. The first exception stops the loop and is recorded in resp.
 				' Positions already closed stay closed.
-				Master.DataManager.PoolOfAccountPositions(accountID).Items.Where(a).ToList.ForEach(Sub(h) ClosePosition(DirectCast(h, Abstracts.AccountPosition)))
+				Master.DataManager.PoolOfAccountPositions(accountID).Items.Where(a).ToList.ForEach(Sub(h) SetPositionToZero(DirectCast(h, Abstracts.AccountPosition)))
 
 			Catch ex As Exception
 				resp.AddError(ex)
@@ -126,7 +126,7 @@ Namespace Core
 
 				For Each i In p
 
-					ClosePosition(i)
+					SetPositionToZero(i)
 
 
 				Next

@@ -324,7 +324,7 @@ Partial Public NotInheritable Class OrderApplication
                         Dim olo = New OrderList(o)
                         ' For a String, "= Nothing" is also true for an empty string, so both get
                         ' a practice id. The client id defaults to the order id.
-                        If olo.orderId = Nothing Then olo.orderId = GetPracticeOrderMasterId()
+                        If olo.orderId = Nothing Then olo.orderId = GetNextPracticeOrderID()
                         If olo.clientOrderId = Nothing Then olo.clientOrderId = olo.orderId
                         ' The queued order is marked for removal once its order-list copy has been
                         ' added to the pool.

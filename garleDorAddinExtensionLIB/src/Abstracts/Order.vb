@@ -102,6 +102,13 @@ Namespace Abstracts
             Me.symbol = symbol
         End Sub
 
+        ''' <summary>A copy of order o (as an add-in hands it over).</summary>
+        Public Sub New(o As Order)
+            If o Is Nothing Then Exit Sub
+            CopyFrom(o)
+            Quote = o.Quote
+        End Sub
+
         Public Property IgnoreAssociatedOrderNumber As Boolean
 
         Public Function HasOrders() As Boolean
@@ -163,6 +170,33 @@ Namespace Abstracts
             Next
         End Sub
 
+        ''' <summary>Gives this order the account, broker and root of order e, and passes them to its legs (a close order stays linked to e's pair).</summary>
+        Public Sub SyncIDInfo(e As Order)
+            If e Is Nothing Then Exit Sub
+            accountID = e.accountID
+            BrokerID = e.BrokerID
+            RootOrderGUID = If(String.IsNullOrEmpty(e.RootOrderGUID), e.ItemGUID, e.RootOrderGUID)
+            SyncIDInfo()
+        End Sub
+
+        ''' <summary>
+        ''' Aligns the legs beside entry order e with it (account, broker, routing, term, the
+        ''' entry's quantity), leaving each leg's side and prices as they are.
+        ''' </summary>
+        Public Sub SyncSiblingOrdersToEntryOrder(e As Order)
+            If e Is Nothing Then Exit Sub
+            EntryQuantity = e.orderedQuantity
+            For Each o In Orders
+                If o Is e Then Continue For
+                o.accountID = e.accountID
+                o.BrokerID = e.BrokerID
+                o.RoutingDestination = e.RoutingDestination
+                o.orderTerm = e.orderTerm
+                o.EntryQuantity = e.orderedQuantity
+                o.SyncSiblingOrdersToEntryOrder(e)
+            Next
+        End Sub
+
         Public Sub SyncOrderedQuantity()
             For Each o In Orders
                 o.orderedQuantity = orderedQuantity
@@ -196,6 +230,38 @@ Namespace Abstracts
             Next
             Return Nothing
         End Function
+
+        ''' <summary>The filled leg a linked leg o follows: the history entry of its parent leg, or Nothing while that has not gone out.</summary>
+        Public Function GetRelativeOrder(o As OrderBase) As Order
+            If o Is Nothing OrElse String.IsNullOrEmpty(o.ParentGUID) Then Return Nothing
+            Return GetHistoricalOrderByOrderGUID(o.ParentGUID)
+        End Function
+
+        ''' <summary>
+        ''' Takes what the broker reported for leg OriginalOrder: the fill (price, time, side, short
+        ''' sale, cancel) as this order's Response*, the status as LastAssociatedOrderStatus, and the
+        ''' status, fill and order number on the leg's history entry.
+        ''' </summary>
+        Public Sub AttachOrderResponseInfo(r As OrderList, OriginalOrder As OrderBase)
+            If r Is Nothing Then Exit Sub
+            If r.filledQuantity > 0 OrElse r.IsCancelled Then
+                ResponseExecutedPrice = r.executedPrice
+                ResponseExecutedTime = r.orderExecutedTime
+                ResponseOrderAction = r.orderAction
+                ResponseWasCancelled = r.IsCancelled
+                ResponseWasSoldSHort = r.IsSoldShort
+            End If
+            LastAssociatedOrderStatus = r.orderStatus
+            Dim h As OrderHistoryReference = GetHistoricalOrderByOrderID(r.orderId)
+            If h Is Nothing AndAlso OriginalOrder IsNot Nothing Then h = GetHistoricalOrderByOrderGUID(OriginalOrder.ItemGUID)
+            If h IsNot Nothing Then
+                h.orderId = r.orderId
+                h.orderStatus = r.orderStatus
+                h.filledQuantity = r.filledQuantity
+                h.executedPrice = r.executedPrice
+                h.orderExecutedTime = r.orderExecutedTime
+            End If
+        End Sub
 
         Public Sub AddOrderHistory(o As OrderBase)
             If o IsNot Nothing Then OrderHistory.Add(New OrderHistoryReference(o))
@@ -312,6 +378,42 @@ Namespace Abstracts
         Public Sub ConvertToMarketOrderIfIsNotLimitType()
             If priceType <> EnumPriceType.Limit Then ConvertToMarketOrder()
         End Sub
+
+        ''' <summary>The desk's own stop kinds go to the broker as a plain stop (trailing, synthetic, stop if touched) or stop limit (their limit forms).</summary>
+        Public Sub ConcertToStopIfSendStoptoBrokerType()
+            Select Case priceType
+                Case EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStopLimit
+                    priceType = EnumPriceType.StopLimit
+                Case EnumPriceType.TrailStop, EnumPriceType.SyntheticStop, EnumPriceType.StopAtTop
+                    priceType = EnumPriceType.STOP
+                Case Else
+                    If IsSpecialStopPriceType() Then priceType = EnumPriceType.STOP
+            End Select
+        End Sub
+
+        ''' <summary>
+        ''' The quote price a quote-priced type reads: bid, ask, last, mid, open, the previous close,
+        ''' high, low; the VWAP types the day's typical price ((high + low + last) / 3, with the bid,
+        ''' ask or mid in the last's place for VWAP_Bid/Ask/Mid). Other types: 0.
+        ''' </summary>
+        Public Shared Function GetBaseVariblePrice(p As EnumPriceType, q As Quote) As Decimal
+            If q Is Nothing Then Return 0
+            Select Case p
+                Case EnumPriceType.Bid : Return q.bid
+                Case EnumPriceType.Ask : Return q.ask
+                Case EnumPriceType.Last : Return q.lastTrade
+                Case EnumPriceType.Mid : Return q.mid
+                Case EnumPriceType.Open : Return q.open
+                Case EnumPriceType.Close : Return q.prevClose
+                Case EnumPriceType.High : Return q.high
+                Case EnumPriceType.Low : Return q.low
+                Case EnumPriceType.VWAP : Return (q.high + q.low + q.lastTrade) / 3
+                Case EnumPriceType.VWAP_Bid : Return (q.high + q.low + q.bid) / 3
+                Case EnumPriceType.VWAP_Ask : Return (q.high + q.low + q.ask) / 3
+                Case EnumPriceType.VWAP_Mid : Return (q.high + q.low + q.mid) / 3
+            End Select
+            Return 0
+        End Function
 
         ''' <summary>The limit and stop prices rounded to the tick.</summary>
         Public Sub CorrectPrices(MinTick As Decimal)
@@ -654,7 +756,7 @@ Namespace Abstracts
             Next
         End Sub
 
-        Public Shared Function GetPracticeAccountID() As String
+        Public Shared Shadows Function GetPracticeAccountID() As String
             Return GetPracticeAccountIDShared()
         End Function
 

@@ -107,6 +107,8 @@ Namespace Abstracts
             TrailLimit
             LimitOnOpen
             LimitOnClose
+            ''' <summary>A leg that carries only the conditions of the linked legs it holds: it is not placed, its folders open up instead.</summary>
+            Linked_Order_With_Condition
             Limit_OnOpen = LimitOnOpen
             Limit_OnClose = LimitOnClose
         End Enum
@@ -162,6 +164,8 @@ Namespace Abstracts
             ok_next_market_order
             ok_open_market_order
             partially_filled_cancel_pending
+            ''' <summary>The legs of a folder were dropped because a condition cancelled the order.</summary>
+            AllOrdersCancelledByConditions
             Rejected_By_Broker = Rejected
         End Enum
 
@@ -336,7 +340,12 @@ Namespace Abstracts
         Public Property ProcessedQuantity As Decimal
 
         Public Function IsExpired() As Boolean
-            Return UseExpires AndAlso Now > Expires
+            Return IsExpired(Now)
+        End Function
+
+        ''' <summary>Whether the order's expiry has passed at the given time (the back-test clock, or now).</summary>
+        Public Function IsExpired(CurrentTime As DateTime) As Boolean
+            Return UseExpires AndAlso CurrentTime > Expires
         End Function
 
         Public Function IsMarketPriceType() As Boolean
@@ -348,15 +357,76 @@ Namespace Abstracts
                 Case EnumPriceType.Limit, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailLimit, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStopLimit, EnumPriceType.StoplimitMOC
                     Return True
             End Select
-            Return False
+            Return IsSpecialLimitPriceType()
         End Function
 
-        Public Function IsStopPriceType() As Boolean
+        ''' <summary>The limit types priced from the quote when they go out (at the bid, the ask, the day's high ...).</summary>
+        Public Function IsSpecialLimitPriceType() As Boolean
             Select Case priceType
-                Case EnumPriceType.STOP, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailStop, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStop, EnumPriceType.SyntheticStopLimit, EnumPriceType.StoplimitMOC
+                Case EnumPriceType.Bid, EnumPriceType.Ask, EnumPriceType.Last, EnumPriceType.Mid, EnumPriceType.Open, EnumPriceType.Close,
+                     EnumPriceType.VWAP, EnumPriceType.VWAP_Bid, EnumPriceType.VWAP_Ask, EnumPriceType.VWAP_Mid, EnumPriceType.High, EnumPriceType.Low
                     Return True
             End Select
             Return False
+        End Function
+
+        ''' <summary>The stop types the desk works itself (stop at top, trailing, synthetic, stop if touched) before a plain order goes out.</summary>
+        Public Function IsSpecialStopPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.StopAtTop, EnumPriceType.TrailStop, EnumPriceType.SyntheticStop, EnumPriceType.SyntheticStopLimit
+                    Return True
+            End Select
+            Return IsStopTouchedPriceType()
+        End Function
+
+        Private Function IsStopTouchedPriceType() As Boolean
+            Return priceType >= EnumPriceType.StopTouchedTrailAuto AndAlso priceType <= EnumPriceType.StopTouchedIfLTorEqTrade
+        End Function
+
+        ''' <summary>The offset added to a price: VariablePriceOffset itself, or that percentage of the price (2 on 50 gives 1).</summary>
+        Private Function GetOffset(price As Decimal, o As OrderBase) As Decimal
+            Return If(o.TrailByType = EnumTrailByType.Value, o.VariablePriceOffset, price * (o.VariablePriceOffset / 100))
+        End Function
+
+        ''' <summary>The stop the order goes out with once its trigger price is known: the stop it was given, else the trigger price plus its offset.</summary>
+        Public Function GetFinalStopPrice(price As Decimal, o As OrderBase) As Decimal
+            If o.stopPrice > 0 Then Return o.stopPrice
+            Return price + GetOffset(price, o)
+        End Function
+
+        ''' <summary>The limit of a quote-priced limit type: the quote's price plus the offset (bid 10 and offset -0.05 give 9.95).</summary>
+        Public Function GetFinalLimitPrice(price As Decimal, o As OrderBase) As Decimal
+            Return price + GetOffset(price, o)
+        End Function
+
+        ''' <summary>The price a trailing order watches: the last trade, else the bid or ask.</summary>
+        Public Function GetTrailConditionPrice(q As Quote) As Decimal
+            Return If(q Is Nothing, 0D, q.GetFirstPriceAboveZeroOfLast_Bid_ASk())
+        End Function
+
+        ''' <summary>
+        ''' Moves the trail's trigger with the market, never back: an order that triggers when the
+        ''' price rises to it (a buy, a short cover) keeps its trigger trailPrice above the lowest
+        ''' price seen; one that triggers when the price falls (a sale, a short sale) keeps it
+        ''' trailPrice below the highest (by value, or in percent when TrailByType is not Value).
+        ''' </summary>
+        Public Sub SetTrailTriggerPrice(q As Quote)
+            Dim p = GetTrailConditionPrice(q)
+            If p <= 0 Then Exit Sub
+            Dim offset = If(TrailByType = EnumTrailByType.Value, trailPrice, p * trailPrice / 100)
+            If IsEnteringTrade <> IsSoldShort Then
+                If triggerPrice <= 0 OrElse p + offset < triggerPrice Then triggerPrice = p + offset
+            Else
+                If p - offset > triggerPrice Then triggerPrice = p - offset
+            End If
+        End Sub
+
+        Public Function IsStopPriceType() As Boolean
+            Select Case priceType
+                Case EnumPriceType.STOP, EnumPriceType.Stop_Limit, EnumPriceType.StopLimit, EnumPriceType.TrailStop, EnumPriceType.TrailStopLimit, EnumPriceType.SyntheticStop, EnumPriceType.SyntheticStopLimit, EnumPriceType.StoplimitMOC, EnumPriceType.StopAtTop
+                    Return True
+            End Select
+            Return IsStopTouchedPriceType()
         End Function
 
         ''' <summary>Whether placing the order needs the current quote: market and trailing prices, or a share conversion.</summary>
@@ -369,8 +439,6 @@ Namespace Abstracts
             Return ShareConversionType <> MarketMath.EnumShareConversionType.Shares
         End Function
 
-        Public Property accountID As String
-        Public Property BrokerID As String
         Public Property priceType As EnumPriceType = EnumPriceType.Limit
         Public Property limitPrice As Decimal
         Public Property stopPrice As Decimal
@@ -394,7 +462,6 @@ Namespace Abstracts
         Public Property IsLinked As Boolean
         Public Property IsModifiedOrder As Boolean
         Public Property Message As String
-        Public Property AccountName As String
         Public Property PlacementAttempt As Integer
 
         ''' <summary>The order's quote.</summary>
@@ -487,10 +554,6 @@ Namespace Abstracts
             End Get
         End Property
 
-        Public Function IsPracticeAccount() As Boolean
-            Return IsPracticeAccount(accountID)
-        End Function
-
         ''' <summary>Whether s undoes e: same account and symbol, the opposite side (quantities aside).</summary>
         Public Function CanReverseTransactionIgnoreQuantity(s As OrderBase) As Boolean
             Return s IsNot Nothing AndAlso CommonShared.StringEquals(accountID, s.accountID) AndAlso CommonShared.StringEquals(symbol, s.symbol) _
@@ -566,16 +629,16 @@ Namespace Abstracts
         End Function
 
         ''' <summary>Whether the account is one of the practice accounts (PRACTICE, PRACTICE_1 ...).</summary>
-        Public Shared Function IsPracticeAccount(accountID As String) As Boolean
+        Public Shared Overloads Function IsPracticeAccount(accountID As String) As Boolean
             Return accountID IsNot Nothing AndAlso (CommonShared.StringEquals(accountID, PracticeAccountID) OrElse accountID.StartsWith(PracticeAccountID & "_", StringComparison.OrdinalIgnoreCase))
         End Function
 
-        Public Shared Function GetPracticeAccountIDShared() As String
+        Public Shared Overloads Function GetPracticeAccountIDShared() As String
             Return PracticeAccountID
         End Function
 
         ''' <summary>The ID of the practice account number index (0 is PRACTICE itself).</summary>
-        Public Shared Function GetPracticeAccountIDShared(index As Integer) As String
+        Public Shared Overloads Function GetPracticeAccountIDShared(index As Integer) As String
             Return If(index <= 0, PracticeAccountID, PracticeAccountID & "_" & index)
         End Function
 

@@ -1,8 +1,8 @@
 Namespace Abstracts
 
-    ''' <summary>The root of the order types: where an order came from and how a trailing price moves (by value or by percent).</summary>
+    ''' <summary>The root of the order types: an order is kept under its account (accountID, BrokerID); where it came from and how a trailing price moves (by value or by percent).</summary>
     <Serializable()> Public Class OrderBaseSupersub
-        Inherits SubscriptionObject
+        Inherits AccountBase
 
         Public Enum EnumOrderOrigin
             Backtesting

@@ -5,9 +5,24 @@ Namespace Abstracts
     ''' what was ordered and what executed, at what price and when.
     ''' </summary>
     <Serializable()> Public Class OrderList
-        Inherits OrderBase
+        Inherits Order
 
         Public Property BatchID As String
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>The row an order makes in the account's order list (a practice order as it goes to the list).</summary>
+        Public Sub New(o As Order)
+            If o Is Nothing Then Exit Sub
+            CopyFrom(o)
+            Quote = o.Quote
+        End Sub
+
+        ''' <summary>A practice row can still fill: it is neither filled, cancelled (or asked to be), rejected nor expired.</summary>
+        Public Function CanAttemptExecute() As Boolean
+            Return Not (IsCompletelyFilled() OrElse IsCancelled() OrElse IsCancelRequestedByAnyType() OrElse IsRejected() OrElse IsExpired())
+        End Function
 
         ''' <summary>Profit and loss matching has used up the row's filled quantity.</summary>
         Public ReadOnly Property ProcessedQuantityComplete As Boolean

@@ -13,7 +13,7 @@ Namespace Abstracts
             Quote = o.Quote
         End Sub
 
-        Public Property Title As String
+        Public Shadows Property Title As String
             Get
                 Return Message
             End Get

@@ -2,6 +2,7 @@ Namespace Data.Collections
 
     ''' <summary>A thread-safe list that takes only the items its constraint accepts.</summary>
     Public Class ConcurrentListWithContraints(Of T)
+        Implements IEnumerable(Of T)
 
         Private ReadOnly _Items As New List(Of T)
         Private ReadOnly _Constraint As Func(Of T, Boolean)
@@ -38,6 +39,17 @@ Namespace Data.Collections
                 End SyncLock
             End Get
         End Property
+
+        ''' <summary>Walks a copy of the items, so the loop may remove them as it goes.</summary>
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            SyncLock _Items
+                Return _Items.ToList.GetEnumerator
+            End SyncLock
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
 
     End Class
 
