@@ -1,11 +1,11 @@
 Namespace Abstracts
 
     ''' <summary>
-    ''' A position an account holds: symbol, quantity, side and what it cost; the price paid per
-    ''' share and the gain follow from the quote.
+    ''' A position an account holds (kept under the account, like its orders): symbol, quantity,
+    ''' side and what it cost; the price paid per share and the gain follow from the quote.
     ''' </summary>
     <Serializable()> Public Class AccountPosition
-        Inherits AccountSuperBase
+        Inherits AccountBase
 
         Public Enum EnumLongShort
             [Long]

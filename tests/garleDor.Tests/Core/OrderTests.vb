@@ -1,0 +1,83 @@
+Imports garleDor.Abstracts
+Imports garleDor.Core
+Imports Xunit
+
+' Orders: the day's profit and loss matches each exit with the entry it closes (OrderApplication.
+' CalculateWinLoss, as the back-test and robots call it); the desk's own price types take their
+' prices from the quote; a root order keeps what the broker reported for its legs.
+Public Class OrderTests
+
+    Private Shared Function Fill(action As OrderBase.enumOrderAction, qty As Decimal, price As Decimal, hour As Integer) As OrderList
+        Return New OrderList With {.accountID = "PRACTICE", .symbol = "MSFT", .orderAction = action, .orderedQuantity = qty, .filledQuantity = qty,
+                                   .executedPrice = price, .orderStatus = OrderBase.EnumOrderStatus.OrderExecuted, .orderExecutedTime = New Date(2026, 12, 15, hour, 0, 0)}
+    End Function
+
+    <Fact>
+    Public Sub EachExitIsMatchedWithTheEntryItClosesUpToTheMarker()
+        Dim orders As New OrderApplication(New MasterApplication)
+        Dim rows As New List(Of OrderList) From {
+            Fill(OrderBase.enumOrderAction.Buy, 100, 10D, 10), Fill(OrderBase.enumOrderAction.Sell, 100, 12.5D, 11),
+            Fill(OrderBase.enumOrderAction.SellShort, 50, 20D, 12), Fill(OrderBase.enumOrderAction.Buy_to_Cover, 50, 21D, 13),
+            Fill(OrderBase.enumOrderAction.Sell, 100, 30D, 17)}
+        Dim d = orders.CalculateWinLoss(rows, New Date(2026, 12, 15, 16, 0, 0))
+        ' The long gains 250, the short loses 50; the sale after the marker is not counted.
+        Assert.Equal(200D, d.IntradayMarketValue)
+        Assert.Equal(2, d.Buys)
+        Assert.Equal(2, d.Sells)
+    End Sub
+
+    <Fact>
+    Public Sub ATrailingTriggerFollowsTheMarketAndNeverBacksOff()
+        Dim q As New Quote("MSFT")
+        Dim sale As New Order With {.orderAction = OrderBase.enumOrderAction.Sell, .TrailByType = OrderBaseSupersub.EnumTrailByType.Value, .trailPrice = 1D}
+        For Each last In {50D, 52D, 51D}
+            q.lastTrade = last
+            sale.SetTrailTriggerPrice(q)
+        Next
+        Assert.Equal(51D, sale.triggerPrice)
+        Dim buy As New Order With {.orderAction = OrderBase.enumOrderAction.Buy, .trailPrice = 2D}
+        For Each last In {50D, 45D, 48D}
+            q.lastTrade = last
+            buy.SetTrailTriggerPrice(q)
+        Next
+        ' Not by value: 2 percent above the lowest price seen.
+        Assert.Equal(45.9D, buy.triggerPrice)
+    End Sub
+
+    <Fact>
+    Public Sub QuotePricedTypesTakeTheirPriceAndOffsetFromTheQuote()
+        Dim q As New Quote("MSFT") With {.bid = 10D, .ask = 10.2D, .lastTrade = 10.2D, .high = 10.6D, .low = 9.8D}
+        Dim atBid As New Order With {.priceType = OrderBase.EnumPriceType.Bid, .TrailByType = OrderBaseSupersub.EnumTrailByType.Value, .VariablePriceOffset = -0.05D}
+        Assert.True(atBid.IsLimitPriceType AndAlso atBid.IsSpecialLimitPriceType)
+        Assert.Equal(9.95D, atBid.GetFinalLimitPrice(Order.GetBaseVariblePrice(atBid.priceType, q), atBid))
+        Assert.Equal(10.2D, Order.GetBaseVariblePrice(OrderBase.EnumPriceType.VWAP, q))
+        ' A stop-if-touched order is a desk stop; a stop it was given stands, else the trigger price plus the offset.
+        Dim touched As New Order With {.priceType = OrderBase.EnumPriceType.StopTouchedIfLTBid, .VariablePriceOffset = 10D}
+        Assert.True(touched.IsStopPriceType AndAlso touched.IsSpecialStopPriceType)
+        Assert.Equal(11D, touched.GetFinalStopPrice(10D, touched))
+        touched.stopPrice = 9.5D
+        Assert.Equal(9.5D, touched.GetFinalStopPrice(10D, touched))
+        touched.ConcertToStopIfSendStoptoBrokerType()
+        Assert.Equal(OrderBase.EnumPriceType.STOP, touched.priceType)
+    End Sub
+
+    <Fact>
+    Public Sub TheRootKeepsWhatTheBrokerReportedForItsLeg()
+        Dim root As New Order
+        Dim leg As New Order With {.orderAction = OrderBase.enumOrderAction.SellShort, .orderedQuantity = 10}
+        root.Add(leg)
+        root.AddOrderHistory(leg)
+        Dim report As New OrderList(leg) With {.orderId = "B-7", .filledQuantity = 10, .executedPrice = 20.5D, .orderStatus = OrderBase.EnumOrderStatus.FilledFully}
+        Assert.False(report.CanAttemptExecute)
+        root.AttachOrderResponseInfo(report, leg)
+        Assert.Equal(20.5D, root.ResponseExecutedPrice)
+        Assert.True(root.ResponseWasSoldSHort)
+        Assert.Equal(OrderBase.EnumOrderStatus.FilledFully, root.LastAssociatedOrderStatus)
+        Assert.True(root.GetHistoricalOrderByOrderID("B-7").IsCompletelyFilled)
+        ' A leg that follows it is priced from that fill.
+        Dim linked As New Order
+        leg.Add(linked)
+        Assert.Same(root.GetHistoricalOrderByOrderID("B-7"), root.GetRelativeOrder(linked))
+    End Sub
+
+End Class
