@@ -567,6 +567,9 @@ Partial Public NotInheritable Class OrderApplication
 
         If _MustSave Then SaveOrderQue()
 
+        'Work out the intraday profit and loss of the accounts that asked for it
+        CheckWinLossCalculation()
+
     End Function
 
 #End Region
