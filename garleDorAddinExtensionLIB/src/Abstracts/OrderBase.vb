@@ -343,9 +343,9 @@ Namespace Abstracts
             Return IsExpired(Now)
         End Function
 
-        ''' <summary>Whether the order's expiry has passed at the given time (the back-test clock, or now).</summary>
-        Public Function IsExpired(CurrentTime As DateTime) As Boolean
-            Return UseExpires AndAlso CurrentTime > Expires
+        ''' <summary>Whether the order has expired at the time d (the program's current time, a back-test's clock on its route).</summary>
+        Public Function IsExpired(d As DateTime) As Boolean
+            Return UseExpires AndAlso d > Expires
         End Function
 
         Public Function IsMarketPriceType() As Boolean
