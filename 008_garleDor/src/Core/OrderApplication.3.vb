@@ -231,7 +231,7 @@ Namespace Core
                                               ' predicate (any status except Open), and the
                                               ' matches are copied to a list before cancelling.
                                               Dim ques = x.Value.GetAllByInCondition(AddressOf IsStalePracticeOrderInOrderlist).ToList
-                                              ques.ForLoopSafe(Sub(o)
+                                              ques.ForEach(Sub(o)
                                                                    CancelOrder(CType(o, Abstracts.OrderBase))
                                                                    HasStaleOrders = True
                                                                End Sub)
