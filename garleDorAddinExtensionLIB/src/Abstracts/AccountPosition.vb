@@ -7,6 +7,13 @@ Namespace Abstracts
     <Serializable()> Public Class AccountPosition
         Inherits AccountBase
 
+        ''' <summary>Orders and positions are rows of their own, not of their account: the row is the item's ItemGUID.</summary>
+        Public Overrides ReadOnly Property RowID As String
+            Get
+                Return ItemGUID
+            End Get
+        End Property
+
         Public Enum EnumLongShort
             [Long]
             [Short]
