@@ -150,7 +150,7 @@ Public Class AddinRulesTests
     <Fact>
     Public Sub CsvBecomesATable()
         Dim t = DataHelper.CSVToDataTable("Date,Value,Note" & vbLf & "2026-01-05,1.5,""a, b""" & vbLf & "2026-01-06,2,""say """"hi""""""", True)
-        Assert.Equal({"Date", "Value", "Note"}, t.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal({"Date", "Value", "Note"}, t.Columns.Cast(Of System.Data.DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal(2, t.Rows.Count)
         Assert.Equal("a, b", t.Rows(0)("Note"))
         Assert.Equal("say ""hi""", t.Rows(1)("Note"))

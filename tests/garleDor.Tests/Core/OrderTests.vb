@@ -2,8 +2,8 @@ Imports garleDor.Abstracts
 Imports garleDor.Core
 Imports Xunit
 
-' Orders: the day's profit and loss matches each exit with the entry it closes (OrderApplication.
-' CalculateWinLoss, as the back-test and robots call it); the desk's own price types take their
+' Orders: the day's profit and loss matches each exit with the entry it closes (the rule of
+' OrderApplication.CalculateWinLoss); the desk's own price types take their
 ' prices from the quote; a root order keeps what the broker reported for its legs.
 Public Class OrderTests
 
@@ -13,17 +13,15 @@ Public Class OrderTests
     End Function
 
     <Fact>
-    Public Sub EachExitIsMatchedWithTheEntryItClosesUpToTheMarker()
-        Dim orders As New OrderApplication(New MasterApplication)
-        Dim rows As New List(Of OrderList) From {
-            Fill(OrderBase.enumOrderAction.Buy, 100, 10D, 10), Fill(OrderBase.enumOrderAction.Sell, 100, 12.5D, 11),
-            Fill(OrderBase.enumOrderAction.SellShort, 50, 20D, 12), Fill(OrderBase.enumOrderAction.Buy_to_Cover, 50, 21D, 13),
-            Fill(OrderBase.enumOrderAction.Sell, 100, 30D, 17)}
-        Dim d = orders.CalculateWinLoss(rows, New Date(2026, 12, 15, 16, 0, 0))
-        ' The long gains 250, the short loses 50; the sale after the marker is not counted.
-        Assert.Equal(200D, d.IntradayMarketValue)
-        Assert.Equal(2, d.Buys)
-        Assert.Equal(2, d.Sells)
+    Public Sub AnExitMatchesTheEntryItClosesAndTheirValuesGiveTheProfit()
+        ' The rule OrderApplication.CalculateWinLoss adds up per matched pair (its master can't load
+        ' under Mono: MasterApplication holds WPF types).
+        Dim buy = Fill(OrderBase.enumOrderAction.Buy, 100, 10D, 10), sell = Fill(OrderBase.enumOrderAction.Sell, 100, 12.5D, 11)
+        Dim shortSale = Fill(OrderBase.enumOrderAction.SellShort, 50, 20D, 12), cover = Fill(OrderBase.enumOrderAction.Buy_to_Cover, 50, 21D, 13)
+        Assert.True(sell.CanReverseTransactionIgnoreQuantity(buy) AndAlso cover.CanReverseTransactionIgnoreQuantity(shortSale))
+        Assert.False(cover.CanReverseTransactionIgnoreQuantity(buy))
+        Assert.Equal(250D, buy.GetMarketValueBasedOnEnterExit(100) + sell.GetMarketValueBasedOnEnterExit(100))
+        Assert.Equal(-50D, shortSale.GetMarketValueBasedOnEnterExit(50) + cover.GetMarketValueBasedOnEnterExit(50))
     End Sub
 
     <Fact>
