@@ -23,8 +23,8 @@ Partial Public NotInheritable Class OrderApplication
     Public Event OnOptionConfigurationSaved As OnOptionConfigurationSavedEventHandler
     Public Event OnClearPracticeOrders As OnClearPracticeOrdersEventHandler
     Public Property IgnoreOrderPlacementRequest As Boolean Implements garleDor.Interfaces.IAddInOrderApplicationInterface.IgnoreOrderPlacementRequest
-    Private Event On__Internal_Only_FileSave As On__Internal_Only_FileSaveEventHandler
-    Private FileSaveProcess As System.Reactive.Disposables.CompositeDisposable
+    Public Event On__Internal_Only_FileSave As On__Internal_Only_FileSaveEventHandler
+    Private FileSaveProcess As IDisposable
 
     Friend Function HasIntradayRequest() As Boolean
         ' True while any account still has a pending intraday request.

@@ -164,11 +164,8 @@ Namespace Provider
         Public Overridable Property OAuth_Token_Secret As String
         Public Overridable Property OAuth_Verifier As String
         Public Overridable Property Refresh_Token As String
-        Public Property Token_Type As String
         ''' <summary>The seconds the access token stays valid (from the token response).</summary>
         Public Property Token_Expires_in As Integer
-        Public Property TKI_TRADEPASS As String
-        Public Property TKI_OVERRIDE As String
         Public Property SkipsFirstAuthorizationProcess As Boolean
         Public Property RequiresSecureOAuthAccessTokenURL As Boolean
         Public Property ByPassGetTokenProcess As Boolean
