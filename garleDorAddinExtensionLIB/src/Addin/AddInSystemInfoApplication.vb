@@ -21,7 +21,8 @@ Namespace Addin
             Orders = 6
             Common_Setting = 7
             Scriptings = 8
-            strategies = 9
+            ''' <summary>Strategies; add-ins under Final\Addins\, where MainWindow and the updater put them.</summary>
+            StrategyCenter = 9
             Reports = 10
             InstalledAddinDlls = 11
             Sound = 12
