@@ -350,6 +350,9 @@ Partial Public Class GSChart
             Me.DataContext = Nothing
             Charts.ReleaseAllChartData()
             Charts.Quote = q.Copy
+            ' The chart's key follows its symbol, interval and times; a loaded layout brings the
+            ' key it was saved with.
+            Charts.ID = Nothing
             Charts.MarkedForRemoval = False
             Charts.EndTime = TimeEST()
             If Charts.Time_Span = HistQuoteDataBaseRequest.EnumBarTimeSpan.CustomDates_Intraday Then

@@ -137,7 +137,8 @@ Partial Public NotInheritable Class NewPlus_Feed
 
         End If
 
-        Return f IsNot Nothing
+        ' True once a feed was shown, so the timer polls until the download is on disc.
+        Return f IsNot Nothing AndAlso f.RawData <> Nothing
 
     End Function
 

@@ -203,6 +203,12 @@ Namespace DataProvider
                 End With
                 _SupportedServicesMapping.Add(s)
 
+                ' The news feeds are downloaded here (NewsApplication.ProcessBackGroundService), on
+                ' a worker of their own so a slow feed holds up no other service.
+                s = New ProviderServicesMap
+                s.Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_News_Processing).ToString, 1))
+                s.Services.Last.RateLimit = TimeSpan.FromMilliseconds(1000)
+                _SupportedServicesMapping.Add(s)
 
                 s = New ProviderServicesMap
                 With s

@@ -11,8 +11,16 @@ Namespace Abstracts
         Public Property URL As String
         Public Property UseAsIndicator As Boolean
         Public Property IsUpdated As Boolean
-        Public Property RequiresUpdate As Boolean = True
-        Public Property RequiresRankUpdate As Boolean = True
+        ''' <summary>
+        ''' The feed was last downloaded longer ago than the four hours its disc copy is kept
+        ''' (NewsApplication.LoadFeed); the root source, dated ahead, never requires it.
+        ''' </summary>
+        Public ReadOnly Property RequiresUpdate As Boolean
+            Get
+                Return LastUpdated < Now.AddHours(-4)
+            End Get
+        End Property
+        Public Property RequiresRankUpdate As Boolean
         Public Property LastUpdated As DateTime
         Public Property Keywords As New ObjectModel.ObservableCollection(Of KeyWord)
 
@@ -23,6 +31,30 @@ Namespace Abstracts
             Me.Title = Title
             Me.URL = URL
             Word = Title
+        End Sub
+
+        ''' <summary>Saved with its keywords, so the news store keeps what a source is ranked by.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            Dim c = CreateNewXElement("Keywords")
+            For Each k In Keywords.Where(Function(i) i IsNot Nothing)
+                c.Add(k.Save)
+            Next
+            x.Add(c)
+            Return x
+        End Function
+
+        ''' <summary>A source read from the store has not been downloaded in this session yet (IsUpdated).</summary>
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            IsUpdated = False
+            Keywords.Clear()
+            If e.Element("Keywords") Is Nothing Then Exit Sub
+            For Each x In e.Element("Keywords").Elements
+                Dim k As New KeyWord
+                k.Load(x)
+                Keywords.Add(k)
+            Next
         End Sub
 
         Public Sub TimeStampLastUpdated()

@@ -1,6 +1,9 @@
 Namespace Abstracts
 
-    ''' <summary>A node of the news tree: the root, a category or a news source (NewsSourceGUID), with its children.</summary>
+    ''' <summary>
+    ''' A node of the news tree: the root, a category or a news source (NewsSourceGUID), with its
+    ''' children. The views name a source node Node (tree), Link (feed) and Source (keywords).
+    ''' </summary>
     <Serializable()> Public Class NewsSourceNavigation
         Inherits BaseAbstract
 
@@ -10,11 +13,11 @@ Namespace Abstracts
             NewsSource
             CnMarketNews
             Search
-            Link
+            News
             Configuration
-            News = NewsSource
             Source = NewsSource
-            Node = Category
+            Link = NewsSource
+            Node = NewsSource
         End Enum
 
         Public Property Title As String
@@ -24,6 +27,28 @@ Namespace Abstracts
 
         Public Sub Add(e As NewsSourceNavigation)
             If e IsNot Nothing Then Items.Add(e)
+        End Sub
+
+        ''' <summary>Saved with its child nodes, so the news store (NewsApplication.SaveItems) keeps the whole tree.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            Dim c = CreateNewXElement("Items")
+            For Each n In Items.Where(Function(i) i IsNot Nothing)
+                c.Add(n.Save)
+            Next
+            x.Add(c)
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            Items.Clear()
+            If e.Element("Items") Is Nothing Then Exit Sub
+            For Each x In e.Element("Items").Elements
+                Dim n As New NewsSourceNavigation
+                n.Load(x)
+                Items.Add(n)
+            Next
         End Sub
 
         ''' <summary>This node or the first node below it whose ItemGUID is ItemGUID; Nothing when none is.</summary>

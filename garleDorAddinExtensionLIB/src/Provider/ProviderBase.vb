@@ -6,7 +6,7 @@ Namespace Provider
     ''' requests the program sends it. A provider serves what it overrides; a request it does not
     ''' serve answers Request_Failed with "not supported".
     ''' </summary>
-    <Serializable()> Public MustInherit Class ProviderBase : Inherits Abstracts.BaseAbstract : Implements Interfaces.IAddinClassInfo, IDisposable
+    <Serializable()> Public MustInherit Class ProviderBase : Inherits Abstracts.BaseAbstract : Implements Interfaces.IAddinClassInfo, IDisposable, IEqualityComparer(Of Abstracts.BaseAbstract)
 
         Public Enum EnumProviderServices
             Quote = 0
@@ -259,6 +259,19 @@ Namespace Provider
             If Not _Disposed Then Dispose(True)
             GC.SuppressFinalize(Me)
         End Sub
+
+        ''' <summary>
+        ''' The provider is the comparer the engine merges its quote lists with (Distinct): two items
+        ''' are one when IsTheSame says so, so a quote of the same symbol is asked for once.
+        ''' </summary>
+        Public Overloads Function Equals(x As Abstracts.BaseAbstract, y As Abstracts.BaseAbstract) As Boolean Implements IEqualityComparer(Of Abstracts.BaseAbstract).Equals
+            If x Is Nothing OrElse y Is Nothing Then Return x Is y
+            Return x.IsTheSame(y)
+        End Function
+
+        Public Overloads Function GetHashCode(obj As Abstracts.BaseAbstract) As Integer Implements IEqualityComparer(Of Abstracts.BaseAbstract).GetHashCode
+            Return If(TryCast(obj, Abstracts.Quote)?.symbol, "").ToUpperInvariant.GetHashCode
+        End Function
 
 #End Region
 

@@ -28,6 +28,18 @@ Namespace AddinFramework
                          Global.garleDor.Tools.ToolSet.LoadAttribute(x, "AddinType", Global.garleDor.Addin.AddinClassInfo.EnumAddinType.Loader))
         End Sub
 
+        ' The engine merges the pooled and the pending quotes with the provider as comparer
+        ' (Distinct), so a symbol in both is asked for once.
+        <Fact>
+        Public Sub TheProviderMergesQuotesOfTheSameSymbol()
+            Dim pooled As New List(Of Global.garleDor.Abstracts.BaseAbstract) From {New Global.garleDor.Abstracts.Quote("MSFT"), New Global.garleDor.Abstracts.Quote("AAPL")}
+            Dim pending As New List(Of Global.garleDor.Abstracts.BaseAbstract) From {New Global.garleDor.Abstracts.Quote("msft"), New Global.garleDor.Abstracts.Quote("IBM")}
+            Dim merged = pooled.Concat(pending).Distinct(CType(New Feed, IEqualityComparer(Of Global.garleDor.Abstracts.BaseAbstract))).Cast(Of Global.garleDor.Abstracts.Quote)
+            Assert.Equal({"MSFT", "AAPL", "IBM"}, merged.Select(Function(q) q.symbol))
+        End Sub
+
+        Private Class Feed : Inherits Global.garleDor.Provider.ProviderBase : End Class
+
     End Class
 
 End Namespace

@@ -61,6 +61,31 @@ Namespace Model
             Assert.Null(root.FindParent(root, root.ItemGUID))
         End Sub
 
+        ' The news store (NewsApplication.SaveItems, LoadItems) keeps the tree and the keywords; a
+        ' stored source is downloaded again once its disc copy is stale, the root (dated ahead) never.
+        <Fact>
+        Public Sub TheNewsStoreKeepsTheTreeAndTheKeywords()
+            Dim root As New NewsSourceNavigation With {.NavigationType = NewsSourceNavigation.EnumType.ROOT}
+            Dim feed As New NewsSourceNavigation With {.NavigationType = NewsSourceNavigation.EnumType.Node, .NewsSourceGUID = "S1"}
+            root.Add(New NewsSourceNavigation With {.Title = "Market News"})
+            root.Items(0).Add(feed)
+            Dim tree As New NewsSourceNavigation
+            tree.Load(root.Save)
+            Assert.Equal("Market News", tree.FindParent(tree, feed.ItemGUID).Title)
+            Assert.Equal(NewsSourceNavigation.EnumType.Link, tree.Find(feed.ItemGUID).NavigationType)
+
+            Dim source As New NewsSource("My News", "http://127.0.0.1/rss") With {.IsUpdated = True}
+            source.Keywords.Add(New KeyWord With {.Word = "beat", .Weight = 2})
+            source.TimeStampLastUpdated()
+            Dim stored As New NewsSource
+            stored.Load(source.Save)
+            Assert.Equal(2, stored.Keywords.Single(Function(k) k.Word = "beat").Weight)
+            Assert.False(stored.IsUpdated OrElse stored.RequiresUpdate)
+            stored.LastUpdated = Now.AddHours(-5)
+            Assert.True(stored.RequiresUpdate)
+            Assert.False(New NewsSource With {.LastUpdated = Now.AddYears(200)}.RequiresUpdate)
+        End Sub
+
     End Class
 
 End Namespace
