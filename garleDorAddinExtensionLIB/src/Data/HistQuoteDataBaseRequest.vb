@@ -200,6 +200,12 @@ Namespace Data
             End If
         End Sub
 
+        ''' <summary>Requests (and bars) of the same chart are the same: the chart's key (ID) decides, so the request pool keeps one request per chart.</summary>
+        Public Overrides Function IsTheSame(e As Abstracts.BaseAbstract) As Boolean
+            Dim r = TryCast(e, HistQuoteDataBaseRequest)
+            Return r IsNot Nothing AndAlso Abstracts.CommonShared.StringEquals(r.ID, ID)
+        End Function
+
         ''' <summary>Copies the request's own settings from another request.</summary>
         Public Sub CopyRequestFrom(e As HistQuoteDataBaseRequest)
             If e Is Nothing Then Exit Sub

@@ -31,4 +31,16 @@ Public Class ChartRequestTests
         pending.IgnoreRequest = True
         Assert.True(pending.IsExpired)
     End Sub
+
+    ' The request pool (DataPoolManager.AddToRequest) keeps one request per chart: the chart's
+    ' copies ask for the same bars, a copy made after the interval changed asks for other bars.
+    <Fact>
+    Public Sub RequestsOfTheSameChartAreOne()
+        Dim chart As New HistoricalQuoteDataRequest With {.Symbol = "MSFT", .Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_5}
+        Dim first = CType(chart.Copy, HistQuoteDataBaseRequest)
+        chart.Interval = HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_15
+        Dim second = CType(chart.Copy, HistQuoteDataBaseRequest)
+        Assert.True(first.IsTheSame(New HistoricalDataPointChain(first)))
+        Assert.False(first.IsTheSame(second))
+    End Sub
 End Class
