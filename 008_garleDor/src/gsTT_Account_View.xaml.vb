@@ -41,6 +41,7 @@ Partial Public NotInheritable Class gsTT_Account_View
     End Sub
 
     Private Sub ApplyColumns()
+        DataGrid1.ContextMenu.Visibility = UIHelper.ToVisibilityCollasped(_DisplayMode = EnumDisplayMode.OrderView)
         If _DisplayMode = EnumDisplayMode.OrderView Then
             gm.ApplyBindedColumnsWithIntercept(DataGrid1, New OrderList, New OrderList().GetDefaultColumns)
         Else
@@ -68,6 +69,15 @@ Partial Public NotInheritable Class gsTT_Account_View
 
     Private Sub AccountSelector1_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles AccountSelector1.SelectionChanged
         ShowAccount()
+    End Sub
+
+    ''' <summary>The orders' action menu: the selected order is cancelled or opened for modification (OrderApplication.ProcessCommand).</summary>
+    Private Sub CancelOrder_Click(sender As Object, e As RoutedEventArgs)
+        DD.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Cancel, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
+    End Sub
+
+    Private Sub ModifyOrder_Click(sender As Object, e As RoutedEventArgs)
+        DD.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Modify, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
     End Sub
 
     Private Sub Attach_AccountPosition_Templates(A As DataGrid, B As GridManagerColumnBindArgument, ByRef C As Boolean) Handles gm.BeforeAddBindedColumns

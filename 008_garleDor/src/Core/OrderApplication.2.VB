@@ -629,7 +629,7 @@ Partial Public NotInheritable Class OrderApplication
                     CancelOrder(CType(o, OrderBase), s)
 
                 Case OrderCommand.EnumOrderCommands.Modify
-
+                    ShowModifyOrderDialog(TryCast(o, OrderList))
 
             End Select
 

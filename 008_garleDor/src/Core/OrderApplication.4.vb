@@ -82,15 +82,15 @@ Namespace Core
                 If o.IsValid Then
                     o.TimeStamp()
                     ' A modified practice order first cancels its earlier copy, from the order
-                    ' list if pending or otherwise from the queue. It then resets its IDs so it is
-                    ' queued as a new order.
+                    ' list (by order number) if it is pending there or otherwise from the queue (by
+                    ' ItemGUID). It then resets its IDs so it is queued as a new order.
                     If o.IsModifedOrder AndAlso o.IsPracticeAccount Then
-                        Select Case o.orderStatus
-                            Case OrderBase.EnumOrderStatus.Pending
-                                CancelOrder(o, DataPoolManager.EnumServicesSubTypes.OrderList)
-                            Case Else
-                                CancelOrder(o, DataPoolManager.EnumServicesSubTypes.Order_Que)
-                        End Select
+                        Dim earlier = GetOrderlist(o.accountID, o.orderId)
+                        If o.orderStatus = OrderBase.EnumOrderStatus.Pending OrElse earlier IsNot Nothing Then
+                            CancelOrder(earlier, DataPoolManager.EnumServicesSubTypes.OrderList)
+                        Else
+                            CancelOrder(GetOrderQueueItem(o.accountID, o.ItemGUID), DataPoolManager.EnumServicesSubTypes.Order_Que)
+                        End If
                         o.ResetAllIDs()
                     End If
 

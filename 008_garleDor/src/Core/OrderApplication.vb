@@ -135,7 +135,7 @@ Partial Public NotInheritable Class OrderApplication
                 Dim Buys As New List(Of OrderList)
                 ' Okay we need to be weary when the order fails to connect but will still have an order ID.
                 'These orders if still not connected by the end of the day will mimic as though they have cancelled so we need to omit those orders
-                Dim Query = From s In Master.DataManager.PoolOfOrderList(acct).Items Where CType(s, OrderList) IsNot Nothing AndAlso CType(s, OrderList).orderStatus = OrderBase.EnumOrderStatus.OrderExecuted AndAlso
+                Dim Query = From s In Master.DataManager.PoolOfOrderList(acct).Items Where CType(s, OrderList) IsNot Nothing AndAlso CType(s, OrderList).processed AndAlso
                             CType(s, OrderList).ProcessedQuantityComplete = False Order By CType(s, OrderList).orderExecutedTime
                 Dim OrdeData As List(Of BaseAbstract) = Query.ToList
                 ' With no matching orders the stored values for the account are returned

@@ -48,10 +48,10 @@ Namespace Abstracts
             End Get
         End Property
 
-        ''' <summary>The row reports an executed order.</summary>
+        ''' <summary>The row reports an executed order (Executed, as the practice fill and the brokers set it, or OrderExecuted).</summary>
         Public ReadOnly Property processed As Boolean
             Get
-                Return orderStatus = EnumOrderStatus.OrderExecuted
+                Return orderStatus = EnumOrderStatus.Executed OrElse orderStatus = EnumOrderStatus.OrderExecuted
             End Get
         End Property
 

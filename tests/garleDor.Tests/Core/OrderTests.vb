@@ -9,7 +9,7 @@ Public Class OrderTests
 
     Private Shared Function Fill(action As OrderBase.enumOrderAction, qty As Decimal, price As Decimal, hour As Integer) As OrderList
         Return New OrderList With {.accountID = "PRACTICE", .symbol = "MSFT", .orderAction = action, .orderedQuantity = qty, .filledQuantity = qty,
-                                   .executedPrice = price, .orderStatus = OrderBase.EnumOrderStatus.OrderExecuted, .orderExecutedTime = New Date(2026, 12, 15, hour, 0, 0)}
+                                   .executedPrice = price, .orderStatus = OrderBase.EnumOrderStatus.Executed, .orderExecutedTime = New Date(2026, 12, 15, hour, 0, 0)}
     End Function
 
     <Fact>
@@ -20,8 +20,19 @@ Public Class OrderTests
         Dim shortSale = Fill(OrderBase.enumOrderAction.SellShort, 50, 20D, 12), cover = Fill(OrderBase.enumOrderAction.Buy_to_Cover, 50, 21D, 13)
         Assert.True(sell.CanReverseTransactionIgnoreQuantity(buy) AndAlso cover.CanReverseTransactionIgnoreQuantity(shortSale))
         Assert.False(cover.CanReverseTransactionIgnoreQuantity(buy))
+        ' A fill counts with the status the practice fill and the brokers set.
+        Assert.True(buy.processed AndAlso sell.processed)
         Assert.Equal(250D, buy.GetMarketValueBasedOnEnterExit(100) + sell.GetMarketValueBasedOnEnterExit(100))
         Assert.Equal(-50D, shortSale.GetMarketValueBasedOnEnterExit(50) + cover.GetMarketValueBasedOnEnterExit(50))
+    End Sub
+
+    <Fact>
+    Public Sub TheEngineSendsANewLiveOrderOrAModificationButNotASentOrder()
+        Dim o As New Order With {.accountID = "12345", .orderId = "B-9"}
+        Assert.False(o.IsExecutableLiveSingularOrder)
+        o.IsModifedOrder = True
+        Assert.True(o.IsExecutableLiveSingularOrder)
+        Assert.True(New Order With {.accountID = "12345"}.IsExecutableLiveSingularOrder)
     End Sub
 
     <Fact>
