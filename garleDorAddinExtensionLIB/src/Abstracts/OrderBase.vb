@@ -545,9 +545,10 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>Whether the order trades the short side: a short sale or its cover (as the fill, price and trail rules read it).</summary>
         Public ReadOnly Property IsSoldShort As Boolean
             Get
-                Return IsShortAction(orderAction)
+                Return IsShortAction(GetEntryActionType(orderAction))
             End Get
         End Property
 

@@ -51,6 +51,13 @@ Public Class OrderTests
         Next
         ' Not by value: 2 percent above the lowest price seen.
         Assert.Equal(45.9D, buy.triggerPrice)
+        ' A short cover buys: it trails above the lowest price, as a buy does.
+        Dim cover As New Order With {.orderAction = OrderBase.enumOrderAction.Buy_to_Cover, .TrailByType = OrderBaseSupersub.EnumTrailByType.Value, .trailPrice = 1D}
+        For Each last In {50D, 45D, 48D}
+            q.lastTrade = last
+            cover.SetTrailTriggerPrice(q)
+        Next
+        Assert.Equal(46D, cover.triggerPrice)
     End Sub
 
     <Fact>
