@@ -86,9 +86,10 @@ Namespace Abstracts
             Return Accounts IsNot Nothing AndAlso Accounts.Count > 0
         End Function
 
-        ''' <summary>Takes the accounts of the selected account: a group's accounts, none for a single account.</summary>
+        ''' <summary>Places the order for the selected account (its number and broker) and takes its accounts: a group's accounts, none for a single account.</summary>
         Public Sub LoadAccounts(e As AccountSuperBase)
             Accounts.Clear()
+            If e IsNot Nothing Then accountID = e.accountID : BrokerID = e.BrokerID
             If TypeOf e Is AccountGroup Then Accounts.AddRange(CType(e, AccountGroup).Accounts)
         End Sub
 

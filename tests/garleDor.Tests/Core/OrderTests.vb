@@ -27,6 +27,19 @@ Public Class OrderTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderFormsOrderIsPlacedForTheSelectedAccountOrGroup()
+        Dim o As New Order
+        o.LoadAccounts(New Account With {.accountID = "12345", .BrokerID = "B1"})
+        Assert.Equal("12345", o.accountID)
+        Assert.Equal("B1", o.BrokerID)
+        Assert.False(o.IsGroupedAccount)
+        Dim g As New AccountGroup With {.accountID = "G1"}
+        g.Accounts.Add(New Account With {.accountID = "12345"})
+        o.LoadAccounts(g)
+        Assert.True(o.IsGroupedAccount AndAlso o.accountID = "G1")
+    End Sub
+
+    <Fact>
     Public Sub TheEngineSendsANewLiveOrderOrAModificationButNotASentOrder()
         Dim o As New Order With {.accountID = "12345", .orderId = "B-9"}
         Assert.False(o.IsExecutableLiveSingularOrder)
