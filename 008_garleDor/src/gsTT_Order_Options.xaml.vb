@@ -115,7 +115,7 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
     Private Sub OnComplete(i As Order)
         ' Prepare applies on both the direct path and the preview path, just before placing.
         If Prepare.IsChecked Then
-            i.orderStatus = 102
+            i.orderStatus = OrderBase.EnumOrderStatus.Prepared
         End If
         DD.GetMaster.Applications.Order.PlaceOrder(i)
     End Sub

@@ -159,7 +159,6 @@ Namespace Abstracts
             Completed
             New_ReadyForTransmit
             Pending_Entry
-            Prepare
             Zero_Unknown
             ok_next_market_order
             ok_open_market_order
@@ -167,6 +166,7 @@ Namespace Abstracts
             ''' <summary>The legs of a folder were dropped because a condition cancelled the order.</summary>
             AllOrdersCancelledByConditions
             Rejected_By_Broker = Rejected
+            Prepare = Prepared
         End Enum
 
         Public Enum EnumTriggerType
