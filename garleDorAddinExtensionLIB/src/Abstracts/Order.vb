@@ -118,6 +118,45 @@ Namespace Abstracts
 
         Public Property IgnoreAssociatedOrderNumber As Boolean
 
+        ''' <summary>
+        ''' Saved with its quote, legs, conditions, accounts and history, so that a copy (Copy,
+        ''' CopyFrom) or an order taken over from a form (Load(form.Order.Save)) is the whole order.
+        ''' </summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            If Quote IsNot Nothing Then SaveToByKey(x, "Quote", Quote.Save)
+            x.Add(SaveItems("Orders", Orders), SaveItems("Conditions", Conditions), SaveItems("CancelConditions", CancelConditions),
+                  SaveItems("PriceConditions", PriceConditions), SaveItems("Accounts", Accounts), SaveItems("OrderHistory", OrderHistory))
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            Dim q = GetLoadByKey(e, "Quote")
+            If q IsNot Nothing Then Quote = New Quote(q)
+            If e.Element("Orders") IsNot Nothing Then Orders = e.Element("Orders").Elements.Select(Function(i) Loaded(New Order, i)).ToList
+            If e.Element("Conditions") IsNot Nothing Then Conditions = New ObjectModel.ObservableCollection(Of MarketCondition)(e.Element("Conditions").Elements.Select(Function(i) New MarketCondition(i)))
+            If e.Element("CancelConditions") IsNot Nothing Then CancelConditions = New ObjectModel.ObservableCollection(Of MarketCondition)(e.Element("CancelConditions").Elements.Select(Function(i) New MarketCondition(i)))
+            If e.Element("PriceConditions") IsNot Nothing Then PriceConditions = New ObjectModel.ObservableCollection(Of MarketCondition)(e.Element("PriceConditions").Elements.Select(Function(i) New MarketCondition(i)))
+            If e.Element("Accounts") IsNot Nothing Then Accounts = e.Element("Accounts").Elements.Select(Function(i) Loaded(New Account, i)).ToList
+            If e.Element("OrderHistory") IsNot Nothing Then OrderHistory = e.Element("OrderHistory").Elements.Select(Function(i) Loaded(New OrderHistoryReference, i)).ToList
+        End Sub
+
+        Private Shared Function SaveItems(Name As String, l As IEnumerable(Of SuperBaseAbstract)) As XElement
+            Dim c = CreateNewXElement(Name)
+            If l IsNot Nothing Then
+                For Each i In l
+                    c.Add(i.Save)
+                Next
+            End If
+            Return c
+        End Function
+
+        Private Shared Function Loaded(Of T As SuperBaseAbstract)(o As T, e As XElement) As T
+            o.Load(e)
+            Return o
+        End Function
+
         Public Function HasOrders() As Boolean
             Return Orders IsNot Nothing AndAlso Orders.Count > 0
         End Function

@@ -27,6 +27,20 @@ Public Class OrderTests
     End Sub
 
     <Fact>
+    Public Sub ACopyOfAnOrderIsTheWholeOrder()
+        ' The queue, the provider engine and the order forms copy orders through Save and Load.
+        Dim root As New Order("MSFT") With {.accountID = "12345"}
+        root.Quote.strikePrice = 30D
+        root.Add(New Order("MSFT") With {.orderAction = OrderBase.enumOrderAction.Sell, .limitPrice = 31D})
+        root.CancelConditions.Add(New MarketCondition With {.Title = "stop"})
+        Dim c = CType(root.Copy, Order)
+        Assert.Equal(30D, c.Quote.strikePrice)
+        Assert.Equal(31D, c.Orders.Single.limitPrice)
+        Assert.Equal(root.Orders.Single.ItemGUID, c.Orders.Single.ItemGUID)
+        Assert.Equal("stop", c.CancelConditions.Single.Title)
+    End Sub
+
+    <Fact>
     Public Sub AnOrderFormsOrderIsPlacedForTheSelectedAccountOrGroup()
         Dim o As New Order
         o.LoadAccounts(New Account With {.accountID = "12345", .BrokerID = "B1"})
