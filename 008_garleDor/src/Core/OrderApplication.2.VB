@@ -458,6 +458,11 @@ Partial Public NotInheritable Class OrderApplication
 
                         If CanProcessCrossOver(o) Then CancelAndReplace(o)
 
+                    Case Else
+
+                        'A root whose legs have not started yet sends its first legs (a started root is a folder and goes on through its legs' responses)
+                        If Not o.IsFolder AndAlso o.HasOrders Then _Return = ProcessQueContingentOrderToMT4(o) Or _Return
+
                 End Select
 
                 o.RemoveAllMarkedForRemoval()

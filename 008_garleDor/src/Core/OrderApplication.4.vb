@@ -270,7 +270,7 @@ Namespace Core
                         If OriginalOrder.RootOrderGUID = Nothing Then 'our orginal order is is our root order
                             rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).orderId = OriginalOrder.orderId) 'if it is our order que then wil will use it for updating
                         Else
-                            rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).orderId = OriginalOrder.RootOrderGUID) 'if it is our order que then wil will use it for updating
+                            rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).ItemGUID = OriginalOrder.RootOrderGUID) 'if it is our order que then wil will use it for updating
                         End If
                     Else
                         rOrder = RootOrder

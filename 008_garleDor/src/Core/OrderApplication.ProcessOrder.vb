@@ -301,7 +301,7 @@ Partial Public NotInheritable Class OrderApplication
 
     Public Sub ProcessNonFolderPracticeOrdersInQue(o As Order) Implements IAddInOrderApplicationInterface.ProcessNonFolderPracticeOrdersInQue
         Try
-            If o Is Nothing OrElse o.IsFolder Then Exit Sub
+            If o Is Nothing OrElse o.IsFolder OrElse o.HasOrders Then Exit Sub
             If o.IsCancelled Then
                 o.MarkForRemoval()
                 Exit Sub

@@ -695,9 +695,9 @@ Namespace Abstracts
             Return IsRobotOrder AndAlso CommonShared.StringEquals(Me.RobotGUID, RobotGUID) AndAlso String.IsNullOrEmpty(orderId)
         End Function
 
-        ''' <summary>A broker account's single order (no folder) not yet sent, or a modification of a sent one (it keeps its order id), that can still execute: what the provider engine places.</summary>
+        ''' <summary>A broker account's single order (no folder, no legs) not yet sent, or a modification of a sent one (it keeps its order id), that can still execute: what the provider engine places.</summary>
         Public Function IsExecutableLiveSingularOrder() As Boolean
-            Return Not IsFolder AndAlso Not IsPracticeAccount() AndAlso (String.IsNullOrEmpty(orderId) OrElse IsModifedOrder) AndAlso IsExecutableOrder(False)
+            Return Not IsFolder AndAlso Not HasOrders() AndAlso Not IsPracticeAccount() AndAlso (String.IsNullOrEmpty(orderId) OrElse IsModifedOrder) AndAlso IsExecutableOrder(False)
         End Function
 
         ''' <summary>

@@ -60,6 +60,10 @@ Public Class OrderTests
         o.IsModifedOrder = True
         Assert.True(o.IsExecutableLiveSingularOrder)
         Assert.True(New Order With {.accountID = "12345"}.IsExecutableLiveSingularOrder)
+        ' A root goes out through its legs, not as an order of its own.
+        Dim root As New Order With {.accountID = "12345"}
+        root.Add(New Order)
+        Assert.False(root.IsExecutableLiveSingularOrder)
     End Sub
 
     <Fact>
