@@ -82,15 +82,15 @@ Namespace Core
                 If o.IsValid Then
                     o.TimeStamp()
                     ' A modified practice order first cancels its earlier copy, from the order
-                    ' list if pending or otherwise from the queue. It then resets its IDs so it is
-                    ' queued as a new order.
+                    ' list (by order number) if it is pending there or otherwise from the queue (by
+                    ' ItemGUID). It then resets its IDs so it is queued as a new order.
                     If o.IsModifedOrder AndAlso o.IsPracticeAccount Then
-                        Select Case o.orderStatus
-                            Case OrderBase.EnumOrderStatus.Pending
-                                CancelOrder(o, DataPoolManager.EnumServicesSubTypes.OrderList)
-                            Case Else
-                                CancelOrder(o, DataPoolManager.EnumServicesSubTypes.Order_Que)
-                        End Select
+                        Dim earlier = GetOrderlist(o.accountID, o.orderId)
+                        If o.orderStatus = OrderBase.EnumOrderStatus.Pending OrElse earlier IsNot Nothing Then
+                            CancelOrder(earlier, DataPoolManager.EnumServicesSubTypes.OrderList)
+                        Else
+                            CancelOrder(GetOrderQueueItem(o.accountID, o.ItemGUID), DataPoolManager.EnumServicesSubTypes.Order_Que)
+                        End If
                         o.ResetAllIDs()
                     End If
 
@@ -270,7 +270,7 @@ Namespace Core
                         If OriginalOrder.RootOrderGUID = Nothing Then 'our orginal order is is our root order
                             rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).orderId = OriginalOrder.orderId) 'if it is our order que then wil will use it for updating
                         Else
-                            rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).orderId = OriginalOrder.RootOrderGUID) 'if it is our order que then wil will use it for updating
+                            rOrder = Master.DataManager.PoolOfOrderQue(Response.accountID).Items.FirstOrDefault(Function(eo) DirectCast(eo, Order).ItemGUID = OriginalOrder.RootOrderGUID) 'if it is our order que then wil will use it for updating
                         End If
                     Else
                         rOrder = RootOrder

@@ -9,7 +9,7 @@ Public Class OrderTests
 
     Private Shared Function Fill(action As OrderBase.enumOrderAction, qty As Decimal, price As Decimal, hour As Integer) As OrderList
         Return New OrderList With {.accountID = "PRACTICE", .symbol = "MSFT", .orderAction = action, .orderedQuantity = qty, .filledQuantity = qty,
-                                   .executedPrice = price, .orderStatus = OrderBase.EnumOrderStatus.OrderExecuted, .orderExecutedTime = New Date(2026, 12, 15, hour, 0, 0)}
+                                   .executedPrice = price, .orderStatus = OrderBase.EnumOrderStatus.Executed, .orderExecutedTime = New Date(2026, 12, 15, hour, 0, 0)}
     End Function
 
     <Fact>
@@ -20,8 +20,50 @@ Public Class OrderTests
         Dim shortSale = Fill(OrderBase.enumOrderAction.SellShort, 50, 20D, 12), cover = Fill(OrderBase.enumOrderAction.Buy_to_Cover, 50, 21D, 13)
         Assert.True(sell.CanReverseTransactionIgnoreQuantity(buy) AndAlso cover.CanReverseTransactionIgnoreQuantity(shortSale))
         Assert.False(cover.CanReverseTransactionIgnoreQuantity(buy))
+        ' A fill counts with the status the practice fill and the brokers set.
+        Assert.True(buy.processed AndAlso sell.processed)
         Assert.Equal(250D, buy.GetMarketValueBasedOnEnterExit(100) + sell.GetMarketValueBasedOnEnterExit(100))
         Assert.Equal(-50D, shortSale.GetMarketValueBasedOnEnterExit(50) + cover.GetMarketValueBasedOnEnterExit(50))
+    End Sub
+
+    <Fact>
+    Public Sub ACopyOfAnOrderIsTheWholeOrder()
+        ' The queue, the provider engine and the order forms copy orders through Save and Load.
+        Dim root As New Order("MSFT") With {.accountID = "12345"}
+        root.Quote.strikePrice = 30D
+        root.Add(New Order("MSFT") With {.orderAction = OrderBase.enumOrderAction.Sell, .limitPrice = 31D})
+        root.CancelConditions.Add(New MarketCondition With {.Title = "stop"})
+        Dim c = CType(root.Copy, Order)
+        Assert.Equal(30D, c.Quote.strikePrice)
+        Assert.Equal(31D, c.Orders.Single.limitPrice)
+        Assert.Equal(root.Orders.Single.ItemGUID, c.Orders.Single.ItemGUID)
+        Assert.Equal("stop", c.CancelConditions.Single.Title)
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderFormsOrderIsPlacedForTheSelectedAccountOrGroup()
+        Dim o As New Order
+        o.LoadAccounts(New Account With {.accountID = "12345", .BrokerID = "B1"})
+        Assert.Equal("12345", o.accountID)
+        Assert.Equal("B1", o.BrokerID)
+        Assert.False(o.IsGroupedAccount)
+        Dim g As New AccountGroup With {.accountID = "G1"}
+        g.Accounts.Add(New Account With {.accountID = "12345"})
+        o.LoadAccounts(g)
+        Assert.True(o.IsGroupedAccount AndAlso o.accountID = "G1")
+    End Sub
+
+    <Fact>
+    Public Sub TheEngineSendsANewLiveOrderOrAModificationButNotASentOrder()
+        Dim o As New Order With {.accountID = "12345", .orderId = "B-9"}
+        Assert.False(o.IsExecutableLiveSingularOrder)
+        o.IsModifedOrder = True
+        Assert.True(o.IsExecutableLiveSingularOrder)
+        Assert.True(New Order With {.accountID = "12345"}.IsExecutableLiveSingularOrder)
+        ' A root goes out through its legs, not as an order of its own.
+        Dim root As New Order With {.accountID = "12345"}
+        root.Add(New Order)
+        Assert.False(root.IsExecutableLiveSingularOrder)
     End Sub
 
     <Fact>
@@ -40,6 +82,13 @@ Public Class OrderTests
         Next
         ' Not by value: 2 percent above the lowest price seen.
         Assert.Equal(45.9D, buy.triggerPrice)
+        ' A short cover buys: it trails above the lowest price, as a buy does.
+        Dim cover As New Order With {.orderAction = OrderBase.enumOrderAction.Buy_to_Cover, .TrailByType = OrderBaseSupersub.EnumTrailByType.Value, .trailPrice = 1D}
+        For Each last In {50D, 45D, 48D}
+            q.lastTrade = last
+            cover.SetTrailTriggerPrice(q)
+        Next
+        Assert.Equal(46D, cover.triggerPrice)
     End Sub
 
     <Fact>
