@@ -210,6 +210,15 @@ Namespace DataProvider
                 s.Services.Last.RateLimit = TimeSpan.FromMilliseconds(1000)
                 _SupportedServicesMapping.Add(s)
 
+                ' The order queue, robots, alerts (Applications.ProcessBackGroundService) and the practice
+                ' fills (ProcessForegroundServices) run here, once a second each, on a worker of their own.
+                s = New ProviderServicesMap
+                For Each service In {EnumServicesSubTypes.NDR_Order_Processing, EnumServicesSubTypes.Order_Practice_Order, EnumServicesSubTypes.NDR_ROBOT_Processing, EnumServicesSubTypes.NDR_Alerts_Processing}
+                    s.Services.Add(New CustomProviderServicesMapDetail(CInt(service).ToString, 1))
+                    s.Services.Last.RateLimit = TimeSpan.FromMilliseconds(1000)
+                Next
+                _SupportedServicesMapping.Add(s)
+
                 s = New ProviderServicesMap
                 With s
                     .Services.Add(New ProviderServicesMapDetail(EnumProviderServices.FinancialApplicationsArchiveX, 1))
