@@ -50,12 +50,12 @@ Partial Public Class MainWindow
         '' Move a pending basic add-in into the add-ins folder.
         Try
             ' The add-in overwrites any existing copy, and the source is deleted only after
-            ' the copy succeeds; a missing destination folder makes Copy throw, which is
-            ' ignored.
+            ' the copy succeeds; the destination folder is made first.
             Dim strIonDESBasicAddinSrc As String = New System.IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).Directory.FullName & "\garleDor_Basic_Addin.isl.dll"
             Dim strIonDESBasicAddinDest As String = New System.IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).Directory.FullName & "\Data\Common\StrategyCenter\Final\Addins\garleDor\garleDor_Basic_Addin.isl.dll"
 
             If System.IO.File.Exists(strIonDESBasicAddinSrc) Then
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(strIonDESBasicAddinDest))
                 System.IO.File.Copy(strIonDESBasicAddinSrc, strIonDESBasicAddinDest, True)
                 System.IO.File.Delete(strIonDESBasicAddinSrc)
             End If

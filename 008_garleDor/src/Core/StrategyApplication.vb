@@ -688,7 +688,7 @@ Namespace Core
         End Function
 
         Public Function GetbaseFolder() As String
-            Return Master.Applications.IO.GetApplicationPathFolder(AddInSystemInfoApplication.EnumSubDirectory.strategies)
+            Return Master.Applications.IO.GetApplicationPathFolder(AddInSystemInfoApplication.EnumSubDirectory.StrategyCenter)
         End Function
 
         Public Property ProjectFilePath As String

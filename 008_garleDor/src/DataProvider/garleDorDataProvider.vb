@@ -195,6 +195,12 @@ Namespace DataProvider
                     ' A zero span means this service gets no individual limit, only the group
                     ' limit below.
                     .Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0)
+                    ' The foreground pass and the background passes that RequestCustomService hands on.
+                    .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.Order_Practice_Order).ToString, 1))
+                    .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_Order_Processing).ToString, 1))
+                    .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_ROBOT_Processing).ToString, 1))
+                    .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_News_Processing).ToString, 1))
+                    .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_Alerts_Processing).ToString, 1))
 
                     ' The group default and minimum are both 1 ms.
                     .RateLimit = New TimeSpan(0, 0, 0, 0, 1)

@@ -21,7 +21,7 @@ Namespace Addin
             Orders = 6
             Common_Setting = 7
             Scriptings = 8
-            strategies = 9
+            StrategyCenter = 9
             Reports = 10
             InstalledAddinDlls = 11
             Sound = 12
