@@ -273,7 +273,7 @@ Public NotInheritable Class IOApplication
         Return Id
     End Function
     Public Function GetSubDirectory(s As Addin.AddInSystemInfoApplication.EnumSubDirectory) As String
-        Return GetSubDirectory(s, Master.PrimaryProvider)
+        Return GetSubDirectory(s, Master.GetRealMaster(Master.DataSourceContext.Route).PrimaryProvider)
     End Function
 
     Public Function GetSubDirectory(s As Addin.AddInSystemInfoApplication.EnumSubDirectory, b As Broker) As String
