@@ -466,10 +466,12 @@ Namespace Abstracts
             LastProcessed = Now
         End Sub
 
-        ''' <summary>Whether this node tests something: an add-in, code, a quote price or time, or an enabled child that does.</summary>
+        ''' <summary>Whether this node tests something: an add-in, code, a quote price or time, a formula, a news source, or an enabled child that does.</summary>
         Public Function HasRealConditions() As Boolean
             If Input IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(Code) Then Return True
             If (ConditionType = EnumConditionTypes.QuoteAbove OrElse ConditionType = EnumConditionTypes.QuoteBelow OrElse ConditionType = EnumConditionTypes.TimeNow) AndAlso Not String.IsNullOrEmpty(Value1) Then Return True
+            If ConditionType = EnumConditionTypes.FormulaConditionType AndAlso Formula IsNot Nothing AndAlso Not String.IsNullOrEmpty(Formula.Formula) Then Return True
+            If ConditionType = EnumConditionTypes.NewsLastFound AndAlso News IsNot Nothing Then Return True
             Return Items IsNot Nothing AndAlso Items.Any(Function(c) c.IsEnabled AndAlso c.HasRealConditions)
         End Function
 

@@ -17,6 +17,16 @@ Public Class ConditionRulesTests
     End Sub
 
     <Fact>
+    Public Sub AFormulaOrNewsConditionIsRunWithItsGroup()
+        ' GetConditionStatus runs only the children that test something.
+        Dim group As New MarketCondition
+        group.Add(New MarketCondition With {.ConditionType = MarketCondition.EnumConditionTypes.FormulaConditionType, .Formula = New MarketConditionFormula With {.Formula = "1+1"}})
+        Assert.True(group.HasRealConditions)
+        Assert.True(New MarketCondition With {.ConditionType = MarketCondition.EnumConditionTypes.NewsLastFound, .News = New NewsSource}.HasRealConditions)
+        Assert.False(New MarketCondition With {.ConditionType = MarketCondition.EnumConditionTypes.FormulaConditionType}.HasRealConditions)
+    End Sub
+
+    <Fact>
     Public Sub APassingNodeThatDisablesItsSiblingsDecidesItsGroupAlone()
         Dim group As New MarketCondition
         Dim first As New MarketCondition, decider As New MarketCondition With {.ConditionValidateBehavior = MarketCondition.EnumValidationBehavior.Parent_Disable_Sibling}, last As New MarketCondition
