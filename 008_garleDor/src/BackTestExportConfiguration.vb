@@ -121,7 +121,6 @@ Public Class BackTestExportConfiguration
                 Case EnumOutputType.Individual_Files
 
                 Case EnumOutputType.Individual_Files_Dated_Folder
-                    Path = IO.Path.Combine(Me.Path, BuildBaseName)
 
                 Case EnumOutputType.Zip_File
 

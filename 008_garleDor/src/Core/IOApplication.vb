@@ -1337,7 +1337,7 @@ Public NotInheritable Class IOApplication
         If IMportRight Then
             d = CType(e, IOpenDialogFilter).GetOpenDialogFilter
         Else
-            d = CType(e, ISaveDialogFilter).GetSaveDialogFilter
+            d = e.GetSaveDialogFilter
         End If
         Dim rs As String = Nothing
         Dim s As String = Nothing
