@@ -60,12 +60,13 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 #Region "Methods"
 
     ''' <summary>
-    ''' Takes the program's settings (Config, which LoadSettings lists and the save writes), fills
-    ''' one tab per settings group, brings the given panel to the front and raises On_DialogOpen,
-    ''' as CloseDialog raises On_DialogClose.
+    ''' Config is a second ConfigApplication of the master: its save writes the program's settings
+    ''' and its BeforeSaveChanges is handed on to the program's Config (the same instance would hand
+    ''' it to itself without end). Fills one tab per settings group, brings the given panel to the
+    ''' front and raises On_DialogOpen, as CloseDialog raises On_DialogClose.
     ''' </summary>
     Private Sub InitializeDialog(ByVal Panel As garleDor.Core.ConfigApplication.EnumSettingPanels)
-        Config = Master.Applications.Config
+        Config = New garleDor.Core.ConfigApplication(Master)
         LoadSettings(Panel)
         Master.Applications.UI.ExecuteUIEvent(Core.UIApplication.EnumUIEvent.On_DialogOpen)
     End Sub

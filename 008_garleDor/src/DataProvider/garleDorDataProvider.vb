@@ -161,8 +161,9 @@ Namespace DataProvider
                     Master.Applications.Order.CleanUpStalePracticeOrders()
                 Case EnumServicesSubTypes.Order_Practice_Order
                     Master.Applications.ProcessForegroundServices()
-                Case EnumServicesSubTypes.AccountPositionsRequest
-                    Master.DataManager.UpdatePracticeAccountCollection(_cs, Nothing)
+                Case EnumServicesSubTypes.AccountPositionsRequest, EnumServicesSubTypes.PortfolioRequest
+                    ' The mapping schedules the practice positions under PortfolioRequest.
+                    Master.DataManager.UpdatePracticeAccountCollection(EnumServicesSubTypes.AccountPositionsRequest, Nothing)
 
                 Case Else
                     Master.DataManager.Update(Master.Applications.ProcessBackGroundService(_cs))
