@@ -6,6 +6,7 @@ Namespace Abstracts
     ''' </summary>
     <Serializable()> Public Class AccountPosition
         Inherits AccountBase
+        Implements Interfaces.IConvertToQuote, Interfaces.IRecaluteUsingCurrentQuote
 
         ''' <summary>Orders and positions are rows of their own, not of their account: the row is the item's ItemGUID.</summary>
         Public Overrides ReadOnly Property RowID As String
@@ -88,6 +89,11 @@ Namespace Abstracts
 
         ''' <summary>The value of the position as the broker reports it.</summary>
         Public Property marketValue As Decimal
+
+        ''' <summary>The position's quote (the practice positions' revaluation, DataPoolManager.UpdatePracticeAccountCollection, reads it).</summary>
+        Public Function ConvertToQuote() As Quote Implements Interfaces.IConvertToQuote.ConvertToQuote
+            Return Quote
+        End Function
 
         ''' <summary>The position's quote (the same object as Quote).</summary>
         Public ReadOnly Property InnerQuote As Quote
@@ -172,7 +178,7 @@ Namespace Abstracts
         End Sub
 
         ''' <summary>Takes the current quote and values the position at its last trade.</summary>
-        Public Sub RecaluteUsingCurrentQuote(q As Quote)
+        Public Sub RecaluteUsingCurrentQuote(q As Quote) Implements Interfaces.IRecaluteUsingCurrentQuote.RecaluteUsingCurrentQuote
             If q Is Nothing Then Exit Sub
             Quote = q
             marketValue = q.lastTrade * Math.Abs(qty) * If(q.Multiplier = 0, 1D, q.Multiplier)
