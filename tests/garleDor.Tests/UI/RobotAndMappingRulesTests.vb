@@ -8,7 +8,7 @@ Namespace UI
     Public Class RobotAndMappingRulesTests
 
         <Fact>
-        Public Sub A_box_keeps_one_mapping_per_property_and_source()
+        Public Sub ABoxKeepsOneMappingPerPropertyAndSource()
             Dim box As New Global.garleDor.Addin.BoxInput
             box.UpdatePropertyMappingReference(New PropertyMappingReference With {.PropertyName = "Price", .SourceGUID = "S1"})
             Dim edited As New PropertyMappingReference With {.PropertyName = "price", .SourceGUID = "S1"}
@@ -20,7 +20,7 @@ Namespace UI
         End Sub
 
         <Fact>
-        Public Sub Only_an_account_group_makes_a_grouped_order()
+        Public Sub OnlyAnAccountGroupMakesAGroupedOrder()
             Dim o As New Order
             Dim g As New AccountGroup("Fund")
             g.Accounts.Add(New Account("A1", "1"))
