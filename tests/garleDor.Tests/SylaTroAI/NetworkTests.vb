@@ -33,7 +33,9 @@ Public Class NetworkTests
             Training.AddInputRow(Inputs(I).ToList())
             Training.AddOutputRow(New List(Of Double) From {Outputs(I)})
         Next
-        Assert.True(App.TrainNetwork(ID, Training).IsTraining())
+        ' A short run may already be done (Ready) when TrainNetwork reads the status back.
+        Dim Started = App.TrainNetwork(ID, Training)
+        Assert.True(Started.IsTraining() OrElse Started.IsReady())
         Assert.True(Done.Wait(60000))
         Return Network
     End Function
