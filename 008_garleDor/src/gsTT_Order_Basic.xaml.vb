@@ -35,18 +35,23 @@ Partial Public NotInheritable Class gsTT_Order_Basic
         With oOrder
             If Routing.SelectedItem IsNot Nothing Then .routingDestination = Order_Entry_Basic_Form.GetRoutingID(Routing)
             .LoadAccounts(AccountSelector1.GetSelectedAccount)
-            If AccountSelector1.GetSelectedAccount IsNot Nothing Then
-                .accountID = AccountSelector1.GetSelectedAccount.accountID
-                .BrokerID = AccountSelector1.GetSelectedAccount.BrokerID
-            End If
             .AccountName = AccountSelector1.GetSelectedTitle
         End With
+        PlaceOrPreview(Me, oOrder, Preview.IsChecked.GetValueOrDefault)
+    End Sub
+
+    ''' <summary>
+    ''' The order hosts' last step: sync the order's IDs, terms and routing, then, if it is valid,
+    ''' show the preview (placed later through the host's IPreviewOrder.OnComplete) or place it;
+    ''' else show its first problem.
+    ''' </summary>
+    Friend Shared Sub PlaceOrPreview(host As IPreviewOrder, oOrder As Order, preview As Boolean)
         oOrder.SyncIDInfo()
         oOrder.SyncTerms()
         oOrder.SyncRouting()
         If oOrder.IsValid Then
-            If Preview.IsChecked Then
-                DD.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
+            If preview Then
+                DD.GetMainUI.ShowPreviewOrderDialog(host, oOrder)
             Else
                 DD.GetMaster.Applications.Order.PlaceOrder(oOrder)
             End If

@@ -37,24 +37,9 @@ Partial Public NotInheritable Class gsTT_Order_Bracketed
             .OrderOrigin = OrderBaseSupersub.EnumOrderOrigin.UI
             If Routing.SelectedItem IsNot Nothing Then .routingDestination = Order_Entry_Basic_Form.GetRoutingID(Routing)
             .LoadAccounts(Account)
-            If Account IsNot Nothing Then
-                .accountID = Account.accountID
-                .BrokerID = Account.BrokerID
-            End If
             .AccountName = AccountSelector1.GetSelectedTitle
         End With
-        oOrder.SyncIDInfo()
-        oOrder.SyncTerms()
-        oOrder.SyncRouting()
-        If oOrder.IsValid Then
-            If Preview.IsChecked Then
-                DD.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
-            Else
-                DD.GetMaster.Applications.Order.PlaceOrder(oOrder)
-            End If
-        Else
-            MessagePlusBox.Show(oOrder.Errors(0).Problem, "Order Issue", MessageBoxButton.OK)
-        End If
+        gsTT_Order_Basic.PlaceOrPreview(Me, oOrder, Preview.IsChecked.GetValueOrDefault)
     End Sub
 
     Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete

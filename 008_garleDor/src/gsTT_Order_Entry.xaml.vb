@@ -48,27 +48,12 @@ Partial Public NotInheritable Class gsTT_Order_Entry
             If Routing.SelectedItem IsNot Nothing Then .routingDestination = Order_Entry_Basic_Form.GetRoutingID(Routing)
             If _ModifiedOrder Is Nothing Then
                 .LoadAccounts(AccountSelector1.GetSelectedAccount)
-                If AccountSelector1.GetSelectedAccount IsNot Nothing Then
-                    .accountID = AccountSelector1.GetSelectedAccount.accountID
-                    .BrokerID = AccountSelector1.GetSelectedAccount.BrokerID
-                End If
                 .AccountName = AccountSelector1.GetSelectedTitle
             Else
                 .IsModifedOrder = True
             End If
         End With
-        oOrder.SyncIDInfo()
-        oOrder.SyncTerms()
-        oOrder.SyncRouting()
-        If oOrder.IsValid Then
-            If Preview.IsChecked Then
-                DD.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
-            Else
-                DD.GetMaster.Applications.Order.PlaceOrder(oOrder)
-            End If
-        Else
-            MessagePlusBox.Show(oOrder.Errors(0).Problem, "Order Issue", MessageBoxButton.OK)
-        End If
+        gsTT_Order_Basic.PlaceOrPreview(Me, oOrder, Preview.IsChecked.GetValueOrDefault)
     End Sub
 
     Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete
