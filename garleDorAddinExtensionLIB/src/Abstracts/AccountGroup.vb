@@ -42,11 +42,7 @@ Namespace Abstracts
         ''' <summary>Saved with its accounts, so the groups store keeps which accounts each group holds.</summary>
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
-            Dim c = CreateNewXElement("Accounts")
-            For Each a In Accounts
-                c.Add(a.Save)
-            Next
-            x.Add(c)
+            x.Add(SaveItems("Accounts", Accounts))
             Return x
         End Function
 

@@ -31,6 +31,17 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>A list saved as one element holding each item's own element (read back by the owner's Load).</summary>
+        Protected Shared Function SaveItems(Name As String, l As IEnumerable(Of SuperBaseAbstract)) As XElement
+            Dim c = CreateNewXElement(Name)
+            If l IsNot Nothing Then
+                For Each i In l
+                    c.Add(i.Save)
+                Next
+            End If
+            Return c
+        End Function
+
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property Key As String
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property IsDirty As Boolean
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property MarkedForRemoval As Boolean

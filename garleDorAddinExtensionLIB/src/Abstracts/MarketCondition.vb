@@ -185,11 +185,7 @@ Namespace Abstracts
                 i.SetAttributeValue("MappedAssemblyReferenceTypeName", Input.MappedAssemblyReferenceTypeName)
                 SaveToByKey(x, "Input", i)
             End If
-            Dim c = CreateNewXElement("Items")
-            For Each i In Items
-                c.Add(i.Save)
-            Next
-            x.Add(c)
+            x.Add(SaveItems("Items", Items))
             Return x
         End Function
 

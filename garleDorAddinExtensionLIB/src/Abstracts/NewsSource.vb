@@ -36,11 +36,7 @@ Namespace Abstracts
         ''' <summary>Saved with its keywords, so the news store keeps what a source is ranked by.</summary>
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
-            Dim c = CreateNewXElement("Keywords")
-            For Each k In Keywords.Where(Function(i) i IsNot Nothing)
-                c.Add(k.Save)
-            Next
-            x.Add(c)
+            x.Add(SaveItems("Keywords", Keywords.Where(Function(i) i IsNot Nothing)))
             Return x
         End Function
 

@@ -32,11 +32,7 @@ Namespace Abstracts
         ''' <summary>Saved with its child nodes, so the news store (NewsApplication.SaveItems) keeps the whole tree.</summary>
         Public Overrides Function Save() As XElement
             Dim x = MyBase.Save()
-            Dim c = CreateNewXElement("Items")
-            For Each n In Items.Where(Function(i) i IsNot Nothing)
-                c.Add(n.Save)
-            Next
-            x.Add(c)
+            x.Add(SaveItems("Items", Items.Where(Function(i) i IsNot Nothing)))
             Return x
         End Function
 

@@ -142,16 +142,6 @@ Namespace Abstracts
             If e.Element("OrderHistory") IsNot Nothing Then OrderHistory = e.Element("OrderHistory").Elements.Select(Function(i) Loaded(New OrderHistoryReference, i)).ToList
         End Sub
 
-        Private Shared Function SaveItems(Name As String, l As IEnumerable(Of SuperBaseAbstract)) As XElement
-            Dim c = CreateNewXElement(Name)
-            If l IsNot Nothing Then
-                For Each i In l
-                    c.Add(i.Save)
-                Next
-            End If
-            Return c
-        End Function
-
         Private Shared Function Loaded(Of T As SuperBaseAbstract)(o As T, e As XElement) As T
             o.Load(e)
             Return o
