@@ -21,7 +21,17 @@ Namespace Abstracts
         End Enum
 
         Public Property Quote As New Quote
+        Private _qty As Decimal
+        ''' <summary>The quantity held; a change redraws the position's row in the views (its cost and gain follow it).</summary>
         Public Property qty As Decimal
+            Get
+                Return _qty
+            End Get
+            Set(value As Decimal)
+                _qty = value
+                NotifyChange(String.Empty)
+            End Set
+        End Property
         Public Property costBasis As Decimal
         Public Property longOrShort As EnumLongShort
 
@@ -87,8 +97,17 @@ Namespace Abstracts
             End Get
         End Property
 
-        ''' <summary>The value of the position as the broker reports it.</summary>
+        Private _marketValue As Decimal
+        ''' <summary>The value of the position as the broker reports it (or the practice revaluation sets it); a change redraws the row.</summary>
         Public Property marketValue As Decimal
+            Get
+                Return _marketValue
+            End Get
+            Set(value As Decimal)
+                _marketValue = value
+                NotifyChange(String.Empty)
+            End Set
+        End Property
 
         ''' <summary>The position's quote (the practice positions' revaluation, DataPoolManager.UpdatePracticeAccountCollection, reads it).</summary>
         Public Function ConvertToQuote() As Quote Implements Interfaces.IConvertToQuote.ConvertToQuote

@@ -622,6 +622,27 @@ Namespace Abstracts
             Return SymbolSelector IsNot Nothing AndAlso SymbolSelector.Enabled
         End Function
 
+        ''' <summary>
+        ''' Whether the order can be placed; Errors says what is missing: each order that goes
+        ''' out (each leg, or this order when it has none) needs a symbol (or a symbol selector
+        ''' above it that gives one) and a quantity.
+        ''' </summary>
+        Public Overrides Function IsValid() As Boolean
+            Errors.Clear()
+            AddLegProblems(Errors, False)
+            Return Not Errors.HasErrors
+        End Function
+
+        Private Sub AddLegProblems(e As Errors, symbolSelected As Boolean)
+            symbolSelected = symbolSelected OrElse HasSelectionSymbols()
+            If HasOrders() Then
+                Orders.ForEach(Sub(o) o.AddLegProblems(e, symbolSelected))
+                Exit Sub
+            End If
+            If String.IsNullOrEmpty(symbol) AndAlso Not symbolSelected Then e.Add("The order has no symbol.")
+            If orderedQuantity <= 0 Then e.Add("The order's quantity must be greater than 0.")
+        End Sub
+
         Public Function ContainsEntryOrder() As Boolean
             Return IsEnteringTrade OrElse Orders.Any(Function(o) o.ContainsEntryOrder)
         End Function

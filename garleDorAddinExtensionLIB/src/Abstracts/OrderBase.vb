@@ -453,7 +453,17 @@ Namespace Abstracts
         Public Property orderedQuantity As Decimal
         Public Property filledQuantity As Decimal
         Public Property executedPrice As Decimal
+        Private _orderStatus As EnumOrderStatus
+        ''' <summary>The order's status; a change redraws the order's row in the views (with the fill, price and times set beside it).</summary>
         Public Property orderStatus As EnumOrderStatus
+            Get
+                Return _orderStatus
+            End Get
+            Set(value As EnumOrderStatus)
+                _orderStatus = value
+                NotifyChange(String.Empty)
+            End Set
+        End Property
         Public Property orderTerm As EnumOrderTerm
         Public Property orderType As EnumOrderType
         Public Property orderPlacedTime As DateTime

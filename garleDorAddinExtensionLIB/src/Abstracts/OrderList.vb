@@ -190,10 +190,14 @@ Namespace Abstracts
             End Get
         End Property
 
-        ''' <summary>The position the row's fill makes: its filled quantity at the executed price, long or short by its side.</summary>
+        ''' <summary>
+        ''' The position the row's fill makes, long or short by its side: its ordered quantity (the
+        ''' practice fill takes the position before it writes the fill, and fills the row whole) at
+        ''' the executed price.
+        ''' </summary>
         Public Function ConvertToAccountPosition() As AccountPosition
-            Dim p As New AccountPosition(BrokerID) With {.accountID = accountID, .Quote = Quote, .qty = filledQuantity,
-                                                        .costBasis = executedPrice * filledQuantity * If(Quote Is Nothing OrElse Quote.Multiplier = 0, 1D, Quote.Multiplier)}
+            Dim p As New AccountPosition(BrokerID) With {.accountID = accountID, .Quote = Quote, .qty = orderedQuantity,
+                                                        .costBasis = executedPrice * orderedQuantity * If(Quote Is Nothing OrElse Quote.Multiplier = 0, 1D, Quote.Multiplier)}
             p.SetLongShort(IsSoldShort)
             Return p
         End Function
@@ -202,13 +206,19 @@ Namespace Abstracts
             Return orderAction.ToString.Replace("_", " ")
         End Function
 
-        ''' <summary>An order with this row's account, symbol, side, price type, prices and quantity.</summary>
+        ''' <summary>
+        ''' The order this row reports on: its account, symbol, side, price type, prices and
+        ''' quantity, and the root, robot, behaviours and alert its response follows.
+        ''' </summary>
         Public Function ConvertToOrder() As Order
             Return New Order With {.accountID = accountID, .BrokerID = BrokerID, .Quote = Quote, .orderAction = orderAction,
                                    .priceType = priceType, .limitPrice = limitPrice, .stopPrice = stopPrice, .orderTerm = orderTerm,
                                    .orderedQuantity = orderedQuantity, .orderId = orderId, .clientOrderId = clientOrderId,
                                    .orderStatus = orderStatus, .executedPrice = executedPrice, .filledQuantity = filledQuantity,
-                                   .orderPlacedTime = orderPlacedTime, .orderExecutedTime = orderExecutedTime, .Flag = Flag}
+                                   .orderPlacedTime = orderPlacedTime, .orderExecutedTime = orderExecutedTime, .Flag = Flag,
+                                   .RootOrderGUID = RootOrderGUID, .RobotGUID = RobotGUID, .OrderOrigin = OrderOrigin,
+                                   .PendingOrderBehavior = PendingOrderBehavior, .CancelledOrderBehavior = CancelledOrderBehavior,
+                                   .RejectedOrderBehavior = RejectedOrderBehavior, .AlertTarget = AlertTarget, .AlertSound = AlertSound}
         End Function
 
     End Class
