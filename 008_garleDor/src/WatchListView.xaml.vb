@@ -174,10 +174,22 @@ Public NotInheritable Class WatchListView
         If Me.DisplayType = EnumDisplayType.TopList Then
             SymbolLinkHeader1.SymbolGroup.Visibility = Visibility.Collapsed
             If _Toplists Is Nothing Then
-                _Toplists = New ComboBox
+                _Toplists = New ComboBox With {.DisplayMemberPath = "Value", .SelectedValuePath = "Key"}
+                Dim lists = TryCast(GetMaster.PrimaryProvider, Provider.ISupportEquityTopListEnumerations)
+                If lists IsNot Nothing Then _Toplists.ItemsSource = lists.GetTopListEnumerations
                 Me.ControlsStack.Children.Insert(0, _Toplists)
             End If
         End If
+    End Sub
+
+    ''' <summary>A chosen top list replaces this view's request; the grid shows the quotes the provider returns for it.</summary>
+    Private Sub _Toplists_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles _Toplists.SelectionChanged
+        If _Toplists.SelectedValue Is Nothing Then Return
+        With GetMaster.DataManager
+            .Pools(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.Equity_Top_List_Request).UnSubscribe(Me.ItemGUID)
+            .PoolOfTopListQuotes.Items.Clear()
+            .AddToRequest(New EquityTopListRequest With {.Key = CStr(_Toplists.SelectedValue)}, Me.ItemGUID)
+        End With
     End Sub
 
     Private WithEvents gm As New GridManager
@@ -264,13 +276,13 @@ Public NotInheritable Class WatchListView
     Private Sub displaygriditems()
         DataLoaded = True
         If Me.cvsDataGrid1.Source Is Nothing Then
-            ' The grid's source is the shared pool of all quotes, set only once. This list's
-            ' filter narrows it to the watched symbols.
-            Me.cvsDataGrid1.Source = GetMaster.DataManager.PoolOfQuotes.Items
+            ' The grid's source is the shared pool of all quotes (of the top-list quotes in top-list
+            ' mode), set only once. This list's filter narrows it to the watched symbols.
+            Me.cvsDataGrid1.Source = If(DisplayType = EnumDisplayType.TopList, GetMaster.DataManager.PoolOfTopListQuotes.Items, GetMaster.DataManager.PoolOfQuotes.Items)
         End If
         ' Assigning Filter makes the view re-evaluate every item, so reassigning it on each call
-        ' picks up symbols added to or removed from ListOfQuotes.
-        cvsDataGrid1.View.Filter = AddressOf ListOfQuotes.IsFiltered
+        ' picks up symbols added to or removed from ListOfQuotes. A top list shows its whole pool.
+        If DisplayType <> EnumDisplayType.TopList Then cvsDataGrid1.View.Filter = AddressOf ListOfQuotes.IsFiltered
         ' Columns are built only while the grid has none, so callers that change Columns clear
         ' DataGrid1.Columns first.
         If Me.DataGrid1.Columns.Count = 0 Then
@@ -431,6 +443,7 @@ Public NotInheritable Class WatchListView
                 cvsDataGrid1.View.Filter = Nothing
                 cvsDataGrid1.Source = Nothing
                 GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
+                GetMaster.DataManager.Pools(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.Equity_Top_List_Request).UnSubscribe(Me.ItemGUID)
                 ListOfQuotes.Clear()
                 ' After disposal the list is gone, and disposedValue keeps a second Dispose from
                 ' repeating this.

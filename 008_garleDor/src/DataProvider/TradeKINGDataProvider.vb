@@ -916,7 +916,7 @@ Namespace DataProvider
                 Case EnumServicesSubTypes.AccountPositionsRequest
                     ResourcePath = String.Format("/accounts/{0}/holdings.xml", dr.Data)
 
-                Case EnumServicesSubTypes.Equity_Top_List_Request
+                Case EnumServicesSubTypes.Equity_Top_List, EnumServicesSubTypes.Equity_Top_List_Request
                     Dim tl As List(Of String) = CType(dr.Data, List(Of String))
 
                     ResourcePath = String.Format("/market/toplists/{0}.xml", tl(0))

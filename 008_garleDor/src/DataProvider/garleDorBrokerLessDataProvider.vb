@@ -124,6 +124,8 @@ Namespace DataProvider
         ''' <returns></returns>
         ''' <remarks></remarks>
         Friend Overrides Function ProcessXML(ByVal e As DataPoolManager.EnumServicesSubTypes, ByVal XmlString As String, ByVal dr As DataRouter) As Object
+            ' Chart replies are read by the providers' common chart code.
+            If e = DataPoolManager.EnumServicesSubTypes.ChartsRequest Then Return ProcessCommonChartData(e, XmlString, dr)
             ' Any reply without a "<" is taken to be CSV and rebuilt as the same XML shape, so
             ' ProcessXML2 handles both forms.
             If Not XmlString.Contains("<") Then XmlString = keyXMLAll(XmlString)
@@ -370,8 +372,8 @@ Namespace DataProvider
                     URL = String.Format(URL, query)
                     sq = Nothing
 
-                Case DataPoolManager.EnumServicesSubTypes.NewsRequest, DataPoolManager.EnumServicesSubTypes.NewsStoryRequest
-                    ' News requests use the base provider's URL building unchanged.
+                Case DataPoolManager.EnumServicesSubTypes.NewsRequest, DataPoolManager.EnumServicesSubTypes.NewsStoryRequest, DataPoolManager.EnumServicesSubTypes.ChartsRequest
+                    ' News and chart requests use the base provider's URL building unchanged.
                     Return MyBase.GetURLBasedOnSubService(dr)
             End Select
 
@@ -414,7 +416,7 @@ Namespace DataProvider
                 Dim OB As OrderProcessParameters = Nothing
 
                 Select Case service
-                    Case DataPoolManager.EnumServicesSubTypes.Quote, DataPoolManager.EnumServicesSubTypes.Quote_Pending_Approval
+                    Case DataPoolManager.EnumServicesSubTypes.Quote, DataPoolManager.EnumServicesSubTypes.Quote_Pending_Approval, DataPoolManager.EnumServicesSubTypes.ChartsRequest
 
                         Try
                             ' The router type is set to CallBack before the URL is built from it.

@@ -132,8 +132,10 @@ Namespace Abstracts
             Load(e)
         End Sub
 
+        ''' <summary>A quote of the symbol; an on-demand symbol ("iqd.…") is add-in bar data.</summary>
         Public Sub New(symbol As String)
             Me.symbol = symbol
+            If IsOnDemandSymbol(symbol) Then type = EnumType.Gemini_Bar_Data
         End Sub
 
         Public Sub New(symbol As String, type As EnumType)
@@ -217,13 +219,19 @@ Namespace Abstracts
             Return s IsNot Nothing AndAlso IndexSymbols.Contains(s.Trim.ToUpperInvariant)
         End Function
 
-        ''' <summary>Sets the kind of instrument from the symbol: an OCC option symbol, an index, or else a stock; an empty symbol is not ready.</summary>
+        ''' <summary>Whether the symbol names an on-demand add-in's data ("iqd.", the add-in's short ID, then its input, e.g. "iqd.qdl.DB/SET&amp;limit=100").</summary>
+        Public Shared Function IsOnDemandSymbol(s As String) As Boolean
+            Return s IsNot Nothing AndAlso s.Trim.StartsWith("iqd.", StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        ''' <summary>Sets the kind of instrument from the symbol: an OCC option symbol, an index, an on-demand add-in's bars, or else a stock; an empty symbol is not ready.</summary>
         Public Sub SetFromSymbol(s As String)
             If String.IsNullOrWhiteSpace(s) Then
                 IsDataReady = False
             ElseIf Not ConvertFromOptionSymbology(s) Then
                 symbol = s.Trim
                 If IsDowNasdaqSPXSymbol(symbol) Then type = EnumType.Index
+                If IsOnDemandSymbol(symbol) Then type = EnumType.Gemini_Bar_Data
             End If
         End Sub
 
