@@ -125,6 +125,9 @@ Namespace DataProvider
                     ' always finishes first.
                     If worker.CancellationPending Then Exit For
                 Next
+                ' Each round ends with the map's own rate limit, after a success too and when no
+                ' service was due.
+                If Not worker.CancellationPending Then mService.SleepIfRequired(Nothing)
             Loop
 
             ' Runs once the loop ends on cancellation, so the broker can drop requests still

@@ -209,6 +209,7 @@ Namespace DataProvider
                 s = New ProviderServicesMap
                 s.Services.Add(New CustomProviderServicesMapDetail(CInt(EnumServicesSubTypes.NDR_News_Processing).ToString, 1))
                 s.Services.Last.RateLimit = TimeSpan.FromMilliseconds(1000)
+                s.RateLimit = TimeSpan.FromMilliseconds(1000)
                 _SupportedServicesMapping.Add(s)
 
                 ' The order queue, robots, alerts (Applications.ProcessBackGroundService) and the practice
@@ -218,6 +219,7 @@ Namespace DataProvider
                     s.Services.Add(New CustomProviderServicesMapDetail(CInt(service).ToString, 1))
                     s.Services.Last.RateLimit = TimeSpan.FromMilliseconds(1000)
                 Next
+                s.RateLimit = TimeSpan.FromMilliseconds(1000)
                 _SupportedServicesMapping.Add(s)
 
                 s = New ProviderServicesMap

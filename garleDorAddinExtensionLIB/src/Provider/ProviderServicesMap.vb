@@ -27,10 +27,12 @@ Namespace Provider
             Services.Where(Function(s) s IsNot Nothing).ToList.ForEach(Sub(s) s.StartIfNotRunning())
         End Sub
 
-        ''' <summary>Pauses the worker for the longer of the group's and the service's rate limit (at least RateLimitMin).</summary>
+        ''' <summary>
+        ''' Pauses the worker for the group's rate limit (at least RateLimitMin). A service's own
+        ''' rate limit is not waited for here: CanExecute passes the service over until it is due.
+        ''' </summary>
         Public Sub SleepIfRequired(Service As ProviderServicesMapDetail)
             Dim pause = RateLimit
-            If Service IsNot Nothing AndAlso Service.RateLimit > pause Then pause = Service.RateLimit
             If pause < RateLimitMin Then pause = RateLimitMin
             If pause > TimeSpan.Zero Then Threading.Thread.Sleep(pause)
         End Sub

@@ -51,13 +51,12 @@ Namespace Provider
         End Sub
 
         ''' <summary>
-        ''' True when the service may run now: it is running and not disabled. When the rate limit
-        ''' since the last run has not passed yet, it waits out the rest first.
+        ''' True when the service may run now: it is running, not disabled, and its rate limit has
+        ''' passed since its last run. A service that is not due yet is passed over (False at once).
         ''' </summary>
         Public Function CanExecute() As Boolean
             If Disabled OrElse RunState <> EnumRunState.Running Then Return False
-            Dim wait = RateLimit - (Now - _LastRun)
-            If wait > TimeSpan.Zero Then Threading.Thread.Sleep(wait)
+            If Now - _LastRun < RateLimit Then Return False
             _LastRun = Now
             Return True
         End Function
