@@ -28,10 +28,7 @@ Public NotInheritable Class AlertSettings
         Items.Clear()
         _AlertItem = g
         Items.Add(_AlertItem)
-        ' DataFormItem is only assigned when the form has none yet.
-        If DataForm1.DataFormItem Is Nothing Then
-            DataForm1.DataFormItem = Items(0)
-        End If
+        DataForm1.DataFormItem = Items(0)
         DataForm1.Visibility = UIHelper.ToVisibilityCollasped(True)
         Try
             ' Any exception from selecting the first item is ignored.

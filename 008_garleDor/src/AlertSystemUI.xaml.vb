@@ -217,10 +217,10 @@ Public NotInheritable Class AlertSystemUI
             ' Matched by the ID the dialog displayed, taking the newest when several share it.
             Dim alert = _Alerts.Where(Function(o) o.AlertSourceID = id).LastOrDefault
             If alert IsNot Nothing AndAlso TypeOf alert Is Security.PermissionRequest Then
-                ' Only remote requests get a grant or deny reply; other origins are dropped
+                ' Order and remote requests get a grant or deny reply; other origins are dropped
                 ' without one.
                 Select Case DirectCast(alert, Security.PermissionRequest).Origin
-                    Case Security.PermissionRequest.EnumOrigin.Remote
+                    Case Security.PermissionRequest.EnumOrigin.Trading_Order, Security.PermissionRequest.EnumOrigin.Remote
                         Master.Applications.Permissions.GrantDeny(alert, result)
                     Case Else
                         ' dont do anything, strategy-specific required dialog

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Combo box for choosing an alert target. The chosen index is saved with the layout and mapped
-''' back to a target by position.
+''' back to a target by the entry's Tag.
 ''' </summary>
 Public NotInheritable Class AlertSelectorView : Implements Interfaces.ILayout, IDisposable
 
@@ -19,23 +19,8 @@ Public NotInheritable Class AlertSelectorView : Implements Interfaces.ILayout, I
             Dim tmp = New Abstracts.AlertItemArgument
             ' With nothing selected, the returned argument keeps its default values.
             If AlertSelector.SelectedItem Is Nothing Then Return tmp
-            ' Position decides the target: 0 is None, 1 is InApp, any later index is a sound. This
-            ' relies on Load adding the items in that order.
-            Select Case AlertSelector.SelectedIndex
-                Case 0
-                    tmp.AlertTarget = Abstracts.AlertItem.EnumAlertTarget.None
-                Case 1
-                    tmp.AlertTarget = Abstracts.AlertItem.EnumAlertTarget.InApp
-                Case Else
-                    tmp.AlertTarget = Abstracts.AlertItem.EnumAlertTarget.Sound
-                    Try
-                        ' The sound value is the index minus one. For example, index 2 gives sound
-                        ' value 1.
-                        tmp.AlertSound = CType(AlertSelector.SelectedIndex - 1, Abstracts.AlertItem.EnumSounds)
-                    Catch ex As Exception
-                        tmp.AlertSound = Abstracts.AlertItem.EnumSounds.Alert01
-                    End Try
-            End Select
+            ' Each entry's Tag holds the number of its target (UIHelper.GetListItemByEnum).
+            tmp.AlertTarget = CType(CInt(CType(AlertSelector.SelectedItem, System.Windows.Controls.ComboBoxItem).Tag), Abstracts.AlertItem.EnumAlertTarget)
             Return tmp
 
 

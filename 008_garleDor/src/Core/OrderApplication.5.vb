@@ -305,9 +305,9 @@ Partial Public NotInheritable Class OrderApplication
 #Region "Permission"
 
     Public Sub GrantDeny(d As Security.PermissionRequest, Granted As Boolean) Implements IAddInOrderApplicationInterface.GrantDeny
-        ' The lookup uses plain = on the GUID; if no order is found the grant or denial is
-        ' ignored.
-        Dim order As Order = Master.DataManager.PoolOfOrderQue(d.AccountID).Items.FirstOrDefault(Function(d1) d1.ItemGUID = d.ItemGuid)
+        ' The request's AlertSourceID is its order's GUID (PermissionRequestCheck); if no order
+        ' is found the grant or denial is ignored.
+        Dim order As Order = Master.DataManager.PoolOfOrderQue(d.AccountID).Items.FirstOrDefault(Function(d1) d1.ItemGUID = d.AlertSourceID)
         GrantDeny(order, If(Granted, Security.PermissionRequest.EnumPermissionState.Granted, Security.PermissionRequest.EnumPermissionState.Denied))
     End Sub
 

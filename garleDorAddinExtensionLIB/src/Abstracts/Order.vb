@@ -8,6 +8,7 @@ Namespace Abstracts
     ''' </summary>
     <Serializable()> Public Class Order
         Inherits ActiveOrderBase
+        Implements Interfaces.ICanRequirePermission
 
         Public Property Orders As New List(Of Order)
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
@@ -37,10 +38,10 @@ Namespace Abstracts
         End Property
 
         Public Property IsFolder As Boolean
-        Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType
-        Public Property PermissionState As Security.PermissionRequest.EnumPermissionState
-        Public Property AlertSourceID As String
-        Public Property AlertTitle As String
+        Public Property PermissionRequestType As Security.PermissionRequest.EnumRequestType Implements Interfaces.ICanRequirePermission.PermissionRequestType
+        Public Property PermissionState As Security.PermissionRequest.EnumPermissionState Implements Interfaces.ICanRequirePermission.PermissionState
+        Public Property AlertSourceID As String Implements Interfaces.ICanRequirePermission.AlertSourceID
+        Public Property AlertTitle As String Implements Interfaces.ICanRequirePermission.AlertTitle
         Public Property AlertTarget As AlertItem.EnumAlertTarget
         Public Property AlertSound As AlertItem.EnumSounds
         ''' <summary>The quantity the entry was placed with (exit legs size from it).</summary>
