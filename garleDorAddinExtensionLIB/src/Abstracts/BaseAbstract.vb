@@ -14,7 +14,7 @@ Namespace Abstracts
 
         Private _ItemGUID As String = Guid.NewGuid.ToString
 
-        <Display(AutoGenerateField:=False), Bindable(False)> Public Property ItemGUID As String
+        <Display(AutoGenerateField:=False), Bindable(False), Attributes.SQLDataTypeDescription(DataType:=SqlDbType.NVarChar, Size:="36", PrimaryKey:=True, IsNullAble:=False)> Public Property ItemGUID As String
             Get
                 Return _ItemGUID
             End Get
