@@ -2137,7 +2137,7 @@ Public NotInheritable Class BackTestApplication
     End Function
 
     Private Sub ApplyOptimizationLoopStateToOrder()
-        ApplyOptimizationLoopStateToOrder(Me.CurrentBackTest.Order.Copy, Me.CurrentBackTest.Optimizations)
+        ApplyOptimizationLoopStateToOrder(Me.CurrentBackTest.Order, Me.CurrentBackTest.Optimizations)
     End Sub
 
     Friend Sub ApplyOptimizationLoopStateToOrder(o As Order, co As Global.A.OptimizationManager)

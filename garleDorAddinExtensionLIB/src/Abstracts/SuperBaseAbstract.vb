@@ -211,10 +211,12 @@ Namespace Abstracts
         End Function
 
         Shared Function CreateObjectInstance(DLLName As String, TypeName As String) As Object
-            ' Only assemblies already loaded into the AppDomain are searched, matched by module
-            ' file name. Nothing is loaded here, so a DLL that is not loaded gives a null
-            ' reference.
-            Return AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.ManifestModule.Name = DLLName).FirstOrDefault().CreateInstance(TypeName)
+            ' Assemblies already loaded into the AppDomain are searched, matched by module file
+            ' name; a script add-in's source file (see MappedAssemblyReferenceDLL) is compiled, once.
+            ' A DLL that is not loaded gives a null reference.
+            Dim found = AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.ManifestModule.Name = DLLName).FirstOrDefault()
+            If found Is Nothing AndAlso IO.File.Exists(DLLName) Then found = Scripting.ScriptingHelper.LoadAssemblyFromFile(DLLName).Data
+            Return found.CreateInstance(TypeName)
         End Function
 
         ''' <summary>

@@ -37,6 +37,24 @@ Namespace Addin
             Return Optimizations IsNot Nothing AndAlso Optimizations.Count > 0
         End Function
 
+        ''' <summary>Saved with its optimisation settings, so a condition's copy and its store keep them.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            If Optimizations IsNot Nothing Then x.Add(SaveItems("Optimizations", Optimizations.Values))
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            Optimizations = New Dictionary(Of String, Abstracts.OptimizationSetting)
+            If e.Element("Optimizations") Is Nothing Then Exit Sub
+            For Each o In e.Element("Optimizations").Elements
+                Dim s As New Abstracts.OptimizationSetting
+                s.Load(o)
+                Optimizations(s.PropertyName) = s
+            Next
+        End Sub
+
         ''' <summary>The named values this input's add-in offers to property extensions (none by default).</summary>
         Public Overridable Function GetPropertyExtensionOutputValueList() As List(Of PropertyExtensionOutputValueItem)
             Return New List(Of PropertyExtensionOutputValueItem)

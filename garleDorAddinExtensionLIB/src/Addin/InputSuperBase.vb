@@ -50,10 +50,13 @@ Namespace Addin
             End Get
         End Property
 
-        ''' <summary>The file name of the assembly that holds this input's class (an add-in's input lives in the add-in).</summary>
+        ''' <summary>
+        ''' The file name of the assembly that holds this input's class (an add-in's input lives in the add-in);
+        ''' for an add-in compiled from a script, the script's file, which is compiled again when read back.
+        ''' </summary>
         <Attributes.HideFormMember()> Public ReadOnly Property MappedAssemblyReferenceDLL As String
             Get
-                Return Me.GetType.Assembly.ManifestModule.Name
+                Return If(Scripting.ScriptingHelper.GetSourceFile(Me.GetType.Assembly), Me.GetType.Assembly.ManifestModule.Name)
             End Get
         End Property
 

@@ -12,6 +12,7 @@ Namespace Scripting
     Public NotInheritable Class ScriptingHelper
 
         Private Shared ReadOnly _Compiled As New Concurrent.ConcurrentDictionary(Of String, Assembly)
+        Private Shared ReadOnly _SourceFiles As New Concurrent.ConcurrentDictionary(Of Assembly, String)
 
         ''' <summary>The program's folder for the compiler's temporary files; the system temp folder when not set.</summary>
         Public Shared Property TempScriptingsDirectory As String
@@ -123,10 +124,17 @@ Namespace Scripting
                     Return r
                 End If
                 Select Case IO.Path.GetExtension(Path).ToLowerInvariant
-                    Case ".cs"
-                        Return Compile("CSharp", IO.File.ReadAllText(Path), False, ScriptBase.EnumCompilerVersion.Default, 0)
-                    Case ".vb"
-                        Return Compile("VisualBasic", IO.File.ReadAllText(Path), False, ScriptBase.EnumCompilerVersion.Default, 0)
+                    Case ".cs", ".vb"
+                        ' The same source gives the same assembly (a saved input found through its file, then the add-in).
+                        Dim language = If(IO.Path.GetExtension(Path).ToLowerInvariant = ".cs", "CSharp", "VisualBasic")
+                        Dim source = IO.File.ReadAllText(Path)
+                        Dim key As String = String.Join("|", language, False, ScriptBase.EnumCompilerVersion.Default, source)
+                        If Not _Compiled.TryGetValue(key, r.Data) Then
+                            r = Compile(language, source, False, ScriptBase.EnumCompilerVersion.Default, 0)
+                            If r.Data Is Nothing Then Return r
+                            r.Data = _Compiled.GetOrAdd(key, r.Data)
+                        End If
+                        _SourceFiles(r.Data) = IO.Path.GetFullPath(Path)
                     Case Else
                         r.Data = Assembly.LoadFrom(Path)
                 End Select
@@ -134,6 +142,13 @@ Namespace Scripting
                 r.AddError(ex.Message)
             End Try
             Return r
+        End Function
+
+        ''' <summary>The source file an add-in assembly was compiled from, or Nothing for one loaded from a dll.</summary>
+        Public Shared Function GetSourceFile(a As Assembly) As String
+            Dim f As String = Nothing
+            _SourceFiles.TryGetValue(a, f)
+            Return f
         End Function
 
 #End Region
