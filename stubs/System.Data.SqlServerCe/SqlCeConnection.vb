@@ -1,20 +1,8 @@
 ' Stand-in for System.Data.SqlServerCe.SqlCeConnection (SQL Server Compact, not served): a SQLite
 ' connection to the database file that the SQL CE connection string names. A SQL CE password
 ' encrypts the file; plain SQLite has no encryption, so the password is not used.
-Imports System.Runtime.InteropServices
-Imports SQLitePCL
-
 Public Class SqlCeConnection
     Inherits SqliteConnection
-
-    ''' <summary>SQLite itself: the e_sqlite3 library of this OS and processor, under runtimes beside the program.</summary>
-    Shared Sub New()
-        Dim windows = RuntimeInformation.IsOSPlatform(OSPlatform.Windows)
-        Dim rid = If(windows, "win-", "linux-") & RuntimeInformation.ProcessArchitecture.ToString().ToLowerInvariant()
-        Dim folder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "runtimes", rid, "native")
-        SQLite3Provider_dynamic_cdecl.Setup("e_sqlite3", NativeLibrary.Setup(NativeLibrary.Load(IO.Path.Combine(folder, If(windows, "e_sqlite3.dll", "libe_sqlite3.so")))))
-        raw.SetProvider(New SQLite3Provider_dynamic_cdecl())
-    End Sub
 
     Public Sub New()
     End Sub
