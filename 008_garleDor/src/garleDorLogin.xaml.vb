@@ -245,8 +245,7 @@ Partial Public NotInheritable Class garleDorLogin
     Private ReadOnly Property TradeDeskService As TradeDeskWSSoapClient
         Get
             If _TradeDeskService Is Nothing Then
-                _TradeDeskService = New TradeDeskWSSoapClient
-                _TradeDeskService.Endpoint.Address = New EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx", GetHost))
+                _TradeDeskService = New TradeDeskWSSoapClient(New BasicHttpBinding(), New EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx", GetHost)))
             End If
             Return _TradeDeskService
         End Get
