@@ -114,13 +114,16 @@ Partial Public Class MainWindow
         'should any idle addins require updates? if so then add these additional files'
         '  to the update set - included in either trade desk update or force desk update if nothing else 
         '  updates
+        Dim addinsUpdate As Boolean
         Try
-            InstallClient.AddinsRequireUpdate(InstallClient.GetLocalInstallInstructionsPath())
+            addinsUpdate = InstallClient.AddinsRequireUpdate(InstallClient.GetLocalInstallInstructionsPath())
         Catch ex As Exception
         End Try
 
         Try
-            If localVersion.Version = remoteVersion.Version Then
+            If localVersion.Version = remoteVersion.Version AndAlso addinsUpdate Then
+                LaunchAutoUpdateProcess()
+            ElseIf localVersion.Version = remoteVersion.Version Then
                 Startup_garleDor()
             Else
                 ShowUpdateOption(remoteVersion)

@@ -110,17 +110,16 @@ Public Class InstallClient
     End Sub
 
     ''' <summary>
-    ''' A running program, such as this updater, can't be overwritten but can be moved aside:
-    ''' alreLix.exe becomes alreLix.exe_hold, which the install instructions exclude.
+    ''' A running program, such as this updater, can't be overwritten: its new file is written beside
+    ''' it as alreLix.exe_hold, which the trading desk's start copies over alreLix.exe and the install
+    ''' instructions exclude.
     ''' </summary>
     Private Shared Sub InstallFile(Source As String, Target As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Target))
         Try
             IO.File.Copy(Source, Target, True)
         Catch ex As IO.IOException
-            IO.File.Delete(Target & "_hold")
-            IO.File.Move(Target, Target & "_hold")
-            IO.File.Copy(Source, Target)
+            IO.File.Copy(Source, Target & "_hold", True)
         End Try
     End Sub
 

@@ -140,7 +140,21 @@ Public Class InstallClientTests
     End Function
 
     <Fact>
-    Public Sub AnAddinRequiresUpdateWhenItsUpdateFolderListsChangedFiles()
+    Public Async Function AFileInUseGetsItsNewVersionBesideItAsHold() As Task
+        Dim c As New InstallClient, done As New TaskCompletionSource(Of Boolean)
+        Dim remote As String = CreateInstructions(c)
+        AddHandler c.OnUpdateCompleted, Sub(ok) done.SetResult(ok)
+        ' b.txt runs, as alreLix.exe does: it can be moved aside but not overwritten
+        Using running As New FileStream(App & "b.txt", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete)
+            c.BeginInstall(remote, App, Install)
+            Assert.True(Await done.Task)
+        End Using
+        ' (Mono empties b.txt when the copy over it fails, so its old text isn't checked)
+        Assert.Equal({"bb", "c"}, {"b.txt_hold", "c.txt"}.Select(Function(f) File.ReadAllText(App & f)))
+    End Function
+
+    <Fact>
+    Public Async Function AnAddinWhoseUpdateFolderListsChangedFilesJoinsTheInstall() As Task
         Dim c As New InstallClient, s As New InstallSources, iddAddins As New InstallDirectoryDirection
         Dim addins As String = App & "Addins" & Path.DirectorySeparatorChar
         Directory.CreateDirectory(addins)
@@ -151,13 +165,22 @@ Public Class InstallClientTests
         iddAddins.IncludePatterns.Add("*.*")
         iddAddins.IsAddinPath = True
         s.Items.Add(iddAddins)
-        c.CreateInstallInStructions(s, Instructions, App)
+        ' the add-ins' folder is the root here: Download takes a sub-folder from "\" paths only
+        c.CreateInstallInStructions(s, Instructions, addins)
         Assert.False(c.AddinsRequireUpdate(Instructions))
 
         Dim remote As New InstallSources
         remote.LoadFromFile(Instructions)
         remote.Items(0).Items.First(Function(f) f.Path.EndsWith("X.isl.dll")).Size = 4
         File.WriteAllText(Path.Combine(AppFiles, "X.isl.dll.install.xml"), remote.Save.ToString)
+        File.WriteAllText(Path.Combine(AppFiles, "X.isl.dll"), "new")
         Assert.True(c.AddinsRequireUpdate(Instructions))
-    End Sub
+
+        ' nothing of the desk changes: the add-in's files alone make the update
+        Dim done As New TaskCompletionSource(Of Boolean)
+        AddHandler c.OnUpdateCompleted, Sub(ok) done.SetResult(ok)
+        c.BeginInstall(New InstallSources().Save.ToString, addins, Install)
+        Assert.True(Await done.Task)
+        Assert.Equal("new", File.ReadAllText(addins & "X.isl.dll"))
+    End Function
 End Class
