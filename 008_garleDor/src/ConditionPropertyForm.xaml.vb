@@ -5,7 +5,7 @@ Imports garleDor.Core
 ''' <summary>
 ''' The property pane of ConditionForm_Advanced: it edits the selected condition (its own settings,
 ''' and the input of its add-in), adds a condition for a chosen strategy add-in, links a strategy
-''' link to its file and names the quote of a price condition.
+''' link to its file, names the quote of a price condition and edits a formula's text and variables.
 ''' </summary>
 Partial Public NotInheritable Class ConditionPropertyForm
     Inherits UserControl
@@ -46,7 +46,7 @@ Partial Public NotInheritable Class ConditionPropertyForm
         Me._Condition = c
         If Me.ComboAddins.ItemsSource Is Nothing Then
             With Master.Applications.Strategy
-                Me.ComboAddins.ItemsSource = .StrategyDataMiner.Concat(.StrategyTechnicals).Concat(.StrategySignals).OrderBy(Function(a) a.Title).ToList
+                Me.ComboAddins.ItemsSource = .StrategyDataMiner.Concat(.StrategyTechnicals).Concat(.StrategySignals).Concat(.StrategyQuoteSignals).Concat(.StrategyUtilites).Concat(.StrategyPropertyExtension).OrderBy(Function(a) a.Title).ToList
             End With
         End If
         Me.DataFormCondition.DataFormItem = c
@@ -55,8 +55,8 @@ Partial Public NotInheritable Class ConditionPropertyForm
     End Sub
 
     ''' <summary>
-    ''' The link panel shows for a strategy link, the input form for a condition with an add-in
-    ''' input, and the symbol for QuoteAbove (it compares the condition's own quote) or, where no
+    ''' The link panel shows for a strategy link, the formula panel for a formula, the input form
+    ''' for an add-in input (the condition's or a formula variable's), and the symbol for QuoteAbove (it compares the condition's own quote) or, where no
     ''' order quote is at hand, for QuoteBelow.
     ''' </summary>
     Private Sub ShowPanels()
@@ -64,7 +64,10 @@ Partial Public NotInheritable Class ConditionPropertyForm
         If c Is Nothing Then Exit Sub
         Me.PanelStrategyLink.Visibility = UIHelper.ToVisibilityCollasped(c.ConditionType = MarketCondition.EnumConditionTypes.StrategyLink)
         Me.TextLinkLocation.Text = c.StrategyLinkLocation
-        Me.DataFormInput.Visibility = UIHelper.ToVisibilityCollasped(c.Input IsNot Nothing)
+        Me.PanelFormula.Visibility = UIHelper.ToVisibilityCollasped(c.ConditionType = MarketCondition.EnumConditionTypes.FormulaConditionType)
+        Me.TextFormula.Text = c.Formula.Formula
+        Me.ListVariables.ItemsSource = c.Formula.Items
+        Me.DataFormInput.Visibility = UIHelper.ToVisibilityCollasped(Me.DataFormInput.DataFormItem IsNot Nothing)
         Me.PanelSymbol.Visibility = UIHelper.ToVisibilityCollasped(c.ConditionType = MarketCondition.EnumConditionTypes.QuoteAbove OrElse (c.ConditionType = MarketCondition.EnumConditionTypes.QuoteBelow AndAlso Not SupportsConditionFromOrderQuote))
         Me.TextSymbol.Text = If(c.Quote Is Nothing, Nothing, c.Quote.symbol)
     End Sub
@@ -85,12 +88,45 @@ Partial Public NotInheritable Class ConditionPropertyForm
         NotifyConditionChanged()
     End Sub
 
+    Private Sub TextFormula_LostFocus(sender As Object, e As RoutedEventArgs) Handles TextFormula.LostFocus
+        If Me._Condition Is Nothing Then Exit Sub
+        Me._Condition.Formula.Formula = Me.TextFormula.Text
+        NotifyConditionChanged()
+    End Sub
+
+    ''' <summary>A formula variable: the chosen technical, whose latest value the formula reads under the name typed.</summary>
+    Private Sub btnAddVariable_Click(sender As Object, e As RoutedEventArgs) Handles btnAddVariable.Click
+        Dim a = TryCast(Me.ComboAddins.SelectedItem, AddinClassInfo)
+        If Me._Condition Is Nothing OrElse a Is Nothing OrElse String.IsNullOrWhiteSpace(Me.TextVariable.Text) Then Exit Sub
+        Dim i = TryCast(Master.Applications.Strategy.GetAddinInputObject(a), InputIndicatorBase)
+        If i Is Nothing Then Exit Sub
+        i._Formula_Variable = Me.TextVariable.Text.Trim
+        Me._Condition.Formula.Items.Add(New MarketCondition With {.Title = i._Formula_Variable & " = " & a.Title, .Addin = CType(a.Copy, AddinClassInfo), .Input = i})
+        NotifyConditionChanged()
+    End Sub
+
+    Private Sub btnRemoveVariable_Click(sender As Object, e As RoutedEventArgs) Handles btnRemoveVariable.Click
+        Dim v = TryCast(Me.ListVariables.SelectedItem, MarketCondition)
+        If Me._Condition Is Nothing OrElse v Is Nothing Then Exit Sub
+        Me._Condition.Formula.Items.Remove(v)
+        Me.DataFormInput.DataFormItem = Me._Condition.Input
+        NotifyConditionChanged()
+    End Sub
+
+    ''' <summary>The input form edits the selected variable's add-in input.</summary>
+    Private Sub ListVariables_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListVariables.SelectionChanged
+        Dim v = TryCast(Me.ListVariables.SelectedItem, MarketCondition)
+        If v Is Nothing Then Exit Sub
+        Me.DataFormInput.DataFormItem = v.Input
+        ShowPanels()
+    End Sub
+
     ''' <summary>A new condition that runs the chosen add-in with a fresh input.</summary>
     Private Sub btnAddAddin_Click(sender As Object, e As RoutedEventArgs) Handles btnAddAddin.Click
         Dim a = TryCast(Me.ComboAddins.SelectedItem, AddinClassInfo)
         If a Is Nothing Then Exit Sub
         Dim c As New MarketCondition With {.Title = a.Title, .Addin = CType(a.Copy, AddinClassInfo),
-                                           .ConditionType = If(a.AddinType = AddinClassInfo.EnumAddinType.DataMiner, MarketCondition.EnumConditionTypes.Data_Mining, MarketCondition.EnumConditionTypes.ScriptStrategyType)}
+                                           .ConditionType = MarketCondition.GetConditionType(a.AddinType)}
         c.Input = TryCast(Master.Applications.Strategy.GetAddinInputObject(a), InputBase)
         RaiseEvent OnAddMarketCondition(c)
     End Sub

@@ -863,6 +863,7 @@ Namespace Core
         ''' quote and order, a data miner gets the pooled results of the condition's children
         ''' (e.ChildData), and its GetData runs. The output is the status's DataResult, and the
         ''' output's errors are the status's errors: an add-in reports an unmet condition as errors.
+        ''' A signal add-in's condition holds only when the latest bar carries its signal.
         ''' </summary>
         Friend Function GetConditionResultForTechnical(c As MarketCondition, e As MarketConditonRequestArgument) As MarketConditionStatus
             Dim res As New MarketConditionStatus
@@ -891,6 +892,10 @@ Namespace Core
                 res.Errors.Add("Addin didn't response with an output.")
             Else
                 res.Errors.Add(res.DataResult.Errors)
+                If Not res.Errors.HasErrors AndAlso TypeOf res.DataResult Is SignalOutput Then
+                    Dim bars = c.Input.garleDor.Data.OHLC(c.Input)
+                    If Not CType(res.DataResult, SignalOutput).HasSignalOn(If(bars Is Nothing, Nothing, bars.Data.LastOrDefault), TryCast(c.Input, IAddinInputSignals)) Then res.Errors.Add("No signal on the latest bar.")
+                End If
             End If
             Return res
         End Function

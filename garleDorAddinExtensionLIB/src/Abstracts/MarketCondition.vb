@@ -169,6 +169,20 @@ Namespace Abstracts
             Load(e)
         End Sub
 
+        ''' <summary>
+        ''' The type a condition that runs an add-in of kind t takes, as the condition engine runs it:
+        ''' a data miner runs over its children's results (AddinStrategy), a property extension sets a
+        ''' property of its parent's input (Data_Mining), and any other add-in (technicals, signals,
+        ''' quote signals, utilities) is a test of its own (ScriptStrategyType).
+        ''' </summary>
+        Public Shared Function GetConditionType(t As Addin.AddinClassInfo.EnumAddinType) As EnumConditionTypes
+            Select Case t
+                Case Global.garleDor.Addin.AddinClassInfo.EnumAddinType.DataMiner : Return EnumConditionTypes.AddinStrategy
+                Case Global.garleDor.Addin.AddinClassInfo.EnumAddinType.PropertyExtension : Return EnumConditionTypes.Data_Mining
+                Case Else : Return EnumConditionTypes.ScriptStrategyType
+            End Select
+        End Function
+
         ''' <summary>The file type a saved condition is written as.</summary>
         Public Function GetSaveDialogFilter() As List(Of DialogFilter)
             Return New List(Of DialogFilter) From {New DialogFilter("*.ids_MarketCondition", "garleDor Market Condition")}

@@ -19,6 +19,17 @@ Namespace Addin
             End Get
         End Property
 
+        ''' <summary>
+        ''' Whether the newest signal fired on the candle Bar and is of the type the input asks for
+        ''' (Wanted.Signals); without a choice, or with both buy and sell, any signal counts.
+        ''' </summary>
+        Public Function HasSignalOn(Bar As Data.HistoricalDataPoint, Wanted As Interfaces.IAddinInputSignals) As Boolean
+            Dim s = LastSignal
+            If Bar Is Nothing OrElse s Is Nothing OrElse s.Date <> Bar.Date OrElse s.SignalType = SignalOutputItem.EnumSignalType.None Then Return False
+            If Wanted Is Nothing OrElse Wanted.Signals = SignalOutputItem.EnumSignalType.None OrElse Wanted.Signals = SignalOutputItem.EnumSignalType.Buy_Sell Then Return True
+            Return s.SignalType = Wanted.Signals
+        End Function
+
         Public Overrides Function GetOutputValue(Key As String) As Double?
             If Data.Count = 0 Then Return Nothing
             Return CDbl(Data.Last.Value)
