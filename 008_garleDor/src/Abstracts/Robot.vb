@@ -31,8 +31,20 @@ Namespace Abstracts
 
         <Display(AutoGenerateField:=False)>
         Public Property Order As New Order
+        Private _OrderAccountID As String
+        ''' <summary>The account its orders went to; before its first order, its model order's (none: "").</summary>
         <Display(AutoGenerateField:=False)>
         Public Property OrderAccountID As String
+            Get
+                Return If(_OrderAccountID, If(Order.accountID, ""))
+            End Get
+            Set(value As String)
+                _OrderAccountID = value
+            End Set
+        End Property
+        ''' <summary>The order model form's layout as it was last shown for this robot (the form builds the order from it).</summary>
+        <Display(AutoGenerateField:=False)>
+        Public Property OrderModelLayout As String
         <Display(AutoGenerateField:=False)>
         Public Property OrderEnterExitStyle As EnumOrderEnterExistStyle
         <Display(AutoGenerateField:=False)>
@@ -91,6 +103,13 @@ Namespace Abstracts
                        (.MaxNoOfTradesPerDay = 0 OrElse NumberOfDayTrades < .MaxNoOfTradesPerDay) AndAlso
                        LastTradeTime.AddMinutes(.MinTimeBetweenTrades) <= Now
             End With
+        End Function
+
+        ''' <summary>Its model order must be valid; the order's problems are the robot's.</summary>
+        Public Overrides Function IsValid() As Boolean
+            Errors.Clear()
+            If Not Order.IsValid Then Errors.Add(Order.Errors)
+            Return Not Errors.HasErrors
         End Function
 
         Public Function FailedTradeIsExceeeded() As Boolean

@@ -270,9 +270,6 @@ Namespace Core
             Dim response As New RobotProcessingResponse
             If MaxRobotsAllowedOnlineAtOnceIsValid() Then
 
-                'Clean root to ensure that no robot root has an orders attached.
-                r.MarkAsClean()
-
                 Dim PollOfTradeCandidates As New List(Of RobotProxy)
                 'First collect the robots ready for candidate list
                 For Each RootChild As RobotGroup In r.Items
