@@ -144,6 +144,8 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
         _Robot = Nothing
 
         Order_Entry_Basic_Form1.NewForm()
+        ' The robot's order as the form last showed it.
+        If g.IsRobot AndAlso DirectCast(g, Robot).OrderModelLayout <> Nothing Then LoadLayout(XElement.Parse(DirectCast(g, Robot).OrderModelLayout))
 
         DataContext = g
         _Robot = CType(DataContext, RobotBase)
@@ -205,6 +207,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
             ' The robot keeps its own copy, refreshed through a Save/Load round trip of a freshly
             ' built Order on every form change.
             DirectCast(_Robot, Robot).Order.Load(Order.Save())
+            DirectCast(_Robot, Robot).OrderModelLayout = SaveLayout().ToString
             _Robot.NotifyObjectStateChanged()
         End If
 
