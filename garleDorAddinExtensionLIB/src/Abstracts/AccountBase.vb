@@ -16,6 +16,11 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>Account selectors (plain combo boxes) show an account or group by its DisplayName.</summary>
+        Public Overrides Function ToString() As String
+            Return DisplayName
+        End Function
+
         ''' <summary>An account's row is its broker and number, which stay the same when the broker's list is fetched again or a layout is opened in a later session.</summary>
         Public Overrides ReadOnly Property RowID As String
             Get
