@@ -62,11 +62,6 @@ Namespace ConditionAddins
     ''' <summary>Conditions that run add-ins, through the condition engine (ConditionApplication, StrategyApplication, FormulasApplication).</summary>
     Public Class ConditionAddinTests
 
-        ' MasterApplication's constructor builds WPF objects Mono can't load; its parts are made lazily.
-        Private Shared Function NewMaster() As MasterApplication
-            Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MasterApplication)), MasterApplication)
-        End Function
-
         Private Shared Function Run(m As MasterApplication, c As MarketCondition) As MarketConditionStatus
             Return m.Applications.Conditions.GetConditionStatus(New MarketConditonRequestArgument(New MarketCondition() {c}, Nothing, Nothing, Nothing, Nothing))
         End Function

@@ -8,15 +8,6 @@ Imports Xunit
 ' back through Permissions.GrantDeny to the queued order the request names.
 Public Class OrderPermissionTests
 
-    ' MasterApplication's field initialisers (its Layout) name WPF types that Mono can't load: the
-    ' master is made without them, with the empty provider list Master.Start would fill (the
-    ' Permissions store lies in Common_Setting, so it needs no broker).
-    Private Shared Function NewMaster() As MasterApplication
-        Dim m = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MasterApplication)), MasterApplication)
-        GetType(MasterApplication).GetField("_ActiveProviders", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(m, New DataProvider.Providers)
-        Return m
-    End Function
-
     ' A queued root order whose entry leg asks on screen, as PermissionCheck hands the leg on.
     Private Shared Function RequestFor(m As MasterApplication, root As Order) As PermissionRequest
         Dim leg As New Order("MSFT") With {.orderAction = OrderBase.enumOrderAction.Buy, .PermissionRequestType = PermissionRequest.EnumRequestType.AlertBox}
