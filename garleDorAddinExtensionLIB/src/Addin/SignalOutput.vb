@@ -20,12 +20,13 @@ Namespace Addin
         End Property
 
         ''' <summary>
-        ''' Whether the newest signal fired on the candle Bar and is of the type the input asks for
+        ''' Whether the newest signal fired on the candle Bar (at its time, or later for a signal
+        ''' stamped with the time a quote fired it) and is of the type the input asks for
         ''' (Wanted.Signals); without a choice, or with both buy and sell, any signal counts.
         ''' </summary>
         Public Function HasSignalOn(Bar As Data.HistoricalDataPoint, Wanted As Interfaces.IAddinInputSignals) As Boolean
             Dim s = LastSignal
-            If Bar Is Nothing OrElse s Is Nothing OrElse s.Date <> Bar.Date OrElse s.SignalType = SignalOutputItem.EnumSignalType.None Then Return False
+            If Bar Is Nothing OrElse s Is Nothing OrElse s.Date < Bar.Date OrElse s.SignalType = SignalOutputItem.EnumSignalType.None Then Return False
             If Wanted Is Nothing OrElse Wanted.Signals = SignalOutputItem.EnumSignalType.None OrElse Wanted.Signals = SignalOutputItem.EnumSignalType.Buy_Sell Then Return True
             Return s.SignalType = Wanted.Signals
         End Function
