@@ -112,14 +112,18 @@ Public Class InstallClient
     ''' <summary>
     ''' A running program, such as this updater, can't be overwritten: its new file is written beside
     ''' it as alreLix.exe_hold, which the trading desk's start copies over alreLix.exe and the install
-    ''' instructions exclude.
+    ''' instructions exclude. A library it has loaded (the LIB) is moved aside as .bak and replaced.
     ''' </summary>
     Private Shared Sub InstallFile(Source As String, Target As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Target))
         Try
             IO.File.Copy(Source, Target, True)
-        Catch ex As IO.IOException
+        Catch ex As IO.IOException When Target.EndsWith(".exe", StringComparison.OrdinalIgnoreCase)
             IO.File.Copy(Source, Target & "_hold", True)
+        Catch ex As IO.IOException
+            IO.File.Delete(Target & ".bak")
+            IO.File.Move(Target, Target & ".bak")
+            IO.File.Copy(Source, Target)
         End Try
     End Sub
 

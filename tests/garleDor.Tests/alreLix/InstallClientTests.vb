@@ -142,15 +142,21 @@ Public Class InstallClientTests
     <Fact>
     Public Async Function AFileInUseGetsItsNewVersionBesideItAsHold() As Task
         Dim c As New InstallClient, done As New TaskCompletionSource(Of Boolean)
-        Dim remote As String = CreateInstructions(c)
+        File.WriteAllText(App & "u.exe", "u")
+        Dim remote As New InstallSources
+        remote.LoadSourcesXML(CreateInstructions(c))
+        remote.Items(0).Items.First(Function(f) f.Path = "u.exe").Size = 2
+        File.WriteAllText(Path.Combine(AppFiles, "u.exe"), "uu")
         AddHandler c.OnUpdateCompleted, Sub(ok) done.SetResult(ok)
-        ' b.txt runs, as alreLix.exe does: it can be moved aside but not overwritten
-        Using running As New FileStream(App & "b.txt", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete)
-            c.BeginInstall(remote, App, Install)
+        ' u.exe runs, as alreLix.exe does, and b.txt is loaded by it, as the LIB's dll is: each can
+        ' be moved aside but not overwritten
+        Using running As New FileStream(App & "u.exe", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete),
+              loaded As New FileStream(App & "b.txt", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete)
+            c.BeginInstall(remote.Save.ToString, App, Install)
             Assert.True(Await done.Task)
         End Using
-        ' (Mono empties b.txt when the copy over it fails, so its old text isn't checked)
-        Assert.Equal({"bb", "c"}, {"b.txt_hold", "c.txt"}.Select(Function(f) File.ReadAllText(App & f)))
+        ' (Mono empties a file when the copy over it fails, so the old texts aren't checked)
+        Assert.Equal({"uu", "bb", "c"}, {"u.exe_hold", "b.txt", "c.txt"}.Select(Function(f) File.ReadAllText(App & f)))
     End Function
 
     <Fact>
