@@ -105,9 +105,10 @@ Namespace Abstracts
             End With
         End Function
 
-        ''' <summary>Its model order must be valid; the order's problems are the robot's.</summary>
+        ''' <summary>Its model order, with what its group gives it (the symbol), must be valid; the order's problems are the robot's.</summary>
         Public Overrides Function IsValid() As Boolean
             Errors.Clear()
+            ApplyRulesFromGroup()
             If Not Order.IsValid Then Errors.Add(Order.Errors)
             Return Not Errors.HasErrors
         End Function

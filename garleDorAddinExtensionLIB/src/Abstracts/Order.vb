@@ -8,7 +8,7 @@ Namespace Abstracts
     ''' </summary>
     <Serializable()> Public Class Order
         Inherits ActiveOrderBase
-        Implements Interfaces.ICanRequirePermission
+        Implements Interfaces.ICanRequirePermission, Interfaces.ISupportExtendedVoiceMessage
 
         Public Property Orders As New List(Of Order)
         Public Property Conditions As New ObjectModel.ObservableCollection(Of MarketCondition)
@@ -197,11 +197,12 @@ Namespace Abstracts
             Next
         End Sub
 
-        ''' <summary>Gives every leg this order's account, broker and root.</summary>
+        ''' <summary>Gives every leg this order's account, broker, root and robot (a robot hears of its legs' fills).</summary>
         Public Sub SyncIDInfo()
             For Each o In Orders
                 o.accountID = accountID
                 o.BrokerID = BrokerID
+                o.RobotGUID = RobotGUID
                 o.RootOrderGUID = If(String.IsNullOrEmpty(RootOrderGUID), ItemGUID, RootOrderGUID)
                 o.SyncIDInfo()
             Next
@@ -643,6 +644,11 @@ Namespace Abstracts
             If String.IsNullOrEmpty(symbol) AndAlso Not symbolSelected Then e.Add("The order has no symbol.")
             If orderedQuantity <= 0 Then e.Add("The order's quantity must be greater than 0.")
         End Sub
+
+        ''' <summary>The order as the activity alerts (placed, filled, cancelled) speak it: its side, quantity and symbol.</summary>
+        Public Function GetExtendedVoiceMessage() As String Implements Interfaces.ISupportExtendedVoiceMessage.GetExtendedVoiceMessage
+            Return String.Format("{0} {1} {2}", orderAction.ToString.Replace("_", " "), orderedQuantity, symbol)
+        End Function
 
         Public Function ContainsEntryOrder() As Boolean
             Return IsEnteringTrade OrElse Orders.Any(Function(o) o.ContainsEntryOrder)

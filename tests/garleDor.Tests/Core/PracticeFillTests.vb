@@ -37,8 +37,9 @@ Public Class PracticeFillTests
 
     <Fact>
     Public Sub AFilledLegLeadsToItsRootAndItsRobot()
-        Dim root As New Order("MSFT") With {.accountID = "PRACTICE"}
-        Dim leg As New Order("MSFT") With {.orderedQuantity = 10, .RobotGUID = "robot-1", .AlertTarget = AlertItem.EnumAlertTarget.Sound,
+        ' The robot's GUID is on the root (PlaceRobotTrade) and reaches the leg through SyncIDInfo.
+        Dim root As New Order("MSFT") With {.accountID = "PRACTICE", .RobotGUID = "robot-1"}
+        Dim leg As New Order("MSFT") With {.orderedQuantity = 10, .AlertTarget = AlertItem.EnumAlertTarget.Sound,
                                            .RejectedOrderBehavior = OrderBase.EnumRejectedOrderBehavior.Silent}
         root.Add(leg)
         root.SyncIDInfo()
