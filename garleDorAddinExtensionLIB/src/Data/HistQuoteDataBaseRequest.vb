@@ -154,6 +154,8 @@ Namespace Data
             Set(value As String)
                 If Quote Is Nothing Then Quote = New Abstracts.Quote
                 Quote.symbol = value
+                ' A copy rebuilds its quote from the symbol alone: an on-demand symbol stays custom-routed.
+                If Abstracts.Quote.IsOnDemandSymbol(value) Then Quote.type = Abstracts.Quote.EnumType.Gemini_Bar_Data
             End Set
         End Property
 
