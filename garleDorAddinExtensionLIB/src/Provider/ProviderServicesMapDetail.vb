@@ -56,8 +56,8 @@ Namespace Provider
         ''' </summary>
         Public Function CanExecute() As Boolean
             If Disabled OrElse RunState <> EnumRunState.Running Then Return False
-            If Now - _LastRun < RateLimit Then Return False
-            _LastRun = Now
+            If Date.UtcNow - _LastRun < RateLimit Then Return False
+            _LastRun = Date.UtcNow
             Return True
         End Function
 
@@ -76,7 +76,7 @@ Namespace Provider
         ''' <summary>Starts over: the first chunk, and the rate limit counted from now.</summary>
         Public Sub Restart()
             Interval = 0
-            _LastRun = Now
+            _LastRun = Date.UtcNow
             RunState = EnumRunState.Running
         End Sub
 
