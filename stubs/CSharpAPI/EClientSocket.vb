@@ -47,6 +47,10 @@ Public Class EClientSocket
         _wrapper.error(-1, NotConnected, "Not connected")
     End Sub
 
+    Public Sub reqPositions()
+        _wrapper.error(-1, NotConnected, "Not connected")
+    End Sub
+
     Public Sub reqHistoricalData(tickerId As Integer, contract As Contract, endDateTime As String, durationString As String, barSizeSetting As String, whatToShow As String, useRTH As Integer, formatDate As Integer, chartOptions As List(Of TagValue))
         _wrapper.error(tickerId, NotConnected, "Not connected")
     End Sub

@@ -51,6 +51,8 @@ Namespace DataProvider
             Dim r As New Response.BasicResponse
             Ask(Sub() clientSocket.eConnect(Connection.Host, Connection.Port, Connection.Client_ID)).ForEach(Sub(m) r.AddError(m))
             Connection.IsConnected = clientSocket.IsConnected
+            ' TWS streams the positions (position) from here on.
+            clientSocket.reqPositions()
             Return r
         End Function
 
