@@ -6,7 +6,7 @@ Imports Xunit
 ' ProcessNonFolderPracticeOrdersInQue makes it); the fill (ProcessOrderExecutedOnPracticeAccount)
 ' takes the row's position before it writes the fill, and reports the row as the order
 ' (ConvertToOrder) to ProcessOrderResponse, which finds a leg's root in the queue by
-' RootOrderGUID. (OrderApplication itself can't load under Mono: its master holds WPF types.)
+' RootOrderGUID (RobotPracticeFillTests runs the whole pass).
 Public Class PracticeFillTests
 
     ' The fill as the practice pass writes it (its fills are complete).
