@@ -110,15 +110,15 @@ Public Class InstallClient
     End Sub
 
     ''' <summary>
-    ''' A running program, such as this updater, can't be overwritten: its new file is written beside
-    ''' it as alreLix.exe_hold, which the trading desk's start copies over alreLix.exe and the install
-    ''' instructions exclude. A library it has loaded (the LIB) is moved aside as .bak and replaced.
+    ''' This running updater can't be overwritten: its new file is written beside it as alreLix.exe_hold,
+    ''' which the trading desk's start copies over alreLix.exe and the install instructions exclude.
+    ''' Any other file in use (the desk, or the LIB the updater has loaded) is moved aside as .bak and replaced.
     ''' </summary>
     Private Shared Sub InstallFile(Source As String, Target As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Target))
         Try
             IO.File.Copy(Source, Target, True)
-        Catch ex As IO.IOException When Target.EndsWith(".exe", StringComparison.OrdinalIgnoreCase)
+        Catch ex As IO.IOException When IO.Path.GetFileName(Target).Equals(IO.Path.GetFileName(Reflection.Assembly.GetExecutingAssembly.Location), StringComparison.OrdinalIgnoreCase)
             IO.File.Copy(Source, Target & "_hold", True)
         Catch ex As IO.IOException
             IO.File.Delete(Target & ".bak")

@@ -140,23 +140,27 @@ Public Class InstallClientTests
     End Function
 
     <Fact>
-    Public Async Function AFileInUseGetsItsNewVersionBesideItAsHold() As Task
-        Dim c As New InstallClient, done As New TaskCompletionSource(Of Boolean)
-        File.WriteAllText(App & "u.exe", "u")
+    Public Async Function TheUpdaterInUseGetsItsNewVersionAsHoldAnotherProgramIsMovedAside() As Task
+        Dim c As New InstallClient, done As New TaskCompletionSource(Of Boolean), exes = {"alreLix.exe", "u.exe"}
+        For Each f In exes
+            File.WriteAllText(App & f, "u")
+        Next
         Dim remote As New InstallSources
         remote.LoadSourcesXML(CreateInstructions(c))
-        remote.Items(0).Items.First(Function(f) f.Path = "u.exe").Size = 2
-        File.WriteAllText(Path.Combine(AppFiles, "u.exe"), "uu")
+        For Each f In exes
+            remote.Items(0).Items.First(Function(i) i.Path = f).Size = 2
+            File.WriteAllText(Path.Combine(AppFiles, f), "uu")
+        Next
         AddHandler c.OnUpdateCompleted, Sub(ok) done.SetResult(ok)
-        ' u.exe runs, as alreLix.exe does, and b.txt is loaded by it, as the LIB's dll is: each can
-        ' be moved aside but not overwritten
-        Using running As New FileStream(App & "u.exe", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete),
-              loaded As New FileStream(App & "b.txt", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete)
+        ' both run (alreLix.exe is this updater, u.exe the desk): each can be moved aside but not overwritten
+        Using running As New FileStream(App & "alreLix.exe", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete),
+              desk As New FileStream(App & "u.exe", FileMode.Open, FileAccess.Read, FileShare.Read Or FileShare.Delete)
             c.BeginInstall(remote.Save.ToString, App, Install)
             Assert.True(Await done.Task)
         End Using
         ' (Mono empties a file when the copy over it fails, so the old texts aren't checked)
-        Assert.Equal({"uu", "bb", "c"}, {"u.exe_hold", "b.txt", "c.txt"}.Select(Function(f) File.ReadAllText(App & f)))
+        Assert.Equal({"uu", "uu", "bb", "c"}, {"alreLix.exe_hold", "u.exe", "b.txt", "c.txt"}.Select(Function(f) File.ReadAllText(App & f)))
+        Assert.True(File.Exists(App & "u.exe.bak"))
     End Function
 
     <Fact>
