@@ -141,6 +141,11 @@ Partial Public NotInheritable Class ConditionPropertyForm
         ShowPanels()
     End Sub
 
+    ''' <summary>An input the form edits (a property extension's) asks for the condition being edited.</summary>
+    Private Sub DataFormInput_OnRequestAddinContext(ByRef obj As AddinEditorContext) Handles DataFormInput.OnRequestAddinContext
+        obj.Current = Me._Condition
+    End Sub
+
     Private Sub DataFormInput_OnBindCustomControl(ByRef c As Control, e As Data.PropertyInfoShell) Handles DataFormInput.OnBindCustomControl
         If Not BackTestApplication.CanOptimize(e.PropertyInfo, e.SourceObject) Then Exit Sub
         Dim h As New OptimizationHelper With {.PropertyName = e.PropertyInfo.Name, .TargetObject = e.SourceObject}

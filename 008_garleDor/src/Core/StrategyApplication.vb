@@ -863,7 +863,8 @@ Namespace Core
         ''' quote and order, a data miner gets the pooled results of the condition's children
         ''' (e.ChildData), and its GetData runs. The output is the status's DataResult, and the
         ''' output's errors are the status's errors: an add-in reports an unmet condition as errors.
-        ''' A signal add-in's condition holds only when the latest bar carries its signal.
+        ''' A signal add-in's condition holds only when the latest bar carries its signal, a quote
+        ''' signal's only when it fires (answers other than None, Neutral or Condition, 007's "no signal").
         ''' </summary>
         Friend Function GetConditionResultForTechnical(c As MarketCondition, e As MarketConditonRequestArgument) As MarketConditionStatus
             Dim res As New MarketConditionStatus
@@ -895,6 +896,8 @@ Namespace Core
                 If Not res.Errors.HasErrors AndAlso TypeOf res.DataResult Is SignalOutput Then
                     Dim bars = c.Input.garleDor.Data.OHLC(c.Input)
                     If Not CType(res.DataResult, SignalOutput).HasSignalOn(If(bars Is Nothing, Nothing, bars.Data.LastOrDefault), TryCast(c.Input, IAddinInputSignals)) Then res.Errors.Add("No signal on the latest bar.")
+                ElseIf Not res.Errors.HasErrors AndAlso TypeOf res.DataResult Is QuoteSignalOutput Then
+                    If {SignalOutputItem.EnumSignalType.None, SignalOutputItem.EnumSignalType.Neutral, SignalOutputItem.EnumSignalType.Condition}.Contains(CType(res.DataResult, QuoteSignalOutput).Data.SignalType) Then res.Errors.Add("The quote signal didn't fire.")
                 End If
             End If
             Return res

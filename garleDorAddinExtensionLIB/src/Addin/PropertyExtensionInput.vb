@@ -2,8 +2,9 @@ Namespace Addin
 
     ''' <summary>
     ''' The input of a PropertyExtensionBase add-in, which writes a value into a property
-    ''' (Target_Property) of another add-in's input. While it is edited, it asks the editor for the
-    ''' condition it belongs to (GetAddinEditorContext) to offer the properties it can write.
+    ''' (Target_Property) of another add-in's input: that of the condition its own sits under. While it
+    ''' is edited, it asks the editor for the condition it belongs to (GetAddinEditorContext) to offer
+    ''' the properties of that input it can write.
     ''' </summary>
     <Serializable()> Public Class PropertyExtensionInput : Inherits InputBase : Implements Interfaces.IRequestAddinEditorContext, Interfaces.ICreateCustomDataFormList
 
@@ -16,13 +17,13 @@ Namespace Addin
 
         Public Property Validation_Behavior As EnumPropertyExtensionInputBehavior
 
-        ''' <summary>The property Target_Property names on the input of the condition being edited, or Nothing.</summary>
+        ''' <summary>The property Target_Property names on the input it extends (the edited condition's parent's), or Nothing.</summary>
         <Attributes.HideFormMember(), Xml.Serialization.XmlIgnore()>
         Public ReadOnly Property Target_PropertyInfo As Reflection.PropertyInfo
             Get
                 Dim c = GetAddinEditorContext()
-                If c.Current Is Nothing OrElse c.Current.Input Is Nothing OrElse String.IsNullOrEmpty(Target_Property) Then Return Nothing
-                Return c.Current.Input.GetType.GetProperty(Target_Property)
+                If c.Current?.Parent?.Input Is Nothing OrElse String.IsNullOrEmpty(Target_Property) Then Return Nothing
+                Return c.Current.Parent.Input.GetType.GetProperty(Target_Property)
             End Get
         End Property
 
@@ -47,15 +48,15 @@ Namespace Addin
         End Function
 
         ''' <summary>
-        ''' The choices of Target_Property: the properties of the edited condition's input this
-        ''' extension can write (name, title). Other properties have no list.
+        ''' The choices of Target_Property: the properties of the input it extends (that of the edited
+        ''' condition's parent) this extension can write (name, title). Other properties have no list.
         ''' </summary>
         Public Overridable Function GetCustomDataFormList(PropertyName As String) As List(Of KeyValuePair(Of String, String)) Implements Interfaces.ICreateCustomDataFormList.GetCustomDataFormList
             Dim r As New List(Of KeyValuePair(Of String, String))
             If PropertyName <> NameOf(Target_Property) Then Return r
             Dim c = GetAddinEditorContext()
-            If c.Current Is Nothing OrElse c.Current.Input Is Nothing Then Return r
-            For Each p In c.Current.Input.GetType.GetProperties.Where(Function(x) CanExtendProperty(x))
+            If c.Current?.Parent?.Input Is Nothing Then Return r
+            For Each p In c.Current.Parent.Input.GetType.GetProperties.Where(Function(x) CanExtendProperty(x))
                 r.Add(New KeyValuePair(Of String, String)(p.Name, p.Name.Replace("_", " ")))
             Next
             Return r
