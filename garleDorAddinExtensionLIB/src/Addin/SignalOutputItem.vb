@@ -38,7 +38,7 @@ Namespace Addin
             Both_Sell_and_Buy_Signals = Buy_Sell
             LONG_SHORT = Buy_Sell
             Condition = 5
-            In_Event = Condition
+            In_Event = 8
             Override = 6
             Invalid = 7
         End Enum
