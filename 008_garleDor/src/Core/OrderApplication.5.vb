@@ -292,7 +292,7 @@ Partial Public NotInheritable Class OrderApplication
         ' the timeout before the order state changes.
         A.AlertSourceID = A.RootOrderGUID
         Master.Applications.Permissions.TimedOut(A)
-        GrantDeny(A, Security.PermissionRequest.EnumPermissionState.TimedOut)
+        GrantDeny(If(GetRootOrder(A), A), Security.PermissionRequest.EnumPermissionState.TimedOut)
     End Sub
 
     Private Sub PermissionRequestCheck(A As Abstracts.Order)
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class OrderApplication
                             .PermissionRequestType = A.PermissionRequestType
                             .Permission_Pending_TimeOut_In_Minutes = A.Permission_Pending_TimeOut_In_Minutes
                         End With
-                        ' The timeout is applied to B, so B's state, not A's, becomes Denied.
+                        ' The timeout is applied to B's root order, which becomes Denied.
                         PermissionTimedOutCheck(B)
                     End If
             End Select

@@ -535,11 +535,12 @@ Namespace Abstracts
             TimeStamped = Now
         End Sub
 
-        ''' <summary>Asks for the user's permission before the order is placed, as the request says.</summary>
+        ''' <summary>Asks for the user's permission before the order is placed, as the request says; the request shows the order's title (its side, quantity and symbol if none is given).</summary>
         Public Sub RequestPermission(e As Security.PermissionRequest)
             PermissionRequestType = e.PermissionRequestType
             PermissionState = Security.PermissionRequest.EnumPermissionState.Required
             If Not String.IsNullOrEmpty(e.AlertTitle) Then AlertTitle = e.AlertTitle
+            If String.IsNullOrEmpty(AlertTitle) Then AlertTitle = GetExtendedVoiceMessage()
         End Sub
 
         ''' <summary>No permission is asked for, or it was granted.</summary>
