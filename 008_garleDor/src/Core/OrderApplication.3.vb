@@ -667,9 +667,9 @@ Namespace Core
                     End With
                 End If
 
-                ' Root limit orders and live-account child limits always pass; only practice child
-                ' limits are simulated against the quote.
-                If TypeOf o Is Abstracts.Order Then
+                ' Root limit orders and live-account child limits always pass; only practice
+                ' order-list rows (an OrderList is an Order too) are simulated against the quote.
+                If TypeOf o Is Abstracts.Order AndAlso Not TypeOf o Is OrderList Then
                     'root limits are always tradeable
                     Return True
                 Else

@@ -70,6 +70,17 @@ Namespace Abstracts
 
         Public Property TotalFilledOutstanding As Decimal
 
+        ''' <summary>The bracket's profit target (its preview lists it): the price its first Target leg, at any depth, was set at (else its limit), or 0 without one.</summary>
+        Public ReadOnly Property TargetPrice As Decimal
+            Get
+                For Each o In Orders
+                    If o.OrderPointType = EnumOrderPointType.Target Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, o.limitPrice)
+                    If o.TargetPrice <> 0 Then Return o.TargetPrice
+                Next
+                Return 0D
+            End Get
+        End Property
+
         ''' <summary>The quantity this order holds in house: what its fills left open (TotalFilledOutstanding).</summary>
         Public ReadOnly Property PositionInHouse As Decimal
             Get
@@ -626,23 +637,23 @@ Namespace Abstracts
 
         ''' <summary>
         ''' Whether the order can be placed; Errors says what is missing: each order that goes
-        ''' out (each leg, or this order when it has none) needs a symbol (or a symbol selector
-        ''' above it that gives one) and a quantity.
+        ''' out (each leg at any depth, an entry with its exits below it too, or this order when
+        ''' it has no legs; not a folder of legs) needs a symbol (or a symbol selector above it
+        ''' that gives one) and a quantity.
         ''' </summary>
         Public Overrides Function IsValid() As Boolean
             Errors.Clear()
-            AddLegProblems(Errors, False)
+            AddLegProblems(Errors, False, True)
             Return Not Errors.HasErrors
         End Function
 
-        Private Sub AddLegProblems(e As Errors, symbolSelected As Boolean)
+        Private Sub AddLegProblems(e As Errors, symbolSelected As Boolean, Optional isRoot As Boolean = False)
             symbolSelected = symbolSelected OrElse HasSelectionSymbols()
-            If HasOrders() Then
-                Orders.ForEach(Sub(o) o.AddLegProblems(e, symbolSelected))
-                Exit Sub
+            If Not (HasOrders() AndAlso (isRoot OrElse IsFolder)) Then
+                If String.IsNullOrEmpty(symbol) AndAlso Not symbolSelected Then e.Add("The order has no symbol.")
+                If orderedQuantity <= 0 Then e.Add("The order's quantity must be greater than 0.")
             End If
-            If String.IsNullOrEmpty(symbol) AndAlso Not symbolSelected Then e.Add("The order has no symbol.")
-            If orderedQuantity <= 0 Then e.Add("The order's quantity must be greater than 0.")
+            Orders.ForEach(Sub(o) o.AddLegProblems(e, symbolSelected))
         End Sub
 
         ''' <summary>The order as the activity alerts (placed, filled, cancelled) speak it: its side, quantity and symbol.</summary>

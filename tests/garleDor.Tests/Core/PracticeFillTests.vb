@@ -1,4 +1,5 @@
 Imports garleDor.Abstracts
+Imports garleDor.Core
 Imports garleDor.Data.DataContainers
 Imports Xunit
 
@@ -9,30 +10,34 @@ Imports Xunit
 ' RootOrderGUID (RobotPracticeFillTests runs the whole pass).
 Public Class PracticeFillTests
 
-    ' The fill as the practice pass writes it (its fills are complete).
-    Private Shared Function Filled(row As OrderList, price As Decimal) As OrderList
-        With row
-            .executedPrice = price
-            .filledQuantity = .orderedQuantity
-            .orderStatus = OrderBase.EnumOrderStatus.Executed
-        End With
-        Return row
-    End Function
+    ' The order queue's pass and the practice pass, as the program runs them.
+    Friend Shared Sub RunPasses(m As MasterApplication, acct As String)
+        For pass = 1 To 2
+            m.Applications.Order.ProcessBackGroundService()
+            m.Applications.Order.ProcessAllPracticeData(acct)
+        Next
+    End Sub
 
     <Fact>
-    Public Sub APracticeFillMakesAPositionOfItsQuantityThatALaterSaleCloses()
-        Dim buyRow As New OrderList(New Order("MSFT") With {.accountID = "PRACTICE", .orderedQuantity = 100})
-        Dim position = buyRow.ConvertToAccountPosition()
-        Assert.Equal(100D, position.qty)
-        ' Closing the position orders its whole quantity.
-        Assert.Equal(100D, position.ConvertToOrder().orderedQuantity)
-        Filled(buyRow, 10D)
-        Dim sellRow = Filled(New OrderList(New Order("MSFT") With {.accountID = "PRACTICE", .orderAction = OrderBase.enumOrderAction.Sell, .orderedQuantity = 100}), 12D)
-        ' CalculateWinLoss takes the processed rows whose quantity is not yet used up, and pairs
-        ' the sale with the buy it reverses.
-        Assert.True(buyRow.processed AndAlso Not buyRow.ProcessedQuantityComplete)
-        Assert.True(sellRow.processed AndAlso Not sellRow.ProcessedQuantityComplete)
-        Assert.True(sellRow.CanReverseTransactionIgnoreQuantity(buyRow))
+    Public Sub APracticeSaleLeavesTheRestOfThePositionAndItsWinLossPairsTheSale()
+        Dim m = NewMaster()
+        Dim acct = OrderBase.GetPracticeAccountIDShared()
+        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100}
+        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
+        q.bid = 10D : q.ask = 10.1D : q.lastTrade = 10.05D : q.IsDataReady = True
+        m.Applications.Order.AddToQue(buy)
+        RunPasses(m, acct)
+        q.bid = 12D : q.ask = 12.1D : q.lastTrade = 12.05D
+        m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 60})
+        RunPasses(m, acct)
+
+        Assert.Equal(40D, CType(m.DataManager.PoolOfAccountPositions(acct).Items.Single, AccountPosition).qty)
+        ' The next queue pass works out the day the fill asked for: the buy filled at the ask, the
+        ' sale at the bid, 60 × (12 − 10.1).
+        m.Applications.Order.ProcessBackGroundService()
+        Dim day = m.Applications.Order.GetIntradayDetail(acct)
+        Assert.Equal(114D, day.IntradayMarketValue, 4)
+        Assert.Equal(1, day.Sells)
     End Sub
 
     <Fact>
@@ -46,7 +51,7 @@ Public Class PracticeFillTests
         Dim que As New DataPool
         que.Items.Add(root)
 
-        Dim original = Filled(New OrderList(leg), 20D).ConvertToOrder()
+        Dim original = New OrderList(leg).ConvertToOrder()
         Assert.Same(root, que.GetByItemGUID(original.RootOrderGUID))
         Assert.True(original.IsRobotOrder AndAlso original.HasAlert)
         Assert.Equal(OrderBase.EnumRejectedOrderBehavior.Silent, original.RejectedOrderBehavior)
