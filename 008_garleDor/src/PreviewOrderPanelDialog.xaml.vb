@@ -97,7 +97,7 @@ Public NotInheritable Class PreviewOrderPanelDialog
         End With
 
         ' Bracket orders show all three prices whatever the price type.
-        If o.groupOrderType = OrderBaseSupersub.EnumGroupOrderType.Bracket Then
+        If o.groupOrderType = OrderBaseSupersub.EnumGroupOrderType.Bracketed Then
             v.Add("limitPrice")
             v.Add("TargetPrice")
             v.Add("stopPrice")
