@@ -15,7 +15,7 @@ Namespace Abstracts
         ''' <summary>The option of this row as a quote (OCC symbol, underlier, strike, side, expiration, prices).</summary>
         Public Function ConvertToQuote() As Quote
             Dim q As New Quote With {.type = Quote.EnumType.Option, .optionUnderlier = symbol, .strikePrice = strikePrice, .OptionType = OptionType,
-                                     .lastTrade = lastTrade, .bid = bid, .ask = ask, .prevClose = prevClose, .volume = totalVolume}
+                                     .lastTrade = lastTrade, .bid = bid, .ask = ask, .prevClose = prevClose, .volume = totalVolume, .openInterest = openInterest}
             q.SetExpiration(If(expirationYear = 0, CType(Nothing, DateTime?), GetExpiration()))
             q.symbol = q.ToOptionSymbology
             Return q

@@ -43,7 +43,29 @@ Namespace Abstracts
         Public Property companyName As String
         Public Property symbolDesc As String
         Public Property type As EnumType = EnumType.Stock
+        Private _lastTrade As Decimal
+        Private _dirLast As EnumChangeState
+
+        ''' <summary>The last trade's price; a new price that differs from the one before sets dirLast.</summary>
         Public Property lastTrade As Decimal
+            Get
+                Return _lastTrade
+            End Get
+            Set(value As Decimal)
+                If _lastTrade <> 0 AndAlso value <> 0 AndAlso value <> _lastTrade Then _dirLast = If(value > _lastTrade, EnumChangeState.Increasing, EnumChangeState.Decreasing)
+                _lastTrade = value
+            End Set
+        End Property
+
+        ''' <summary>The direction of the last trade against the one before it (Unchanged until the price first moves).</summary>
+        Public ReadOnly Property dirLast As EnumChangeState
+            Get
+                Return _dirLast
+            End Get
+        End Property
+
+        ''' <summary>The option's open contracts.</summary>
+        Public Property openInterest As Long
         Public Property bid As Decimal
         Public Property ask As Decimal
         Public Property bidSize As Long
@@ -64,7 +86,8 @@ Namespace Abstracts
         Public Property prevDayVolume As Long
         Public Property eps As Decimal
         Public Property beta As Decimal
-        Public Property Currency As String
+        ''' <summary>The quote's currency code as the brokers take it; the desk trades US markets.</summary>
+        Public Property Currency As String = "USD"
 
         ''' <summary>The day's volume (volume).</summary>
         Public Property totalVolume As Long
@@ -164,6 +187,13 @@ Namespace Abstracts
         Public ReadOnly Property Change As Decimal
             Get
                 Return If(prevClose = 0 OrElse lastTrade = 0, 0D, lastTrade - prevClose)
+            End Get
+        End Property
+
+        ''' <summary>The change since the previous close in percent ((last trade - previous close) / previous close * 100).</summary>
+        Public ReadOnly Property ChangePCTN As Decimal
+            Get
+                Return If(lastTrade = 0, 0D, MarketMath.PercentageChangeNoRounding(prevClose, lastTrade))
             End Get
         End Property
 
