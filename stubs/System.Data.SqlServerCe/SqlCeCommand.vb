@@ -1,13 +1,15 @@
 ' Stand-in for System.Data.SqlServerCe.SqlCeCommand (SQL Server Compact, not served): a SQLite
 ' command. The SQL CE form "SELECT TOP n ..." that garleDor writes, also in a sub-query, is run as
-' "SELECT ... LIMIT n" at the end of that query; the rest of its SQL (bracketed names, CREATE/ALTER
-' TABLE ... ADD, DELETE) SQLite takes as it is.
+' "SELECT ... LIMIT n" at the end of that query; in "CONVERT(type, value[, style])" the type is
+' passed as text to the CONVERT function the connection registers; the rest of its SQL (bracketed
+' names, CREATE/ALTER TABLE ... ADD, DELETE) SQLite takes as it is.
 Imports System.Text.RegularExpressions
 
 Public Class SqlCeCommand
     Inherits SqliteCommand
 
     Private Shared ReadOnly TopClause As New Regex("\bSELECT\s+TOP\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
+    Private Shared ReadOnly ConvertType As New Regex("\bCONVERT\s*\(\s*(\w+\s*(\(\s*\d+\s*\))?)\s*,", RegexOptions.IgnoreCase)
 
     Public Sub New()
     End Sub
@@ -40,6 +42,7 @@ Public Class SqlCeCommand
                     Dim body = top.Index + top.Length, [end] = QueryEnd(value, body)
                     value = value.Substring(0, top.Index) & "SELECT " & value.Substring(body, [end] - body).TrimEnd().TrimEnd(";"c) & " LIMIT " & top.Groups(1).Value & value.Substring([end])
                 Next
+                value = ConvertType.Replace(value, "CONVERT('$1',")
             End If
             MyBase.CommandText = value
         End Set

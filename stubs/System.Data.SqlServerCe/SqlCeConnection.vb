@@ -1,6 +1,9 @@
 ' Stand-in for System.Data.SqlServerCe.SqlCeConnection (SQL Server Compact, not served): a SQLite
 ' connection to the database file that the SQL CE connection string names. A SQL CE password
-' encrypts the file; plain SQLite has no encryption, so the password is not used.
+' encrypts the file; plain SQLite has no encryption, so the password is not used. On opening it
+' registers SQL CE's CONVERT for the forms garleDor sends (SqlCeCommand passes the type as text).
+Imports System.Globalization
+
 Public Class SqlCeConnection
     Inherits SqliteConnection
 
@@ -30,6 +33,23 @@ Public Class SqlCeConnection
         Dim lite As New SqliteConnectionStringBuilder With {.Mode = mode, .Pooling = False}
         If ce.ContainsKey("Data Source") Then lite.DataSource = CStr(ce("Data Source"))
         Return lite.ConnectionString
+    End Function
+
+    Public Overrides Sub Open()
+        MyBase.Open()
+        CreateFunction(Of String, String, String)("CONVERT", Function(type, value) Convert(type, value, 0))
+        CreateFunction(Of String, String, Integer, String)("CONVERT", AddressOf Convert)
+    End Sub
+
+    ''' <summary>
+    ''' CONVERT(DATETIME, text) gives the date in the form SQLite keeps dates in; CONVERT(nvarchar(n),
+    ''' date, 101) gives it as mm/dd/yyyy; other text conversions give the value as text.
+    ''' </summary>
+    Private Shared Function Convert(type As String, value As String, style As Integer) As String
+        If value Is Nothing Then Return Nothing
+        If type.StartsWith("datetime", StringComparison.OrdinalIgnoreCase) Then Return Date.Parse(value, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF", CultureInfo.InvariantCulture)
+        If style = 101 Then Return Date.Parse(value, CultureInfo.InvariantCulture).ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+        Return value
     End Function
 
     Public Overrides Function CreateCommand() As SqliteCommand

@@ -188,6 +188,13 @@ Public NotInheritable Class BackTestRun : Inherits BaseAbstract
    Public Sub StampStart()
       RunStarted = Now
    End Sub
+   ''' <summary>The run's name in the runs grid: its day and the strategy (optimisation experiment) it ran.</summary>
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property Title As String
+      Get
+         Return String.Format("{0:ddd MMM d, yyyy} - Strategy {1}", StartTimeOfDay, StrategyIndex)
+      End Get
+   End Property
 
    ''' <summary>
    ''' Profit is overwritten with the latest market value, not added to. With a previous value of
@@ -313,6 +320,59 @@ Public NotInheritable Class BackTestOrderList : Inherits OrderList
          Return If(EnteringTrade, "Entering", "Exiting")
       End Get
    End Property
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property Time As DateTime
+      Get
+         Return orderExecutedTime
+      End Get
+   End Property
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property AveragePrice As Decimal
+      Get
+         Return executedPrice
+      End Get
+   End Property
+   ''' <summary>
+   ''' An exit's profit: its move from the entry price that DrawUp is measured from (the high less
+   ''' DrawUp for a long, the low plus DrawUp for a short), in money. An entry, or an exit saved
+   ''' without the day's high and low, has none.
+   ''' </summary>
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property Pnl As Decimal
+      Get
+         If EnteringTrade OrElse HighestPrice = 0 Then Return 0
+         Return Worth(If(IsSoldShort, LowestPrice + DrawUp - executedPrice, executedPrice - HighestPrice + DrawUp))
+      End Get
+   End Property
+   ''' <summary>The worst move against the trade (DrawDown) in points and in money; MFE is the best move for it (DrawUp).</summary>
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property MAE As Double
+      Get
+         Return DrawDown
+      End Get
+   End Property
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property MAEValue As Decimal
+      Get
+         Return Worth(DrawDown)
+      End Get
+   End Property
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property MFE As Double
+      Get
+         Return DrawUp
+      End Get
+   End Property
+   <Display(AutoGenerateField:=False)>
+   Public ReadOnly Property MFEValue As Decimal
+      Get
+         Return Worth(DrawUp)
+      End Get
+   End Property
+   ''' <summary>What a move of p points is worth on this trade: p times its filled quantity and its quote's multiplier.</summary>
+   Private Function Worth(p As Double) As Decimal
+      Return CDec(p) * filledQuantity * If(Quote Is Nothing OrElse Quote.Multiplier = 0, 1D, Quote.Multiplier)
+   End Function
    <garleDor.Attributes.SQLDataTypeDescriptionAttribute(DataType:=SqlDbType.Int),
       garleDor.Attributes.ShowDatabaseField()>
    Public Property StrategyIndex() As Integer = 0

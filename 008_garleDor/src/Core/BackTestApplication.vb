@@ -2218,7 +2218,7 @@ Public NotInheritable Class BackTestApplication
         Me.CurrentBackTest.Optimizations.Clear()
 
         If Me.CurrentBackTest.OptimizationsEnabled Then
-            LoadOptimizations(Me.CurrentBackTest.Order.Copy, Me.CurrentBackTest.Optimizations)
+            LoadOptimizations(DirectCast(Me.CurrentBackTest.Order.Copy, Order), Me.CurrentBackTest.Optimizations)
         End If
 
         Me.CurrentBackTest.CurrentLoopState = Me.CurrentBackTest.Optimizations.GetCurrentLoopState()

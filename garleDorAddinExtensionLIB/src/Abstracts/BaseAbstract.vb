@@ -14,7 +14,7 @@ Namespace Abstracts
 
         Private _ItemGUID As String = Guid.NewGuid.ToString
 
-        <Display(AutoGenerateField:=False), Bindable(False), Attributes.SQLDataTypeDescription(DataType:=SqlDbType.NVarChar, Size:="36", PrimaryKey:=True, IsNullAble:=False)> Public Property ItemGUID As String
+        <Display(AutoGenerateField:=False), Bindable(False), Attributes.ShowDatabaseField, Attributes.SQLDataTypeDescription(DataType:=SqlDbType.NVarChar, Size:="36", PrimaryKey:=True, IsNullAble:=False)> Public Property ItemGUID As String
             Get
                 Return _ItemGUID
             End Get
@@ -69,12 +69,12 @@ Namespace Abstracts
             Return Me.GetType.Name
         End Function
 
-        ''' <summary>Sets this object's properties from the columns of a database row with the same names.</summary>
+        ''' <summary>Sets this object's properties from the columns of a database row with the same names (an enum from its stored number, as text, the form SetProperty reads).</summary>
         Public Sub ReadFrom(r As System.Data.DataRow)
             If r Is Nothing Then Exit Sub
             For Each p In Me.GetType.GetProperties
                 If CanReadWrite(p) AndAlso r.Table.Columns.Contains(p.Name) AndAlso Not r.IsNull(p.Name) Then
-                    SetPropertyByName(Me, p.Name, r(p.Name))
+                    SetPropertyByName(Me, p.Name, If(p.PropertyType.IsEnum, r(p.Name).ToString, r(p.Name)))
                 End If
             Next
         End Sub

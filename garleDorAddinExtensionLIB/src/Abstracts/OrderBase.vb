@@ -449,10 +449,10 @@ Namespace Abstracts
         Public Property priceType As EnumPriceType = EnumPriceType.Limit
         Public Property limitPrice As Decimal
         Public Property stopPrice As Decimal
-        Public Property orderAction As enumOrderAction = enumOrderAction.Buy
-        Public Property orderedQuantity As Decimal
-        Public Property filledQuantity As Decimal
-        Public Property executedPrice As Decimal
+        <Attributes.ShowDatabaseField> Public Property orderAction As enumOrderAction = enumOrderAction.Buy
+        <Attributes.ShowDatabaseField> Public Property orderedQuantity As Decimal
+        <Attributes.ShowDatabaseField> Public Property filledQuantity As Decimal
+        <Attributes.ShowDatabaseField, Attributes.SQLDataTypeDescription(DataType:=SqlDbType.Decimal, Size:="18,5")> Public Property executedPrice As Decimal
         Private _orderStatus As EnumOrderStatus
         ''' <summary>The order's status; a change redraws the order's row in the views (with the fill, price and times set beside it).</summary>
         Public Property orderStatus As EnumOrderStatus
@@ -467,8 +467,8 @@ Namespace Abstracts
         Public Property orderTerm As EnumOrderTerm
         Public Property orderType As EnumOrderType
         Public Property orderPlacedTime As DateTime
-        Public Property orderExecutedTime As DateTime
-        Public Property OrderPointType As EnumOrderPointType
+        <Attributes.ShowDatabaseField> Public Property orderExecutedTime As DateTime
+        <Attributes.ShowDatabaseField> Public Property OrderPointType As EnumOrderPointType
         Public Property OrderOrigin As EnumOrderOrigin
         Public Property CancelledOrderBehavior As EnumCancelledOrderBehavior
         Public Property RejectedOrderBehavior As EnumRejectedOrderBehavior
@@ -539,7 +539,7 @@ Namespace Abstracts
         End Property
 
         ''' <summary>The order's symbol, kept in its quote.</summary>
-        Public Property symbol As String
+        <Attributes.ShowDatabaseField> Public Property symbol As String
             Get
                 Return If(_Quote Is Nothing, Nothing, _Quote.symbol)
             End Get

@@ -1,0 +1,64 @@
+Imports garleDor.Abstracts
+Imports garleDor.Addin
+Imports garleDor.Core
+Imports Xunit
+
+' A back-test as BackTestApplication runs it, its database (SQL CE, run on SQLite) in a temporary folder.
+Public Class BackTestRunTests
+    Implements IDisposable
+
+    Private ReadOnly folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString()) & IO.Path.DirectorySeparatorChar
+    Private ReadOnly bt As BackTestApplication
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(folder)
+        Dim m = NewMaster()
+        GetType(DatabaseApplication).GetField("_DB_Folder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(m.Applications.Database, folder)
+        bt = New BackTestApplication(m) With {.RealMaster = m}
+        bt.CurrentBackTest.StartPoint = New Date(2024, 3, 14)
+        bt.CurrentBackTest.EndPoint = New Date(2024, 3, 15)
+        bt.CurrentBackTest.Broker_Fees = BackTest.EnumBrokerFeesApplied.Do_Not_Apply
+        bt.Initialize()
+    End Sub
+
+    Private Sub RunPrivate(name As String)
+        GetType(BackTestApplication).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bt, Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub ATestWithOptimisationsLoadsThemFromItsOrder()
+        Dim input As New InputBase
+        input.Optimizations.Add("Addin_Weighting", New OptimizationSetting With {.PropertyName = "Addin_Weighting", .Enabled = True, .SelectedValues = New List(Of Decimal) From {1D, 2.5D}})
+        bt.CurrentBackTest.Order.Conditions.Add(New MarketCondition With {.Input = input})
+        RunPrivate("InitializeCurrentBackTest")
+        Assert.Equal(2D, bt.CurrentBackTest.Optimizations.TotalExperiments)
+    End Sub
+
+    <Fact>
+    Public Sub ADaysTradesAreStoredAndReadBackByTheRunsSummaries()
+        Dim acct = OrderBase.GetPracticeAccountIDShared(), sold = New Date(2024, 3, 14, 10, 15, 0)
+        RunPrivate("InitializeDataPools")
+        For Each o In {New OrderList With {.orderAction = OrderBase.enumOrderAction.Buy, .executedPrice = 10D, .orderExecutedTime = sold.AddMinutes(-30), .OrderPointType = OrderBase.EnumOrderPointType.Entry},
+                       New OrderList With {.orderAction = OrderBase.enumOrderAction.Sell, .executedPrice = 10.5D, .orderExecutedTime = sold, .OrderPointType = OrderBase.EnumOrderPointType.TargetProfit}}
+            o.accountID = acct : o.symbol = "MSFT" : o.orderedQuantity = 100 : o.filledQuantity = 100 : o.orderStatus = OrderBase.EnumOrderStatus.Executed
+            bt.Master.DataManager.PoolOfOrderList(acct).Items.Add(o)
+        Next
+        RunPrivate("PopulateDailyTradeInformation")
+
+        Dim run = bt.CurrentBackTestRun
+        Dim sale = bt.Data_GetDailyTrades(run).Rows.Cast(Of System.Data.DataRow).Select(Function(r) New BackTestOrderList(r)).Single(Function(t) Not t.EnteringTrade)
+        Assert.Equal("MSFT", sale.symbol)
+        Assert.Equal(100D, sale.filledQuantity)
+        Assert.Equal(10.5D, sale.executedPrice)
+        Assert.Equal(sold, sale.orderExecutedTime)
+        Assert.Equal(OrderBase.enumOrderAction.Sell, sale.orderAction)
+        Assert.Equal("MSFT", bt.GetBackTestSymbol(run))
+        Assert.Equal(200, bt.Summary_EnteringExiting_SharesContracts_Run(run, BackTestApplication.EnumTradeselections.All))
+        Assert.Equal(1, bt.Summary_SellTargets(run, OrderBase.EnumOrderPointType.TargetProfit))
+        Assert.Equal(0, bt.Summary_SellTargets(run, OrderBase.EnumOrderPointType.StopLoss))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.Directory.Delete(folder, True)
+    End Sub
+End Class
