@@ -42,12 +42,13 @@ Public Class SqlCeConnection
     End Sub
 
     ''' <summary>
-    ''' CONVERT(DATETIME, text) gives the date in the form SQLite keeps dates in; CONVERT(nvarchar(n),
+    ''' CONVERT(DATETIME, text) gives the date, read as the program writes it (ToShortDateString, the
+    ''' current culture), in the form SQLite keeps dates in; CONVERT(nvarchar(n),
     ''' date, 101) gives it as mm/dd/yyyy; other text conversions give the value as text.
     ''' </summary>
     Private Shared Function Convert(type As String, value As String, style As Integer) As String
         If value Is Nothing Then Return Nothing
-        If type.StartsWith("datetime", StringComparison.OrdinalIgnoreCase) Then Return Date.Parse(value, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF", CultureInfo.InvariantCulture)
+        If type.StartsWith("datetime", StringComparison.OrdinalIgnoreCase) Then Return Date.Parse(value).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF", CultureInfo.InvariantCulture)
         If style = 101 Then Return Date.Parse(value, CultureInfo.InvariantCulture).ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
         Return value
     End Function
