@@ -1,13 +1,11 @@
 Imports garleDor.Abstracts
 Imports garleDor.Core
-Imports garleDor.Data.DataContainers
 Imports Xunit
 
-' A practice order goes to the account's order list as a row (New OrderList(order), as
-' ProcessNonFolderPracticeOrdersInQue makes it); the fill (ProcessOrderExecutedOnPracticeAccount)
-' takes the row's position before it writes the fill, and reports the row as the order
-' (ConvertToOrder) to ProcessOrderResponse, which finds a leg's root in the queue by
-' RootOrderGUID (RobotPracticeFillTests runs the whole pass).
+' A practice order goes to the account's order list as a row (ProcessNonFolderPracticeOrdersInQue);
+' the fill (ProcessOrderExecutedOnPracticeAccount) makes or reduces the position, and the queue
+' pass works out the day's win/loss (CalculateWinLoss). A leg's fill reaching its root and robot
+' is RobotPracticeFillTests'.
 Public Class PracticeFillTests
 
     ' The order queue's pass and the practice pass, as the program runs them.
@@ -38,23 +36,6 @@ Public Class PracticeFillTests
         Dim day = m.Applications.Order.GetIntradayDetail(acct)
         Assert.Equal(114D, day.IntradayMarketValue, 4)
         Assert.Equal(1, day.Sells)
-    End Sub
-
-    <Fact>
-    Public Sub AFilledLegLeadsToItsRootAndItsRobot()
-        ' The robot's GUID is on the root (PlaceRobotTrade) and reaches the leg through SyncIDInfo.
-        Dim root As New Order("MSFT") With {.accountID = "PRACTICE", .RobotGUID = "robot-1"}
-        Dim leg As New Order("MSFT") With {.orderedQuantity = 10, .AlertTarget = AlertItem.EnumAlertTarget.Sound,
-                                           .RejectedOrderBehavior = OrderBase.EnumRejectedOrderBehavior.Silent}
-        root.Add(leg)
-        root.SyncIDInfo()
-        Dim que As New DataPool
-        que.Items.Add(root)
-
-        Dim original = New OrderList(leg).ConvertToOrder()
-        Assert.Same(root, que.GetByItemGUID(original.RootOrderGUID))
-        Assert.True(original.IsRobotOrder AndAlso original.HasAlert)
-        Assert.Equal(OrderBase.EnumRejectedOrderBehavior.Silent, original.RejectedOrderBehavior)
     End Sub
 
     <Fact>
