@@ -197,6 +197,14 @@ Namespace Abstracts
             End Get
         End Property
 
+        ''' <summary>A new last trade or previous close (as the pool copies a provider's quote in) also changes Change, ChangePCTN and dirLast, which the grids show.</summary>
+        Public Overrides Sub NotifyChange(propertyName As String)
+            MyBase.NotifyChange(propertyName)
+            If propertyName = "lastTrade" OrElse propertyName = "prevClose" Then
+                For Each n In {"Change", "ChangePCTN", "dirLast"} : MyBase.NotifyChange(n) : Next
+            End If
+        End Sub
+
         ''' <summary>Today's open less the previous close.</summary>
         Public ReadOnly Property OpeningGap As Decimal
             Get
