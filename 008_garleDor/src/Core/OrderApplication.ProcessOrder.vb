@@ -120,7 +120,7 @@ Partial Public NotInheritable Class OrderApplication
                 End If
 
 
-                If IsPriceConditionMet(A) AndAlso IsBidAskSizeReferencePriceMet(A) Then
+                If PriceMeetsCondition(A) AndAlso IsBidAskSizeReferencePriceMet(A) Then
 
                     Dim AcctChg As AccountPosition = A.ConvertToAccountPosition()
                     Dim exePrice As Single = GetPrice(A)

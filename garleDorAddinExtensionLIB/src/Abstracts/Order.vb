@@ -345,9 +345,9 @@ Namespace Abstracts
             Return PriceConditions IsNot Nothing AndAlso PriceConditions.Any
         End Function
 
-        ''' <summary>Whether a condition (of the order or of one of its legs) must hold before it is placed.</summary>
+        ''' <summary>Whether a condition (of the order or of one of its legs: its own, or a price condition such as a special stop's trigger) or a custom trigger must hold before it is placed.</summary>
         Public Function HasAnyRealConditions() As Boolean
-            Return (Conditions IsNot Nothing AndAlso Conditions.Any) OrElse CustomTrigger IsNot Nothing OrElse Orders.Any(Function(o) o.HasAnyRealConditions)
+            Return (Conditions IsNot Nothing AndAlso Conditions.Any) OrElse HasRealConditions(MarketCondition.EnumGroupType.B_PriceConditions) OrElse CustomTrigger IsNot Nothing OrElse Orders.Any(Function(o) o.HasAnyRealConditions)
         End Function
 
         ''' <summary>The conditions of a group: A the leg's own conditions, B its price conditions, C its cancel conditions.</summary>
