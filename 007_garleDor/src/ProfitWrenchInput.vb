@@ -295,9 +295,7 @@ Public NotInheritable Class ProfitWrenchInput
         End Get
         Set(value As Int32)
             Item.Selection_Window_Size = value
-            ' This raises the literal "Selection_Size" rather than the property name, and the
-            ' display rules use the same literal. Keep the three spellings matching.
-            NotifyChange("Selection_Size")
+            NotifyChange(NameOf(Selection_Window_Size))
         End Set
     End Property
 
@@ -579,7 +577,7 @@ Public NotInheritable Class ProfitWrenchInput
                 df_hide.AddRange({NameOf(ATR_Average_Type), NameOf(ATR_Source_Type)})
 
                 ' selection
-                df_hide.AddRange({NameOf(Selection_Shift), "Selection_Size"})
+                df_hide.AddRange({NameOf(Selection_Shift), NameOf(Selection_Window_Size)})
 
 
                 ' interval, time-span
@@ -619,7 +617,7 @@ Public NotInheritable Class ProfitWrenchInput
                         ' show atr stuff
                         tps.AddRange({NameOf(ATR_Maximum), NameOf(ATR_Minimum)})
                         tps.AddRange({NameOf(ATR_Average_Type), NameOf(ATR_Source_Type)})
-                        tps.AddRange({NameOf(Selection_Shift), "Selection_Size"})
+                        tps.AddRange({NameOf(Selection_Shift), NameOf(Selection_Window_Size)})
                         tps.AddRange({NameOf(ATR_Interval), NameOf(ATR_Time_Span)})
                         tps.AddRange({NameOf(ATR_Factor)})
 

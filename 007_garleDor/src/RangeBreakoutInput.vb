@@ -27,7 +27,7 @@ Public NotInheritable Class RangeBreakoutInput
         ' returns an empty rule.
         Select Case PropertyName
             Case "Selection_Method"
-                PropertiesToUpdate.Add("Selection_Size")
+                PropertiesToUpdate.Add("Selection_Window_Size")
                 ' The size entry is shown only for Previous_Candles and hidden for every other
                 ' method, matching HasEnoughData, which counts the window only for that method.
                 Select Case Selection_Method
