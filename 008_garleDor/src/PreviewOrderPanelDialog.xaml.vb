@@ -100,7 +100,7 @@ Public NotInheritable Class PreviewOrderPanelDialog
         If o.groupOrderType = OrderBaseSupersub.EnumGroupOrderType.Bracketed Then
             v.Add("limitPrice")
             v.Add("TargetPrice")
-            v.Add("stopPrice")
+            v.Add("StopLossPrice")
         Else
 
             ' Market orders show no price; both limit and stop appear when both checks hold.

@@ -60,11 +60,11 @@ Public NotInheritable Class PriceTowerTrailingOptions
 
     Friend Shared Function IsSpecialLimitType(e As OrderBase.EnumTriggerType) As Boolean
         ' A member named just "Limit" is excluded, since it both starts and ends with "limit". The
-        ' same holds for "Stop" below.
+        ' same holds for "Stop" below, and for the plain stops StopMarket and StopLimit.
         Return e.ToString.ToLower.StartsWith("limit") AndAlso Not e.ToString.ToLower.EndsWith("limit")
     End Function
     Friend Shared Function IsSpecialStopType(e As OrderBase.EnumTriggerType) As Boolean
-        Return e.ToString.ToLower.StartsWith("stop") AndAlso Not e.ToString.ToLower.EndsWith("stop")
+        Return e.ToString.ToLower.StartsWith("stop") AndAlso Not e.ToString.ToLower.EndsWith("stop") AndAlso e <> OrderBase.EnumTriggerType.StopMarket AndAlso e <> OrderBase.EnumTriggerType.StopLimit
     End Function
 
     Friend Shared Function Trails(e As OrderBase.EnumTriggerType) As Boolean
