@@ -460,8 +460,8 @@ Partial Public NotInheritable Class OrderApplication
 
                     Case Else
 
-                        'A root whose legs have not started yet sends its first legs (a started root is a folder and goes on through its legs' responses)
-                        If Not o.IsFolder AndAlso o.HasOrders Then _Return = ProcessQueContingentOrderToMT4(o) Or _Return
+                        'A root whose legs have not started yet sends its first legs; a started root (a folder, going on through its legs' responses) sends the legs a response cleared to go but their price held
+                        If o.HasOrders AndAlso (Not o.IsFolder OrElse o.Orders.Any(Function(p) p.IgnoreAssociatedOrderNumber)) Then _Return = ProcessQueContingentOrderToMT4(o) Or _Return
 
                 End Select
 
