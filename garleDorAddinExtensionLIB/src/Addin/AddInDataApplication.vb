@@ -11,7 +11,7 @@ Namespace Addin
         Public Enum EnumDataSourceRoute
             Internet = 0
             LIVE = Internet
-            Practice = 1
+            Practice = Internet
             Simulation = 2
             BackTest = 3
             BackTesting = BackTest

@@ -1,0 +1,35 @@
+Imports garleDor.Abstracts
+Imports garleDor.Core
+Imports Xunit
+
+' At logout the desk saves its practice stores (Order.SaveAllData -> SavePracticeList_ReRoute);
+' the next start loads them back (Order.Start -> LoadAllData). The stores are written beside the
+' program (IOApplication.GetApplicationPathFolder, no other folder can be set), so the test removes
+' them when it ends.
+Public Class PracticeSaveLoadTests
+
+    <Fact>
+    Public Sub AFilledPracticeOrderAndItsPositionComeBackAfterANewStart()
+        Dim m = NewMaster()
+        Dim acct = OrderBase.GetPracticeAccountIDShared()
+        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100}
+        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
+        q.bid = 9.9D : q.ask = 10D : q.lastTrade = 9.95D : q.IsDataReady = True
+        m.Applications.Order.AddToQue(buy)
+        PracticeFillTests.RunPasses(m, acct)
+        Try
+            m.Applications.Order.SaveAllData()
+
+            Dim n = NewMaster()
+            n.Applications.Order.Start()
+            Dim row = CType(Assert.Single(n.DataManager.PoolOfOrderList(acct).Items), OrderList)
+            Assert.Equal(100D, row.filledQuantity)
+            Assert.Equal(10D, row.executedPrice, 4)
+            Assert.Equal(100D, CType(Assert.Single(n.DataManager.PoolOfAccountPositions(acct).Items), AccountPosition).qty)
+        Finally
+            For Each s In {IOApplication.EnumDataStore.Prepared_ORders, IOApplication.EnumDataStore.PracticeAccount_OrderList, IOApplication.EnumDataStore.OrderQue, IOApplication.EnumDataStore.PracticeAccount_Positions}
+                m.Applications.IO.DeleteStore(m.Applications.IO.GetStoreFileName(s), Addin.AddInSystemInfoApplication.EnumSubDirectory.Common_Setting)
+            Next
+        End Try
+    End Sub
+End Class
