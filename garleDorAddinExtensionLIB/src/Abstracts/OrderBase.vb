@@ -208,18 +208,19 @@ Namespace Abstracts
             StopLimit
         End Enum
 
+        ''' <summary>The point a leg stands for. The price tower's Entry, Target and Stop (StopDropDown) are the same points as EntryPrice, TargetProfit and StopLoss; each short name is declared after its synonyms, so ToString gives it as the tower shows it.</summary>
         Public Enum EnumOrderPointType
             Sell_Point
-            [Stop]
-            Entry
-            Target
-            EntryPrice
+            EntryPrice = 4
             StopLoss
-            StopDropDown
-            None
+            StopDropDown = StopLoss
+            [Stop] = StopLoss
+            Entry = EntryPrice
+            None = 7
             Limit
             Stop_Trigger
             TargetProfit
+            Target = TargetProfit
             Linked_Stop_Order
         End Enum
 

@@ -12,7 +12,7 @@ Namespace Addin
             Internet = 0
             LIVE = Internet
             Practice = 1
-            Simulation = 2
+            Simulation = BackTest
             BackTest = 3
             BackTesting = BackTest
             HistoricalBackTest = BackTest

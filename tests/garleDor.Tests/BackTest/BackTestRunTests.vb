@@ -3,25 +3,29 @@ Imports garleDor.Addin
 Imports garleDor.Core
 Imports Xunit
 
-' A back-test as BackTestApplication runs it, its database (SQL CE, run on SQLite) in a temporary folder.
+' A back-test as BackTestApplication runs it, its database (SQL CE, run on SQLite) in a temporary folder,
+' on two masters joined as BT_Workspace joins them: the simulated master routed to Simulation, its
+' back-test's RealMaster the program's.
 Public Class BackTestRunTests
     Implements IDisposable
 
     Private ReadOnly folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString()) & IO.Path.DirectorySeparatorChar
-    Private ReadOnly bt As BackTestApplication
+    Friend ReadOnly bt As BackTestApplication
 
     Public Sub New()
         IO.Directory.CreateDirectory(folder)
         Dim m = NewMaster()
+        m.DataSourceContext.Route = AddInDataApplication.EnumDataSourceRoute.Simulation
         GetType(DatabaseApplication).GetField("_DB_Folder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(m.Applications.Database, folder)
-        bt = New BackTestApplication(m) With {.RealMaster = m}
+        bt = m.Applications.BackTest
+        bt.RealMaster = NewMaster()
         bt.CurrentBackTest.StartPoint = New Date(2024, 3, 14)
         bt.CurrentBackTest.EndPoint = New Date(2024, 3, 15)
         bt.CurrentBackTest.Broker_Fees = BackTest.EnumBrokerFeesApplied.Do_Not_Apply
         bt.Initialize()
     End Sub
 
-    Private Sub RunPrivate(name As String)
+    Friend Sub RunPrivate(name As String)
         GetType(BackTestApplication).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bt, Nothing)
     End Sub
 
