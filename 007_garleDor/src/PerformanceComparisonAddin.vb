@@ -147,7 +147,7 @@ Public NotInheritable Class PerformanceComparisonAddin
                 End Select
                 ' Any entry for the target holding the winning value triggers the signal, so a
                 ' tie for best or worst still signals.
-                If quotes.Any(Function(s) s.symbol = target_quote.symbol AndAlso s.GetValueByName(signalField) = signalValue) Then
+                If quotes.Any(Function(s) s.symbol = target_quote.symbol AndAlso If(e.Criteria = PerformanceComparisonInput.EnumCriteria.Absolute_Best OrElse e.Criteria = PerformanceComparisonInput.EnumCriteria.Absolute_Worst, Math.Abs(s.GetValueByName(signalField)), s.GetValueByName(signalField)) = signalValue) Then
                     o.Data.SignalType = e.Signals
                 End If
                 ' The winning value is reported even when the signal stays Hold.

@@ -97,10 +97,28 @@ Namespace Data
             Data.Clear()
         End Sub
 
-        ''' <summary>Adds the bars of e whose time of day lies between the times of day of StartTime and EndTime.</summary>
+        ''' <summary>Adds the bars of e from the one that holds StartTime (a daily bar of StartTime's day, dated 00:00, too) up to EndTime.</summary>
         Public Sub AddRange(e As HistoricalDataPointChain, StartTime As DateTime, EndTime As DateTime)
             If e Is Nothing Then Return
-            Data.AddRange(e.Data.Where(Function(d) d IsNot Nothing AndAlso d.Date.TimeOfDay >= StartTime.TimeOfDay AndAlso d.Date.TimeOfDay <= EndTime.TimeOfDay))
+            Data.AddRange(e.Data.Where(Function(d) d IsNot Nothing AndAlso d.Date >= PeriodStart(StartTime, e.Interval) AndAlso d.Date <= EndTime))
+        End Sub
+
+        ''' <summary>Saved with its bars, so a chart written to disk (DataApplication.SaveChartDatatoDisk) or copied (Copy) keeps them.</summary>
+        Public Overrides Function Save() As XElement
+            Dim x = MyBase.Save()
+            x.Add(SaveItems("Data", Data))
+            Return x
+        End Function
+
+        Public Overrides Sub Load(e As XElement)
+            MyBase.Load(e)
+            If e.Element("Data") Is Nothing Then Exit Sub
+            Data = New List(Of HistoricalDataPoint)
+            For Each i In e.Element("Data").Elements
+                Dim b As New HistoricalDataPoint
+                b.Load(i)
+                Data.Add(b)
+            Next
         End Sub
 
         ''' <summary>The bars of e replace these (the request stays).</summary>
