@@ -81,11 +81,11 @@ Namespace Abstracts
             End Get
         End Property
 
-        ''' <summary>The bracket's stop loss (its preview lists it): the price its first exit leg that is no Target, at any depth, was set at (else its stop), or 0 without one.</summary>
+        ''' <summary>The bracket's stop loss (its preview lists it): the price its first StopLoss leg (the tower's Stop), at any depth, was set at (else its stop), or 0 without one.</summary>
         Public ReadOnly Property StopLossPrice As Decimal
             Get
                 For Each o In Orders
-                    If o.OrderPointType <> EnumOrderPointType.Entry AndAlso o.OrderPointType <> EnumOrderPointType.Target Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, o.stopPrice)
+                    If o.OrderPointType = EnumOrderPointType.StopLoss Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, o.stopPrice)
                     If o.StopLossPrice <> 0 Then Return o.StopLossPrice
                 Next
                 Return 0D

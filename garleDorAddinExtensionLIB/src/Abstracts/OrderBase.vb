@@ -208,7 +208,7 @@ Namespace Abstracts
             StopLimit
         End Enum
 
-        ''' <summary>The point a leg stands for. The price tower's Entry, Target and Stop (StopDropDown) are the same points as EntryPrice, TargetProfit and StopLoss; each short name is declared after its synonyms, so ToString gives it as the tower shows it.</summary>
+        ''' <summary>The point a leg stands for. The price tower's Entry, Target and Stop (StopDropDown) are the same points as EntryPrice, TargetProfit and StopLoss; ToString of a shared value gives one of its names (under Mono the tower's short one).</summary>
         Public Enum EnumOrderPointType
             Sell_Point
             EntryPrice = 4
