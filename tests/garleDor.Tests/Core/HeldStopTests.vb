@@ -2,10 +2,11 @@ Imports garleDor.Abstracts
 Imports garleDor.Core
 Imports Xunit
 
-' A practice bracket (entry with its target and stop under it, as the price tower builds it): the
-' entry's fill sends the exits (the root's ProcessQueContingentOrderToMT4), the target rests and the
-' stop is held while the price is above it; the root is a folder from then on. The queue pass looks
-' at the started root's held leg again, so the stop goes out once the price falls through it.
+' A practice bracket (entry with its target and stop under it; a price tower's, the three side by
+' side under the root, goes the same way): the entry's fill sends the exits (the root's
+' ProcessQueContingentOrderToMT4), the target rests and the stop is held while the price is above
+' it; the root is a folder from then on. The queue pass looks at the started root's held leg again,
+' so the stop goes out once the price falls through it.
 Public Class HeldStopTests
     <Fact>
     Public Sub ABracketsHeldStopGoesOutOnceWhenThePriceFallsThroughItWhileTheTargetRests()
