@@ -136,7 +136,7 @@ Namespace Data
         End Function
 
         ''' <summary>
-        ''' Takes the context: off the live route (practice, simulation, back-test) the request
+        ''' Takes the context: off the live route (the back-test; Practice is the live route) the request
         ''' covers the context's day up to its current time, so no bar after that time is asked for.
         ''' </summary>
         Public Sub SyncStartEndTimes(e As DataSourceContext)
