@@ -70,27 +70,29 @@ Namespace Abstracts
 
         Public Property TotalFilledOutstanding As Decimal
 
-        ''' <summary>The bracket's profit target (its preview lists it): the price its first Target leg, at any depth, was set at (else its limit), or 0 without one.</summary>
+        ''' <summary>The bracket's profit target (its preview lists it): the price its first Target leg was set at (else its limit), or 0 without one.</summary>
         Public ReadOnly Property TargetPrice As Decimal
             Get
-                For Each o In Orders
-                    If o.OrderPointType = EnumOrderPointType.Target Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, o.limitPrice)
-                    If o.TargetPrice <> 0 Then Return o.TargetPrice
-                Next
-                Return 0D
+                Return PointPrice(EnumOrderPointType.Target)
             End Get
         End Property
 
-        ''' <summary>The bracket's stop loss (its preview lists it): the price its first StopLoss leg (the tower's Stop), at any depth, was set at (else its stop), or 0 without one.</summary>
+        ''' <summary>The bracket's stop loss (its preview lists it): the price its first StopLoss leg (the tower's Stop) was set at (else its stop), or 0 without one.</summary>
         Public ReadOnly Property StopLossPrice As Decimal
             Get
-                For Each o In Orders
-                    If o.OrderPointType = EnumOrderPointType.StopLoss Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, o.stopPrice)
-                    If o.StopLossPrice <> 0 Then Return o.StopLossPrice
-                Next
-                Return 0D
+                Return PointPrice(EnumOrderPointType.StopLoss)
             End Get
         End Property
+
+        ''' <summary>The price the first leg marked e, at any depth, was set at, else its limit (a target) or stop price; 0 without one.</summary>
+        Private Function PointPrice(e As EnumOrderPointType) As Decimal
+            For Each o In Orders
+                If o.OrderPointType = e Then Return If(o.OriginalLegPrice <> 0, o.OriginalLegPrice, If(e = EnumOrderPointType.Target, o.limitPrice, o.stopPrice))
+                Dim p = o.PointPrice(e)
+                If p <> 0 Then Return p
+            Next
+            Return 0D
+        End Function
 
         ''' <summary>The quantity this order holds in house: what its fills left open (TotalFilledOutstanding).</summary>
         Public ReadOnly Property PositionInHouse As Decimal

@@ -208,14 +208,14 @@ Namespace Abstracts
             StopLimit
         End Enum
 
-        ''' <summary>The point a leg stands for. The price tower's Entry, Target and Stop (StopDropDown) are the same points as EntryPrice, TargetProfit and StopLoss; ToString of a shared value gives one of its names (under Mono the tower's short one).</summary>
+        ''' <summary>The point a leg stands for. The price tower's Entry, Target and Stop (StopDropDown) are the same points as EntryPrice, TargetProfit and StopLoss; each value's names are declared in value order, the tower's last, where ToString's binary search over the sorted values (Mono, .NET Framework) finds the tower's name.</summary>
         Public Enum EnumOrderPointType
             Sell_Point
             EntryPrice = 4
+            Entry = EntryPrice
             StopLoss
             StopDropDown = StopLoss
             [Stop] = StopLoss
-            Entry = EntryPrice
             None = 7
             Limit
             Stop_Trigger
