@@ -48,13 +48,7 @@ Namespace Abstracts
 
         Public Overrides Sub Load(e As XElement)
             MyBase.Load(e)
-            Accounts = New List(Of Account)
-            If e.Element("Accounts") Is Nothing Then Exit Sub
-            For Each a In e.Element("Accounts").Elements
-                Dim acc As New Account
-                acc.Load(a)
-                Accounts.Add(acc)
-            Next
+            Accounts = If(e.Element("Accounts") Is Nothing, New List(Of Account), e.Element("Accounts").Elements.Select(Function(a) Loaded(New Account, a)).ToList)
         End Sub
 
         Public Function HasAccounts() As Boolean

@@ -42,6 +42,12 @@ Namespace Abstracts
             Return c
         End Function
 
+        ''' <summary>o loaded from e, for reading back a list that SaveItems wrote.</summary>
+        Protected Shared Function Loaded(Of T As SuperBaseAbstract)(o As T, e As XElement) As T
+            o.Load(e)
+            Return o
+        End Function
+
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property Key As String
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property IsDirty As Boolean
         <Display(AutoGenerateField:=False), Bindable(False)> Public Property MarkedForRemoval As Boolean

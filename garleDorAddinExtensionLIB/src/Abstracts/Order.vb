@@ -167,11 +167,6 @@ Namespace Abstracts
             If e.Element("OrderHistory") IsNot Nothing Then OrderHistory = e.Element("OrderHistory").Elements.Select(Function(i) Loaded(New OrderHistoryReference, i)).ToList
         End Sub
 
-        Private Shared Function Loaded(Of T As SuperBaseAbstract)(o As T, e As XElement) As T
-            o.Load(e)
-            Return o
-        End Function
-
         Public Function HasOrders() As Boolean
             Return Orders IsNot Nothing AndAlso Orders.Count > 0
         End Function

@@ -112,13 +112,7 @@ Namespace Data
 
         Public Overrides Sub Load(e As XElement)
             MyBase.Load(e)
-            If e.Element("Data") Is Nothing Then Exit Sub
-            Data = New List(Of HistoricalDataPoint)
-            For Each i In e.Element("Data").Elements
-                Dim b As New HistoricalDataPoint
-                b.Load(i)
-                Data.Add(b)
-            Next
+            If e.Element("Data") IsNot Nothing Then Data = e.Element("Data").Elements.Select(Function(i) Loaded(New HistoricalDataPoint, i)).ToList
         End Sub
 
         ''' <summary>The bars of e replace these (the request stays).</summary>
