@@ -1376,7 +1376,7 @@ Public NotInheritable Class BackTestApplication
                                       ' before the win/loss calculation.
                                       o.ProcessedQuantity = 0
                                   End Sub)
-            Return Master.Applications.Order.CalculateWinLoss(pdetail.Items.Where(Function(o As OrderList) o IsNot Nothing AndAlso o.IsCompletelyFilled).Cast(Of OrderList).ToList, DateTime.MinValue)
+            Return Master.Applications.Order.CalculateWinLoss(pdetail.Items.Where(Function(o As OrderList) o IsNot Nothing AndAlso o.IsCompletelyFilled).Cast(Of OrderList).ToList, Me.CurrentBackTest.CurrentTime)
         Else
             Return New IntradayDetails
         End If
