@@ -466,7 +466,7 @@ Namespace Abstracts
             End Set
         End Property
         Public Property orderTerm As EnumOrderTerm
-        Public Property orderType As EnumOrderType
+        <Attributes.ShowDatabaseField> Public Property orderType As EnumOrderType
         Public Property orderPlacedTime As DateTime
         <Attributes.ShowDatabaseField> Public Property orderExecutedTime As DateTime
         <Attributes.ShowDatabaseField> Public Property OrderPointType As EnumOrderPointType

@@ -43,7 +43,7 @@ Public Class BackTestRunTests
         Dim acct = OrderBase.GetPracticeAccountIDShared(), sold = New Date(2024, 3, 14, 10, 15, 0)
         RunPrivate("InitializeDataPools")
         For Each o In {New OrderList With {.orderAction = OrderBase.enumOrderAction.Buy, .executedPrice = 10D, .orderExecutedTime = sold.AddMinutes(-30), .OrderPointType = OrderBase.EnumOrderPointType.Entry},
-                       New OrderList With {.orderAction = OrderBase.enumOrderAction.Sell, .executedPrice = 10.5D, .orderExecutedTime = sold, .OrderPointType = OrderBase.EnumOrderPointType.TargetProfit}}
+                       New OrderList With {.orderAction = OrderBase.enumOrderAction.Sell, .executedPrice = 10.5D, .orderExecutedTime = sold, .OrderPointType = OrderBase.EnumOrderPointType.TargetProfit, .orderType = OrderBase.EnumOrderType.Stock}}
             o.accountID = acct : o.symbol = "MSFT" : o.orderedQuantity = 100 : o.filledQuantity = 100 : o.orderStatus = OrderBase.EnumOrderStatus.Executed
             bt.Master.DataManager.PoolOfOrderList(acct).Items.Add(o)
         Next
@@ -56,6 +56,7 @@ Public Class BackTestRunTests
         Assert.Equal(10.5D, sale.executedPrice)
         Assert.Equal(sold, sale.orderExecutedTime)
         Assert.Equal(OrderBase.enumOrderAction.Sell, sale.orderAction)
+        Assert.Equal(OrderBase.EnumOrderType.Stock, sale.orderType)
         Assert.Equal("MSFT", bt.GetBackTestSymbol(run))
         Assert.Equal(200, bt.Summary_EnteringExiting_SharesContracts_Run(run, BackTestApplication.EnumTradeselections.All))
         Assert.Equal(1, bt.Summary_SellTargets(run, OrderBase.EnumOrderPointType.TargetProfit))
