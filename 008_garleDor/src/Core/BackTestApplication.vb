@@ -881,7 +881,7 @@ Public NotInheritable Class BackTestApplication
 
             ' Raise this together with any new upgrade block below, or the new block will never
             ' run on databases already at the old number.
-            v_New.Version = CStr(25)
+            v_New.Version = CStr(26)
 
 
             v_Current = Master.Applications.Database.GetVersion(Me.DBName, Me.DBPassword)
