@@ -16,15 +16,21 @@ Public Class PracticeFillTests
         Next
     End Sub
 
+    ''' <summary>Queues a practice buy of 100 MSFT of the given price type while the quote is bid/ask, runs the passes and gives the quote.</summary>
+    Friend Shared Function QueueBuy(m As MasterApplication, acct As String, bid As Decimal, ask As Decimal, Optional priceType As OrderBase.EnumPriceType = OrderBase.EnumPriceType.Market, Optional limitPrice As Decimal = 0D, Optional stopPrice As Decimal = 0D) As Quote
+        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = priceType, .limitPrice = limitPrice, .stopPrice = stopPrice, .orderedQuantity = 100}
+        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
+        q.bid = bid : q.ask = ask : q.lastTrade = (bid + ask) / 2 : q.IsDataReady = True
+        m.Applications.Order.AddToQue(buy)
+        RunPasses(m, acct)
+        Return q
+    End Function
+
     <Fact>
     Public Sub APracticeSaleLeavesTheRestOfThePositionAndItsWinLossPairsTheSale()
         Dim m = NewMaster()
         Dim acct = OrderBase.GetPracticeAccountIDShared()
-        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100}
-        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
-        q.bid = 10D : q.ask = 10.1D : q.lastTrade = 10.05D : q.IsDataReady = True
-        m.Applications.Order.AddToQue(buy)
-        RunPasses(m, acct)
+        Dim q = QueueBuy(m, acct, 10D, 10.1D)
         q.bid = 12D : q.ask = 12.1D : q.lastTrade = 12.05D
         m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 60})
         RunPasses(m, acct)

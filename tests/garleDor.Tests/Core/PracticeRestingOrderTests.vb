@@ -8,21 +8,11 @@ Imports Xunit
 ' lets fill once the quote reaches it. Either fills at the quote.
 Public Class PracticeRestingOrderTests
 
-    ''' <summary>Queues a practice buy of 100 MSFT of the given price type while the quote is 20/20.2, runs the passes and gives the quote.</summary>
-    Private Shared Function QueueBuyAway(m As MasterApplication, acct As String, priceType As OrderBase.EnumPriceType, limitPrice As Decimal, stopPrice As Decimal) As Quote
-        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = priceType, .limitPrice = limitPrice, .stopPrice = stopPrice, .orderedQuantity = 100}
-        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
-        q.bid = 20D : q.ask = 20.2D : q.lastTrade = 20.1D : q.IsDataReady = True
-        m.Applications.Order.AddToQue(buy)
-        PracticeFillTests.RunPasses(m, acct)
-        Return q
-    End Function
-
     <Fact>
     Public Sub APracticeLimitRestsUntilTheQuoteReachesIt()
         Dim m = NewMaster()
         Dim acct = OrderBase.GetPracticeAccountIDShared()
-        Dim q = QueueBuyAway(m, acct, OrderBase.EnumPriceType.Limit, 5D, 0D)
+        Dim q = PracticeFillTests.QueueBuy(m, acct, 20D, 20.2D, OrderBase.EnumPriceType.Limit, 5D, 0D)
         Dim row = CType(m.DataManager.PoolOfOrderList(acct).Items.Single, OrderList)
         Assert.False(row.processed)
         Assert.Empty(m.DataManager.PoolOfAccountPositions(acct).Items)
@@ -38,7 +28,7 @@ Public Class PracticeRestingOrderTests
     Public Sub AStopIfTouchedRestsUntilTheQuoteReachesItsTrigger()
         Dim m = NewMaster()
         Dim acct = OrderBase.GetPracticeAccountIDShared()
-        Dim q = QueueBuyAway(m, acct, OrderBase.EnumPriceType.StopTouchedIfGTLast, 0D, 25D)
+        Dim q = PracticeFillTests.QueueBuy(m, acct, 20D, 20.2D, OrderBase.EnumPriceType.StopTouchedIfGTLast, 0D, 25D)
         PracticeFillTests.RunPasses(m, acct)
         Assert.Empty(m.DataManager.PoolOfAccountPositions(acct).Items)
 

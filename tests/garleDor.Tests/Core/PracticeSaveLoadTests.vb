@@ -12,11 +12,7 @@ Public Class PracticeSaveLoadTests
     Public Sub AFilledPracticeOrderAndItsPositionComeBackAfterANewStart()
         Dim m = NewMaster()
         Dim acct = OrderBase.GetPracticeAccountIDShared()
-        Dim buy As New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Buy, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100}
-        Dim q = m.DataManager.GetQuoteOrAdd(buy.Quote)
-        q.bid = 9.9D : q.ask = 10D : q.lastTrade = 9.95D : q.IsDataReady = True
-        m.Applications.Order.AddToQue(buy)
-        PracticeFillTests.RunPasses(m, acct)
+        PracticeFillTests.QueueBuy(m, acct, 9.9D, 10D)
         Try
             m.Applications.Order.SaveAllData()
 
