@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.IO
+Imports System.Runtime.Serialization
 
 <Serializable()>
 Public Class IAINetworkBase
@@ -16,6 +17,11 @@ Public Class IAINetworkBase
 
    <NonSerialized()>
    Public WithEvents Threader As New BackgroundWorker
+
+   <OnDeserialized()>
+   Private Sub RecreateThreader(ByVal context As StreamingContext)
+      Threader = New BackgroundWorker
+   End Sub
    ''' <summary>
    ''' Network progress State is populated in the LastTrainingState property
    ''' </summary>
@@ -84,8 +90,12 @@ Public Class IAINetworkBase
    End Sub
    Private Sub Threader_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Threader.RunWorkerCompleted
       LastTrainedEnd = Now
-      Status = IAINetworkStatus.EnumStatus.Ready
-      Me.Save(BrainSourcePath)
+      If e.Error Is Nothing Then
+         Status = IAINetworkStatus.EnumStatus.Ready
+         Me.Save(BrainSourcePath)
+      Else
+         Status = IAINetworkStatus.EnumStatus.Ready_Not_Trained
+      End If
 
       RaiseEvent OnCompleted()
    End Sub

@@ -96,6 +96,28 @@ Public Class NetworkTests
     End Sub
 
     <Fact>
+    Public Sub AFailedTrainingIsNeitherReadyNorSavedAndMayStartAgain()
+        Dim App = AddNetwork()
+        Dim Network = App.GetNetwork(ID)
+        Dim Done As New ManualResetEventSlim
+        AddHandler Network.OnCompleted, Sub() Done.Set()
+        ' One input value a row for a network of two inputs: the training fails.
+        Dim Training As New IAINetworkTrainingArgument
+        For I = 0 To Inputs.Length - 1
+            Training.AddInputRow(New List(Of Double) From {Inputs(I)(0)})
+            Training.AddOutputRow(New List(Of Double) From {Outputs(I)})
+        Next
+        App.TrainNetwork(ID, Training)
+        Assert.True(Done.Wait(60000))
+
+        Assert.False(App.GetNetworkStatus(ID).IsReady())
+        Assert.Equal(IAINetworkStatus.EnumStatus.Ready_Not_Trained, NewApplication().GetNetwork(ID).Status)
+        Assert.True(App.GetNetworkStatus(ID).RequiresTraining())
+        Train(App, 0.001, 5000)
+        Assert.True(App.GetNetworkStatus(ID).IsReady())
+    End Sub
+
+    <Fact>
     Public Sub ANetworkThatDoesNotExist()
         Dim App = AddNetwork()
         Assert.True(App.DeleteNetwork(ID))
