@@ -51,7 +51,7 @@ Public Class NetworkProgressState
    Public Sub UpdatePercentageComplete()
       If Interation = 1 Then InitialError = CurrentError
       If TargetError > 0 Then
-         If InitialError <> TargetError Then PercentageComplete = CInt(((CurrentError - TargetError) / (InitialError - TargetError)) * 100)
+         If InitialError <> TargetError Then PercentageComplete = CInt(((InitialError - CurrentError) / (InitialError - TargetError)) * 100)
       Else
          PercentageComplete = CInt(Interation / MaxInterations * 100)
       End If
@@ -70,7 +70,7 @@ Public Class NetworkProgressState
          Return True
       End If
 
-      TrainingStopType = EnumTrainingStopType.Stopped_By_Interation_Limit
+      If Interation >= MaxInterations Then TrainingStopType = EnumTrainingStopType.Stopped_By_Interation_Limit
 
       Return Interation >= MaxInterations
    End Function
