@@ -10,7 +10,7 @@ Public Class IAINetworkTrainingArgument
          _learningRate = Math.Max(0.00001, Math.Min(1.0, value))
       End Set
    End Property
-   Private _learningRate As Double = 2.0
+   Private _learningRate As Double = 1.0
    Public Property momentum() As Double
       Get
          Return _momentum
