@@ -79,6 +79,8 @@ Public Class InstallFileSource
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            Cli.Dispose()
         End Try
     End Function
 
@@ -216,7 +218,7 @@ Partial Public Class InstallDirectoryDirection
 
     'returns something like {AddinName}.isl.dll.install.xml
     Private Function GetAddInstallFileName() As String
-        Return AddinInfoName.Replace(".dll.", ".dll.install.")
+        Return Microsoft.VisualBasic.Strings.Replace(AddinInfoName, ".dll.", ".dll.install.", 1, -1, CompareMethod.Text)
     End Function
 
     ''' <summary>
@@ -250,9 +252,9 @@ Partial Public Class InstallDirectoryDirection
                 Dim cli As New System.Net.WebClient
                 Try
                     Dim s As String = cli.DownloadString(r)
-                    Items.Clear()
                     Dim l As New InstallSources
                     l.LoadSourcesXML(s)
+                    Items.Clear()
                     If l.Items.Count > 0 Then
                         CopyFrom(l.Items(0))
                     End If
