@@ -97,6 +97,10 @@ Partial Public Class MainWindow
         Me.CloseWindow()
     End Sub
     Private Sub _TradeDeskService_GetInstallInstructionsWPFCompleted(sender As Object, e As TradeDeskWS.GetInstallInstructionsWPFCompletedEventArgs) Handles _TradeDeskService.GetInstallInstructionsWPFCompleted
+        If e.Error IsNot Nothing OrElse e.Cancelled Then
+            ServerConnectionIsBadToGARLEDOR()
+            Return
+        End If
         Me.InstallClient.BeginInstall(e.Result, InstallClient.GetLocalDirectoryPath(), InstallClient.GetLocalInstallDirectoryPath())
     End Sub
     ''' <summary>
