@@ -157,14 +157,18 @@ Namespace garleDor.Linx.Client
                     _tcp,
                     New EndpointAddress(strMethod)
                 )
-                Return factory.CreateChannel()
+                Dim channel As Object = factory.CreateChannel()
+                AddHandler DirectCast(channel, ICommunicationObject).Closed, Sub() factory.Abort()
+                Return channel
             Else
                 Dim _tcp As ServiceModel.Channels.Binding = Configuration.CreateBinding
                 Dim factory = New ChannelFactory(Of manager)(
                     _tcp,
                     New EndpointAddress(strMethod)
                 )
-                Return factory.CreateChannel()
+                Dim channel As Object = factory.CreateChannel()
+                AddHandler DirectCast(channel, ICommunicationObject).Closed, Sub() factory.Abort()
+                Return channel
             End If
 
         End Function
