@@ -46,10 +46,9 @@ Public Class ServicesHelper
         res.Data = ServiceProcess.ServiceControllerStatus.Stopped
         Try
 
-            Dim sc = New ServiceProcess.ServiceController(ServiceName, machineName)
-            res.Data = sc.Status
-
-            sc = Nothing
+            Using sc = New ServiceProcess.ServiceController(ServiceName, machineName)
+                res.Data = sc.Status
+            End Using
 
         Catch ex As Exception
             res.AddError(ex)
