@@ -13,7 +13,7 @@ Namespace garleDor.Linx.Host
         Private _serviceHosts As New List(Of ServiceModel.ServiceHost)
         ''' <summary>
         ''' Keyed by WCF session id, so each session holds at most one callback channel. Entries are
-        ''' removed only by UnSubscribeToEvents.
+        ''' removed by UnSubscribeToEvents or when the session channel closes or faults.
         ''' </summary>
         Private _listeners As New Dictionary(Of String, garleDor.Interfaces.LinxClientCallBack)
 
@@ -206,6 +206,7 @@ Namespace garleDor.Linx.Host
                 ' A second subscription from the same session returns Data False with an error.
                 ' Outside a service operation, OperationContext.Current is Nothing, and the
                 ' resulting exception is returned in the result.
+                SyncLock _listeners
                 If _listeners.ContainsKey(ServiceModel.OperationContext.Current.SessionId) Then
                     result.Data = False
                     result.AddError(New Exception("Channel already connected."))
@@ -213,7 +214,11 @@ Namespace garleDor.Linx.Host
                     result.Data = True
                     Dim client As garleDor.Interfaces.LinxClientCallBack = ServiceModel.OperationContext.Current.GetCallbackChannel(Of garleDor.Interfaces.LinxClientCallBack)()
                     _listeners.Add(ServiceModel.OperationContext.Current.SessionId, client)
+                    Dim sessionId As String = ServiceModel.OperationContext.Current.SessionId
+                    AddHandler ServiceModel.OperationContext.Current.Channel.Closed, Sub(s, a) RemoveListener(sessionId)
+                    AddHandler ServiceModel.OperationContext.Current.Channel.Faulted, Sub(s, a) RemoveListener(sessionId)
                 End If
+                End SyncLock
             Catch ex As Exception
                 result.AddError(ex)
             End Try
@@ -223,6 +228,7 @@ Namespace garleDor.Linx.Host
         Public Function UnSubscribeToEvents() As Response.GenericResponse(Of Boolean) Implements garleDor.Interfaces.LinxServerClientRegistrationInterface.UnSubscribeToEvents
             Dim result As New Response.GenericResponse(Of Boolean)
             Try
+                SyncLock _listeners
                 If _listeners.ContainsKey(ServiceModel.OperationContext.Current.SessionId) Then
                     result.Data = True
                     _listeners.Remove(ServiceModel.OperationContext.Current.SessionId)
@@ -230,6 +236,7 @@ Namespace garleDor.Linx.Host
                     result.Data = False
                     result.AddError(New Exception("Channel doesn't exist."))
                 End If
+                End SyncLock
             Catch ex As Exception
                 result.AddError(ex)
             End Try
@@ -237,14 +244,27 @@ Namespace garleDor.Linx.Host
         End Function
 
         Public Function HasEventListeners() As Boolean
-            Return _listeners.Any()
+            Return GetListeners().Any()
         End Function
 
+        Private Function GetListeners() As KeyValuePair(Of String, garleDor.Interfaces.LinxClientCallBack)()
+            SyncLock _listeners
+                Return _listeners.ToArray()
+            End SyncLock
+        End Function
+
+        Private Sub RemoveListener(sessionId As String)
+            SyncLock _listeners
+                _listeners.Remove(sessionId)
+            End SyncLock
+        End Sub
+
         ''' <summary>
-        ''' Broadcasts to every listener. A client that throws is skipped but stays registered.
+        ''' Broadcasts to every listener. A client that throws is skipped but stays registered
+        ''' until its session closes or faults.
         ''' </summary>
         Public Sub Send_OrderCancelledEvent(e As Response.GenericResponse(Of Abstracts.OrderList)) Implements garleDor.Interfaces.LinxClientCallBack.Send_OrderCancelledEvent
-            For Each client In _listeners
+            For Each client In GetListeners()
                 Try
                     client.Value.Send_OrderCancelledEvent(e)
                 Catch ex As Exception
@@ -253,7 +273,7 @@ Namespace garleDor.Linx.Host
         End Sub
 
         Public Sub Send_OrderPlacedEvent(e As Response.GenericResponse(Of Abstracts.OrderList)) Implements garleDor.Interfaces.LinxClientCallBack.Send_OrderPlacedEvent
-            For Each client In _listeners
+            For Each client In GetListeners()
                 Try
                     client.Value.Send_OrderPlacedEvent(e)
                 Catch ex As Exception
@@ -262,7 +282,7 @@ Namespace garleDor.Linx.Host
         End Sub
 
         Public Sub Send_OrderRejectedEvent(e As Response.GenericResponse(Of Abstracts.OrderList)) Implements garleDor.Interfaces.LinxClientCallBack.Send_OrderRejectedEvent
-            For Each client In _listeners
+            For Each client In GetListeners()
                 Try
                     client.Value.Send_OrderRejectedEvent(e)
                 Catch ex As Exception
