@@ -443,11 +443,11 @@ Public NotInheritable Class SharedRatioAddin
                 Case SharedRatioInput.EnumFocus.askSize
                     ' Share of the combined book on the ask side: askSize 300 and bidSize 100
                     ' give 75.
-                    value = ((Q.askSize) / (Q.askSize + Q.bidSize)) * 100
+                    If (Q.askSize + Q.bidSize) <> 0 Then value = ((Q.askSize) / (Q.askSize + Q.bidSize)) * 100
                     v = Q.askSize
                 Case SharedRatioInput.EnumFocus.bidSize
                     ' Share on the bid side: bidSize 100 and askSize 300 give 25.
-                    value = ((Q.bidSize) / (Q.askSize + Q.bidSize)) * 100
+                    If (Q.askSize + Q.bidSize) <> 0 Then value = ((Q.bidSize) / (Q.askSize + Q.bidSize)) * 100
                     v = Q.bidSize
             End Select
 
