@@ -74,7 +74,7 @@ Class CriticalPointsEngine
         pointIndexsToKeep.Add(lastPoint)
 
         'The first and the last point cannot be the same
-        While Points(firstPoint).Equals(Points(lastPoint))
+        While lastPoint > firstPoint AndAlso Points(firstPoint).Equals(Points(lastPoint))
             lastPoint -= 1
         End While
 
