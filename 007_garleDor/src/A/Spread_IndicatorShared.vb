@@ -35,6 +35,7 @@ Namespace Global.A
                 output.Errors.Add("technical #1 didn't product data")
                 Return output
             End If
+            BaseInput.Symbol = e.Symbol
             Dim Technical2 = GetDataFromAddin(BaseInput, e.Technical_2_Symbol, e.Technical_2_Period, e.Technical_2, e.Technical_2 = Spread_IndicatorSharedInput.SymbolsValueOnly, e.Technical_2_Symbol_Trigger, e)
             If Technical2.HasData = False Then
                 output.Errors.Add("technical #2 didn't product data")
