@@ -134,7 +134,7 @@ Public NotInheritable Class ATRFinder
         Dim sCur = New SignalOutput
         ' The error list is rebuilt from the input's own errors, and a generic message is
         ' added so the caller never gets an invalid result with an empty error list.
-        If Not e.IsValid AndAlso e.Symbol <> Nothing Then
+        If Not e.IsValid Then
             sCur.Errors.Clear()
             If e.Symbol = Nothing Then
                 sCur.Errors.Add("Please add symbol")
