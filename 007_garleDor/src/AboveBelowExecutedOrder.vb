@@ -40,9 +40,9 @@ Public NotInheritable Class AboveBelowExecutedOrder
             If e.AssociatedOrderInfo.EntryExecutedPrice > 0 Then
                 ExecutedValue = e.AssociatedOrderInfo.EntryExecutedPrice
                 ExecutedTime = e.AssociatedOrderInfo.EntryExecutedTime
+                EntrySymbol = e.AssociatedOrderInfo.AssociatedOrder.symbol
             Else
                 ' Order info without an executed price falls back to fetching the order itself.
-                ' Only this path takes the symbol from the order.
                 Dim Order As Abstracts.Order = e.garleDor.Order.GetAssociatedOrder(e.AssociatedOrderInfo)
                 If Order IsNot Nothing Then
                     ExecutedValue = Order.ResponseExecutedPrice
@@ -112,8 +112,8 @@ Public NotInheritable Class AboveBelowExecutedOrder
 
             Case AboveBelowExecutedOrderInput.EnumWHereAboveBelowType.Before_Executed_Time, AboveBelowExecutedOrderInput.EnumWHereAboveBelowType.After_Executed_Time
 
-                ' Time modes run even when no executed price was found.
-                ResultBullBearBehavior = DoCalculations(ExecutedTime, e)
+                ' Time modes give no signal while no executed price was found.
+                If ExecutedValue > 0 Then ResultBullBearBehavior = DoCalculations(ExecutedTime, e) Else ResultBullBearBehavior = DataHelper.BullBearBehavior3Options.Neutral
                 ' Only Date is assigned, so the signal price is whatever this data point holds by
                 ' default.
                 Dim DP As New HistoricalDataPoint With {
@@ -167,9 +167,9 @@ Public NotInheritable Class AboveBelowExecutedOrder
             ' Candle-metric modes compare the entry candle's metric with the current candle,
             ' inclusive of equality. The offset-adjusted price is not used here.
             Case AboveBelowExecutedOrderInput.EnumWHereAboveBelowType.Above_Candle_Metric_At_Executed_Price
-                ResultBool = BaseEntryDataPoint.GetPricePointValue(e.Candle_Metric) <= DPT
+                ResultBool = BaseEntryDataPoint IsNot Nothing AndAlso BaseEntryDataPoint.GetPricePointValue(e.Candle_Metric) <= DPT
             Case AboveBelowExecutedOrderInput.EnumWHereAboveBelowType.Below_Candle_Metric_At_Executed_Price
-                ResultBool = BaseEntryDataPoint.GetPricePointValue(e.Candle_Metric) >= DPT
+                ResultBool = BaseEntryDataPoint IsNot Nothing AndAlso BaseEntryDataPoint.GetPricePointValue(e.Candle_Metric) >= DPT
         End Select
 
         ' The condition only decides whether a signal fires. Its direction comes from
