@@ -241,8 +241,12 @@ Public NotInheritable Class TimerSolution
                 Case TimerInput.EnumApertureType.Sleep
                     ' Holds the calling thread for the window size. A size of 1 sleeps 60000 ms,
                     ' and the result is then always true.
-                    Threading.Thread.Sleep(CInt(e.Window_Size_in_Minutes * 60 * 1000))
-                    CurrentNotification.Value = True
+                    If e.Window_Size_in_Minutes < 0 Then
+                        result.Errors.Add("Check input")
+                    Else
+                        Threading.Thread.Sleep(CInt(e.Window_Size_in_Minutes * 60 * 1000))
+                        CurrentNotification.Value = True
+                    End If
 
                 Case TimerInput.EnumApertureType.Trading_Interval
 
