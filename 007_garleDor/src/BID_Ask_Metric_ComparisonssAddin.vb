@@ -47,9 +47,17 @@ Public NotInheritable Class BID_Ask_Metric_ComparisonssAddin
                 ''' Ratio of bid / ask
                 Case BID_Ask_Metric_ComparisonssInput.EnumCriteria.BID_Over_ASK_Size_Ratio
                     ' Example: bidSize 300 and askSize 100 give 3.
+                    If Quote_1.askSize = 0 Then
+                        results.Errors.Add("Not valid!")
+                        Return results
+                    End If
                     theCriteria = Quote_1.bidSize / Quote_1.askSize
 
                 Case BID_Ask_Metric_ComparisonssInput.EnumCriteria.ASK_Over_BID_Size_Ratio
+                    If Quote_1.bidSize = 0 Then
+                        results.Errors.Add("Not valid!")
+                        Return results
+                    End If
                     theCriteria = Quote_1.askSize / Quote_1.bidSize
 
                 ''' Spread Slippage

@@ -68,27 +68,18 @@ Public Class AddinRulesTests
         Assert.Equal(3, DataHelper.GetATRValues(HistoricalDataPoint.EnumTrueRangeType.Standard, c, True).Count)
     End Sub
 
-    ' With the ask side empty there is no bid/ask size ratio, so a ratio test can't pass on it.
+    ' With a side of the book empty there is no bid/ask size ratio, and with both empty no share of
+    ' the book, so neither size test gives a signal.
     <Fact>
-    Public Sub ABidAskSizeRatioGivesNoSignalWhileTheAskSideIsEmpty()
+    Public Sub AnEmptyBookSideGivesNoSizeSignal()
         Dim m = NewMaster()
-        With m.Applications.Data.Quote("MSFT")
-            .bidSize = 300 : .askSize = 0 : .IsDataReady = True
-        End With
+        Dim q = m.Applications.Data.Quote("MSFT")
+        q.bidSize = 300 : q.askSize = 0 : q.IsDataReady = True
         Dim e As New BID_Ask_Metric_ComparisonssInput With {.Symbol = "MSFT", .Source = BID_Ask_Metric_ComparisonssInput.EnumCriteria.BID_Over_ASK_Size_Ratio,
             .Operator = Abstracts.CommonShared.EnumOperatorTypes.Greater_Than, .Value_1 = 3, .garleDor = New AddInConnection(m)}
         Assert.NotEqual(SignalOutputItem.EnumSignalType.Buy, New BID_Ask_Metric_ComparisonssAddin().GetData(e).Data.SignalType)
-    End Sub
-
-    ' An empty book has no share on either side, so the share test gives no signal.
-    <Fact>
-    Public Sub ABookShareGivesNoSignalWhileTheBookIsEmpty()
-        Dim m = NewMaster()
-        With m.Applications.Data.Quote("MSFT")
-            .bidSize = 0 : .askSize = 0 : .IsDataReady = True
-        End With
-        Dim e As New SharedRatioInput With {.Symbol = "MSFT", .garleDor = New AddInConnection(m)}
-        Assert.Equal(SignalOutputItem.EnumSignalType.x, SharedRatioAddin.GetData(e).Data.SignalType)
+        q.bidSize = 0
+        Assert.Equal(SignalOutputItem.EnumSignalType.x, SharedRatioAddin.GetData(New SharedRatioInput With {.Symbol = "MSFT", .garleDor = New AddInConnection(m)}).Data.SignalType)
     End Sub
 
     <Fact>
