@@ -455,7 +455,7 @@ Imports garleDor.Addin
 
             ' The window needs at least Selection_Shift + Selection_Window_Size candles. For
             ' example, a shift of 2 and a window of 14 need 16 or more.
-            If d.IsDataReady AndAlso d.Data.Count >= e.Selection_Shift + e.Selection_Window_Size Then
+            If d IsNot Nothing AndAlso d.IsDataReady AndAlso d.Data.Count >= e.Selection_Shift + e.Selection_Window_Size Then
                 Dim SelectedATRInput = DataHelper.GetSelectionData(e, d, d.Data.Count - 1)
                 ATR_Value = DataHelper.CalcAverage(DataHelper.GetATRValues(e.ATR_Source_Type, SelectedATRInput, False), e.ATR_Average_Type)
                 ' The averaged ATR is clamped between ATR_Minimum and ATR_Maximum before it is
