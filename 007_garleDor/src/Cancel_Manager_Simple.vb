@@ -63,6 +63,7 @@ Public NotInheritable Class Cancel_Manager_Simple
 
                             If e.CanCancel(rootleg) Then
                                 lastresult = e.garleDor.Order.CancelOrderInOrderQueue(rootleg)
+                                If lastresult.Errors.Any Then output.Errors.Add(lastresult.Errors)
                             End If
 
                         Case Cancel_Manager_SimpleInput.EnumActivityMode.Deactivate_Order_Leg
@@ -120,7 +121,9 @@ Public NotInheritable Class Cancel_Manager_Simple
                                     legstocancel = e.garleDor.Order.GetOrderQueueUsingFunction(_associtedaccountid, Function(o) o.CanCancel AndAlso o.IsExitingTrade).Cast(Of OrderBase).ToList
 
                                 Case Cancel_Manager_SimpleInput.EnumActivityMode.Cancel_All_Associated_Buy_Or_Sell_Orders_In_Orders_Queue
-                                    legstocancel = e.garleDor.Order.GetOrderQueueUsingFunction(_associtedaccountid, Function(o) o.CanCancel AndAlso (o.IsEnteringTrade OrElse o.IsExitingTrade)).Cast(Of OrderBase).ToList
+                                    Dim orderguidshist = rootleg.OrderHistory.Where(Function(x) (x.IsEnteringTrade OrElse x.IsExitingTrade) AndAlso x.CanCancel AndAlso x.accountID = _associtedaccountid).Select(Function(o) o.orderId).ToList
+
+                                    legstocancel = e.garleDor.Order.GetOrderQueueUsingFunction(_associtedaccountid, Function(o) orderguidshist.Contains(o.orderId)).Cast(Of OrderBase).ToList
 
                                 Case Cancel_Manager_SimpleInput.EnumActivityMode.Cancel_All_Non_Associated_Orders_In_Orders_Queue
                                     ' This excludes the root itself and any order whose
@@ -157,6 +160,7 @@ Public NotInheritable Class Cancel_Manager_Simple
                             ' root cancel.
                             If e.Cancel_Root_Order AndAlso Not output.Errors.Any AndAlso e.CanCancel(rootleg) Then
                                 lastresult = e.garleDor.Order.CancelOrderInOrderQueue(rootleg)
+                                If lastresult.Errors.Any Then output.Errors.Add(lastresult.Errors)
                             End If
 
                     End Select

@@ -123,6 +123,46 @@ Public Class AddinRulesTests
         Assert.Equal(9D, p1.High)
     End Sub
 
+    ' The program's order queue as an add-in's connection reaches it (Applications.Order); cancels are
+    ' recorded.
+    Public Class AddinHostOrders
+        Public Property Root As Abstracts.Order
+        Public Property Queue As New List(Of Abstracts.Order)
+        Public Property Cancelled As New List(Of String)
+        Public Function GetAssociatedRootOrder(e As Abstracts.OrderProxy) As Abstracts.Order
+            Return Root
+        End Function
+        Public Function GetOrderQueueUsingFunction(AccountID As String, f As Func(Of Abstracts.Order, Boolean)) As List(Of Abstracts.Order)
+            Return Queue.Where(Function(o) o.accountID = AccountID AndAlso f(o)).ToList
+        End Function
+        Public Function CancelOrderInOrderQueueByOrderID(AccountID As String, ItemGUID As String) As Response.BasicResponse
+            Cancelled.Add(ItemGUID)
+            Return New Response.BasicResponse
+        End Function
+    End Class
+    Public Class AddinHostApplications
+        Public ReadOnly Property Order As New AddinHostOrders
+    End Class
+    Public Class AddinHost
+        Public ReadOnly Property Applications As New AddinHostApplications
+    End Class
+
+    ' Cancelling the associated buy or sell legs in the queue leaves another trade of the account alone.
+    <Fact>
+    Public Sub TheCancelManagerCancelsOnlyTheRootsOwnLegsInTheQueue()
+        Dim host As New AddinHost
+        Dim root As New Abstracts.Order("MSFT") With {.accountID = "A1", .orderAction = Abstracts.OrderBase.enumOrderAction.Buy}
+        Dim leg As New Abstracts.Order("MSFT") With {.accountID = "A1", .orderId = "1", .orderAction = Abstracts.OrderBase.enumOrderAction.Sell}
+        Dim other As New Abstracts.Order("GOOG") With {.accountID = "A1", .orderId = "2", .orderAction = Abstracts.OrderBase.enumOrderAction.Buy}
+        root.OrderHistory.Add(New Abstracts.OrderHistoryReference(leg))
+        host.Applications.Order.Root = root
+        host.Applications.Order.Queue.AddRange({leg, other})
+        Dim e As New Cancel_Manager_SimpleInput With {.Mode = Cancel_Manager_SimpleInput.EnumActivityMode.Cancel_All_Associated_Buy_Or_Sell_Orders_In_Orders_Queue, .Cancel_Root_Order = False,
+            .AssociatedOrderInfo = New Abstracts.OrderProxy(root), .garleDor = New AddInConnection(host)}
+        Assert.False(New Cancel_Manager_Simple().GetData(e).Errors.HasErrors)
+        Assert.Equal({leg.ItemGUID}, host.Applications.Order.Cancelled)
+    End Sub
+
     <Fact>
     Public Sub SimplificationKeepsTheCornersOnTheOriginalScale()
         Dim pts = {New garleDorPoint(0, 0), New garleDorPoint(1, 1), New garleDorPoint(2, 2), New garleDorPoint(3, 10), New garleDorPoint(4, 0)}.ToList
