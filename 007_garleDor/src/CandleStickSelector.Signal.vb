@@ -51,9 +51,9 @@ Public NotInheritable Class CandleStickSelector
         End If
 
         ' The candle tested sits Look_Back_Bars before the bar that gets the signal. With 10 bars
-        ' and a look-back of 2, i runs from 2 to 7, so candles 0 to 5 are tested and signals land
-        ' on bars 2 to 7.
-        For i = e.Look_Back_Bars To _count - (e.Look_Back_Bars + 1) Step 1
+        ' and a look-back of 2, i runs from 2 to 9, so candles 0 to 7 are tested and signals land
+        ' on bars 2 to 9.
+        For i = e.Look_Back_Bars To _count - 1 Step 1
             Dim _dp = _data.Data(i - e.Look_Back_Bars)
             If MeetsMinimumCandleSize(_dp, e.Minimum_Candle_Size) AndAlso _
                 MeetsMaximumCandleSize(_dp, e.Maximum_Candle_Size) AndAlso _
