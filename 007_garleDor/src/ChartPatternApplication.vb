@@ -122,7 +122,7 @@ Public NotInheritable Class ChartPatternApplication
 
         Public Sub SavePattern(IsSaveAs As Boolean)
 
-            If Not Pattern.IsValid() Then MessageBox.Show(String.Format("{0} Errors : {1}", "Chart Pattern", Pattern.Errors.First.Problem))
+            If Not Pattern.IsValid() Then MessageBox.Show(String.Format("{0} Errors : {1}", "Chart Pattern", Pattern.Errors.First.Problem)) : Exit Sub
 
             Dim CanSave As Boolean
             ' A pattern needs at least two nodes to be saved.
