@@ -378,7 +378,7 @@ Public Class ClosingPriceAboveBelowMAInput
     Sub SetPropertyValue(ByVal PropertyName As String, ByVal Value As Object) Implements Interfaces.IDataFormGenerateMultipleProperties.SetPropertyValue
         ' Names this input does not declare are written to the solution input.
         If GetPropertyInfo(PropertyName) Is Nothing Then
-            GetSolution.SetPropertyByName(PropertyName, Value)
+            GetSolution?.SetPropertyByName(PropertyName, Value)
         Else
             SetPropertyByName(PropertyName, Value)
         End If
