@@ -267,7 +267,7 @@ Public NotInheritable Class CriticalPointsAndVectorSolutionsInput_Composite
                 InnerDynamicSettings.Add(PropertyName, CStr(Value))
             End If
         Else
-            SuperSubBaseAbstract.GetPropertyInfo(Me, PropertyName)
+            SuperSubBaseAbstract.SetPropertyByName(Me, PropertyName, Value)
         End If
     End Sub
 
