@@ -133,6 +133,8 @@ Public NotInheritable Class DrawSurface
         DrawPointTest(e, P2, i)
     End Sub
     Public Sub DrawPointTest(ByVal e As System.Windows.Forms.PaintEventArgs, ByVal P As Node, ByVal i As Integer)
-        e.Graphics.DrawString(i.ToString, New Font("Arial", 12), New SolidBrush(Color.OrangeRed), P.x, P.y)
+        Using LabelFont As New Font("Arial", 12), LabelBrush As New SolidBrush(Color.OrangeRed)
+            e.Graphics.DrawString(i.ToString, LabelFont, LabelBrush, P.x, P.y)
+        End Using
     End Sub
 End Class
