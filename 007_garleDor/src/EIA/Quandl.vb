@@ -9,7 +9,7 @@ Namespace EIA
 ''' the response's error list and are not thrown.
 ''' </summary>
 Public NotInheritable Class Quandl
-    Const base_url As String = "http://www.quandl.com/api/v1/"
+    Const base_url As String = "https://www.quandl.com/api/v1/"
     Dim authToken As String
 
 
@@ -106,7 +106,7 @@ Public NotInheritable Class Quandl
         Return factory
     End Function
     Private Function GetError(Ex As Exception) As String
-        Return "Error"
+        Return Ex.Message
     End Function
 
 
