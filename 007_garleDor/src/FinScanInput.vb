@@ -218,7 +218,7 @@ Public Class FinScanInput
         enum_tzxqa_f_xx_cap_small_tzxo_Small_300mln_to_2bln
         enum_tzxqa_f_xx_cap_micro_tzxo_Micro_50mln_to_300mln
         enum_tzxqa_f_xx_cap_nano_tzxo_Nano_under_50mln
-        enum_tzxqa_f_xx_cap_larcapver_tzxo_Large_over_10bln
+        enum_tzxqa_f_xx_cap_largeover_tzxo_Large_over_10bln
         enum_tzxqa_f_xx_cap_midover_tzxo_Mid_over_2bln
         enum_tzxqa_f_xx_cap_smallover_tzxo_Small_over_300mln
         enum_tzxqa_f_xx_cap_microover_tzxo_Micro_over_50mln
