@@ -114,8 +114,12 @@ Friend Class FisherTransformCalculator
                     value1(loopIndex) = Convert.ToDouble(x.GetPricePointValue(e.Price_Type))
                     ' Price is scaled into the window range, centred on zero and smoothed with the
                     ' previous value. Example: min 100, max 110, price 108 and previous 0 give
-                    ' 0.66 * 0.3 = 0.198. Equal max and min divide by zero.
-                    value2(loopIndex) = 0.66 * (((value1(loopIndex) - minLine) / (maxLine - minLine)) - 0.5) + 0.67 * value2(loopIndex - 1)
+                    ' 0.66 * 0.3 = 0.198. Equal max and min count as a price centred in the range.
+                    If maxLine = minLine Then
+                        value2(loopIndex) = 0.67 * value2(loopIndex - 1)
+                    Else
+                        value2(loopIndex) = 0.66 * (((value1(loopIndex) - minLine) / (maxLine - minLine)) - 0.5) + 0.67 * value2(loopIndex - 1)
+                    End If
                     ' Pinning beyond 0.99 either way keeps (1 + v) / (1 - v) positive and finite;
                     ' at 0.999 the log term alone is about 3.80.
                     If value2(loopIndex) > 0.99 Then value2(loopIndex) = 0.999
