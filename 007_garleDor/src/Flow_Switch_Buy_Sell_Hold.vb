@@ -69,7 +69,7 @@ Public NotInheritable Class Flow_Switch_Buy_Sell_Hold
             Case Flow_Switch_Buy_Sell_HoldInput.EnumMode.Reading
                 ' A key that was never written reads as Hold, and Hold is stored so that later
                 ' reads agree.
-                If ses.Item(key) = Nothing Then
+                If ses.Item(key) Is Nothing Then
                     ses.Item(key) = Flow_Switch_Buy_Sell_HoldInput.EnumBSHTargetType.Hold
                 End If
                 Try

@@ -184,6 +184,17 @@ Public Class AddinRulesTests
         Assert.InRange(k.Predicition(1) - v, 0.9, 1.1)
     End Sub
 
+    ' A Strong_Sell directive is stored as 0, and a later read still finds it.
+    <Fact>
+    Public Sub AFlowSwitchReadsBackAStoredStrongSell()
+        Dim order As New Abstracts.Order("MSFT")
+        Dim f As New Flow_Switch_Buy_Sell_Hold
+        Dim w As New Flow_Switch_Buy_Sell_HoldInput With {.Mode = Flow_Switch_Buy_Sell_HoldInput.EnumMode.Writing, .Output_Value = Flow_Switch_Buy_Sell_HoldInput.EnumBSHTargetType.Strong_Sell, .AssociatedOrderInfo = New Abstracts.OrderProxy(order)}
+        Assert.False(f.GetData(w).Errors.HasErrors)
+        Dim r As New Flow_Switch_Buy_Sell_HoldInput With {.Mode = Flow_Switch_Buy_Sell_HoldInput.EnumMode.Reading, .Value_1 = Flow_Switch_Buy_Sell_HoldInput.EnumBSHTargetType.Strong_Sell, .AssociatedOrderInfo = New Abstracts.OrderProxy(order)}
+        Assert.False(f.GetData(r).Errors.HasErrors)
+    End Sub
+
     <Fact>
     Public Sub TheMovingAverageCatalogRunsThroughTaLib()
         Dim entries = GenericTechnicalLoader.GetDynamicAddinListShared(Nothing, "Wma")
