@@ -224,9 +224,9 @@ Public NotInheritable Class Flow_Switch_Counter
                     Return output
                 End Try
             Case Flow_Switch_CounterInput.EnumMode.Writing
-                If s.Item(sKey, Nothing) = Nothing Then s.Item(sKey, Nothing) = "0"
+                If s.Item(sKey, Nothing) Is Nothing Then s.Item(sKey, Nothing) = e.Output_Value
                 ' For example, a stored "3" with Counter_Increment 1 gives 4, which is written
-                ' back. A first write from the seeded "0" gives 1.
+                ' back. A first write starts from the seeded Output_Value.
                 e.Output_Value = s.Item(sKey, Nothing)
                 e.Output_Value += e.Counter_Increment
                 s.Item(sKey, Nothing) = e.Output_Value
