@@ -230,6 +230,7 @@ Public Class Graph
         Dim i As Integer = 0
         While removed
             removed = False
+            i = 0
             While i < Nodes.Count
                 If Nodes.Count <= 2 Then Exit While
                 Dim prevNode As Node
@@ -279,10 +280,10 @@ Public Class Graph
                         Else
                             n2 = Nodes.Item(i + 2)
                         End If
-                        prevNode.Length += (Nodes(i).DistanceFrom(prevNode) + Nodes(i).Length)
                         prevNode.SetAngle(n1, n2)
                         Nodes((i - 1 + Nodes.Count) Mod Nodes.Count).SetAngle(Nodes((i - 2 + Nodes.Count) Mod Nodes.Count), Nodes((i + 1) Mod Nodes.Count))
                         If i <> Nodes.Count - 1 Then
+                            prevNode.Length += (Nodes(i).DistanceFrom(prevNode) + Nodes(i).Length)
                             Nodes.RemoveAt(i)
                             removed = True
                             i = -1
