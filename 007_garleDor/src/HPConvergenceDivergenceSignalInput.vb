@@ -183,7 +183,7 @@ Public NotInheritable Class HPConvergenceDivergenceSignalInput
 
     Public Enum EnumPrice_Source As Integer
         Percentage_Change_From_Open
-        Raw_Price = 1
+        Raw_Price = 2
         Percentage_Change_From_Previous_Close = 1
     End Enum
 
