@@ -114,15 +114,15 @@ Public NotInheritable Class Flow_Switch_2
             Case Flow_Switch_2Input.EnumTarget.Associated_Current_Order_Leg
                 TargOrder = e.AssociatedOrderInfo.AssociatedOrder
             Case Flow_Switch_2Input.EnumTarget.Associated_First_Entry_Order
-                ' First and Last follow the order of OrderHistory. When no entry matches, the
-                ' result is Nothing and is caught by the check below.
-                TargOrder = RootTargOrder.OrderHistory.FirstOrDefault(Function(x As OrderHistoryReference) x.IsEnteringTrade)
+                ' First and Last follow the order of OrderHistory. When no entry matches, or no
+                ' root order is found, the result is Nothing and is caught by the check below.
+                TargOrder = RootTargOrder?.OrderHistory.FirstOrDefault(Function(x As OrderHistoryReference) x.IsEnteringTrade)
             Case Flow_Switch_2Input.EnumTarget.Associated_First_Exiting_Order
-                TargOrder = RootTargOrder.OrderHistory.FirstOrDefault(Function(x As OrderHistoryReference) x.IsExitingTrade)
+                TargOrder = RootTargOrder?.OrderHistory.FirstOrDefault(Function(x As OrderHistoryReference) x.IsExitingTrade)
             Case Flow_Switch_2Input.EnumTarget.Associated_Last_Entry_Order
-                TargOrder = RootTargOrder.OrderHistory.LastOrDefault(Function(x As OrderHistoryReference) x.IsEnteringTrade)
+                TargOrder = RootTargOrder?.OrderHistory.LastOrDefault(Function(x As OrderHistoryReference) x.IsEnteringTrade)
             Case Flow_Switch_2Input.EnumTarget.Associated_Last_Exiting_Order
-                TargOrder = RootTargOrder.OrderHistory.LastOrDefault(Function(x As OrderHistoryReference) x.IsExitingTrade)
+                TargOrder = RootTargOrder?.OrderHistory.LastOrDefault(Function(x As OrderHistoryReference) x.IsExitingTrade)
         End Select
 
 

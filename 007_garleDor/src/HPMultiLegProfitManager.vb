@@ -187,6 +187,10 @@ Public NotInheritable Class HPMultLegProfitManager
         End If
 
         Dim rootO = e.garleDor.Order.GetAssociatedRootOrder(e.AssociatedOrderInfo)
+        If rootO Is Nothing Then
+            rO.Errors.Add("Not enough Associated Order Numbers")
+            Return rO
+        End If
 
         ' Collects the distinct symbol and direction pairs from the root order's history.
         ' StringEquals compares the symbols, so one symbol held both long and short gives two
@@ -224,7 +228,7 @@ Public NotInheritable Class HPMultLegProfitManager
                     If e.Use_Unrealized_Gain Then
                         tmpGain = positions.Sum(Function(p) p.UnrealizedGain)
                     Else
-                        tmpGain = positions.Sum(Function(p) CInt(p.Gain))
+                        tmpGain = positions.Sum(Function(p) CDec(p.Gain))
                     End If
                 Case 1
                     If e.Use_Unrealized_Gain Then

@@ -83,6 +83,10 @@ Public NotInheritable Class SymbolSelection_FromOptionCreator_SU
                     ord.orderAction = Order.ConvertOrderAction(e.AssociatedOrderInfo.AssociatedOrder.orderAction, Quote.EnumType.Option)
                 Case SymbolSelection_FromOptionCreator_SU_Input.EnumApplyToLeg.Root_Leg_And_All_Child_Legs
                     Dim ordBase As Order = e.garleDor.Order.GetAssociatedRootOrder(e.AssociatedOrderInfo)
+                    If ordBase Is Nothing Then
+                        rv.Errors.Add("Requires Root order")
+                        Return rv
+                    End If
                     ordBase.Quote = New Quote(getOptionResult)
                     ordBase.orderAction = Order.ConvertOrderAction(e.AssociatedOrderInfo.AssociatedOrder.orderAction, Quote.EnumType.Option)
                     ' The root's new quote is pushed to its legs through SyncOrderSymbol.
