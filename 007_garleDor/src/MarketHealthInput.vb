@@ -154,7 +154,7 @@ Public NotInheritable Class MarketHealthInput
                 If Custom_Symbols <> Nothing Then
                     ' Spaces, semicolons and line breaks all become commas, and empty entries are
                     ' dropped, so "msft; fb" gives MSFT and FB.
-                    results = (From s In (Custom_Symbols).Replace(" ", ",").Replace(";", ",").Replace(vbCrLf, ",").Split(",") Where s <> Nothing).Distinct.Select(Function(s) s.ToUpper).ToList
+                    results = (From s In (Custom_Symbols).Replace(" ", ",").Replace(";", ",").Replace(vbCrLf, ",").Split(",") Where s <> Nothing).Select(Function(s) s.ToUpper).Distinct.ToList
                 End If
         End Select
 
