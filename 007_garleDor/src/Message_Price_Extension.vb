@@ -69,7 +69,7 @@ Public NotInheritable Class System_Data_Points_Property_Extension
             ' and ";" are then stripped so the expression can be wrapped exactly once below.
             ' Example: "return DP * 2;" with variable "DP" and data 10 becomes "10 * 2", which
             ' runs as "return 10 * 2;".
-            Dim strNewFunction As String = e.Math_Function?.Replace(e.Data_Point_Variable_Name, CStr(dpR.Data)).Replace("return", "").Replace(";", "")
+            Dim strNewFunction As String = e.Math_Function?.Replace(e.Data_Point_Variable_Name, System.Convert.ToString(dpR.Data, System.Globalization.CultureInfo.InvariantCulture)).Replace("return", "").Replace(";", "")
 
 #Region "Scripting Condition"
             Dim sMC As New Scripting.ScriptMC
