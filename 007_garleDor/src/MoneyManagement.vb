@@ -56,14 +56,20 @@ Public NotInheritable Class MoneyManagement
         DataRequest.AssociatedOrder = e.AssociatedOrderInfo.AssociatedOrder
 
         ' Input_1 must be read before the shared DataRequest is reassigned for the second account.
-        Input_1 = e.garleDor.Order.GetOrderDataPoint(DataRequest).Data
+        With e.garleDor.Order.GetOrderDataPoint(DataRequest)
+            Input_1 = .Data
+            Result.Errors.Add(.Errors)
+        End With
         ' For every other source, Input_2 keeps its default of 0, so the total below is the first
         ' account's figure alone.
         If e.Account_Source_Type = MoneyManagementInput.EnumAccountSourceType.Manage_Two_Accounts Then
             DataRequest.accountID = Account_ID_2
             DataRequest.Data_Point_Type = e.Data_Point_Type
             DataRequest.AssociatedOrder = e.AssociatedOrderInfo.AssociatedOrder
-            Input_2 = e.garleDor.Order.GetOrderDataPoint(DataRequest).Data
+            With e.garleDor.Order.GetOrderDataPoint(DataRequest)
+                Input_2 = .Data
+                Result.Errors.Add(.Errors)
+            End With
         End If
 
 

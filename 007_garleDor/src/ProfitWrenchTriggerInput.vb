@@ -92,7 +92,12 @@ Public NotInheritable Class ProfitWrench
             ' entry price or short side.
             Case ProfitWrenchInput.EnumAssetTarget.Portfolio
                 Dim arg As New Arguments.OrderDataPointArgument With {.accountID = e.AssociatedOrderInfo.AssociatedOrder.accountID, .AssociatedOrder = e.AssociatedOrderInfo.AssociatedOrder, .Data_Point_Type = e.Portfolio_Value_Type}
-                Dim Value As Decimal = e.garleDor.Order.GetOrderDataPoint(arg).Data
+                Dim ValueResponse = e.garleDor.Order.GetOrderDataPoint(arg)
+                If ValueResponse.Errors.Any Then
+                    Output.Errors.Add(ValueResponse.Errors)
+                    Return Output
+                End If
+                Dim Value As Decimal = ValueResponse.Data
                 Quote = e.garleDor.Data.Quote(e.Symbol).Copy
                 Quote.bid = Value
                 Quote.lastTrade = Value

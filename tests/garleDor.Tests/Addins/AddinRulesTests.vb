@@ -4,7 +4,8 @@ Imports garleDor.Data
 Imports Xunit
 
 ' 007's shared add-in rules (DataHelper), its swing point and simplification engines, the Kalman
-' filter and a TA-Lib loader's catalog, through the add-in pack's own code.
+' filter and a TA-Lib loader's catalog, through the add-in pack's own code; and order add-ins and a
+' provider input against the program (NewMaster).
 Public Class AddinRulesTests
 
     Private Class Window : Implements Interfaces.IHistoricalDataWindowSelection, Interfaces.IHistoricalDataWindowSelectionWithAllRequiredOption
@@ -219,6 +220,17 @@ Public Class AddinRulesTests
         Assert.Equal(2, t.Rows.Count)
         Assert.Equal("a, b", t.Rows(0)("Note"))
         Assert.Equal("say ""hi""", t.Rows(1)("Note"))
+    End Sub
+
+    ' An order without an account: its figure can't be read, which is an error, not a figure of 0.
+    <Fact>
+    Public Sub MoneyManagementReportsAFigureItCouldNotRead()
+        Dim i As New MoneyManagementInput With {.Operator = Abstracts.CommonShared.EnumOperatorTypes.Less_Than, .Value_1 = 1000,
+            .AssociatedOrderInfo = New Abstracts.OrderProxy(New Abstracts.Order("MSFT"))}
+        i.garleDor = New AddInConnection(NewMaster())
+        Dim r = New MoneyManagement().GetData(i)
+        Assert.False(r.IsValid)
+        Assert.Contains("Account ID is empty", r.Errors.Select(Function(x) x.Problem))
     End Sub
 
 End Class
