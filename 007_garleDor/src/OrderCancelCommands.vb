@@ -103,10 +103,13 @@ Public NotInheritable Class OrderCancelCommands
                     End If
                 Next
 
-                ' Any error from a leg leaves the root order in place. Only Cancel_Root_Order
-                ' gates this call, not CanCancelRootOrder.
-                If e.Cancel_Root_Order AndAlso Not o.Errors.Any Then   'only cancel root if their are no errors...;
+                ' Any error from a leg leaves the root order in place, and so does a fill on the
+                ' root under only_if_no_percent_filled. Cancel_Type does not gate this call.
+                If e.Cancel_Root_Order AndAlso Not o.Errors.Any AndAlso (e.Special_Cancel_Order_Conditions <> StrategyUtilityOrderCancelCommands.enumSpecializedCancelOrderActionConditions.only_if_no_percent_filled OrElse Not RootOrder.HasFilledOrders) Then   'only cancel root if their are no errors...;
                     baseResponse = e.garleDor.Order.CancelOrderInOrderQueue(RootOrder)
+                    If baseResponse.Errors.Any Then
+                        o.Errors.Add(baseResponse.Errors)
+                    End If
                 End If
                 baseResponse = Nothing
                 ' The commands are added whenever this branch runs, including when some leg
