@@ -52,6 +52,7 @@ Public NotInheritable Class OrderCommands
                 R.Add(New StrategyUtilityItemStatus(True))
             Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.ClearQueueCounter
                 e.garleDor.Order.ClearOrdersListPerAccount(e.AssociatedOrderInfo.AssociatedOrder.accountID)
+                R.Add(New StrategyUtilityItemStatus(True))
             Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.CancelOrdersInAccountInSameSymbol
                 ' The account comes from the associated order, not from e.Account; the symbol
                 ' comes from the form. Success is reported only when the cancel response holds
@@ -60,6 +61,7 @@ Public NotInheritable Class OrderCommands
                 R.Add(New StrategyUtilityItemStatus(Not Resp.Errors.Any()))
             Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.ClearOrderListForAllAccounts
                 e.garleDor.Order.ClearOrdersListForAllAccounts()
+                R.Add(New StrategyUtilityItemStatus(True))
             Case StrategyUtilityOrderCommands.enumSpecializedOrderAction.CloseOrCancelPositionsInSameSymbol
                 ' Resets the root order's fields to those of a new OrderList and zeroes
                 ' TotalFilledOutstanding. Success is reported whether or not a root order was
