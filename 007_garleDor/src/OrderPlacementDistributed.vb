@@ -113,6 +113,10 @@ Imports garleDor.Addin
         End If
         NewOrder.IsLinked = False
         NewOrdersList = GetList(e, NewOrder, Quote)
+        If NewOrdersList.Count = 0 Then
+            Output.Errors.Add("Unable to build distributed orders")
+            Return Output
+        End If
         ' All children are wrapped under one Watch order that carries the permission request. The
         ' directive below then places only that wrapper.
         If e.Permission_Request_Type <> Security.PermissionRequest.EnumRequestType.NotDefined Then
@@ -137,9 +141,9 @@ Imports garleDor.Addin
         Return Output
     End Function
     Private Sub DoDirectApplication(ByVal A As OrderPlacementDistributedInput, ByVal B As Order, ByVal C As Quote)
-        ' Only Percent conversion rewrites the quantity, rounding down. Other conversion types
-        ' keep the leg's quantity.
-        If A.Apply_Quantity AndAlso A.Conversion_Type = MarketMath.EnumShareConversionType.Percent Then B.orderedQuantity = MarketMath.ConvertShares(C, A.Convert_Using, CInt(A.orderedQuantity), A.Conversion_Type, MarketMath.EnumShareConversionTypeRoundingDirection.Down, 0)
+        ' The requested quantity is used as entered, or converted from a money amount with
+        ' By_Dollar_Amount, rounding down, as OrderAdjustment does.
+        If A.Apply_Quantity Then B.orderedQuantity = If(A.Conversion_Type = MarketMath.EnumShareConversionType.By_Dollar_Amount, MarketMath.ConvertShares(C, A.Convert_Using, CInt(A.orderedQuantity), A.Conversion_Type, MarketMath.EnumShareConversionTypeRoundingDirection.Down, 0), CInt(A.orderedQuantity))
         If A.Apply_Account Then B.accountID = A.AccountID
         If A.Apply_Symbol Then B.symbol = A.Symbol
         If A.Apply_Order_Action Then B.orderAction = A.orderAction
@@ -226,10 +230,9 @@ Imports garleDor.Addin
                 OrdersList.Add(new_order)
             Next
         Catch ex As Exception
-
+            OrdersList.Clear()
         End Try
-        ' Any exception above is swallowed, and only the levels built before it are returned,
-        ' possibly none.
+        ' Any exception above discards all levels built before it, so an empty list is returned.
         Return OrdersList
     End Function
 End Class

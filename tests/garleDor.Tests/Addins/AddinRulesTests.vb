@@ -233,4 +233,25 @@ Public Class AddinRulesTests
         Assert.Contains("Account ID is empty", r.Errors.Select(Function(x) x.Problem))
     End Sub
 
+    ' The input's own example: 300 shares over 3 linear levels are 100 at each level.
+    <Fact>
+    Public Sub DistributedPlacementSpreadsTheQuantityItIsGiven()
+        Dim m = NewMaster()
+        Dim acct = Abstracts.OrderBase.GetPracticeAccountIDShared()
+        Dim root As New Abstracts.Order("MSFT") With {.accountID = acct, .orderType = Abstracts.OrderBase.EnumOrderType.Template, .orderedQuantity = 100}
+        Dim leg As New Abstracts.Order("MSFT") With {.accountID = acct, .orderedQuantity = 100}
+        root.Add(leg)
+        root.SyncIDInfo()
+        m.Applications.Order.AddToQue(root)
+        With m.DataManager.GetQuoteOrAdd(New Abstracts.Quote("MSFT"))
+            .bid = 10D : .ask = 10.1D : .lastTrade = 10.05D : .IsDataReady = True
+        End With
+        Dim i As New OrderPlacementDistributedInput With {.Apply_Quantity = True, .orderedQuantity = 300,
+            .Order_Directive = OrderPlacementDistributedInput.EnumOrderDirective.Place_Orders_By_Adding_To_Current_leg,
+            .AssociatedOrderInfo = New Abstracts.OrderProxy(leg)}
+        i.garleDor = New AddInConnection(m)
+        Assert.True(New OrderPlacementDistributed().GetData(i).IsValid)
+        Assert.Equal({100D, 100D, 100D}, leg.Orders.Select(Function(o) o.orderedQuantity))
+    End Sub
+
 End Class
