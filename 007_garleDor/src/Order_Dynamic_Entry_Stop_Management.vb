@@ -57,7 +57,7 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
         ' lookup key, so repeat runs reuse that stop instead of adding another.
         Dim StopSession_Key As String = CStr(e.Session("StopKey", Nothing))
         Dim FirstRun As Boolean = e.Session("FirstTime", True)
-        If e.Apply_Stop_Leg_Settings Then
+        If e.Apply_Entry_Leg_Settings Then
             DoStopSetup(InputOrder, e, LReturnItem, LQuote)
         End If
         If LReturnItem.Errors.HasErrors Then Return LReturnItem
@@ -111,6 +111,10 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 ' under the entry order, where the ItemGUID lookup finds it next run.
                 Select Case e.Application_Behavior
                     Case Order_Dynamic_Entry_Stop_ManagementInput.EnumStopApplicationBehavior.Adjust_First_Stop_Found_Or_Create_New_Stop
+                        If RootOrder Is Nothing Then
+                            LReturnItem.Errors.Add("can't capture root order")
+                            Return LReturnItem
+                        End If
                         RootOrder.Add(ExistingAssociatedStop)
                     Case Order_Dynamic_Entry_Stop_ManagementInput.EnumStopApplicationBehavior.Create_New_Stop
                         InputOrder.Add(ExistingAssociatedStop)
