@@ -177,7 +177,7 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_ManagementInput
             ' visibility stays as it was.
             Case NameOf(Stop_Type)
 
-                ShowList.AddRange(New String() {"Candle_Selection_Size", "Candle_Shift"})
+                ShowList.AddRange(New String() {NameOf(Selection_Window_Size), NameOf(Selection_Shift)})
 
                 HideList.AddRange(New String() {NameOf(Critical_Point_Tolerance)})
 
