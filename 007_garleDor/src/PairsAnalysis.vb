@@ -140,6 +140,7 @@ Public NotInheritable Class PairsAnalysis : Inherits Addin.TechnicalBase
                         If vCurrent1 Is Nothing OrElse vCurrent2 Is Nothing Then Continue For
                         Dim t1open As garleDor.Data.HistoricalDataPoint = Chain1.Data.ElementAtOrDefault(0)
                         Dim t2open As garleDor.Data.HistoricalDataPoint = Chain2.Data.ElementAtOrDefault(0)
+                        If t1open Is Nothing OrElse t2open Is Nothing Then Continue For
 
                         Dim vOriginal As Decimal = vCurrent1.GetPricePointValue(e.Compare_Price)
                         ' AssetBase is asset 1's own compare price at this candle and is emitted
@@ -188,6 +189,7 @@ Public NotInheritable Class PairsAnalysis : Inherits Addin.TechnicalBase
                         ' The loop starts at 1, so x - 1 is always a valid index.
                         Dim vPrevious1 As garleDor.Data.HistoricalDataPoint = Chain1.Data(x - 1)
                         Dim vPrevious2 As garleDor.Data.HistoricalDataPoint = Chain2.Data(x - 1)
+                        If vPrevious1 Is Nothing OrElse vPrevious2 Is Nothing Then Continue For
                         Dim vOriginal As Decimal = vCurrent1.GetPricePointValue(e.Compare_Price)
                         AssetBase = vOriginal
                         ' Both ends use Compare_Price here, so each candle is measured against the
