@@ -84,7 +84,7 @@ Public NotInheritable Class PairsAnalysisSignalInput
 
             Case "Compare_Type"
                 ShowProps.AddRange({"Value_1"})
-                HideProps.AddRange({"Population_Calculation", "Population_Offset", "Population_Size"})
+                HideProps.AddRange({"Population_Calculation", "Selection_Shift", "Selection_Window_Size"})
 
                 ' Fixed Value shows Value_1 and hides the population fields.
                 If Me.Compare_Type = EnumCompareType.Current_Value_To_Fixed_Value Then
