@@ -218,7 +218,7 @@ Public NotInheritable Class Price_Forecasting
 
         Dim result As New Addin.SignalOutput
 
-        If Not e.IsValid AndAlso e.Symbol <> Nothing Then
+        If Not e.IsValid Then
             result.Errors.Clear()
             If e.Symbol = Nothing Then result.Errors.Add("Please add symbol")
             result.Errors.Add(e.Errors)
@@ -282,7 +282,7 @@ Public NotInheritable Class Price_Forecasting
                         ' sign. Example: centre 0.10, max 0.50 and offset 1 give 0.10 + 0.40 =
                         ' 0.50, while offset 1.5 gives 0.70.
                         _Upper = Center_Point + Math.Abs((Center_Point - _Max_Point) * _Upper)
-                        _Lower = Center_Point - Math.Abs((Center_Point - _Max_Point) * _Lower)
+                        _Lower = Center_Point - Math.Abs((Center_Point - _Min_Point) * _Lower)
 
 
                         ' The upper bound goes in the first value slot and the lower bound in the
