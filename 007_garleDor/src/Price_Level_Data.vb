@@ -292,7 +292,7 @@ Public NotInheritable Class Addin_Output_Values_Property_Extension
             ' "return" and ";" are removed and added back once, so either form works, but only one
             ' expression is allowed. Example: "return X * 15;" with X = 2.5 becomes "return  2.5 *
             ' 15;".
-            MC.Code = "return " & e.Math_Function.Replace(e.Data_Point_Variable_Name, ResponseValue.Data).Replace("return", vbNullString).Replace(";", vbNullString) & ";"
+            MC.Code = "return " & e.Math_Function.Replace(e.Data_Point_Variable_Name, ResponseValue.Data.ToString("R", System.Globalization.CultureInfo.InvariantCulture)).Replace("return", vbNullString).Replace(";", vbNullString) & ";"
             Dim MCR As ScriptBase = ScriptingHelper.GetConditionResultToAddInConnectionMCS(MC, e)
             If MCR.Errors.Any Then
                 result.Errors.Add(MCR.Errors)
