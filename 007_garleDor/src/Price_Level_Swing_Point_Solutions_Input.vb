@@ -654,9 +654,9 @@ Public Class Price_Level_Swing_Point_Solutions_Input
                 Case EnumStartEndTargets.Last_Candle
                     Return historical.Data.LastOrDefault?.Date
                 Case EnumStartEndTargets.Last_Bearish_Signal
-                    Return signals.LastOrDefault(Function(p) p.SignalType = SignalOutputItem.EnumSignalType.Bullish)?.Date
-                Case EnumStartEndTargets.Last_Bullish_Signal
                     Return signals.LastOrDefault(Function(p) p.SignalType = SignalOutputItem.EnumSignalType.Bearish)?.Date
+                Case EnumStartEndTargets.Last_Bullish_Signal
+                    Return signals.LastOrDefault(Function(p) p.SignalType = SignalOutputItem.EnumSignalType.Bullish)?.Date
                 Case EnumStartEndTargets.First_Bullish_Signal
                     Return signals.FirstOrDefault(Function(p) p.SignalType = SignalOutputItem.EnumSignalType.Bullish)?.Date
                 Case EnumStartEndTargets.First_Bearish_Signal
