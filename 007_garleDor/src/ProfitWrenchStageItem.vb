@@ -338,7 +338,7 @@ Imports garleDor.Attributes
         If StopWasSetPreviously Then
             Dim s = sv.Data
             If ExecutedOrderWasSoldSHort Then
-                s = Math.Min(s, LastStop)
+                If s = 0 Then s = LastStop Else s = Math.Min(s, LastStop)
             Else
                 s = Math.Max(s, LastStop)
             End If

@@ -254,4 +254,35 @@ Public Class AddinRulesTests
         Assert.Equal({100D, 100D, 100D}, leg.Orders.Select(Function(o) o.orderedQuantity))
     End Sub
 
+    ' A weekly dataset's symbol reloads as weekly.
+    <Fact>
+    Public Sub AQuandlSymbolKeepsItsInterval()
+        Dim i As New QuandlOnDemandInput With {.Dataset_Code = "DB/SET", .Interval = HistQuoteDataBaseRequest.EnumBarInterval.Bar1W}
+        Dim back As New QuandlOnDemandInput
+        back.UpdateInputFromQuoteSymbol(i.GetQuoteSymbol.Substring("iqd.qdl.".Length))
+        Assert.Equal("DB/SET", back.Dataset_Code)
+        Assert.Equal(HistQuoteDataBaseRequest.EnumBarInterval.Bar1W, back.Interval)
+    End Sub
+
+    ' A short entered at 100 gets its stop at 105 in stage 1; at 97 the price has left stage 1 for a
+    ' Do_Nothing stage 2, which keeps the stop as it would a long's.
+    <Fact>
+    Public Sub AShortKeepsItsStopInADoNothingStage()
+        Dim m = NewMaster()
+        Dim q = m.DataManager.GetQuoteOrAdd(New Abstracts.Quote("MSFT"))
+        q.lastTrade = 99D : q.IsDataReady = True
+        Dim i As New ProfitWrenchInput With {.Symbol = "MSFT", .AssociatedOrderInfo = New Abstracts.OrderProxy(New Abstracts.Order("MSFT"))}
+        i.garleDor = New AddInConnection(m)
+        i.Session("EntryExecutedPrice") = 100D : i.Session("ExecutedOrderWasSoldSHort") = True
+        i.Wrenchs.Add(0, New ProfitWrenchStageItem With {.Stage = ProfitWrenchStageItem.EnumStages.Stage_1, .Enabled = True, .Snap_To_Offset = 5D,
+            .Stage_Behavior = ProfitWrenchStageItem.EnumStageBehavior.Snap_To_Price_Or_Value, .Range_Type = Abstracts.CommonShared.EnumOperatorTypes.Between,
+            .Range_Unit = Enums.EnumAmountUnit.Value, .Stage_Starting_Range_Offset = 0D, .Stage_Ending_Range_Offset = -2D})
+        i.Wrenchs.Add(1, New ProfitWrenchStageItem With {.Stage = ProfitWrenchStageItem.EnumStages.Stage_2, .Enabled = True, .Stage_Behavior = ProfitWrenchStageItem.EnumStageBehavior.Do_Nothing})
+        Assert.Equal(105D, ProfitWrench.GetDataShared(i).TriggerPrice)
+        q.lastTrade = 97D
+        Dim r = ProfitWrench.GetDataShared(i)
+        Assert.False(r.PriceConditionMet)
+        Assert.Equal(105D, r.TriggerPrice)
+    End Sub
+
 End Class
