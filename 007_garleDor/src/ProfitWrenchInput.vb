@@ -512,7 +512,7 @@ Public NotInheritable Class ProfitWrenchInput
     ''' Never returns Nothing. When there are no stages, no match, or an exception from
     ''' ContainsPrice, it returns a new item with Enabled = False, so callers must check Enabled.
     ''' </summary>
-    Friend Function GetActiveStageOrFirstEnabedlStage(q As Quote, EntryExecutedPrice As Single) As ProfitWrenchStageItem
+    Friend Function GetActiveStageOrFirstEnabedlStage(q As Quote, EntryExecutedPrice As Decimal) As ProfitWrenchStageItem
         Dim pw As ProfitWrenchStageItem = Nothing
 
         If Wrenchs.Count = 0 Then

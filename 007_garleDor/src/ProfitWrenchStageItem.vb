@@ -126,7 +126,7 @@ Imports garleDor.Attributes
         Return q.GetPriceFromPriceType(Trigger_Price)
     End Function
 
-    Friend Function GetStopPrice(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Single, ExecutedOrderWasSoldSHort As Boolean, atr As Decimal) As Response.GenericResponse(Of Decimal)
+    Friend Function GetStopPrice(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Decimal, ExecutedOrderWasSoldSHort As Boolean, atr As Decimal) As Response.GenericResponse(Of Decimal)
 
         Dim sv As New Response.GenericResponse(Of Decimal)
         Dim p = GetQuotePrice(q)
@@ -271,7 +271,7 @@ Imports garleDor.Attributes
         Return Stage_Behavior.ToString.Contains("Trail")
     End Function
 
-    Friend Function ContainsPrice(q As Abstracts.Quote, basePrice As Single) As Boolean
+    Friend Function ContainsPrice(q As Abstracts.Quote, basePrice As Decimal) As Boolean
         ' A Do_Nothing stage never contains a price. Bounds are rebuilt from basePrice on every
         ' call.
         If Stage_Behavior = EnumStageBehavior.Do_Nothing Then
@@ -292,7 +292,7 @@ Imports garleDor.Attributes
         Return Stage >= e
     End Function
 
-    Friend Function IsStoppedOut(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Single, ExecutedOrderWasSoldSHort As Boolean, LastStop As Decimal, StopWasSetPreviously As Boolean, atr As Decimal) As Boolean
+    Friend Function IsStoppedOut(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Decimal, ExecutedOrderWasSoldSHort As Boolean, LastStop As Decimal, StopWasSetPreviously As Boolean, atr As Decimal) As Boolean
         Dim p = GetQuotePrice(q)
         Dim sv = GetMinimumStop(e, q, basePrice, ExecutedOrderWasSoldSHort, LastStop, StopWasSetPreviously, atr)
 
@@ -315,7 +315,7 @@ Imports garleDor.Attributes
 
     End Function
 
-    Friend Function GetMinimumStop(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Single, ExecutedOrderWasSoldSHort As Boolean, LastStop As Decimal, StopWasSetPreviously As Boolean, atr As Decimal) As Response.GenericResponse(Of Decimal)
+    Friend Function GetMinimumStop(e As ProfitWrenchInput, q As Abstracts.Quote, basePrice As Decimal, ExecutedOrderWasSoldSHort As Boolean, LastStop As Decimal, StopWasSetPreviously As Boolean, atr As Decimal) As Response.GenericResponse(Of Decimal)
 
         Dim sv As New Response.GenericResponse(Of Decimal)
 

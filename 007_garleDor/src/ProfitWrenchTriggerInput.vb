@@ -66,7 +66,7 @@ Public NotInheritable Class ProfitWrench
         End If
 
         Dim Quote As Quote = Nothing
-        Dim EntryExecutedPrice As Single = e.Session("EntryExecutedPrice", 0)
+        Dim EntryExecutedPrice As Decimal = e.Session("EntryExecutedPrice", 0)
         Dim ExecutedOrderWasSoldSHort As Boolean = e.Session("ExecutedOrderWasSoldSHort", False)
 
         Select Case e.Asset_Target
