@@ -75,6 +75,10 @@ Public NotInheritable Class QuandlOnDemandInput
                 Quote.Append(ArgumentAsString("limit", Limit))
             End If
 
+            If Me.Interval <> Global.garleDor.Data.HistQuoteDataBaseRequest.EnumBarInterval.Bar1D Then
+                Quote.Append(ArgumentAsString("collapse", Me.Interval.ToString))
+            End If
+
             If Me.Open_Column_Index > 0 Then
                 Quote.Append(ArgumentAsString("co", Open_Column_Index))
             End If
