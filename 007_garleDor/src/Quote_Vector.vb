@@ -44,6 +44,7 @@ Public NotInheritable Class Quote_VectorInput
     Public Property Beta_Units As Enums.EnumAmountUnit
 
 
+    <FormDisplayTrigger()>
     Public Property [Operator] As EnumOperatorTypes
     Public Property Value_1 As Double
     Public Property Value_2 As Double
@@ -62,7 +63,7 @@ Public NotInheritable Class Quote_VectorInput
         Dim gdf As New Rules.DataFormDisplayRule
         gdf.AddToogleType("Operator", Solution <> EnumSolution.Price_Beta)
         gdf.AddToogleType("Value_1", Solution <> EnumSolution.Price_Beta)
-        gdf.AddToogleType("Value_2", Solution <> EnumSolution.Price_Beta)
+        gdf.AddToogleType("Value_2", Solution <> EnumSolution.Price_Beta AndAlso RequiresSecondValue([Operator]))
 
 
         Dim hideprop As New List(Of String)
