@@ -167,6 +167,8 @@ Public NotInheritable Class RangeBreakout
                     Else
                         previousCandleValue.High = theCandle.Max(Function(p) p.High)
                         previousCandleValue.Low = theCandle.Min(Function(p) p.Low)
+                        ' The cross tests start from the close of the range's newest candle.
+                        previousCandleValue.Close = theCandle.First().Close
                     End If
 
                 Else
@@ -216,7 +218,7 @@ Public NotInheritable Class RangeBreakout
 
                                     Case RangeBreakoutInput.EnumBreakOutMethod.Cross_Above_or_Below_Range
 
-                                        hasSignal = DataHelper.CrossesBelow(previousCandleValue, dp, CDec(previousCandleValue.High))
+                                        hasSignal = DataHelper.CrossesBelow(previousCandleValue, dp, CDec(previousCandleValue.Low))
 
                                     Case RangeBreakoutInput.EnumBreakOutMethod.Trading_Above_Or_Below_Range
 
