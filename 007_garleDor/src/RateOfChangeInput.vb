@@ -126,7 +126,7 @@ Public NotInheritable Class RateOfChangeInput
         ' Cleared first so that repeated validation does not pile up old messages.
         Errors.Clear()
         ' Identical direction and target would make every match both bullish and bearish.
-        If Me.Bullish_When = Me.Bearish_When AndAlso Me.Bullish_Target = Me.Bearish_Target Then
+        If Me.Bullish_When = Me.Bearish_When AndAlso Me.GetBullishTargetValue() = Me.GetBearTargetValue() Then
             Errors.Add("Bullish & bearish settings can't be the same.")
         End If
         Return MyBase.IsValid
