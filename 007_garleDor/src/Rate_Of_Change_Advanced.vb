@@ -156,7 +156,7 @@ Public NotInheritable Class Rate_Of_Change_Advanced
 
         Dim result As New Addin.SignalOutput
 
-        If Not e.IsValid AndAlso e.Symbol <> Nothing Then
+        If Not e.IsValid Then
             result.Errors.Clear()
             If e.Symbol = Nothing Then result.Errors.Add("Please add symbol")
             result.Errors.Add(e.Errors)
