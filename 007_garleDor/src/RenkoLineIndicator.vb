@@ -156,7 +156,7 @@ Public NotInheritable Class RenkoLineIndicator
                 lPrevious = oTC.Data.Count - 1
                 oTechnicalOutputItem = oTC.Data(lPrevious)
                 'Copy previous point 
-                If oTC.Data(lPrevious).Value <> Direction AndAlso oTechnicalOutputItem.Value <> oPrice Then
+                If oDirection.Data(lPrevious).Value <> Direction AndAlso oTechnicalOutputItem.Value <> oPrice Then
                     oTC.Data.Add(New TechnicalOutputItem(oPrice, oTechnicalOutputItem.Date))
                     oDirection.Data.Add(New TechnicalOutputItem(0D, oTechnicalOutputItem.Date))
                 End If
