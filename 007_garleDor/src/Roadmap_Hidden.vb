@@ -130,7 +130,7 @@ Public NotInheritable Class Renko
         Dim checkIndex As Integer = index - lkb
         If checkIndex < 0 Then Exit Sub
         Dim trend As TechnicalOutputItem = Nothing
-        If checkIndex + patterns.Length > renkoData.Data.Count Then Exit Sub
+        If checkIndex >= renkoData.Data.Count Then Exit Sub
         If renkoData.Data.Count < patterns.Length Then Exit Sub
         ' Rejects windows whose start, checkIndex + 1 - patterns.Length, would fall below
         ' zero.
