@@ -68,18 +68,19 @@ Public NotInheritable Class FinScan
     End Function
 
     Private Function DownloadData(ByVal strSource As String) As String
-        Dim wClient As System.Net.WebClient = New System.Net.WebClient()
+        Using wClient As System.Net.WebClient = New System.Net.WebClient()
 
-        ' WebClient sends no User-Agent header unless one is added.
-        wClient.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
+            ' WebClient sends no User-Agent header unless one is added.
+            wClient.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
 
-        ' In VB a string compared with Nothing is True for both Nothing and "", so either
-        ' value uses the default screener address.
-        If strSource = Nothing Then
-            strSource = "http://finviz.com/screener.ashx?v=111"
-        End If
-        ' Network and HTTP errors surface as WebException. Nothing in this class catches them.
-        Return wClient.DownloadString(strSource)
+            ' In VB a string compared with Nothing is True for both Nothing and "", so either
+            ' value uses the default screener address.
+            If strSource = Nothing Then
+                strSource = "http://finviz.com/screener.ashx?v=111"
+            End If
+            ' Network and HTTP errors surface as WebException. Nothing in this class catches them.
+            Return wClient.DownloadString(strSource)
+        End Using
     End Function
 
     Private Function ExtractData(str As String) As DataSet
@@ -448,7 +449,7 @@ FormCustomControlAttribute(FormCustomControlAttribute.EnumCustomControl.Scriptin
             xrs.IgnoreWhitespace = True
             xrs.IgnoreComments = True
             xrs.IgnoreProcessingInstructions = True
-            strxml = strxml.Replace("&lt;", "<").Replace("&gt;", ">").Replace(""""c, "'"c)
+            strxml = strxml.Replace(""""c, "'"c)
             Dim xmlex As Xml.Linq.XElement = CType(Xml.Linq.XDocument.Load(Xml.XmlReader.Create(New IO.StringReader(strxml), xrs)).FirstNode, Xml.Linq.XElement)
             For Each itm In xmlex.Elements
                 If itm.Value = Nothing AndAlso itm.FirstNode IsNot Nothing Then
