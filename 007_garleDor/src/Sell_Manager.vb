@@ -118,18 +118,12 @@ Public NotInheritable Class Sell_Manager
                             End If
                         End If
 
-                        If e.Deactive_Associated_Leg Then
-                            ' This runs before the exit orders are built from this same order.
-                            ' Those copies therefore carry NoType_Disabled too, unless
-                            ' Convert_To_Market_Order replaces it with Market.
-                            e.AssociatedOrderInfo.AssociatedOrder.priceType = Abstracts.OrderBase.EnumPriceType.NoType_Disabled
-                        End If
-
                         For Each _Group In _EnteringTradeHistoryGrouping
                             ' An exit group is subtracted only when its key equals this entry
-                            ' group's key. Example: 100 filled in the entry group minus 30 filled
-                            ' in a matching exit group leaves 70.
-                            Dim _ExitedGroupSum As Integer = CInt(_ExitingTradeHistoryGrouping.Where(Function(x) x.Key = _Group.Key).Sum(Function(x) x.Sum(Function(p) p.filledQuantity)))
+                            ' group's symbol joined with the exit counterpart of its action.
+                            ' Example: 100 filled in the entry group minus 30 filled in a
+                            ' matching exit group leaves 70.
+                            Dim _ExitedGroupSum As Integer = CInt(_ExitingTradeHistoryGrouping.Where(Function(x) x.Key = _Group.First().Quote.symbol & ":" & Abstracts.OrderBase.GetExitActionType(_Group.First().orderAction)).Sum(Function(x) x.Sum(Function(p) p.filledQuantity)))
                             _CalcGroupQty = New KeyValuePair(Of String, Integer)(_Group.Key, CInt(_Group.Sum(Function(x) x.filledQuantity) - _ExitedGroupSum))
                             _GroupsExitQtys.Add(_CalcGroupQty)
                         Next
@@ -169,6 +163,12 @@ Public NotInheritable Class Sell_Manager
 
                             e.garleDor.Order.PlaceOrder(_VirtualSellOrder)
                         Next
+
+                        If e.Deactive_Associated_Leg Then
+                            ' This runs after the exit orders are built from this same order,
+                            ' so those copies keep its original price type.
+                            e.AssociatedOrderInfo.AssociatedOrder.priceType = Abstracts.OrderBase.EnumPriceType.NoType_Disabled
+                        End If
 
                         ' When this holds, the root order is left in the queue and the status is
                         ' False, even though exit orders may have been placed.
