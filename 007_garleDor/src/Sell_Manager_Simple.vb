@@ -100,9 +100,9 @@ Public NotInheritable Class Sell_Manager_Simple
                         Dim tobeClosedLeg As New KeyValuePair(Of String, Integer)
                         For Each en In entryPerLeg
                             ' Exit fills count against a leg only when the exit group's key is
-                            ' exactly the same "symbol:action" string.
+                            ' the leg's symbol with the exit action of the leg's entry action.
                             Dim absoluteTotalOrderFileldQunatity = Convert.ToInt32((From y In exit_PerLeg
-                                                                                    Where y.Key2 = en.Key1
+                                                                                    Where y.Key2 = en.Sectors.First().Quote.symbol & ":" & OrderBase.GetExitActionType(en.Sectors.First().orderAction)
                                                                                     Select y.Sectors.Sum(Function(p) p.filledQuantity)).
                                                                                     Sum)
                             ' The remaining quantity is entry fills minus matching exit fills. For
@@ -157,8 +157,8 @@ Public NotInheritable Class Sell_Manager_Simple
                             Dim orderAction =
                                 CType(CInt(index.Key.Split(CChar(":"))(1)), OrderBase.enumOrderAction)
                             Dim symbol = index.Key.Split(CChar(":"))(0)
-                            GenerateNewOrder(e, orderAction, symbol, index.Value)
-                            remainedSharesParameters.Value = True
+                            Dim response = GenerateNewOrder(e, orderAction, symbol, index.Value)
+                            remainedSharesParameters.Value = Not response.HasErrors
                         End If
                         output.Add(remainedSharesParameters)
                     Else

@@ -54,4 +54,14 @@ Public Class SellManagerTests
         Assert.True(r.IsValid)
     End Sub
 
+    <Fact>
+    Public Sub TheSingleSellManagerSellsWhatIsLeftAndReportsARejectedSale()
+        Dim e As New Sell_Manager_SimpleInput With {.Mode = Sell_Manager_SimpleInput.EnumActivityMode.Sell_Remaining_Per_Associated_Order, .AssociatedOrderInfo = New OrderProxy(leg)}
+        e.garleDor = New AddInConnection(m)
+        Assert.True(New Sell_Manager_Simple().GetData(e).IsValid)
+        Assert.Equal(70D, CDec(m.Applications.Order.Placed.Single.orderedQuantity))
+        m.Applications.Order.Rejects = True
+        Assert.False(New Sell_Manager_Simple().GetData(e).IsValid)
+    End Sub
+
 End Class
