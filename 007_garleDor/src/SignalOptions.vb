@@ -90,9 +90,9 @@ Public NotInheritable Class SpecialCandle
                     ' average 2.0 and Size_Difference 1.5 need a bar larger than 3.0.
                     _isSpecial = _lookBackAvg * e.Size_Difference < _currentVal
                 Else
-                    ' Otherwise the scaled bar must exceed the average. For example, average
-                    ' 2.0 and Size_Difference 0.5 also need a bar larger than 4.0.
-                    _isSpecial = _lookBackAvg < _currentVal * e.Size_Difference
+                    ' Otherwise the scaled bar must be below the average. For example, average
+                    ' 2.0 and Size_Difference 2 need a bar smaller than 1.0.
+                    _isSpecial = _currentVal * e.Size_Difference < _lookBackAvg
                 End If
 
                 If _isSpecial Then
@@ -242,6 +242,7 @@ Public NotInheritable Class MACandleCrosses
             _predint = histdata.Data.Where(Function(i) i IsNot Nothing AndAlso i.Date = _prevdate).FirstOrDefault
 
             ' The bar just before the matched candle is the comparison bar for the cross test.
+            If _predint Is Nothing OrElse histdata.IndexOf(_predint) < 1 Then Continue For
             _nowPrey = histdata.Data(histdata.IndexOf(_predint) - 1)
             If _predint Is Nothing OrElse _nowPrey Is Nothing Then Continue For
 
