@@ -67,7 +67,7 @@ Public NotInheritable Class Signal_Processor_Indicator
                 ' left out.
                 Select Case _Difference_Central_Type
                     Case Signal_ProcessorInput.EnumDifference_Central_Type.From_Current_Data_Point
-                        If i - _Difference_Point_Value_Index >= 0 Then
+                        If i - _Difference_Point_Value_Index >= 0 AndAlso i - _Difference_Point_Value_Index <= _End Then
                             _Difference = _Data.Data(i - _Difference_Point_Value_Index).GetPricePointValue(_Difference_Point_Value_Source)
                         Else
                             _Include = False
@@ -110,8 +110,8 @@ Public NotInheritable Class Signal_Processor_Indicator
             ' Reset on every pass, so a point found for an earlier i is not reused when this
             ' pass's index falls below zero.
             _From_Point = Nothing : _To_Point = Nothing
-            If i - _From_Index >= 0 Then _From_Point = Points(i - _From_Index)
-            If i - _To_Index >= 0 Then _To_Point = Points(i - _To_Index)
+            If i - _From_Index >= 0 AndAlso i - _From_Index < Points.Count Then _From_Point = Points(i - _From_Index)
+            If i - _To_Index >= 0 AndAlso i - _To_Index < Points.Count Then _To_Point = Points(i - _To_Index)
             If Not _From_Point Is Nothing AndAlso Not _To_Point Is Nothing Then
                 Select Case Input.From_Point_Type
                     Case DataHelper.BullBearBehavior3OptionAny.Bearish
@@ -133,7 +133,7 @@ Public NotInheritable Class Signal_Processor_Indicator
                 End If
                 ' The difference is To minus From, scaled by Difference_Factor. To close 105, From
                 ' close 100 and factor 2 give 10.
-                If _Add_To Then _Output.Add((_To_Point.GetPricePointValue(Input.To_Point_Value_Source) - _From_Point.GetPricePointValue(Input.From_Point_Value_Source)) * Input.Difference_Factor)
+                If _Add_From AndAlso _Add_To Then _Output.Add((_To_Point.GetPricePointValue(Input.To_Point_Value_Source) - _From_Point.GetPricePointValue(Input.From_Point_Value_Source)) * Input.Difference_Factor)
             End If
         Next
         Return _Output
