@@ -186,7 +186,7 @@ Public NotInheritable Class SimplifyUtility
             Dim EndNode = Nodes(i + 1)
             With StartNode
                 .Length = DistanceBetween(StartNode.X, StartNode.Y, EndNode.X, EndNode.Y)
-                .Angle = Rad2Deg(Angle(StartNode, EndNode))
+                .Angle = Angle(StartNode, EndNode)
                 ' Each node ends up with its outgoing segment, because the next iteration
                 ' overwrites it. The last node keeps its incoming segment.
                 EndNode.Angle = .Angle

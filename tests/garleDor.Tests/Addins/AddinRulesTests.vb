@@ -173,6 +173,14 @@ Public Class AddinRulesTests
         Assert.True(r(2).Angle < 0)
     End Sub
 
+    ' On the normalised scale (x and y each 0 to 1) the segments rise 1 and fall 1 over 0.5.
+    <Fact>
+    Public Sub SegmentAnglesAreInDegrees()
+        Dim r = Simplifynet.SimplifyUtility.Simplify({New garleDorPoint(0, 0), New garleDorPoint(2, 2), New garleDorPoint(4, 0)}.ToList, 0.5)
+        Dim a = Math.Round(Math.Atan2(1, 0.5) * 180 / Math.PI, 4)
+        Assert.Equal({a, -a}, r.Take(2).Select(Function(p) Math.Round(p.Angle, 4)))
+    End Sub
+
     <Fact>
     Public Sub TheKalmanFilterFollowsAMovingMeasurement()
         Dim k As New VerySimpleKalman.Kalman1D
