@@ -100,9 +100,9 @@ Public NotInheritable Class SwingPointStop
             ' Offset is added as is for both long and short orders.
             Dim Price As Decimal = GetPrice(Quote, e.Trigger_Price) + e.Offset
 
-            ' This is the last bar dated strictly before the order time, i.e. the bar the order
+            ' This is the last bar dated at or before the order time, i.e. the bar the order
             ' falls in.
-            Dim hdpc As HistoricalDataPoint = OHLC.Data.LastOrDefault(Function(k) k.Date < OrderDateTime)
+            Dim hdpc As HistoricalDataPoint = OHLC.Data.LastOrDefault(Function(k) k.Date <= OrderDateTime)
             If hdpc Is Nothing Then
                 Output.Errors.Add("Not enough info!")
                 Return Output
