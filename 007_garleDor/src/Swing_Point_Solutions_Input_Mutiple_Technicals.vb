@@ -166,7 +166,8 @@ Public NotInheritable Class Swing_Point_Solutions_Input_Mutiple_Technicals
 						End Select
 					End If
 					If Addins.Any Then AddinInfo = Addins.FirstOrDefault(Function(a) a.UniqueGUID = Technical_Line)
-					_State.Add(Technical_Line, GetState)
+					Dim NewState = GetState()
+					If NewState IsNot Nothing Then _State.Add(Technical_Line, NewState)
 				End If
 
 				' The active input is replaced only when its type differs from the cached one.
