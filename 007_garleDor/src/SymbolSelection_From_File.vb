@@ -103,7 +103,7 @@ Public NotInheritable Class SymbolSelection_FromScanner
 
         ' The fallback runs only when the scanner produced no symbols and Symbols is set.
         If Not o.Data.Any AndAlso e.Symbols <> Nothing Then
-            o.Data.AddRange(e.SymbolsToList)
+            o.Data.AddRange(SymbolSelection_FromScanner_Input.SymbolsToList(e.Symbols))
         End If
 
         Return o
