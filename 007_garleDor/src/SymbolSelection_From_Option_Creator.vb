@@ -120,7 +120,7 @@ Public Class SymbolSelection_FromOptionCreator_Input
                 Date_Target = GetXDayInWeek(Date_Target, DayOfWeek.Friday).AddDays(Date_Offset_Increment * 7)
             Case EnumOptionDateOffestUnit.Monthly
                 Date_Target = GetXWeekDayInMonth(GetFirstDayOfMonth(), DayOfWeek.Friday, 3)
-                If Date_Target < IntraDayEndTime(Now) Then Date_Target = GetXWeekDayInMonth(GetFirstDayOfMonth().AddMonths(1), DayOfWeek.Friday, 3)
+                If Now > IntraDayEndTime(Date_Target) Then Date_Target = GetXWeekDayInMonth(GetFirstDayOfMonth().AddMonths(1), DayOfWeek.Friday, 3)
                 ' The date is rebuilt from the first day of the target month, so the offset lands
                 ' on that month's Friday and not just a fixed number of days later.
                 Date_Target = GetXWeekDayInMonth(GetFirstDayOfMonth(Date_Target).AddMonths(Date_Offset_Increment), DayOfWeek.Friday, 3)
@@ -168,10 +168,12 @@ Public Class SymbolSelection_FromOptionCreator_Input
         OptBuilder.SetExpiration(Date_Final)
 
         ' Start is the highest strike at or below the price and Inverse is the lowest strike above
-        ' it. Either is 0 when no such strike exists. For example, with strikes 100, 105, 110 and
-        ' a price of 103.2: Start is 100, Inverse is 105 and Mid is 102.5.
+        ' it. When one of them does not exist, the other is used for both. For example, with
+        ' strikes 100, 105, 110 and a price of 103.2: Start is 100, Inverse is 105 and Mid is 102.5.
         Dim Start As Decimal = Prices.LastOrDefault(Function(i) i <= Value_ATM)
         Dim Inverse As Decimal = Prices.FirstOrDefault(Function(i) i > Value_ATM)
+        If Not Prices.Any(Function(i) i > Value_ATM) Then Inverse = Start
+        If Not Prices.Any(Function(i) i <= Value_ATM) Then Start = Inverse
         Dim Mid As Decimal = (Start + Inverse) / 2
 
         Select Case t.Strike_Round_Method
