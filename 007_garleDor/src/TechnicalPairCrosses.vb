@@ -55,13 +55,14 @@ Public NotInheritable Class TechnicalPairCrosses
             ' The same Technical_Input serves both series. Only the period and indicator key
             ' differ.
             Slow_Output = DataHelper.GetDataFromAddin(Technical_Input, e.Slow_Period, e.Slow_Technical)
-            ' This writes to the caller's input object, so after this call its Fast_Technical
-            ' holds the slow key.
-            If e.Fast_Technical = TechnicalCrossesInput.MatchString Then
-                e.Fast_Technical = e.Slow_Technical
+            ' The placeholder resolves to the slow key for this run only, and the caller's
+            ' Fast_Technical is left as it was.
+            Dim Fast_Key As String = e.Fast_Technical
+            If Fast_Key = TechnicalCrossesInput.MatchString Then
+                Fast_Key = e.Slow_Technical
             End If
-            Fast_Output = DataHelper.GetDataFromAddin(Technical_Input, e.Fast_Period, e.Fast_Technical)
-            Is_Different = e.Slow_Technical <> e.Fast_Technical
+            Fast_Output = DataHelper.GetDataFromAddin(Technical_Input, e.Fast_Period, Fast_Key)
+            Is_Different = e.Slow_Technical <> Fast_Key
             ' Both first series go through the same high/low normalization, using the overall max
             ' High and min Low of the price data. Same-indicator pairs are left as returned.
             If Is_Different Then
