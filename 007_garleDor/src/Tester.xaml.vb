@@ -50,16 +50,16 @@ Public Class Tester
 
 
     Private Sub Button1_Click(sender As Object, e As Windows.RoutedEventArgs) Handles Button1.Click
-        ' IsNumeric also accepts decimals, which CInt rounds, and numbers beyond Integer range,
-        ' which make CInt throw.
-        If IsNumeric(Shares.Text) = False Then
+        ' Only whole numbers within Integer range are accepted as a share count.
+        Dim Quantity As Integer
+        If Integer.TryParse(Shares.Text, Globalization.NumberStyles.Integer Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.CurrentCulture, Quantity) = False Then
             Windows.MessageBox.Show("Please enter shares as a number.")
             Exit Sub
         End If
         Dim Order As New Order
         With Order
             .Quote.symbol = Symbol.Text
-            .orderedQuantity = CInt(Shares.Text)
+            .orderedQuantity = Quantity
             ' Every order from this window is a day market buy.
             .priceType = Abstracts.OrderBase.EnumPriceType.Market
             .orderAction = Abstracts.OrderBase.enumOrderAction.Buy
