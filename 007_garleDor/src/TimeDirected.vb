@@ -213,11 +213,11 @@ End Class
                     ' search scans the series from its start on every step.
                     Dim item As garleDor.Data.HistoricalDataPoint = (From d As garleDor.Data.HistoricalDataPoint In data.Data Where d.Date >= itrator).FirstOrDefault()
                     ' A step with no candle at or after it makes no signal. Otherwise the
-                    ' matched candle must fall on a stock-market weekday, unless
+                    ' step time must fall on a stock-market weekday, unless
                     ' Include_Weekends is set.
                     If item Is Nothing Then
 
-                    ElseIf MarketMath.IsStockMarketDayOfTheWeek(item.Date) OrElse e.Include_Weekends Then
+                    ElseIf MarketMath.IsStockMarketDayOfTheWeek(itrator) OrElse e.Include_Weekends Then
 
                         ' Steps outside the day's window, such as overnight steps, are dropped
                         ' here. The window comes from the matched candle's date, and only the
