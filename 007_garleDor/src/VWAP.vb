@@ -64,11 +64,13 @@ Public NotInheritable Class VWAP
                 'SUMPRODUCT is the sum of products. It multiplies corresponding components in the given arrays, 
                 'typically p1 and p2, and then sums those products to calculate/return the singular value.
 
+                If _SumVolume = 0 Then Continue For
+
                 _VWAP = _SumDayPriceVolume / _SumVolume
 
                 ' Each bar emits the running value. Bars (typical 10, volume 100) and (13, 200)
                 ' give 1000, then (1000 + 2600) / 300 = 12. While cumulative volume is still zero,
-                ' the Decimal division above throws DivideByZeroException.
+                ' the bar is skipped and no point is emitted.
                 _Chain.Data.Add(New Addin.TechnicalOutputItem(_VWAP, _DataPoint.Date))
 
             Next
