@@ -39,13 +39,14 @@ Namespace Global.A
 
         <System.Runtime.CompilerServices.Extension()>
         Public Function LongCountSafe(Of TSource)(source As IEnumerable(Of TSource)) As Integer
-            Dim Count As Int32
-' Counting is retried with no limit until Count succeeds, so a source whose Count always throws
-' never returns.
+            Dim Count, Tries As Int32
+' Counting is retried up to three times, so a source changed during counting is counted again,
+' and a fourth exception from Count is passed on to the caller.
 CountAgain:
             Try
                 Count = source.Count()
-            Catch
+            Catch When Tries < 3
+                Tries += 1
                 GoTo CountAgain
             End Try
             Return Count
