@@ -78,10 +78,10 @@ Friend Class FixOrderConverter
 
     Private Shared Function ToFixSide(ByVal action As garleDor.Abstracts.OrderBase.enumOrderAction) As WC.EnumSide
         Select Case action
-            Case garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Open, garleDor.Abstracts.OrderBase.enumOrderAction.BuyToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToOpen_Option
+            Case garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Open, garleDor.Abstracts.OrderBase.enumOrderAction.BuyToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.BuyToClose_Option
                 Return WC.EnumSide.Buy_1
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Close, garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Close, _
-            garleDor.Abstracts.OrderBase.enumOrderAction.BuyToClose_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToClose_Option
+            garleDor.Abstracts.OrderBase.enumOrderAction.SellToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToClose_Option
                 Return WC.EnumSide.Sell_2
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Open
                 Return WC.EnumSide.SellShort_5
@@ -184,9 +184,9 @@ Friend Class FixOrderConverter
             o1.Instrument.StrkPx = o.Quote.strikePrice
 
             Dim d = o.Quote.GetExpiration()
-            ' The date parts are not zero-padded, and the time is fixed at midnight with a -05:00
-            ' offset. For example, month 3 and day 7 give "-3-7T00:00:00.000-05:00".
-            o1.Instrument.MaturityDate = $"{d.Year}-{d.Month}-{d.Day}T00:00:00.000-05:00"
+            ' The date parts are zero-padded, and the time is fixed at midnight with a -05:00
+            ' offset. For example, month 3 and day 7 give "-03-07T00:00:00.000-05:00".
+            o1.Instrument.MaturityDate = $"{d.Year:D4}-{d.Month:D2}-{d.Day:D2}T00:00:00.000-05:00"
 
             o1.PositionEffect = ToPositionEffect(o.orderAction)
 

@@ -24,9 +24,20 @@ Public Class FixOrderTests
         Assert.Equal("OPT", i.@SecTyp)
         Assert.Equal("SPY", i.@Sym)
         Assert.Equal("OC", i.@CFI)
-        Assert.Equal("2013-1-19T00:00:00.000-05:00", i.@MatDt)
+        Assert.Equal("2013-01-19T00:00:00.000-05:00", i.@MatDt)
         Assert.Equal("150", i.@StrkPx)
         Assert.Equal("3", order.Element("OrdQty").@Qty)
+    End Sub
+
+    <Fact>
+    Public Sub ASellToOpenOptionOrderIsSentAsASellThatOpens()
+        Dim q As New Quote("SPY") With {.optionUnderlier = "SPY", .strikePrice = 150D, .OptionType = OptionChainBase.EnumchainType.Put_}
+        q.SetExpiration(New Date(2013, 1, 19))
+        Dim o As New Order With {.accountID = "A1", .orderAction = OrderBase.enumOrderAction.SellToOpen_Option, .priceType = OrderBase.EnumPriceType.Limit,
+                                 .limitPrice = 1.25D, .orderedQuantity = 3, .Quote = q}
+        Dim f = FixOrderConverter.ToFIXOrder(o)
+        Assert.Equal(WC.EnumSide.Sell_2, f.Side)
+        Assert.Equal(WC.EnumPositionEffect.Open_O, f.PositionEffect)
     End Sub
 
     <Fact>
