@@ -77,8 +77,8 @@ Friend Class OptimizationManager 'Management Class
         Dim Completed = False
         Current = 0
         Do Until Completed
+            Experiments += 1
             For idx As Integer = Count To 0 Step -1
-                Experiments += 1
                 CurrentOptSetting = TempAlle(idx)
                 CurrentOptSetting.IncrementFactorial()
                 If CurrentOptSetting.IsComplete = False Then Exit For
