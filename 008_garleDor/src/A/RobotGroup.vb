@@ -398,14 +398,17 @@ Namespace Abstracts
         Public Overrides Sub Load(e As XElement)
             MyBase.Load(e)
 
-            ' Errors are swallowed: a bad robot element stops the loading of the rest, while
-            ' robots added before it stay. Load appends, so loading twice duplicates robots.
+            ' Errors are swallowed: a bad robot element is skipped and the robots after it still
+            ' load. Load appends, so loading twice duplicates robots.
             Try
 
                 If e.Element("Robots") Is Nothing = False Then
 
                     For Each re In e.Element("Robots").Elements
-                        Add(New Robot(re))
+                        Try
+                            Add(New Robot(re))
+                        Catch ex As Exception
+                        End Try
                     Next
 
                 End If
