@@ -30,7 +30,7 @@ Friend Class YC : Inherits NC
 
     <ZC(710)>
     Public Property PosReqID As String = System.Guid.NewGuid.ToString
-    <ZC(43)>
+    <ZC(724)>
     Public Property PosReqType As Integer = 0
 
 End Class
