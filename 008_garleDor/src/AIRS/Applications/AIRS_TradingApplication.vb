@@ -140,10 +140,12 @@ Namespace AIRS.Applications
         Private Sub PingTrainingAll()
             ' The filtered entries are copied to a list first, so the dictionary is not changed
             ' while it is being walked.
+            SyncLock Pings
             Pings.Where(Function(p) Not p.Value.IsBusy).ToList().ForEach(Sub(t)
                                                                              RemoveHandler t.Value.DoWork, AddressOf PingTrainingStatus
                                                                              Pings.Remove(t.Key)
                                                                          End Sub)
+            End SyncLock
         End Sub
 
         Friend Sub PingTraining(o As AIRS_SignalBase, e As AIRS_SignalInputBase)
@@ -152,6 +154,7 @@ Namespace AIRS.Applications
                 ' For example, addin GUID "G1" and brain ID "B7" give the key "G1_B7".
                 Dim _key_id As String = o.AddinInfo.UniqueGUID & "_" & e.UniqueBrainID
                 'Check to see if is running!
+                SyncLock Pings
                 If Not Pings.ContainsKey(_key_id) Then
                     Dim _thread As New BackgroundWorker
                     AddHandler _thread.DoWork, AddressOf PingTrainingStatus
@@ -160,6 +163,7 @@ Namespace AIRS.Applications
                     _thread.RunWorkerAsync(New Object() {o, e, Me})
                     Pings.Add(_key_id, _thread)
                 End If
+                End SyncLock
             End If
         End Sub
 
