@@ -138,6 +138,7 @@ Partial Public NotInheritable Class AboutMe
 
             If Not rkReg Is Nothing Then
                 objValue = rkReg.GetValue("Path")
+                rkReg.Close()
             End If
 
             ' The fallback key holds a folder rather than a full path, so MSInfo32.exe is appended
@@ -147,6 +148,7 @@ Partial Public NotInheritable Class AboutMe
 
                 If Not rkReg Is Nothing Then
                     objValue = rkReg.GetValue("MSInfo")
+                    rkReg.Close()
 
                     If Not objValue Is Nothing Then
                         strPath = Path.Combine(objValue.ToString(), "MSInfo32.exe")
