@@ -259,7 +259,7 @@ Namespace Abstracts
     <Display(Description:="Specifies the maximum bid/ask size. A value of zero will auto generate the max size based on the formula (volume per interval / 10).", Order:=5)>
     Public Property Custom_Bid_Ask_Size() As Double
         Set(ByVal value As Double)
-            If value <= 0 Then value = 0.02
+            If value < 0 Then value = 0.02
             _Maximum_Custom_Bid_Ask_Size = value
         End Set
         Get
@@ -426,8 +426,8 @@ Namespace Abstracts
     End Sub
     Sub IncrementTime()
         ' The interval enum holds seconds, so one step of Interval__2_Min moves the clock by 120
-        ' seconds.
-        Me.CurrentTime = Me.CurrentTime.AddSeconds(Me.Simulated_Quote_Interval)
+        ' seconds. Interval__30_Min keeps its stored value 900 and moves it by 1800 seconds.
+        Me.CurrentTime = Me.CurrentTime.AddSeconds(If(Me.Simulated_Quote_Interval = EnumSimulated_Quote_Interval.Interval__30_Min, 1800, Me.Simulated_Quote_Interval))
         '//raise event
         RaiseEvent OnIncrementTime()
     End Sub

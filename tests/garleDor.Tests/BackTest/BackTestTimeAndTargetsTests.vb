@@ -50,4 +50,11 @@ Public Class BackTestTimeAndTargetsTests
             Assert.Equal(0D, run.Losses)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AThirtyMinuteIntervalMovesTheClockByThirtyMinutes()
+        Dim t As New BackTest With {.Simulated_Quote_Interval = BackTest.EnumSimulated_Quote_Interval.Interval__30_Min, .CurrentTime = New Date(2024, 3, 14, 9, 30, 0)}
+        t.IncrementTime()
+        Assert.Equal(New Date(2024, 3, 14, 10, 0, 0), t.CurrentTime)
+    End Sub
 End Class
