@@ -289,9 +289,9 @@ Public NotInheritable Class BackTestOrderList : Inherits OrderList
       Get
          Select Case Me.priceType
             Case EnumPriceType.Market : Return "MKT"
-            Case EnumPriceType.StopLimit : Return "STP"
+            Case EnumPriceType.StopLimit : Return "SLT"
             Case EnumPriceType.Limit : Return "LMT"
-            Case EnumPriceType.Stop : Return "SLT"
+            Case EnumPriceType.Stop : Return "STP"
             ' A price type name shorter than three characters makes Substring throw
             ' ArgumentOutOfRangeException.
             Case Else : Return priceType.ToString.Substring(0, 3)
