@@ -116,8 +116,8 @@ Public NotInheritable Class Opinion
     End Sub
 
     Public Overrides Function IsValid() As Boolean
-        ApplyRules()
         Errors.Clear()
+        ApplyRules()
 
         If Me.Condition.IsValid = False Then
             ' The category tags Condition's errors so that, once they are copied into this list,
