@@ -134,6 +134,7 @@ Public Class OptionConfigurationBase
             End If
 
         Catch
+            Throw
         End Try
 
 
