@@ -229,7 +229,7 @@ Namespace Abstracts
 
         '##################################################################################################################################################
 
-        <Range(1, 10000, ErrorMessage:="Range 1 - 10,000")>
+        <Range(0, 10000, ErrorMessage:="Range 0 - 10,000")>
         <Display(GroupName:="Fails", Name:="Max Failed Trades", Description:="Specifies the maximum losing trades allowed before robot is taken offline.", Order:=99)>
         Public Property MaxFailedTrades As Integer = 0
 
