@@ -235,6 +235,8 @@ Public NotInheritable Class AccountSelector
         If rowID <> Nothing Then
             For i = 0 To AccountList.Items.Count - 1
                 If DirectCast(AccountList.Items(i), AccountBase).RowID = rowID Then
+                    ' Once selected, the layout's row is not forced again on later list loads.
+                    _nearestrowID = Nothing
                     Selectby_no(i)
                     Exit For
                 End If
@@ -245,14 +247,17 @@ Public NotInheritable Class AccountSelector
 #Region "ILayout"
     Public Sub LoadLayout(ByVal e As System.Xml.Linq.XElement) Implements ILayout.LoadLayout
         ' A missing attribute gives Nothing and leaves the selection as it is. If the list is not
-        ' loaded yet, nothing matches.
-        SelectByRowID(SuperSubBaseAbstract.LoadAttributeShared(e, "SelectedAccountID", Nothing))
+        ' loaded yet, the row is selected when the list loads.
+        _nearestrowID = SuperSubBaseAbstract.LoadAttributeShared(e, "SelectedAccountID", Nothing)
+        SelectByRowID(_nearestrowID)
     End Sub
 
     Public Sub SaveLayout(ByVal e As System.Xml.Linq.XElement) Implements ILayout.SaveLayout
         ' The attribute is named SelectedAccountID but holds the RowID. LoadLayout reads it back
         ' as a RowID, so both sides must change together.
-        SuperSubBaseAbstract.SaveAttributeShared(e, "SelectedAccountID", GetSelectedAccount.RowID)
+        If GetSelectedAccount() IsNot Nothing Then
+            SuperSubBaseAbstract.SaveAttributeShared(e, "SelectedAccountID", GetSelectedAccount().RowID)
+        End If
     End Sub
 #End Region
 
