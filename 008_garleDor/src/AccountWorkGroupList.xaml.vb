@@ -159,7 +159,7 @@ Public NotInheritable Class AccountWorkGroupList
     End Sub
 
     Private Sub DataGrid1_CellEditEnding(sender As Object, e As Controls.DataGridCellEditEndingEventArgs) Handles DataGrid1.CellEditEnding
-        ' Each time a cell edit ends, all groups are saved right away.
-        Master.Applications.Account.SaveAccountGroups()
+        ' Each time a cell edit ends, all groups are saved once the edited value is committed.
+        Dispatcher.BeginInvoke(New Action(Sub() Master.Applications.Account.SaveAccountGroups()), System.Windows.Threading.DispatcherPriority.Background)
     End Sub
 End Class
