@@ -424,7 +424,8 @@ Public NotInheritable Class Advanced_Options_Order_Form
                 r.TimeStamp()
 
             Catch ex As Exception
-
+                ' An order that could not be completed is not returned; an empty order is returned instead.
+                Return New Abstracts.Order
             End Try
 
             Return r

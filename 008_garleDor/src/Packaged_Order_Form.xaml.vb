@@ -315,6 +315,8 @@ Partial Public NotInheritable Class Packaged_Order_Form
 
                 xOrder.TimeStamp()
             Catch ex As Exception
+                ' An order that could not be completed is not returned; an empty order is returned instead.
+                Return New Abstracts.Order
             End Try
             Return xOrder
         End Get
