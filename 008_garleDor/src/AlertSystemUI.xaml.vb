@@ -91,7 +91,7 @@ Public NotInheritable Class AlertSystemUI
                                           Dim alert = Me._Alerts.FirstOrDefault(Function(a) a.AlertSourceID = type)
                                           If alert IsNot Nothing Then
                                               Me._Alerts.Remove(alert)
-                                              UpdateAlert()
+                                              UpdateUI()
                                           End If
                                       End If
                                   End Sub)
@@ -103,7 +103,7 @@ Public NotInheritable Class AlertSystemUI
                                           Dim alert = Me._Alerts.FirstOrDefault(Function(a) a.AlertSourceID = request.AlertSourceID)
                                           If alert IsNot Nothing Then
                                               Me._Alerts.Remove(alert)
-                                              UpdateAlert()
+                                              UpdateUI()
                                           End If
                                       End If
                                   End Sub)
