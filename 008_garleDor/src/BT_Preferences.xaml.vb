@@ -63,9 +63,9 @@ Partial Public NotInheritable Class BT_Preferences
         Try
             ' Exports the object the form shows at this moment, and the name is the base name plus
             ' "BackTestSettings", e.g. base "Run1_" gives "Run1_BackTestSettings".
-            GetMaster.Applications.IO.Export(Settings.DataFormItem, Configuration.Path, Configuration.Base_Name & "BackTestSettings")
+            If Not GetMaster.Applications.IO.Export(Settings.DataFormItem, Configuration.Path, Configuration.Base_Name & "BackTestSettings") Then Throw New System.IO.IOException("The back-test settings could not be written to " & Configuration.Path)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

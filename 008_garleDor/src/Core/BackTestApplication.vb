@@ -257,7 +257,7 @@ Public NotInheritable Class BackTestApplication
         Try
             RaiseEvent OnExportBackTestSettings(e)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
