@@ -245,6 +245,7 @@ Public NotInheritable Class BT_Workspace
             End If
 
         Catch ex As System.Exception
+            System.Diagnostics.Trace.TraceError("Failed to load the stored order layout: " & ex.ToString())
         End Try
     End Sub
 
