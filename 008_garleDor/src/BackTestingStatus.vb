@@ -103,9 +103,15 @@ Public NotInheritable Class BackTestingStatus
         DialogBackTestExportConfiguration.ShowDialog()
         If DialogBackTestExportConfiguration.Result = System.Windows.Forms.DialogResult.OK Then
             Backtestxp.StartUp()
-            Me.ExportConfiguration(Backtestxp)
+            Dim exportFailed As Boolean = False
+            Try
+                Me.ExportConfiguration(Backtestxp)
+            Catch ex As Exception
+                exportFailed = True
+                MessageBox.Show("Export failed: " & ex.Message)
+            End Try
             ' No message is shown when the base name is taken from the strategy title.
-            If Not Backtestxp.Override_Basename_With_Strategy_Title Then MessageBox.Show("Export Complete!")
+            If Not exportFailed AndAlso Not Backtestxp.Override_Basename_With_Strategy_Title Then MessageBox.Show("Export Complete!")
         End If
 
         DialogBackTestExportConfiguration.Dispose()
@@ -114,25 +120,23 @@ Public NotInheritable Class BackTestingStatus
     Public Sub ExportConfiguration(ByVal e As BackTestExportConfiguration)
         Try
             ' The export steps run in order. An exception in one skips the rest, but e.Complete
-            ' below still runs.
+            ' in Finally still runs and the exception reaches the caller.
             If e.Export_Order Then e.BackTestApp.ExportOrder(e)
             If e.Export_BackTest_Settings Then e.BackTestApp.ExportBackTestSettings(e)
             If e.Export_Statistics Then
                 ' For Base_Name "Run1" this gives "Run1_Statistics." followed by the extension for
                 ' the chosen format. This overload builds one table from every report query.
                 Dim FilterOpendialogue As String = Path.Combine(e.Path, e.Base_Name & "_Statistics." & Export.GetExtension(e.Data_Output))
-                ExportData(FilterOpendialogue, e.Data_Output, e.BackTest.ItemGUID)
+                If ExportData(FilterOpendialogue, e.Data_Output, e.BackTest.ItemGUID).Errors.HasErrors Then Throw New IOException("Could not write " & FilterOpendialogue)
             End If
             If e.Export_Trade_Summary Then
                 Dim FilterOpendialogue As String = Path.Combine(e.Path, e.Base_Name & "_Trade_Summary." & Export.GetExtension(e.Data_Output))
-                ExportData(FilterOpendialogue, e.Data_Output)
+                If ExportData(FilterOpendialogue, e.Data_Output).Errors.HasErrors Then Throw New IOException("Could not write " & FilterOpendialogue)
             End If
             If e.Export_Image_Snap_Shot Then ExportSnapshot(e)
-        Catch ex As Exception
-
+        Finally
+            e.Complete()
         End Try
-
-        e.Complete()
     End Sub
     Public Sub RemoveColumns(ByVal t As DataTable, s As List(Of String))
         For Each Item As String In s
@@ -605,7 +609,7 @@ Public NotInheritable Class BackTestingStatus
             Dim filename As String = Path.Combine(e.Path, String.Concat(e.Base_Name, "_SnapShot.", e.Image_Output.ToString))
             ToolSet.SaveToImage(Me, filename, e.Image_Output)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

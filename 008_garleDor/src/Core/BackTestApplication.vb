@@ -265,7 +265,7 @@ Public NotInheritable Class BackTestApplication
         Try
             RaiseEvent OnExportOrderRequest(e)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
