@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Reflection
 Imports System.Windows
 Imports System.Windows.Controls
@@ -34,6 +35,7 @@ Partial Public NotInheritable Class BracketOrderPlusTower
         If Me.disposedValue Then Exit Sub
         If disposing Then
             Me.TriggerMenu.Dispose()
+            Me.OrderLegOptionMenu.Dispose()
             ' Each column is disposed before the grid is emptied.
             RemoveAllColumns()
 
@@ -743,10 +745,10 @@ Partial Public NotInheritable Class BracketOrderPlusTower
                     .WindowStartupLocation = WindowStartupLocation.Manual
                     ' Stored as "Width,Height,Top,Left", for example "600,520,100,200". A
                     ' malformed value falls back to centering through the catch.
-                    .Width = CDbl(ConfigWindowPreviousWindowSize.Split(","c)(0))
-                    .Height = CDbl(ConfigWindowPreviousWindowSize.Split(","c)(1))
-                    .Top = CDbl(ConfigWindowPreviousWindowSize.Split(","c)(2))
-                    .Left = CDbl(ConfigWindowPreviousWindowSize.Split(","c)(3))
+                    .Width = Double.Parse(ConfigWindowPreviousWindowSize.Split(","c)(0), CultureInfo.InvariantCulture)
+                    .Height = Double.Parse(ConfigWindowPreviousWindowSize.Split(","c)(1), CultureInfo.InvariantCulture)
+                    .Top = Double.Parse(ConfigWindowPreviousWindowSize.Split(","c)(2), CultureInfo.InvariantCulture)
+                    .Left = Double.Parse(ConfigWindowPreviousWindowSize.Split(","c)(3), CultureInfo.InvariantCulture)
                 End If
             Catch ex As Exception
                 .WindowStartupLocation = WindowStartupLocation.CenterOwner
@@ -772,7 +774,7 @@ Partial Public NotInheritable Class BracketOrderPlusTower
 
         ' Geometry is kept on every close, including cancel. It lives only in this field, so
         ' each tower instance remembers its own.
-        ConfigWindowPreviousWindowSize = ConfigWindow.Width & "," & ConfigWindow.Height & "," & ConfigWindow.Top & "," & ConfigWindow.Left
+        ConfigWindowPreviousWindowSize = ConfigWindow.Width.ToString(CultureInfo.InvariantCulture) & "," & ConfigWindow.Height.ToString(CultureInfo.InvariantCulture) & "," & ConfigWindow.Top.ToString(CultureInfo.InvariantCulture) & "," & ConfigWindow.Left.ToString(CultureInfo.InvariantCulture)
         ConfigWindow.Dispose()
         ConfigWindow = Nothing
         Return B
@@ -782,13 +784,14 @@ Partial Public NotInheritable Class BracketOrderPlusTower
         ' A numeric Tag is a built-in trigger type, and choosing one drops any custom trigger.
         ' Any other Tag is an add-in GUID and opens the configuration dialog. Cancelling that
         ' dialog leaves the point unchanged.
-        If IsNumeric(CType(sender, MenuItemExtended).Tag) Then
+        Dim Clicked As MenuItemExtended = CType(e.OriginalSource, MenuItemExtended)
+        If IsNumeric(Clicked.Tag) Then
             Dim P As BracketOrderPricePoint = CType(TriggerMenu.PlacementTarget, BracketOrderPricePoint)
-            P.TriggerType = CInt(CType(sender, MenuItemExtended).Tag)
+            P.TriggerType = CInt(Clicked.Tag)
             P.ClearCustomTrigger()
             P = Nothing
         Else
-            Dim ReturnedAddinData As InputAndAddinReference = ShowCustomTriggersEditingInMenuItem(CStr(CType(sender, MenuItemExtended).Tag), CType(TriggerMenu.PlacementTarget, BracketOrderPricePoint).CustomTrigger)
+            Dim ReturnedAddinData As InputAndAddinReference = ShowCustomTriggersEditingInMenuItem(CStr(Clicked.Tag), CType(TriggerMenu.PlacementTarget, BracketOrderPricePoint).CustomTrigger)
             If ReturnedAddinData IsNot Nothing Then CType(TriggerMenu.PlacementTarget, BracketOrderPricePoint).SetCustomTrigger(ReturnedAddinData)
         End If
     End Sub
