@@ -51,6 +51,7 @@ Public NotInheritable Class BrokerFixedMessage
         If Not Me._isDisposed Then
             If disposing Then
                 Me.StopWebBrowser()
+                Me.WebBrowser1.Dispose()
             End If
         End If
 
