@@ -86,7 +86,7 @@ Partial Public Class Chart_Generic
 
     Private Sub YAxisPrice_SizeChanged(sender As Object, e As System.Windows.SizeChangedEventArgs) Handles YAxisPrice.SizeChanged
         Dim ideal = Math.Max(YAxisPrice.ActualWidth, 0)
-        If ideal > YAxisPrice.ActualWidth Then YAxisPrice.MinWidth = ideal
+        If ideal > YAxisPrice.MinWidth Then YAxisPrice.MinWidth = ideal
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
