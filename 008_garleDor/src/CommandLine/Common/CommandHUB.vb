@@ -15,7 +15,7 @@ Namespace CommandLine.Common
 
         End Sub
         Public Function Process() As CommandLineResult
-            Return Process(Environment.GetCommandLineArgs)
+            Return Process(Environment.GetCommandLineArgs.Skip(1).ToArray)
         End Function
 
         Public Function Process(arguments As String()) As CommandLineResult
