@@ -255,7 +255,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
     <ActionExt(Title:="Replicate")> _
     Public Sub MoreActionsMenu_Replicate()
 
-        If Me._cm_ObjItm Is Nothing OrElse (Me._cm_ObjItm.Parent Is Nothing AndAlso Me._cm_ObjItm.CanCopyToClipBoard) Then Exit Sub
+        If Me._cm_ObjItm Is Nothing OrElse Me._cm_ObjItm.Parent Is Nothing OrElse Not Me._cm_ObjItm.CanCopyToClipBoard Then Exit Sub
         Try
 
             ' Copies are pasted into the parent, so the replicas become siblings of the clicked
@@ -398,6 +398,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
                 If currentCount < parent.Items.Count Then
                     Me._cm_ObjItm.Condition.MarkForRemoval()
                     parent.RemoveAllMarkedForRemoval()
+                    Refresh_Treeview()
                 End If
             End If
 
