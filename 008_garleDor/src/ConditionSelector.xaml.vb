@@ -5,6 +5,7 @@ Imports System.Xml.Linq
 Imports System.Windows
 Imports System.Windows.Data
 Imports System.IO
+Imports System.Globalization
 Imports A
 
 Public NotInheritable Class ConditionSelector
@@ -94,14 +95,14 @@ Public NotInheritable Class ConditionSelector
                     .WindowStartupLocation = WindowStartupLocation.CenterOwner
                 Else
                     .WindowStartupLocation = WindowStartupLocation.Manual
-                    .Width = CondtionWindow.Split(",")(0)
-                    .Height = CondtionWindow.Split(",")(1)
-                    .Top = CondtionWindow.Split(",")(2)
-                    .Left = CondtionWindow.Split(",")(3)
+                    .Width = Convert.ToDouble(CondtionWindow.Split(",")(0), CultureInfo.InvariantCulture)
+                    .Height = Convert.ToDouble(CondtionWindow.Split(",")(1), CultureInfo.InvariantCulture)
+                    .Top = Convert.ToDouble(CondtionWindow.Split(",")(2), CultureInfo.InvariantCulture)
+                    .Left = Convert.ToDouble(CondtionWindow.Split(",")(3), CultureInfo.InvariantCulture)
                     ' A four-field string still restores size and position and leaves the splitter
                     ' height unchanged.
                     If CondtionWindow.Split(",").Length > 4 Then
-                        .SplitterHeight = CondtionWindow.Split(",")(4)
+                        .SplitterHeight = Convert.ToDouble(CondtionWindow.Split(",")(4), CultureInfo.InvariantCulture)
                     End If
 
                 End If
@@ -132,7 +133,7 @@ Public NotInheritable Class ConditionSelector
         End If
         ' Fields are stored as Width,Height,Top,Left,SplitterHeight, the same order the split
         ' above reads them; this runs after OK and after cancel alike.
-        CondtionWindow = cnd.Width & "," & cnd.Height & "," & cnd.Top & "," & cnd.Left & "," & cnd.SplitterHeight
+        CondtionWindow = Convert.ToString(cnd.Width, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Height, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Top, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Left, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.SplitterHeight, CultureInfo.InvariantCulture)
         sstwdw = SuperSubBaseAbstract.CreateNewByName("WindowState")
         cnd.SaveLayout(sstwdw)
         WIndowstate = sstwdw.ToString

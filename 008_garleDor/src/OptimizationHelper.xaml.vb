@@ -52,10 +52,10 @@ Public NotInheritable Class OptimizationHelper
             ' failing one stay applied.
             Try
                 If lvLastPos <> Nothing Then
-                    .Width = CDbl(lvLastPos.Split(CChar(","))(0))
-                    .Height = CDbl(lvLastPos.Split(CChar(","))(1))
-                    .Top = CDbl(lvLastPos.Split(CChar(","))(2))
-                    .Left = CDbl(lvLastPos.Split(CChar(","))(3))
+                    .Width = Double.Parse(lvLastPos.Split(CChar(","))(0), Globalization.CultureInfo.InvariantCulture)
+                    .Height = Double.Parse(lvLastPos.Split(CChar(","))(1), Globalization.CultureInfo.InvariantCulture)
+                    .Top = Double.Parse(lvLastPos.Split(CChar(","))(2), Globalization.CultureInfo.InvariantCulture)
+                    .Left = Double.Parse(lvLastPos.Split(CChar(","))(3), Globalization.CultureInfo.InvariantCulture)
                 End If
             Catch
             End Try
@@ -97,7 +97,7 @@ Public NotInheritable Class OptimizationHelper
             RaiseEvent OnCancelled()
         End If
 
-        DD.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing) = lvOptimize.Width & "," & lvOptimize.Height & "," & lvOptimize.Top & "," & lvOptimize.Left
+        DD.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing) = lvOptimize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Height.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Top.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Left.ToString(Globalization.CultureInfo.InvariantCulture)
         lvOptimize.Dispose()
         lvOptimize = Nothing
         RaiseEvent OnFormClosed()

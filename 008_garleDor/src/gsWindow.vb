@@ -279,7 +279,7 @@ Partial Public NotInheritable Class gsWindow
     Friend Sub SavePosition()
         Dim gsWindowPoint = New Point(Margin.Left, Margin.Top)
         ' Stored as the text "X,Y". LoadPosition splits this same text on the comma.
-        Global.A.DD.GetMaster.Applications.IO(gsWindowKey(), Nothing) = gsWindowPoint.X & "," & gsWindowPoint.Y
+        Global.A.DD.GetMaster.Applications.IO(gsWindowKey(), Nothing) = gsWindowPoint.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & gsWindowPoint.Y.ToString(Globalization.CultureInfo.InvariantCulture)
     End Sub
 
     Friend Sub LoadPosition()
@@ -291,7 +291,7 @@ Partial Public NotInheritable Class gsWindow
         SaveOnClose = SavePositionOnClose
         Dim gsWindowPoint As String = Global.A.DD.GetMaster.Applications.IO(gsWindowKey(), Nothing)
         If gsWindowPoint <> Nothing Then
-            Dim TmpPoint = New Point(CDbl(gsWindowPoint.Split(",")(0)), CDbl(gsWindowPoint.Split(",")(1)))
+            Dim TmpPoint = New Point(Double.Parse(gsWindowPoint.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(gsWindowPoint.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
             Dim MainUI = A.DD.GetMainUI
             ' A stored point past the main view's right or bottom edge is pulled back so the
             ' panel's far edge meets that edge. Example: view width 1000, stored X 1200 and Width
@@ -426,11 +426,11 @@ Partial Public NotInheritable Class gsWindow
 
         Dim bBufferWindow As String = ADASE.LoadAttribute(gsLayout, "NativeWindowSize", Nothing)
         If bBufferWindow <> Nothing Then
-            NativeWindowSize = New Size(bBufferWindow.Split(",")(0), bBufferWindow.Split(",")(1))
+            NativeWindowSize = New Size(Double.Parse(bBufferWindow.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(bBufferWindow.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
         End If
         bBufferWindow = ADASE.LoadAttribute(gsLayout, "NativeWindowPosition", Nothing)
         If bBufferWindow <> Nothing Then
-            NativeWindowPosition = New Point(bBufferWindow.Split(",")(0), bBufferWindow.Split(",")(1))
+            NativeWindowPosition = New Point(Double.Parse(bBufferWindow.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(bBufferWindow.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
         End If
 
         ' This creates the native window through the NativeWindow property. Because it now exists,
@@ -470,8 +470,8 @@ Partial Public NotInheritable Class gsWindow
             NativeWindowSize = New Size(_NativeWindow.Width, _NativeWindow.Height)
             NativeWindowPosition = New Point(_NativeWindow.Left, _NativeWindow.Top)
         End If
-        ADASE.SaveAttribute(gsLayout, "NativeWindowSize", NativeWindowSize.Width & "," & NativeWindowSize.Height)
-        ADASE.SaveAttribute(gsLayout, "NativeWindowPosition", NativeWindowPosition.X & "," & NativeWindowPosition.Y)
+        ADASE.SaveAttribute(gsLayout, "NativeWindowSize", NativeWindowSize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowSize.Height.ToString(Globalization.CultureInfo.InvariantCulture))
+        ADASE.SaveAttribute(gsLayout, "NativeWindowPosition", NativeWindowPosition.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowPosition.Y.ToString(Globalization.CultureInfo.InvariantCulture))
         If TypeOf WindowContent Is Addin.AddInPlatformWindow Then
             ADASE.SaveAttribute(gsLayout, "AddInPlatformWindowInfo", CType(WindowContent, Addin.AddInPlatformWindow).AddinInfo.UniqueGUID)
         End If
