@@ -20,6 +20,7 @@ Public NotInheritable Class AccountApplication
         MyBase.New(e)
     End Sub
     Public Property MarketValueMeter As List(Of MarketValueMeter) = New List(Of MarketValueMeter)()
+    Private ReadOnly mUnreadStores As New HashSet(Of EnumDataStore)()
 
     Public ReadOnly Property AccountGroups As ObservableCollection(Of BaseAbstract)
         Get
@@ -65,16 +66,18 @@ Public NotInheritable Class AccountApplication
         Dim advisorCount As Integer = Master.Applications.LIC.AdvisorAccounts
         ' The result is always practice accounts first, then live, then groups. The live filter
         ' does not depend on the account, so live accounts are either all included or all left
-        ' out. Groups are included only when they hold accounts.
+        ' out. When only filled groups are asked for, groups are included only when they hold accounts.
         Return Enumerable.Cast(Of AccountBase)(GetPracticeAccounts()) _
                         .Concat(Enumerable.Cast(Of AccountBase)(From x As Account In GetLiveAccounts() Where iShowLiveAccounts)) _
                         .Concat(Enumerable.Cast(Of AccountBase)(From gx As AccountGroup In GetGroupAccounts() _
-                                                               Where iShowGroupedAccounts AndAlso gx.HasAccounts)).ToList
+                                                               Where iShowGroupedAccounts AndAlso (Not ShowOnlyFilledGroups OrElse gx.HasAccounts))).ToList
     End Function
     Friend Sub SaveData(ByVal u As EnumDataStore)
 
         ' No store of either kind is written while the broker's account list pool is empty.
         If Master.DataManager.PoolOfAccountLists.Items.Count = 0 Then Return
+        ' A store that could not be read is not overwritten.
+        If mUnreadStores.Contains(u) Then Return
 
         Dim appData As DataPoolManager.EnumAppDataContainers
         Select Case u
@@ -128,7 +131,9 @@ Public NotInheritable Class AccountApplication
                     stored.Add(bbA)
                 Next
             End If
+            mUnreadStores.Remove(u)
         Catch
+            mUnreadStores.Add(u)
         End Try
     End Sub
 
