@@ -138,6 +138,8 @@ Namespace Core
         Private Sub registerAlertActivations(ByVal A As AlertItem, ByVal B As Boolean)
             If [A] Is Nothing Then Return
 
+            If Not B Then Return
+
             If A.IsOneTimeAlert Then Return
 
             A.TimeStampLastUpdated()
