@@ -40,24 +40,27 @@ Namespace Core
         End Function
         ''' <summary>
         ''' Writes every item under a single root element built from this application. Null entries
-        ''' are skipped. Each item's IsDirty is cleared as it is added, before the store is written.
-        ''' Any exception is swallowed: the store is then left unwritten, but items already added
-        ''' stay marked clean.
+        ''' are skipped. Each item's IsDirty is cleared only after the store is written.
+        ''' Any exception is passed on to the caller, and the items then stay marked dirty.
         ''' </summary>
         Protected Friend Sub Save(ByVal c As IEnumerable(Of BaseAbstract), ByVal t As IOApplication.EnumDataStore)
             Dim x As XDocument = New XDocument
             Dim j As XElement
+            Dim saved As New List(Of BaseAbstract)
             Try
                 j = SuperSubBaseAbstract.CreateNewXElement(Me)
                 c.ToList.ForEach(Sub(o As BaseAbstract)
-                                     If Not IsNothing(o) Then j.Add(CType(o, SuperSubBaseAbstract).Save) : o.IsDirty = False
+                                     If Not IsNothing(o) Then j.Add(CType(o, SuperSubBaseAbstract).Save) : saved.Add(o)
                                  End Sub)
                 x.Add(j)
 
                 Master.Applications.IO.SaveStore(t, x)
+                saved.ForEach(Sub(o As BaseAbstract) o.IsDirty = False)
 
 
-            Catch : End Try
+            Catch
+                Throw
+            End Try
         End Sub
 
 

@@ -180,7 +180,13 @@ Partial Public NotInheritable Class OrderApplication
     Private Sub ProcessFileSaveQueue(ByVal e As System.Reactive.EventPattern(Of Object))
         Dim k As Integer
         While FIleToSave.TryDequeue(k)
-            OnSaveDataProcess(CType(k, DataPoolManager.EnumServicesSubTypes))
+            ' A failed save goes to Errors rather than out on the throttle's thread, where it
+            ' would end the program; the other queued saves still run.
+            Try
+                OnSaveDataProcess(CType(k, DataPoolManager.EnumServicesSubTypes))
+            Catch ex As Exception
+                Errors.Add(ex)
+            End Try
         End While
     End Sub
 
