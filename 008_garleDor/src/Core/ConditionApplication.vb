@@ -290,7 +290,9 @@ Namespace Core
                                 If ccs.IsEnabled Then
                                     'Run the Check
 
-                                    Dim mRes As MarketConditionStatus = GetConditionStatusDirect(ccs, c.Quote, ContextRoute, New MarketConditonRequestArgument(ccs.Items, c.Quote, ContextRoute, e.Order, ccs.ItemGUID))
+                                    Dim cr As New MarketConditonRequestArgument(ccs.Items, c.Quote, ContextRoute, e.Order, ccs.ItemGUID)
+                                    cr.RequiresDataOutputOnly = True
+                                    Dim mRes As MarketConditionStatus = GetConditionStatusDirect(ccs, c.Quote, ContextRoute, cr)
                                     Dim dm As New DataMiningSource
                                     dm.DataSource = mRes.DataResult
                                     dm.Input = ccs.Input
