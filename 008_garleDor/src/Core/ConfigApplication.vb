@@ -166,10 +166,11 @@ Namespace Core
             End Get
         End Property
 
+        <NonSerialized> Private _saveError As Exception
         ''' <summary>
         ''' Writes one group as its own document: a root element for this application wrapping the
-        ''' group's saved element, under the key that LoadSettings reads with slot 1. Any failure is
-        ''' swallowed, so one bad group does not stop the others from saving.
+        ''' group's saved element, under the key that LoadSettings reads with slot 1. A failure is
+        ''' recorded rather than thrown, so one bad group does not stop the others from saving.
         ''' </summary>
         Private Sub _SaveSetting(c As garleDor.Settings.ConfigSetting)
             Try
@@ -188,14 +189,15 @@ Namespace Core
                 xApp = Nothing
                 itemSetting = Nothing
 
-            Catch
-
+            Catch ex As Exception
+                If _saveError Is Nothing Then _saveError = ex
             End Try
         End Sub
 
         Private Sub _saveAll()
 
             Dim cSetting As Settings.ConfigSetting = Nothing
+            _saveError = Nothing
 
             ' Reading each property runs its getter, so any group not yet loaded is created and
             ' loaded from the store before it is written back. Properties whose value is not a
@@ -208,6 +210,12 @@ Namespace Core
                 End If
 
             Next prop
+
+            If _saveError IsNot Nothing Then
+                Dim failure As Exception = _saveError
+                _saveError = Nothing
+                Throw New InvalidOperationException("A settings group could not be saved.", failure)
+            End If
 
         End Sub
 
