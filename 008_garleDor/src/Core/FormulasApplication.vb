@@ -46,7 +46,9 @@ Namespace Core
                 End If
                 Try
                     Variables.Add(CType(it.Input, InputIndicatorBase)._Formula_Variable, Output.Value)
-                Catch
+                Catch ex As Exception
+                    res.Errors.Add("Formula variable could not be added: " & ex.Message)
+                    Exit For
                 End Try
             Next
             If res.Errors.HasErrors Then
