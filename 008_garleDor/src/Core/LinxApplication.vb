@@ -77,7 +77,7 @@ Namespace Core
                 End If
 
             Catch ex As Exception
-
+                Errors.Add(ex)
             End Try
 
 
