@@ -71,7 +71,8 @@ Namespace Core
                     e.ReturnValue = svp.Data
                 End If
             Catch ex As Exception
-                ' An exception leaves ReturnValue False without adding an error entry.
+                ' An exception leaves ReturnValue False and adds its message as an error entry.
+                e.Errors.Add(ex.Message)
                 e.ReturnValue = False
             End Try
             Return e
@@ -243,7 +244,7 @@ Namespace Core
                     ' Supplied code that is empty or lacks this word is placed into the template's
                     ' marker instead of replacing the whole file.
                     If String.IsNullOrEmpty(a.ScriptCode) OrElse (Not a.ScriptCode.ToLower.Contains("garleDorScript".ToLower)) Then
-                        a.ScriptCode = scode.Replace("'XX00XX_CODE_REPLACE_XX00XX", x).Replace("//XX00XX_CODE_REPLACE_XX00XX", a.ScriptCode)
+                        a.ScriptCode = scode.Replace("'XX00XX_CODE_REPLACE_XX00XX", a.ScriptCode).Replace("//XX00XX_CODE_REPLACE_XX00XX", a.ScriptCode)
                     End If
 
                     ' The script file is overwritten with the current code on every open.
@@ -409,7 +410,7 @@ Namespace Core
             If Groups.Count = 0 Then
                 AddGroup()
             End If
-            If Groups(Groupindex) Is Nothing Then
+            If Groupindex >= Groups.Count OrElse Groups(Groupindex) Is Nothing Then
                 MessagePlusBox.Show("Group doesn't exist" & Groupindex)
             Else
                 Groups(Groupindex).Items.Add(e)
