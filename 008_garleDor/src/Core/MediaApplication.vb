@@ -147,15 +147,21 @@ Namespace Core
                                                         If s.Media <> Nothing Then
                                                             System.Threading.Tasks.Task.Factory.StartNew(
                                                         Sub()
-                                                            ' Cancelling queued speech lets a new message
-                                                            ' interrupt an older one.
-                                                            Me.Voice.SpeakAsyncCancelAll()
-                                                            ' The synthesizer takes 0 to 100, so a configured
-                                                            ' volume of 5 becomes 50.
-                                                            Me.Voice.Volume = CInt(Me.VoiceVolume * 10)
-                                                            ' The synthesizer accepts rates from -10 to 10.
-                                                            Me.Voice.Rate = CInt(s.Rate)
-                                                            Me.Voice.SpeakAsync(s.Media)
+                                                            Try
+                                                                SyncLock Me.Voice
+                                                                    ' Cancelling queued speech lets a new message
+                                                                    ' interrupt an older one.
+                                                                    Me.Voice.SpeakAsyncCancelAll()
+                                                                    ' The synthesizer takes 0 to 100, so a configured
+                                                                    ' volume of 5 becomes 50.
+                                                                    Me.Voice.Volume = CInt(Me.VoiceVolume * 10)
+                                                                    ' The synthesizer accepts rates from -10 to 10.
+                                                                    Me.Voice.Rate = CInt(s.Rate)
+                                                                    Me.Voice.SpeakAsync(s.Media)
+                                                                End SyncLock
+                                                            Catch ex As Exception
+                                                                Master.Applications.Monitor.LogEvent(New LogEvent("Voice", ex.Message, "Media", "Voice", , "PlayTextToSpeech"))
+                                                            End Try
                                                         End Sub)
                                                         End If
                                                     End Sub)
