@@ -459,7 +459,7 @@ Public NotInheritable Class MainUI
     Private Sub _Messaging_OnSendEmail(ByVal _From As String, ByVal To1 As String, ByVal Subject As String, ByVal Message As String, ByVal uid As String) Handles _Messaging.OnSendEmail
         Dispatcher.BeginInvoke(Sub()
                                    If Master.Applications.Messaging.SendText(_From, To1, Subject, Message) Then
-                                       Master.Applications.Messaging.SendTextMessageCompleted(Nothing, New garleDor.TradeDeskWS.SendTextMessageCompletedEventArgs(Nothing, Nothing, False, uid))
+                                       Master.Applications.Messaging.SendTextMessageCompleted(Nothing, New garleDor.TradeDeskWS.SendTextMessageCompletedEventArgs(New Object() {True}, Nothing, False, uid))
                                    End If
                                End Sub)
 

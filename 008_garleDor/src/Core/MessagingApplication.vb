@@ -64,7 +64,7 @@ Public NotInheritable Class MessagingApplication
                 ToEmail = ToEmail.Replace(",", ";")
                 If ToEmail.Contains(";") Then
                     For Each _To In ToEmail.Split(";")
-                        .To.Add(_To)
+                        If Not String.IsNullOrWhiteSpace(_To) Then .To.Add(_To)
                     Next
                 Else
                     .To.Add(ToEmail)
@@ -72,7 +72,9 @@ Public NotInheritable Class MessagingApplication
                 .IsBodyHtml = False
             End With
 
-            Email.Send(_message)
+            Using _client = Email
+                _client.Send(_message)
+            End Using
             Return True
         Catch ex As Exception
             ' Errors is not cleared here. Any failure, including a malformed address, adds this
@@ -142,7 +144,7 @@ Public NotInheritable Class MessagingApplication
             .Body = message,
             .Subject = Subject
             }
-        Sendmail(m)
+        MessageQue.Add(m)
     End Sub
 
     Friend Sub Tweet(ByVal m As Abstracts.TwitterMessage)
@@ -180,7 +182,7 @@ Public NotInheritable Class MessagingApplication
             ToEmail = ToEmail.Replace(",", ";")
             If ToEmail.Contains(";") Then
                 For Each _To In ToEmail.Split(";")
-                    .To.Add(_To)
+                    If Not String.IsNullOrWhiteSpace(_To) Then .To.Add(_To)
                 Next
             Else
                 .To.Add(ToEmail)
@@ -210,7 +212,9 @@ Public NotInheritable Class MessagingApplication
         ' Errors holds only the outcome of the latest Send.
         Errors.Clear()
         Try
-            Email.Send(m)
+            Using _client = Email
+                _client.Send(m)
+            End Using
             Return True
         Catch ex As Exception
             Errors.Add("Could not send message. Please check email address and or email settings.")
@@ -229,7 +233,7 @@ Public NotInheritable Class MessagingApplication
                 ToEmail = ToEmail.Replace(",", ";")
                 If ToEmail.Contains(";") Then
                     For Each _To In ToEmail.Split(";")
-                        .To.Add(_To)
+                        If Not String.IsNullOrWhiteSpace(_To) Then .To.Add(_To)
                     Next
                 Else
                     .To.Add(ToEmail)
@@ -238,9 +242,11 @@ Public NotInheritable Class MessagingApplication
             End With
 
             ' Send(m) handles failures of the send itself. The outer Catch covers address errors
-            ' while the message is built, and it returns False without adding to Errors.
+            ' while the message is built, and it records the reason in Errors and returns False.
             Return Send(m)
         Catch ex As Exception
+            Errors.Clear()
+            Errors.Add("Could not send message. Please check email address. " & ex.Message)
             Return False
 
         End Try
