@@ -61,7 +61,7 @@ Namespace Core
                         ' LoggingMaxDepth entries. A depth of zero or less turns the limit off. A
                         ' full dictionary still evicts one entry even when the incoming key is
                         ' already present.
-                        If Me.LogItems.Count >= Me.LoggingMaxDepth Then Me.LogItems.Remove(Me.LogItems.Keys.First)
+                        If Me.LogItems.Count >= Me.LoggingMaxDepth Then RemoveOldest(Me.LogItems)
                     End If
 
                     Dim tmpLogEvent As Abstracts.LogEvent = Nothing
@@ -88,13 +88,24 @@ Namespace Core
         End Sub
 
 
+        ''' <summary>
+        ''' Removes the oldest entry and rebuilds the rest in order, so that Keys.First stays the oldest
+        ''' (a Dictionary fills a removed entry's slot with the next one added).
+        ''' </summary>
+        Private Shared Sub RemoveOldest(Of T)(Items As Dictionary(Of String, T))
+            Items.Remove(Items.Keys.First)
+            Dim Kept = Items.ToList
+            Items.Clear()
+            Kept.ForEach(Sub(p) Items.Add(p.Key, p.Value))
+        End Sub
+
         Public Sub StartBenchmark(ByVal e As Benchmark) Implements IAddInMonitorInterface.StartBenchmark
 
             If Me.BenchmarkingEnabled = True Then
 
                 'Remove the first one if we are full
                 If Me.BenchmarkMaxDepth > 0 Then
-                    If Me.BenchmarkItems.Count >= Me.BenchmarkMaxDepth Then Me.BenchmarkItems.Remove(Me.BenchmarkItems.Keys.First)
+                    If Me.BenchmarkItems.Count >= Me.BenchmarkMaxDepth Then RemoveOldest(Me.BenchmarkItems)
                 End If
 
                 If Me.BenchmarkItems.ContainsKey(e.UniqueKey) = True Then
@@ -298,7 +309,7 @@ Namespace Core
                     Response.Data.ForEach(Sub(p) LogSave.Add(p.Save))
                     ' Strips the namespace prefix from type names written into the XML.
                     Dim XmlString = LogSave.ToString.Replace("garleDor.Abstracts.", "")
-                    Dim FileName As String = String.Format("garleDor Event Log {0} {1} {2} {3}", Now.Year, Now.Day, Now.Hour, Now.Minute) & ".xml"
+                    Dim FileName As String = String.Format("garleDor Event Log {0} {1} {2} {3} {4}", Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute) & ".xml"
                     Dim FolderPath As String = Me.Master.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.EventLogs)
 
                     'Rotate out log deletes
