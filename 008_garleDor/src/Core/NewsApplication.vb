@@ -81,7 +81,7 @@ Namespace Core
 							' the value must still hold one for CDate to read the rest.
 							S = S.Substring(0, S.LastIndexOf(" "))
 							d = CDate(S)
-							RSSNodes.Value = ToRFC822Date(d)
+							RSSNodes.Value = d.ToString("ddd, dd MMM yyyy HH:mm:ss +0000", Globalization.CultureInfo.InvariantCulture)
 						End If
 				End Select
 			End If
