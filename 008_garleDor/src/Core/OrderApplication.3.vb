@@ -610,6 +610,7 @@ Namespace Core
                             Dim price As Decimal
 
                             price = GetTriggerPrice(o, Quote)
+                            If price = -1 Then Return False
 
                             ' The same offset is added to the trigger price, and the result is
                             ' used as both stop and limit.

@@ -37,4 +37,14 @@ Public Class PracticeRestingOrderTests
         Assert.Equal(25.3D, CType(m.DataManager.PoolOfOrderList(acct).Items.Single, OrderList).executedPrice, 4)
         Assert.Equal(100D, CType(m.DataManager.PoolOfAccountPositions(acct).Items.Single, AccountPosition).qty)
     End Sub
+
+    <Fact>
+    Public Sub ASyntheticStopWaitsWhileTheQuoteHasNoTradePrice()
+        Dim m = NewMaster()
+        Dim acct = OrderBase.GetPracticeAccountIDShared()
+        PracticeFillTests.QueueBuy(m, acct, 0D, 0D, OrderBase.EnumPriceType.SyntheticStop)
+        Dim o = m.DataManager.PoolOfOrderQue(acct).Items.Concat(m.DataManager.PoolOfOrderList(acct).Items).Cast(Of OrderBase).Single
+        Assert.Equal(OrderBase.EnumPriceType.SyntheticStop, o.priceType)
+        Assert.Equal(0D, o.stopPrice)
+    End Sub
 End Class
