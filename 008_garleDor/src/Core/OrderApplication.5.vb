@@ -267,6 +267,7 @@ Partial Public NotInheritable Class OrderApplication
                         Case SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.First
                             A.Quote = New Quote(list.First())
                         Case SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.Random
+                            A.Quote = New Quote(list(New Random().Next(list.Count)))
                     End Select
                 Else
                     A.Quote = New Quote(list.First())
