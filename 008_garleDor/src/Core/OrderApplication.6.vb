@@ -64,9 +64,12 @@ Partial Public NotInheritable Class OrderApplication
         ' order's account.
         Response.Data.accountID = TargetAccountID
         Response.Data.SyncAccountID()
-        ' PlacePreparedOrder swallows its own exceptions, so Response only reports errors from the
-        ' lookup.
-        PlacePreparedOrder(Response.Data)
+        ' Response reports errors from the lookup and from placing the order.
+        Try
+            Response.Errors.Add(PlacePreparedOrderCopy(Response.Data).Errors)
+        Catch ex As Exception
+            Response.Errors.Add(ex)
+        End Try
 
         Return Response
     End Function
@@ -82,25 +85,33 @@ Partial Public NotInheritable Class OrderApplication
 
         Response.Data = New Order
         Response.Data.CopyFrom(r.Data)
-        PlacePreparedOrder(Response.Data)
+        Try
+            Response.Errors.Add(PlacePreparedOrderCopy(Response.Data).Errors)
+        Catch ex As Exception
+            Response.Errors.Add(ex)
+        End Try
 
         Return Response
     End Function
 
     Sub PlacePreparedOrder(ByVal o As Order) Implements IAddInOrderApplicationInterface.PlacePreparedOrder
         Try
-            ' The caller's order is copied, so the status and Message set below never change it.
-            Dim no As New Order
-            no.CopyFrom(o)
-            no.orderStatus = Abstracts.OrderBase.EnumOrderStatus.AddedToOrderQue
-            ' Message holds the prepared-order name that GetPreparedOrderByName matches on. It is
-            ' cleared so the placed order does not carry that name.
-            no.Message = Nothing
-            PlaceOrder(no)
+            PlacePreparedOrderCopy(o)
         Catch ex As Exception
 
         End Try
     End Sub
+
+    Private Function PlacePreparedOrderCopy(ByVal o As Order) As GenericResponse(Of Order)
+        ' The caller's order is copied, so the status and Message set below never change it.
+        Dim no As New Order
+        no.CopyFrom(o)
+        no.orderStatus = Abstracts.OrderBase.EnumOrderStatus.AddedToOrderQue
+        ' Message holds the prepared-order name that GetPreparedOrderByName matches on. It is
+        ' cleared so the placed order does not carry that name.
+        no.Message = Nothing
+        Return PlaceOrder(no)
+    End Function
 
     Function PlaceOrderIntoPreparedQueue(ByVal o As Order) As GenericResponse(Of Order) Implements IAddInOrderApplicationInterface.PlaceOrderIntoPreparedQueue
         Dim Response As New GenericResponse(Of Order)
