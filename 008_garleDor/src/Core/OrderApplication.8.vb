@@ -102,7 +102,7 @@ Namespace Core
                 pob = uhm.PendingOrderBehavior
             End If
             'CASE Scale
-            If QueOrder.HasOrders Then
+            If QueOrder.HasOrders AndAlso uhm IsNot Nothing Then
 
                 Select Case uhm.groupOrderType
                     Case OrderBaseSupersub.EnumGroupOrderType.OSO_Groups
@@ -467,7 +467,7 @@ Namespace Core
             ' This clears children marked during the loop, such as check orders already turned
             ' into sent copies.
             QueOrder.RemoveAllMarkedForRemoval()
-            Return Nothing
+            Return AssociatingNextOrderSucceeded
         End Function
 
 #End Region
