@@ -44,7 +44,7 @@ Namespace Core
 
 				' The first exception from a cancellation stops the remaining ones and is recorded
 				' in resp. Orders cancelled before it stay cancelled.
-				Master.DataManager.PoolOfOrderList(accountID).Items.Where(a).ForEach(Sub(h) CancelOrderInOrderList(DirectCast(h, Abstracts.OrderList)))
+				Master.DataManager.PoolOfOrderList(accountID).Items.Where(a).ForEach(Sub(h) resp.Errors.Add(CancelOrderInOrderList(DirectCast(h, Abstracts.OrderList)).Errors))
 
 			Catch ex As Exception
 				resp.AddError(ex)
@@ -506,7 +506,7 @@ Namespace Core
 						' The distance is the quote price minus the order price, signed. Example:
 						' Ask 10.50, limit 10.00, PriceDiff 0.25: 0.50 > 0.25, so MoreThan selects
 						' it. An order priced above the quote gives a negative distance. In the
-						' Equals branch the test is >=, so any distance of at least PriceDiff
+						' Equals branch the test is =, so only a distance of exactly PriceDiff
 						' matches.
 						Select Case t
 
@@ -517,16 +517,16 @@ Namespace Core
 									Select Case [From]
 
 										Case CommonShared.EnumQuotePriceType.Ask
-											Return (LastQuote.Ask - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal) >= PriceDiff
+											Return (LastQuote.Ask - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal) = PriceDiff
 
 										Case CommonShared.EnumQuotePriceType.AvgPrice
-											Return (Quote.GetAvgPrice(LastQuote) - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal >= PriceDiff)
+											Return (Quote.GetAvgPrice(LastQuote) - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal = PriceDiff)
 
 										Case CommonShared.EnumQuotePriceType.Bid
-											Return (LastQuote.Bid - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal >= PriceDiff)
+											Return (LastQuote.Bid - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal = PriceDiff)
 
 										Case CommonShared.EnumQuotePriceType.LastPrice
-											Return (LastQuote.LastPrice - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal >= PriceDiff)
+											Return (LastQuote.LastPrice - DirectCast(n, Abstracts.Order).limitPrice.ConvertToDecimal = PriceDiff)
 
 									End Select
 
@@ -537,16 +537,16 @@ Namespace Core
 									Select Case [From]
 
 										Case CommonShared.EnumQuotePriceType.Ask
-											Return (LastQuote.Ask - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal >= PriceDiff)
+											Return (LastQuote.Ask - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal = PriceDiff)
 
 										Case CommonShared.EnumQuotePriceType.AvgPrice
-											Return (Quote.GetAvgPrice(LastQuote) - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal >= PriceDiff)
+											Return (Quote.GetAvgPrice(LastQuote) - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal = PriceDiff)
 
 										Case CommonShared.EnumQuotePriceType.Bid
-											Return (LastQuote.Bid - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal >= PriceDiff)
+											Return (LastQuote.Bid - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal = PriceDiff)
 
 										Case CommonShared.EnumQuotePriceType.LastPrice
-											Return (LastQuote.LastPrice - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal >= PriceDiff)
+											Return (LastQuote.LastPrice - DirectCast(n, Abstracts.Order).stopPrice.ConvertToDecimal = PriceDiff)
 
 									End Select
 

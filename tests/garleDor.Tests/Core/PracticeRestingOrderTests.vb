@@ -47,4 +47,16 @@ Public Class PracticeRestingOrderTests
         Assert.Equal(OrderBase.EnumPriceType.SyntheticStop, o.priceType)
         Assert.Equal(0D, o.stopPrice)
     End Sub
+
+    <Fact>
+    Public Sub CancellingByAnEqualPriceDistanceCancelsOnlyTheRestingLimitAtThatDistance()
+        Dim m = NewMaster()
+        Dim acct = OrderBase.GetPracticeAccountIDShared()
+        PracticeFillTests.QueueBuy(m, acct, 20D, 20.2D, OrderBase.EnumPriceType.Limit, 5D, 0D)
+        PracticeFillTests.QueueBuy(m, acct, 20D, 20.2D, OrderBase.EnumPriceType.Limit, 10D, 0D)
+        m.Applications.Order.CancelByPrice(acct, 10.2D, CommonShared.EnumQuotePriceType.Ask, CommonShared.EnumOperatorTypes_One_Operator.equals, CommonShared.EnumOrderPriceType.LimitPrice)
+        Dim rows = m.DataManager.PoolOfOrderList(acct).Items.Cast(Of OrderList).ToList
+        Assert.True(rows.Single(Function(r) r.limitPrice = 10D).MarkedForRemoval)
+        Assert.False(rows.Single(Function(r) r.limitPrice = 5D).MarkedForRemoval)
+    End Sub
 End Class
