@@ -286,7 +286,7 @@ Partial Public NotInheritable Class OrderApplication
 
     Public Sub ProcessSpecialTaskPriorToSendingToMarket(o As Order) Implements IAddInOrderApplicationInterface.ProcessSpecialTaskPriorToSendingToMarket
         If o.IsFolder Then
-            If o.HasOrders Then
+            If Not o.HasOrders Then
             ElseIf o.Orders.Count = 1 Then
                 'garleDor Rule 7.4 (Decoupling Discrete Orders):
                 'If a discreet order is in a folder, it will be decoupled out on activation into a single standalone order and sent to market without the folder.
