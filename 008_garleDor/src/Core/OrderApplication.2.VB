@@ -125,7 +125,13 @@ Partial Public NotInheritable Class OrderApplication
         Catch
         End Try
 
-        CalculateWinLoss(A)
+        ' A failed calculation raises no update and keeps the request for the next pass; the
+        ' other accounts' requests still run.
+        Try
+            CalculateWinLoss(A)
+        Catch
+            Return
+        End Try
         Try
             _IntradayRequest.Remove(A)
         Catch

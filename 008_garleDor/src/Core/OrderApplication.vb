@@ -172,7 +172,7 @@ Partial Public NotInheritable Class OrderApplication
 
             End If
         Catch ex As Exception
-
+            Throw
         End Try
         Return Values
     End Function
