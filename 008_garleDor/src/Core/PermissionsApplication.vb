@@ -22,6 +22,8 @@ Namespace Core
         Public Delegate Sub OnRemotePermissionAppliedEventHandler(ByVal permissionRequest As PermissionRequest, ByVal t As PermissionsApplication.EnumPermissionPolicy)
         Public Event OnRemotePermissionApplied As OnRemotePermissionAppliedEventHandler
 
+        Private Shared ReadOnly _itemsLock As New Object
+
         Public Delegate Sub OnPermissionRequestTimeOutEventHandler(p1 As String)
         Public Event OnPermissionRequestTimeOut As OnPermissionRequestTimeOutEventHandler
 
@@ -57,7 +59,9 @@ Namespace Core
 
             ' The request is stored before OnRequest is raised, so handlers find it in Items. It
             ' is saved only after the e-mail has been sent.
-            Items.Add(r)
+            SyncLock _itemsLock
+                Items.Add(r)
+            End SyncLock
 
             RaiseEvent OnRequest(r)
 
@@ -67,7 +71,9 @@ Namespace Core
 
             Master.Applications.Messaging.AlertActivity(ActivityEvent.EnumActivityEventType.PermissionRequested)
 
-            SaveItems()
+            SyncLock _itemsLock
+                SaveItems()
+            End SyncLock
 
         End Sub
 
@@ -83,21 +89,23 @@ Namespace Core
 
             ' Matched by ItemGUID. A request that is no longer in Items is skipped, and the list
             ' is saved anyway.
-            Dim i = Items.Where(Function(o) o.ItemGUID = d.ItemGUID).FirstOrDefault
+            SyncLock _itemsLock
+                Dim i = Items.Where(Function(o) o.ItemGUID = d.ItemGUID).FirstOrDefault
 
-            If i IsNot Nothing Then
+                If i IsNot Nothing Then
 
-                Items.Remove(i)
+                    Items.Remove(i)
 
-            End If
+                End If
 
-            SaveItems()
+                SaveItems()
 
-            If _PermissionWorkerItems IsNot Nothing Then
-                ' Stops every poller for the same AlertSourceID, so an answer from one e-mail ends
-                ' polling for all of them. ToList makes the loop run over a snapshot.
-                _PermissionWorkerItems.ToList.ForEach(Sub(o) If o.OrignalRequest.AlertSourceID = d.AlertSourceID Then o.StopProcess())
-            End If
+                If _PermissionWorkerItems IsNot Nothing Then
+                    ' Stops every poller for the same AlertSourceID, so an answer from one e-mail ends
+                    ' polling for all of them. ToList makes the loop run over a snapshot.
+                    _PermissionWorkerItems.ToList.ForEach(Sub(o) If o.OrignalRequest.AlertSourceID = d.AlertSourceID Then o.StopProcess())
+                End If
+            End SyncLock
 
             If e Then
                 Master.Applications.Messaging.AlertActivity(ActivityEvent.EnumActivityEventType.PermissionGranted)
@@ -141,7 +149,9 @@ Namespace Core
             ' download's time adds to this, because the clock is stopped while downloading.
             Dim worker As New PermissionWorkerItem With {.URL = url & "&P=2", .Attempts = 36, .Parent = Me}
             worker.Clock.Interval = 5000
-            PermissionWorkerItems.Add(worker)
+            SyncLock _itemsLock
+                PermissionWorkerItems.Add(worker)
+            End SyncLock
             worker.Start()
 
             ' This is set after Start. The first reply can only arrive after the 5-second
@@ -178,16 +188,18 @@ Namespace Core
         End Sub
 
         Public Sub RemoveExipredPermissionWorkerItems()
-            If _PermissionWorkerItems IsNot Nothing Then
-                ' A copy is enumerated because items are removed from the list inside the loop.
-                _PermissionWorkerItems.ToList.ForEach(
-                    Sub(w As PermissionWorkerItem)
-                        If w.IsExpired Then
-                            w.Dispose()
-                            _PermissionWorkerItems.Remove(w)
-                        End If
-                    End Sub)
-            End If
+            SyncLock _itemsLock
+                If _PermissionWorkerItems IsNot Nothing Then
+                    ' A copy is enumerated because items are removed from the list inside the loop.
+                    _PermissionWorkerItems.ToList.ForEach(
+                        Sub(w As PermissionWorkerItem)
+                            If w.IsExpired Then
+                                w.Dispose()
+                                _PermissionWorkerItems.Remove(w)
+                            End If
+                        End Sub)
+                End If
+            End SyncLock
         End Sub
 
         Public Sub TimedOut(o As ICanRequirePermission)
