@@ -1093,6 +1093,7 @@ Namespace Core
                 Response.Errors.Add("Robot not found : " & RobotGUID)
             Else
                 r.Dock()
+                Response.Data = True
             End If
 
             Return Response
