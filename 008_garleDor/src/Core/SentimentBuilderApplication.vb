@@ -499,7 +499,13 @@ Namespace Core
         Friend Function GetSentimentEvents(ByVal SelectedCategories As List(Of Abstracts.SentimentCategory)) As DataTable
             Dim sSQL As String
             sSQL = String.Format("Select * FROM    SentimentItem ", String.Empty)
-            Return GetData(sSQL)
+            Dim db As DataTable = GetData(sSQL)
+            ' With categories selected, only their events (SentimentGUID) are kept.
+            If db IsNot Nothing AndAlso SelectedCategories IsNot Nothing AndAlso SelectedCategories.Count > 0 Then
+                Dim CategoryGUIDs = SelectedCategories.Select(Function(c) c.ItemGUID).ToList
+                db.Select().Where(Function(r) Not CategoryGUIDs.Contains(r("SentimentGUID").ToString, StringComparer.OrdinalIgnoreCase)).ToList.ForEach(Sub(r) db.Rows.Remove(r))
+            End If
+            Return db
         End Function
 
         Public Function LoadEvents(ByVal SelectedCategories As List(Of Abstracts.SentimentCategory)) As List(Of Abstracts.SentimentEvent)
