@@ -275,7 +275,11 @@ Namespace Core
             End Try
 
 
-            ts = b.GetTypes()
+            Try
+                ts = b.GetTypes()
+            Catch ex As Exception
+                Return
+            End Try
 
             Dim ivarImplType = GetType(IgarleDorAddin)
 
@@ -358,11 +362,10 @@ Namespace Core
 
 
                 Master.ReportStatus("Loading Addins")
-                Dim Folders As List(Of String) = GetAllAddinFolders()
+                Dim Folders As List(Of String) = GetAllAddinFolders().Where(Function(f) IO.Directory.Exists(f)).ToList
 
-                ' An exception from any folder, such as one that does not exist, ends the whole
-                ' scan. In that case OnLoadAddinsComplete is not raised and the status text is not
-                ' cleared.
+                ' Folders that do not exist are skipped. Any other exception ends the whole scan,
+                ' but OnLoadAddinsComplete is still raised and the status text is cleared.
                 For Each Folder In Folders
                     ' Only the immediate subfolders of each configured folder are searched. Files
                     ' placed directly in the folder or nested deeper are not found. Compiled files
@@ -399,6 +402,8 @@ Namespace Core
                 RaiseEvent OnLoadAddinsComplete()
                 Master.ReportStatus("")
             Catch ex As Exception
+                RaiseEvent OnLoadAddinsComplete()
+                Master.ReportStatus("")
             End Try
 
 
@@ -729,6 +734,7 @@ Namespace Core
 
         Public Function GetAddinInputObject(a As AddinClassInfo) As InputSuperBase
             Dim obj = LoadAddin(a)
+            If obj Is Nothing Then Return Nothing
 
             ' Picks a public method that returns an OutputBase-derived type and takes exactly one
             ' InputBase- or InputSuperBase-derived parameter. GetMethods returns methods in no
@@ -837,11 +843,13 @@ Namespace Core
                 o.CustomTrigger.DataSourceContext.CopyFrom(Master.DataSourceContext)
                 CType(c.AddinSolution, TriggerBase).SetDataSourceContext(Master.DataSourceContext)
                 Try
-                    ' When GetData throws, DataOutput keeps the empty TriggerOutput made at the
+                    ' When GetData throws, the error is added to the TriggerOutput made at the
                     ' top. The Nothing check below covers only a GetData result of Nothing.
                     DataOutput = CType(c.AddinSolution.GetData(c.Input), TriggerOutput)
 
-                Catch
+                Catch ex As Exception
+                    DataOutput.Errors.Add(ex.Message)
+                    Return DataOutput
                 End Try
 
                 If DataOutput Is Nothing Then
@@ -1080,7 +1088,7 @@ Namespace Core
                 If FoundModule Is Nothing AndAlso .HasCancelConditions Then
 
                     For Each i In .CancelConditions
-                        FoundModule = i.FindModuleByName(e.OrderReference, .Conditions.ToList, e.ModuleName)
+                        FoundModule = i.FindModuleByName(e.OrderReference, .CancelConditions.ToList, e.ModuleName)
 
                         If FoundModule IsNot Nothing Then
 
