@@ -50,8 +50,8 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
                 Dim TotalCore = (From w In DD.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing AndAlso w.IsBusy, 1, 0)).Sum
                 Dim runningcore = (From w In DD.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing, 1, 0)).Sum
 
-                .Add(New SystemStateReportItem("Total Core Processes", TotalCore))
-                .Add(New SystemStateReportItem("Core Processes Running", runningcore))
+                .Add(New SystemStateReportItem("Total Core Processes", runningcore))
+                .Add(New SystemStateReportItem("Core Processes Running", TotalCore))
 
                 ' This item appears only when some non-null worker is idle, and its value is
                 ' always positive. In the example above it is 1.
