@@ -40,8 +40,10 @@ Public NotInheritable Class CustomListFromStringComboxSelectedIndexConvertor
 		If value Is Nothing Then Return Nothing
 		If parameter Is Nothing Then Return Nothing
 
-		' Returns the Tag at the selected index. -1 or an out-of-range index throws.
-		Return CType(CType(parameter, ComboBox).Items.Item(CType(value, Int32)), ComboBoxItem).Tag
+		' Returns the Tag at the selected index. -1 returns Nothing; an out-of-range index throws.
+		Dim _Index As Int32 = CType(value, Int32)
+		If _Index < 0 Then Return Nothing
+		Return CType(CType(parameter, ComboBox).Items.Item(_Index), ComboBoxItem).Tag
 	End Function
 
 End Class

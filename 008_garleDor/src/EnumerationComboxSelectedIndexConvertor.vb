@@ -21,8 +21,9 @@ Public NotInheritable Class EnumerationComboxSelectedIndexConvertor
 
 	Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
 		If value Is Nothing Then Return Nothing
-		' The index picks the name from the same GetNames order that Convert uses. An index
-		' outside the names, such as -1 when nothing is selected, throws.
+		' The index picks the name from the same GetNames order that Convert uses. -1, when
+		' nothing is selected, returns Nothing; an index past the names throws.
+		If CType(value, Int32) < 0 Then Return Nothing
 		Return [Enum].Parse(PropertyType, [Enum].GetNames(PropertyType)(CType(value, Int32)), True)
 	End Function
 End Class
