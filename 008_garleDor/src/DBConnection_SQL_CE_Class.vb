@@ -177,15 +177,16 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
 
     Public Shared Function FieldExist(tblName As String, fldName As String, cnnStr As String) As Boolean
 
-        Dim ConSQL15 As New SqlCeConnection(cnnStr)
+        Using ConSQL15 As New SqlCeConnection(cnnStr)
         ConSQL15.Open()
 
         Dim dbTable As New DataTable
         ' TOP 1 is only there to get the column list. Fill still creates the columns when the
         ' table has no rows. A missing table throws.
         Dim strSQL As String = "Select TOP 1 * from " & tblName
-        Dim dbAdapter As New SqlCeDataAdapter(strSQL, ConSQL15)
+        Using dbAdapter As New SqlCeDataAdapter(strSQL, ConSQL15)
         dbAdapter.Fill(dbTable)
+        End Using
 
         Dim i As Integer = dbTable.Columns.IndexOf(fldName)
 
@@ -200,6 +201,7 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
         ConSQL15.Close()
         ConSQL15.Dispose()
         Return Tesult
+        End Using
 
     End Function
 
@@ -219,6 +221,7 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
                             'Create a Normal connection and command
                             Dim con As New SqlCeConnection(GetSQLConnectionString(Me.DBLocation, Me.DBPwd))
                             Dim cmd As New SqlCeCommand(Me.SQL, con)
+                            Try
                             con.Open()
 
                             'If data is expected to be returned then retrieve the data using datasets, data tables or data adapters
@@ -232,6 +235,8 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
                             Dim sqlAdp As New SqlCeDataAdapter(cmd)
                             Dim dt As New DataSet
                             sqlAdp.Fill(dt)
+                            Me.m_DBDataSet = dt
+                            Me.m_DBDataAdapter = sqlAdp
                             sqlAdp = Nothing
                             cmd = Nothing
                             con.Close()
@@ -244,8 +249,8 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
                                     ' connection string.
                                     Me.m_DBDataAdapter = New SqlCeDataAdapter(Me.SQL, Me.GetConnectionString)
                                 Case EnumDataReturnType.EnumDataReturnType_DataSet
-                                    ' This path returns its own DataSet. The DataSet property
-                                    ' keeps whatever it held before.
+                                    ' This path returns the DataSet it filled, which the DataSet
+                                    ' property also holds.
                                     Return dt
                                 Case EnumDataReturnType.EnumDataReturnType_DataTable
                                     If dt IsNot Nothing Then
@@ -254,6 +259,10 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
                                         Return Nothing
                                     End If
                             End Select
+                            Finally
+                                If cmd IsNot Nothing Then cmd.Dispose()
+                                If con IsNot Nothing Then con.Dispose()
+                            End Try
 
                         Case Else
                             Me.m_DBDataAdapter = New SqlCeDataAdapter(Me.SQL, Me.GetConnectionString)
@@ -393,7 +402,7 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
         Try
             oDataAdapter.Update(oDataTable)
        Catch ex As Exception
-            FallDB(ex, "Insert(ByRef oDataAdapter As OleDb.OleDbDataAdapter, ByRef oDataTable As DataTable) - oDataAdapter.Update(oDataTable) " & oDataAdapter.InsertCommand.CommandText)
+            FallDB(ex, "Insert(ByRef oDataAdapter As OleDb.OleDbDataAdapter, ByRef oDataTable As DataTable) - oDataAdapter.Update(oDataTable) " & If(oDataAdapter.InsertCommand Is Nothing, "", oDataAdapter.InsertCommand.CommandText))
         End Try
 
 
@@ -418,7 +427,7 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
         Try
             oDataAdapter.Update(oDataTable)
         Catch ex As Exception
-            FallDB(ex, "Update(ByRef oDataAdapter As OleDb.OleDbDataAdapter, ByRef oDataTable As DataTable) - oDataAdapter.Update(oDataTable) " & oDataAdapter.InsertCommand.CommandText)
+            FallDB(ex, "Update(ByRef oDataAdapter As OleDb.OleDbDataAdapter, ByRef oDataTable As DataTable) - oDataAdapter.Update(oDataTable) " & If(oDataAdapter.InsertCommand Is Nothing, "", oDataAdapter.InsertCommand.CommandText))
         End Try
     End Sub
 
