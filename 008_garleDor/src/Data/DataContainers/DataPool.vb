@@ -220,6 +220,7 @@ Public NotInheritable Class DataPool
     ''' Captured from the thread that constructs the pool. It is Nothing when that thread has no WPF
     ''' dispatcher.
     ''' </summary>
+    <NonSerialized()>
     Private Dispatcher As Windows.Threading.Dispatcher = System.Windows.Threading.Dispatcher.FromThread(Thread.CurrentThread)
     Private Sub AddThreadSafe(ByVal r As BaseAbstract)
         Me.Items.Add(r)
@@ -327,9 +328,7 @@ Public NotInheritable Class DataPool
     Public Function UpdateIfExist(ByVal l As System.Collections.ObjectModel.ObservableCollection(Of SubscriptionObject)) As Boolean
         Dim nbrFound As Boolean = False
         For Each O As SubscriptionObject In l
-            If nbrFound = False Then
-                If Me.UpdateIfExist(O) Then nbrFound = True
-            End If
+            If Me.UpdateIfExist(O) Then nbrFound = True
         Next
         Return nbrFound
     End Function
