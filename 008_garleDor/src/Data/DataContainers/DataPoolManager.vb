@@ -313,8 +313,8 @@ Public NotInheritable Class DataPoolManager
     End Property
 
     ''' <summary>
-    ''' Every exception in here is swallowed, so a failing update leaves the pools as they were and
-    ''' is not reported.
+    ''' Every exception in here is logged and not rethrown, so a failing update leaves the pools as
+    ''' they were.
     ''' </summary>
     Public Sub ProcessDataFromProvider(ByVal e As DataRouter)
         Try
@@ -355,8 +355,8 @@ Public NotInheritable Class DataPoolManager
             End Select
 
 
-        Catch
-
+        Catch ex As Exception
+            Master.Applications.Monitor.LogEvent(New LogEvent("ProcessDataFromProvider", e?.ServicePath & " - " & ex.Message & " - " & ex.StackTrace, " Error", Master.DataSourceContext.Route.ToString, BaseMonitoring.EnumRecordStyle.DontCare, "ProcessDataFromProvider10001"))
         End Try
 
     End Sub
@@ -475,10 +475,13 @@ Public NotInheritable Class DataPoolManager
                     GetMaster.Applications.Robot.SaveItems()
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            Master.Applications.Monitor.LogEvent(New LogEvent("Update (RobotGroupRoot)", ex.Message & " - " & ex.StackTrace, " Error", Master.DataSourceContext.Route.ToString, BaseMonitoring.EnumRecordStyle.DontCare, "UpdateRobotGroupRoot10001"))
+            myNewGroup.Locked = False
+            Exit Sub
         End Try
-        ' Runs after success, after a swallowed exception and when rg is Nothing. The root always
-        ' ends clean and unlocked, even when the save did not happen.
+        ' Runs after success and when rg is Nothing. After an exception the root is only unlocked
+        ' and keeps its unsaved changes.
         myNewGroup.MarkAsClean()
         myNewGroup.Locked = False
     End Sub
@@ -531,10 +534,12 @@ Public NotInheritable Class DataPoolManager
                         lastL = 5
                     End If
 
-                    ' A failed reply resubmits the original order. A successful one is passed on
-                    ' with the original order.
+                    ' A failed reply resubmits the original request when it is an Order. A
+                    ' successful one is passed on with the original order.
                     If dr.HasErrors Then
-                        GetMaster.Applications.Order.ResumbitFailedOrder(CType(dr.OriginalRequestObject, Order))
+                        If TypeOf dr.OriginalRequestObject Is Order Then
+                            GetMaster.Applications.Order.ResumbitFailedOrder(CType(dr.OriginalRequestObject, Order))
+                        End If
                         lastL = 6
                     Else
                         GetMaster.Applications.Order.ProcessOrderResponseWithOriginalOrder(CType(dr.Data, OrderList), CType(dr.OriginalRequestObject, OrderBase))
@@ -798,8 +803,8 @@ Public NotInheritable Class DataPoolManager
     End Sub
     ''' <summary>
     ''' e is taken as the full position list of one account, split by broker. Positions in the pool
-    ''' from other brokers in the same account are left as they are. Every exception is swallowed,
-    ''' so a failure part way leaves the pool partly merged.
+    ''' from other brokers in the same account are left as they are. Every exception is logged and
+    ''' the pool is notified, though a failure part way leaves the pool partly merged.
     ''' </summary>
     Public Sub Update(ByVal e As IEnumerable(Of AccountPosition), ByVal r As AccountPositionRequest)
         'e should contain all the same account positions by Account of the request
@@ -874,8 +879,11 @@ Public NotInheritable Class DataPoolManager
 
             End If
 
-        Catch
-
+        Catch ex As Exception
+            Master.Applications.Monitor.LogEvent(New LogEvent("Update (AccountPosition)", ex.Message & " - " & ex.StackTrace, " Error", Master.DataSourceContext.Route.ToString, BaseMonitoring.EnumRecordStyle.DontCare, "UpdateAccountPosition10001"))
+            If r IsNot Nothing Then
+                PoolOfAccountPositions(r.accountID).NotifyEndUpdate()
+            End If
         End Try
     End Sub
     Private Sub BindOptionChainToAccountPosition(ByVal d As DataPool)
