@@ -54,10 +54,6 @@ Namespace Data.DataContainers
             If CommittingChanges Then Return
             CommittingChanges = True
             Dim Committed As Boolean = False
-            If ItemMarkedForRemoval Then
-                Committed = True
-                RemoveAllMarkedForRemoval()
-            End If
             ' Reads the field, not the property, so an empty queue is not created just to be
             ' checked.
             If _ItemsAdding IsNot Nothing AndAlso _ItemsAdding.Count > 0 Then
@@ -75,6 +71,10 @@ Namespace Data.DataContainers
                     End Try
                 Loop
                 Committed = True
+            End If
+            If ItemMarkedForRemoval Then
+                Committed = True
+                RemoveAllMarkedForRemoval()
             End If
             CommittingChanges = False
             If Committed Then NotifyEndUpdate()
@@ -100,6 +100,7 @@ Namespace Data.DataContainers
             Try
                 Try
                     Me.Items.Where(Function(o) o?.ItemGUID = ItemGUID).ToList.ForEach(Sub(o) o.MarkForRemoval)
+                    ItemMarkedForRemoval = True
                 Catch
                 End Try
             Catch
@@ -242,9 +243,9 @@ Namespace Data.DataContainers
         End Sub
 
         Private Sub _RemoveItem(A As T)
-            ' Removes from Items directly rather than through this class's Remove, which would
+            ' Removes through the base Remove rather than through this class's Remove, which would
             ' only mark the item again while the collection is busy.
-            Me.Items.Remove(A)
+            MyBase.Remove(A)
         End Sub
 
     End Class
