@@ -146,8 +146,8 @@ Public NotInheritable Class DataForm
                     ClearForm()
                     _ObjectTag = Nothing
                 Else
+                    Me.ProcessObject(value)
                     _ObjectTag = value
-                    Me.ProcessObject(_ObjectTag)
 
                 End If
             Else
@@ -254,6 +254,11 @@ Public NotInheritable Class DataForm
             DisplayMode = EnumDisplay.NoneSelected
         Else
             DeSelectAll()
+            HandleDataFormBindingSwitch(_ObjectTag, False)
+            HandleReferenceValidateOfExistenceSwitch(_ObjectTag, False)
+            HandleRedrawRequests(_ObjectTag, False)
+            HandleOnRequestFormLevelImageRedraw(_ObjectTag, False)
+            HandleFormAddinContextRequests(_ObjectTag, False)
             _ObjectTag = l
             _IsBaseSetupInterface = TypeOf l Is IGenerateDataFormDisplayRules
             _ContainsIDataFormDisplayImagePerForm = TypeOf l Is IDataFormDisplayImagePerForm
@@ -1022,8 +1027,8 @@ Public NotInheritable Class DataForm
                     End Try
                 End If
                 Try
-                    CType(thiscontrol, ComboBox).SelectedValue =
-                        GetNFLData(d, prp.Name)
+                    Dim _stored As Object = GetNFLData(d, prp.Name)
+                    If _stored IsNot Nothing Then CType(thiscontrol, ComboBox).SelectedItem = CType(thiscontrol, ComboBox).Items.Cast(Of ComboBoxItem).FirstOrDefault(Function(i) Object.Equals(i.Tag, CInt(_stored)))
                 Catch
 
                 End Try
@@ -1826,10 +1831,10 @@ Public NotInheritable Class DataForm
     ''' </summary>
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
         ClearCustomBindingPivotList()
-        ClearPropertyInfoShellCollection()
         DisplayTriggers?.Clear()
         TriggerMenu?.Clear()
         ClearForm()
+        ClearPropertyInfoShellCollection()
         HandleDataFormBindingSwitch(_ObjectTag, False)
         HandleReferenceValidateOfExistenceSwitch(_ObjectTag, False)
         HandleRedrawRequests(_ObjectTag, False)
