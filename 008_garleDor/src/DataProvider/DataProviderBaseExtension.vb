@@ -157,14 +157,16 @@ Public MustInherit Class DataProviderBaseExtension
             If e.Cancelled = True Then
 
             ElseIf e.Error IsNot Nothing Then
+                System.Diagnostics.Trace.TraceError(e.Error.ToString())
 
             ElseIf e.Result IsNot Nothing Then
 
-                ' Only a completed result with a value is forwarded. Cancelled and failed runs are
-                ' dropped.
+                ' Only a completed result with a value is forwarded. Cancelled runs are dropped and
+                ' failed runs are traced.
                 Master.DataManager.ProcessDataFromProvider(e.Result)
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
     Protected Overridable Function MinRequestTime(t As EnumServicesTypes) As Integer
