@@ -455,13 +455,14 @@ Namespace DataProvider
 
                                     End Select
 
+                                    If _SaveOrderHistory Then DataAfterWhere.MarkForRemoval()
                                     Master.Applications.Monitor.LogEvent(New LogEvent($"{mBroker.AddinInfo.Title} : Cancel Order Failed", _Response.ResponseStatus.Description, "Cancel Order Failure", Master.DataSourceContext.Route.ToString, BaseMonitoring.EnumRecordStyle.PopUp, DataAfterWhere.orderID))
 
                             End Select
 
                             ' Purges the account's cancel pool right after the outcome. A
-                            ' successful cancel is gone before the next round, while a rejected
-                            ' one is not marked and stays.
+                            ' successful or rejected cancel is gone before the next round, while
+                            ' a failed one with retries left is not marked and stays.
                             Master.DataManager.PoolsByAccount(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel, DataAfterWhere.accountID).Items.RemoveAllMarkedForRemoval()
 
                             If _SaveOrderHistory Then
@@ -723,11 +724,10 @@ Namespace DataProvider
                                     Dim _Temp As List(Of Quote) = QuoteList.Except(_CachedQuoteList).ToList
 
                                     ' While streaming with a non-empty cache, a round that finds
-                                    ' at most one quote outside the cache is skipped. Example: 10
-                                    ' cached and 11 in the pool gives one new quote, so nothing is
-                                    ' sent; 12 in the pool gives two, so those two are sent and
-                                    ' the cache becomes all 12.
-                                    If (_IsStreaming AndAlso _CachedQuoteList.Count <> 0) AndAlso _Temp.Count <= 1 Then
+                                    ' no quote outside the cache is skipped. Example: 10 cached
+                                    ' and 11 in the pool gives one new quote, so that one is sent
+                                    ' and the cache becomes all 11.
+                                    If (_IsStreaming AndAlso _CachedQuoteList.Count <> 0) AndAlso _Temp.Count = 0 Then
                                         IsLastStreamingEquityQuotes = False
                                     Else
                                         IsLastStreamingEquityQuotes = True
