@@ -531,9 +531,8 @@ Public NotInheritable Class EtradeDataProvider
 
             End Select
 
-            ' The request helper is disposed before the reply is parsed; only the string is used
+            ' The request helper is disposed in the Finally below; only the string is used
             ' afterwards.
-            req.Dispose()
 
             Try
                 ' In VB, comparing with Nothing treats an empty string as equal. An empty reply is
@@ -560,10 +559,12 @@ Public NotInheritable Class EtradeDataProvider
 
                 End If
             Catch ex As Exception
-
+                e.Cancel = True
             End Try
         Catch ex As Exception
 
+        Finally
+            req.Dispose()
         End Try
 
     End Sub
@@ -1032,7 +1033,7 @@ Public NotInheritable Class EtradeDataProvider
         If String.IsNullOrEmpty(company) Then
             Throw New ArgumentNullException("company cannot be empty")
         Else
-            resource_url &= "?company=" & company
+            resource_url &= "?company=" & OAuthBase.UrlEncode(company)
         End If
 
         ' Only EQ, ETF, MF or INDX are accepted. An empty type throws ArgumentNullException; any
