@@ -116,7 +116,7 @@ Namespace DataProvider
         ''' Reads the mapping file from the process directory. If it cannot be read, a sample FUT
         ''' mapping is written and saved so the file exists for the watcher below. Otherwise the
         ''' list is replaced by the file's entries. Exceptions are swallowed, and an error mid-read
-        ''' leaves only the entries read so far.
+        ''' keeps the previous entries.
         ''' </summary>
         Private Sub LoadSymbolConversionMap()
             Const SymbolConversionMap As String = "InteractiveBrokers.SymbolMappings.xml"
@@ -137,7 +137,7 @@ Namespace DataProvider
 
                     Master.Applications.IO.SaveStore(SymbolConversionMap, Addin.AddInSystemInfoApplication.EnumSubDirectory.Process_Dir, _SymbolMappings)
                 Else
-                    _SymbolMappings.Clear()
+                    Dim newMappings As New List(Of SymbolMapping)
                     ' Each child of the first element is one mapping, and that child's first
                     ' element holds the saved IBApi.Contract.
                     Dim T = res.Document.Elements.FirstOrDefault
@@ -146,9 +146,10 @@ Namespace DataProvider
                             Dim MySBA As New SymbolMapping(itm)
                             MySBA.DataObject = New IBApi.Contract
                             MySBA.Load(itm.Elements.First, MySBA.DataObject)
-                            _SymbolMappings.Add(MySBA)
+                            newMappings.Add(MySBA)
                         Next
                     End If
+                    _SymbolMappings = newMappings
                 End If
             Catch ex As Exception
             End Try
@@ -806,7 +807,7 @@ Namespace DataProvider
                 Case HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_15
                     Return "FifteenMinutes"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.MiniTick_30
-                    Return "FifteenMinutes"
+                    Return "HalfHour"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.Hourly_60
                     Return "OneHour"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.Daily_1
@@ -861,7 +862,7 @@ Namespace DataProvider
                 Case OrderBase.EnumPriceType.Stop_Limit
                     Return "STP LMT"
                 Case Else
-                    Return "Market"
+                    Return "MKT"
             End Select
         End Function
 
@@ -1106,7 +1107,7 @@ Namespace DataProvider
 
             l.ToList().ForEach(Sub(s)
                                    If ibClient.IsSubscribed(s) = False Then
-                                       id += 1
+                                       id = GetNextID()
                                        Dim contract = ToContract(s.Quote)
                                        ibClient.StarLOBDataRecord(id, contract, s.Depth)
                                    End If
