@@ -410,7 +410,7 @@ Namespace DataProvider
                         ' therefore needs the same router that built the request.
                         If dr.AdditionalParameters("Type") = "search" Then
                             Dim symbolsymbol = dr.AdditionalParameters("Symbol")
-                            Dim sent As List(Of String) = dr.Data
+                            Dim sent As List(Of String) = CType(dr.Data, List(Of Quote)).Select(Function(q As Quote) q.symbol).ToList
 
                             Dim symbolfound As Boolean
                             For Each row In obj("symbols")
@@ -547,9 +547,9 @@ Namespace DataProvider
                                 .qty = XMLNumericValue(row, "openQuantity", 0)
 
                                 .costBasis = XMLNumericValue(row, "totalCost", 0)
-                                ' Long or short is decided by the sign of averageEntryPrice alone.
+                                ' Long or short is decided by the sign of openQuantity alone.
                                 ' A negative value means short.
-                                .longOrShort = If(avgPrice < 0, AccountPosition.EnumLongShort.Short, AccountPosition.EnumLongShort.Long)
+                                .longOrShort = If(CDec(XMLNumericValue(row, "openQuantity", 0)) < 0, AccountPosition.EnumLongShort.Short, AccountPosition.EnumLongShort.Long)
 
                                 .PricePaid = XMLNumericValue(row, "averageEntryPrice", 0)
 
@@ -991,12 +991,12 @@ Namespace DataProvider
                     If optionChainSearch.Key Is Nothing Then
                         Master.Applications.Data.GetQuoteOrAdd(r.Quote.symbol)
                     Else
-                        ' Start and end use the sortable "s" format with a fixed -5:00 appended.
-                        ' The request times therefore have to be expressed in that offset already.
+                        ' Start and end use the sortable format with the Eastern offset of that date
+                        ' appended. The request times therefore have to be Eastern times already.
                         id = String.Format("/v1/markets/candles/{0}?startTime={1}&endTime={2}&interval={3}",
                                                        optionChainSearch.Value,
-                                                       r.StartTime.ToString("s") + "-5:00",
-                                                       r.EndTime.ToString("s") + "-5:00",
+                                                       FormatEasternTime(r.StartTime),
+                                                       FormatEasternTime(r.EndTime),
                                                        Get_TimeInTerval(r.Interval))
                     End If
 
@@ -1217,6 +1217,7 @@ Namespace DataProvider
 
                         Case DataPoolManager.EnumServicesSubTypes.Token_Refresh
                             ProcessTokenRefreshAccessTokenAsync()
+                            webClient.Dispose()
                             Return
 
                     End Select
@@ -1744,7 +1745,7 @@ Namespace DataProvider
                 Case HistQuoteDataBaseRequest.EnumBarInterval.FifteenMinutes
                     Return "FifteenMinutes"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.ThirtyMinutes
-                    Return "FifteenMinutes"
+                    Return "HalfHour"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.OneHour
                     Return "OneHour"
                 Case HistQuoteDataBaseRequest.EnumBarInterval.OneDay
@@ -1752,6 +1753,12 @@ Namespace DataProvider
 
             End Select
             Return "OneMinute"
+        End Function
+
+        Private Function FormatEasternTime(t As Date) As String
+            Dim d As Date = DateTime.SpecifyKind(t, DateTimeKind.Unspecified)
+            Dim offset As TimeSpan = TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time").GetUtcOffset(d)
+            Return New DateTimeOffset(d, offset).ToString("yyyy'-'MM'-'dd'T'HH':'mm':'sszzz", InvariantCulture)
         End Function
 
         ''' <summary>
@@ -2043,7 +2050,7 @@ Namespace DataProvider
                     Return OrderBase.EnumOrderStatus.Expired
 
                 Case "Queued"
-                    Return OrderBase.EnumOrderStatus.Filled
+                    Return OrderBase.EnumOrderStatus.Pending
 
                 Case "Triggered"
                     Return OrderBase.EnumOrderStatus.Open
@@ -2127,8 +2134,8 @@ Namespace DataProvider
                     .stopPrice = XMLNumericValue(e, "stopPrice", 0)
 
                     .allOrNone = e("isAllOrNone")
-                    .orderExecutedTime = e("creationTime")
-                    .orderPlacedTime = e("updateTime")
+                    .orderExecutedTime = e("updateTime")
+                    .orderPlacedTime = e("creationTime")
 
 
 
