@@ -183,7 +183,7 @@ Public NotInheritable Class TradierDataProvider
                         Balances.BuyingPower.stock = GetValueByType(.Self, "stock_buying_power", 0)
                         Balances.BuyingPower.daytrading = GetValueByType(.Self, "stock_buying_power", 0)
                         Balances.BuyingPower.options = GetValueByType(.Self, "option_buying_power", 0)
-                        Balances.Securities.shortstocks = GetValueByType(b, "stock_short_value", 0)
+                        Balances.Securities.shortstocks = GetValueByType(.Self, "stock_short_value", 0)
                     End With
                 End If
                 With Balances
@@ -829,7 +829,7 @@ Public NotInheritable Class TradierDataProvider
 
         Select Case o.priceType
             Case [Order].EnumPriceType.LimitOnClose, [Order].EnumPriceType.LimitOnOpen, [Order].EnumPriceType.Limit_OnClose, [Order].EnumPriceType.Limit_OnOpen
-                params.Add("type", o.priceType.ToString.ToLower.Split("_"c)(1))
+                params.Add("type", o.priceType.ToString.ToLower.Replace("_", "").Substring("limit".Length))
                 params.Add("price", o.limitPrice)
 
             Case [Order].EnumPriceType.Stop 'stop
@@ -966,7 +966,7 @@ Public NotInheritable Class TradierDataProvider
                     ProcessBrokerResponse(e, Fullresponse, dr, servicesubtypes)
                 End If
             Catch ex As Exception
-
+                e.Cancel = True
             End Try
 
         Catch ex As Exception
@@ -1094,12 +1094,14 @@ Public NotInheritable Class TradierDataProvider
             Dim qlst As New List(Of StreamingObject(Of Quote))
             ' Iterating the concurrent queue gives a snapshot, and each pass dequeues one item.
             ' Items enqueued during the loop may stay for the next call.
-            For Each Q In StreamingEquityQue
-                StreamingQuoteItem = New StreamingObject(Of Quote)(New Quote)
-                If StreamingEquityQue.TryDequeue(StreamingQuoteItem) Then
-                    qlst.Add(StreamingQuoteItem)
-                End If
-            Next
+            SyncLock StreamingEquityQue
+                For Each Q In StreamingEquityQue
+                    StreamingQuoteItem = New StreamingObject(Of Quote)(New Quote)
+                    If StreamingEquityQue.TryDequeue(StreamingQuoteItem) Then
+                        qlst.Add(StreamingQuoteItem)
+                    End If
+                Next
+            End SyncLock
             If qlst.Count > 0 Then r.Data = qlst
             ' Success is reported only when queued updates existed. With an empty queue the status
             ' stays ProcessingError even though the stream was started.
@@ -1133,6 +1135,7 @@ Public NotInheritable Class TradierDataProvider
         End With
 
         v = w.UploadStringSync(b)
+        w.Dispose()
         If v.Result <> Nothing Then
             If v.Result.Contains("sessionid") Then
                 Dim xd = IOApplication.LoadFromTextToDocument(v.Result)
@@ -1267,20 +1270,23 @@ Public NotInheritable Class TradierDataProvider
         Dim symbolstrt As String = root.Element("symbol").Value
         ' Updates for a symbol already waiting in the queue are merged into that entry, so only
         ' one entry per symbol is queued between drains.
-        Dim pendingorQuote As StreamingObject(Of Quote) = StreamingEquityQue.Where(Function(d) d.Source.symbol = symbolstrt).FirstOrDefault
-        If pendingorQuote Is Nothing Then
-            pendingorQuote = New StreamingObject(Of Quote)(New Quote)
-            StreamingEquityQue.Enqueue(pendingorQuote)
-        End If
-        Dim propname As String
-        For Each subnode As XElement In root.Elements
-            propname = GetPropertyName(subnode)
-            If propname <> Nothing Then
-                ' Only elements named in GetPropertyName are applied, and their text is passed as
-                ' a string for SetPropertyByName to convert.
-                pendingorQuote.Source.SetPropertyByName(propname, ConvertNodeValue(subnode))
+        SyncLock StreamingEquityQue
+            Dim pendingorQuote As StreamingObject(Of Quote) = StreamingEquityQue.Where(Function(d) d.Source.symbol = symbolstrt).FirstOrDefault
+            Dim isNewQuote As Boolean = pendingorQuote Is Nothing
+            If isNewQuote Then
+                pendingorQuote = New StreamingObject(Of Quote)(New Quote)
             End If
-        Next
+            Dim propname As String
+            For Each subnode As XElement In root.Elements
+                propname = GetPropertyName(subnode)
+                If propname <> Nothing Then
+                    ' Only elements named in GetPropertyName are applied, and their text is passed as
+                    ' a string for SetPropertyByName to convert.
+                    pendingorQuote.Source.SetPropertyByName(propname, ConvertNodeValue(subnode))
+                End If
+            Next
+            If isNewQuote Then StreamingEquityQue.Enqueue(pendingorQuote)
+        End SyncLock
     End Sub
     Private Function GetPropertyName(fc As XElement) As String
         Dim propName As String = fc.Name.LocalName
