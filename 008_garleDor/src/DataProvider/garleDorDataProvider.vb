@@ -26,6 +26,7 @@ Namespace DataProvider
         Dim _SupportedServicesMapping As List(Of ProviderServicesMap)
 
         Dim LastIndexRequest As DateTime = DateTime.MinValue
+        <NonSerialized>
         Dim w As New WebClient
 
         Public Sub New()
@@ -142,6 +143,7 @@ Namespace DataProvider
 
                     End If
                 Catch ex As Exception
+                    e.Cancel = True
                 End Try
 
 
@@ -297,6 +299,7 @@ Namespace DataProvider
             ' HtmlAgilityPack returns Nothing rather than an empty collection when no span
             ' matches. The lookups below need at least one span.
             Dim nd = l.DocumentNode.SelectNodes("//span")
+            If nd Is Nothing Then Return
             ' The first symbol match wins. If the symbol matches none of the three, q is left
             ' unchanged.
             Select Case True
@@ -348,6 +351,7 @@ Namespace DataProvider
                 Try
                     ' A failed download leaves m as Nothing. PopulateQuoteGOOGJSON then returns at
                     ' once and the caller gets an empty list.
+                    If w Is Nothing Then w = New WebClient
                     m = w.DownloadString(u)
                 Catch ex As Exception
                 End Try
