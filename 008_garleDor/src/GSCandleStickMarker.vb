@@ -17,6 +17,7 @@ Public NotInheritable Class GSCandleStickMarker
     End Sub
 
     Protected Overrides Sub OnPropertyChanged(ByVal e As DependencyPropertyChangedEventArgs)
+        MyBase.OnPropertyChanged(e)
 
 
     End Sub
