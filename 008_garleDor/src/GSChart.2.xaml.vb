@@ -62,9 +62,10 @@ Partial Public Class GSChart
         With Me
             If e Is Nothing Then Exit Sub
 
-            ' IsLoading stays True for the whole restore and is set back only after the last
-            ' strategy group loads.
+            ' IsLoading stays True for the whole restore and is set back once it ends, whether it
+            ' completes or fails.
             Me.IsLoading = True
+            Try
 
             Charts.LoadByKey(e, "ChartCFG")
             With Me
@@ -90,7 +91,9 @@ Partial Public Class GSChart
             LoadStrategyLayout(e, StrategyPatterns, NameOf(StrategyPatterns))
             LoadStrategyLayout(e, StrategyPriceLevels, NameOf(StrategyPriceLevels))
 
-            Me.IsLoading = False
+            Finally
+                Me.IsLoading = False
+            End Try
         End With
     End Sub
 
