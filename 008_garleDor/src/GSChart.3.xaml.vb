@@ -298,10 +298,10 @@ Partial Public Class GSChart
 
     Private Sub YAxisPrice_SizeChanged(sender As Object, e As SizeChangedEventArgs)
 
-        ' The volume axis width is not part of the maximum, but it still gets the shared
+        ' The volume axis width is part of the maximum too, and all three axes get the shared
         ' minimum. MinWidth only grows here, so all three panes keep their plot areas lined
         ' up.
-        Dim newWidth = Math.Max(YAxisPrice.ActualWidth, YAxisTechnical.ActualWidth)
+        Dim newWidth = Math.Max(Math.Max(YAxisPrice.ActualWidth, YAxisTechnical.ActualWidth), YAxisVolume.ActualWidth)
 
         If newWidth > YAxisPrice.ActualWidth Then YAxisPrice.MinWidth = newWidth
         If newWidth > YAxisTechnical.ActualWidth Then YAxisTechnical.MinWidth = newWidth
