@@ -251,6 +251,7 @@ Partial Public Class GSChart
 
         Catch ex As Exception
             'Exception loading several chart
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
         ' Reset after the outer catch, so a failed load does not block later calls.
         AddingTechnicalRunning = False
@@ -431,7 +432,7 @@ Partial Public Class GSChart
         ' The solution is the same instance as the chart item's, not a new one.
         mr.AddinSolution = d.AddinSolution
 
-        With CType(d.Input, InputIndicatorBase)
+        With CType(mr.Input, InputIndicatorBase)
             .Symbol = Charts.Quote.symbol
             .Interval = Charts.Interval
             .Time_Span = Charts.Time_Span
