@@ -442,7 +442,7 @@ Partial Public Class GSChart
             Case Else
                 ' The text after the last dot is parsed as an image type name, so "chart.JPG"
                 ' gives "JPG".
-                If Tools.ToolSet.SaveToImage(Me, Path, [Enum].Parse(Tools.ToolSet.EnumImageType.JPG.GetType, Path.Substring(Path.LastIndexOf(".")).Replace(".", ""))) Then
+                If Tools.ToolSet.SaveToImage(Me, Path, [Enum].Parse(Tools.ToolSet.EnumImageType.JPG.GetType, Path.Substring(Path.LastIndexOf(".")).Replace(".", ""), True)) Then
                     Success = True
                 Else
                     MessageBox.Show("Export Failed!")
@@ -482,8 +482,8 @@ Partial Public Class GSChart
     End Function
 
     Private Function DoesUserWantToRestoreSavedIndicators() As Boolean
-        ' Any recorded answer other than None returns True, including No.
-        Return Me.RestoreSavedIndicators <> MessageBoxResult.None
+        ' Only a recorded Yes returns True.
+        Return Me.RestoreSavedIndicators = MessageBoxResult.Yes
     End Function
 
 #End Region
