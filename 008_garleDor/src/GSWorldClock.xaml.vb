@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -131,7 +132,7 @@ Public NotInheritable Class GSWorldClock : Implements IDisposable
         TextBlockDigital.Text = _timeZone.Title
 
         'Sets the AM/PM
-        AMPM.Text = _time.ToLongTimeString().Substring(_time.ToLongTimeString().Length - 2).ToLower()
+        AMPM.Text = _time.ToString("tt", CultureInfo.InvariantCulture).ToLower()
 
         'Updates the Second Angles
         _angle.Angle = _time.Second * 6
