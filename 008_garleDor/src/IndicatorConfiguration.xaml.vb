@@ -343,7 +343,7 @@ Partial Public NotInheritable Class IndicatorConfiguration
 
             ' Replaces every result above, so with this flag set only the weighting attribute
             ' decides.
-            Cancel = System.Attribute.IsDefined(ip, GetType(garleDor.Attributes.StrategyWeightingPropertyAttribute), True) = False
+            Cancel = System.Attribute.IsDefined(ip, GetType(garleDor.Attributes.StrategyWeightingPropertyAttribute), True)
         End If
 
 
