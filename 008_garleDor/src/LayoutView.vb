@@ -148,7 +148,7 @@ Public NotInheritable Class LayoutView
         If w.WindowContent Is Nothing Then Return True
         If Not TypeOf (w.WindowContent) Is IWindowsSetup Then Return True
         Dim ws = DirectCast(w.WindowContent, IWindowsSetup).WindowSetup
-        If (Not ws Is Nothing AndAlso ws.AllowOnlyOnePerLayoutView = False) Then
+        If (ws Is Nothing OrElse ws.AllowOnlyOnePerLayoutView = False) Then
             ws = Nothing
             Return True
         End If
