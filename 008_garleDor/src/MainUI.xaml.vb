@@ -47,7 +47,7 @@ Public NotInheritable Class MainUI
 
                 Dim _newUri As String = Nothing
                 currentUri = garleDor.Tools.ToolSet.GetCurrentUri
-                _newUri = currentUri.AbsoluteUri.Substring(0, currentUri.AbsoluteUri.Length - currentUri.AbsolutePath.Length)
+                _newUri = currentUri.GetLeftPart(UriPartial.Authority)
                 _newUri = _newUri.ToLower
 
                 Dim securityMode As ServiceModel.BasicHttpSecurityMode = ServiceModel.BasicHttpSecurityMode.None
@@ -75,7 +75,7 @@ Public NotInheritable Class MainUI
 
                 Dim _newUri As String = Nothing
                 currentUri = garleDor.Tools.ToolSet.GetCurrentUri
-                _newUri = currentUri.AbsoluteUri.Substring(0, currentUri.AbsoluteUri.Length - currentUri.AbsolutePath.Length)
+                _newUri = currentUri.GetLeftPart(UriPartial.Authority)
                 _newUri = _newUri.ToLower.Replace("https", "http")
 
                 Dim endpoint As New System.ServiceModel.EndpointAddress(String.Format("{0}/ws/BroadcastService.svc", _newUri))
@@ -306,7 +306,7 @@ Public NotInheritable Class MainUI
         '== 2. Mode of Header
         SectionHeader1.HeaderDisplayMode = Master.Applications.IO("HeaderDisplayMode", 1)
 
-        TimerDataProc.Interval = New TimeSpan(0, 15, 0, 0)
+        TimerDataProc.Interval = New TimeSpan(0, 0, 15, 0)
         TimerDataProc.Start()
         MainBackgroundWorker.WorkerSupportsCancellation = True
         MainBackgroundWorker.RunWorkerAsync()
@@ -439,6 +439,10 @@ Public NotInheritable Class MainUI
     End Sub
     Private Sub _TradeDeskService_LogOutCompleted(ByVal sender As Object, ByVal e As garleDor.TradeDeskWS.LogOutCompletedEventArgs) Handles _TradeDeskService.LogOutCompleted
         Try
+            If _TradeDeskService IsNot Nothing Then
+                _TradeDeskService.Abort()
+                _TradeDeskService = Nothing
+            End If
 
             If Application.Current.MainWindow IsNot Nothing Then
                 Application.Current.MainWindow.Close()
@@ -520,8 +524,6 @@ Public NotInheritable Class MainUI
         Try
             If _TradeDeskService IsNot Nothing Then
                 TradeDeskService.LogOutAsync(Master.CurrentUser.ItemGUID)
-                TradeDeskService.Abort()
-                _TradeDeskService = Nothing
             End If
         Catch
             '

@@ -83,7 +83,7 @@ Public NotInheritable Class StartPage
 
     Private Function URL() As String
         Dim u As Uri = ToolSet.GetCurrentUri()
-        Dim theurl As String = u.AbsoluteUri.Substring(0, u.AbsoluteUri.Length - u.AbsolutePath.Length).ToLower()
+        Dim theurl As String = u.GetLeftPart(UriPartial.Authority).ToLower()
         ' The broker id is the primary provider's ProviderID sent as an integer.
         theurl &= "/Pages/HomePage/garleDor_Application_StartPage.aspx?Broker=" & CStr(CInt(CType(A.DD.GetMaster.PrimaryProvider, Provider.ProviderBase).ProviderID))
         theurl &= "&garleDorVersion=" + GetVersion()

@@ -236,7 +236,7 @@ Partial Public NotInheritable Class garleDorLogin
 
     Friend Shared Function GetHost() As String
         Dim mu As Uri = ToolSet.GetCurrentUri
-        Return mu.AbsoluteUri.Substring(0, mu.AbsoluteUri.Length - mu.AbsolutePath.Length).ToLower.Replace("https", "http")
+        Return mu.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
     End Function
 
     ''' <summary>

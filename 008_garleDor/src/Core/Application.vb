@@ -123,7 +123,7 @@ Namespace Core
         ''' </summary>
         ''' <returns></returns>
         Public Function GetHost() As String
-            Return Me.HostSource.AbsoluteUri.Substring(0, Me.HostSource.AbsoluteUri.Length - Me.HostSource.AbsolutePath.Length).ToLower.Replace("https", "http")
+            Return Me.HostSource.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
         End Function
 
         'session id for advisor dashboard part

@@ -95,7 +95,7 @@ Public MustInherit Class DataProviderBaseExtension
     Friend Function GetHost() As String
         If _HostSource = Nothing Then
             Dim h = Master.HostSource
-            _HostSource = (h.AbsoluteUri.Substring(0, h.AbsoluteUri.Length - h.AbsolutePath.Length)).ToLower.Replace("https", "http")
+            _HostSource = h.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
         End If
         Return _HostSource
     End Function
