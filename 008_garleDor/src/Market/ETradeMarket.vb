@@ -281,9 +281,9 @@ Namespace Market
             End If
 
             ' A price of zero becomes an empty element, which is how "no price" is sent.
-            strXML.Append(PlaceOrder_bd_Generate_p("limitPrice", [Convert].ToSingle(ionOrder.limitPrice)))
+            strXML.Append(PlaceOrder_bd_Generate_p("limitPrice", [Convert].ToDecimal(ionOrder.limitPrice)))
 
-            strXML.Append(PlaceOrder_bd_Generate_p("stopPrice", [Convert].ToSingle(ionOrder.stopPrice)))
+            strXML.Append(PlaceOrder_bd_Generate_p("stopPrice", [Convert].ToDecimal(ionOrder.stopPrice)))
 
             ' Always sent empty.
             strXML.Append("<stopLimitPrice></stopLimitPrice>")
@@ -396,9 +396,9 @@ Namespace Market
                 strXML.Append("<orderNum>" & CType(ionOrder, Abstracts.OrderBaseSupersub).orderId & "</orderNum>")
             End If
 
-            strXML.Append(PlaceOrder_bd_Generate_p("limitPrice", [Convert].ToSingle(ionOrder.limitPrice)))
+            strXML.Append(PlaceOrder_bd_Generate_p("limitPrice", [Convert].ToDecimal(ionOrder.limitPrice)))
 
-            strXML.Append(PlaceOrder_bd_Generate_p("stopPrice", [Convert].ToSingle(ionOrder.stopPrice)))
+            strXML.Append(PlaceOrder_bd_Generate_p("stopPrice", [Convert].ToDecimal(ionOrder.stopPrice)))
 
             strXML.Append("<stopLimitPrice></stopLimitPrice>")
 
@@ -492,8 +492,8 @@ Namespace Market
             If String.IsNullOrEmpty(company) Then
                 Return Nothing
             Else
-                ' company is appended without encoding.
-                urlbuilder += "?" & "company=" & company
+                ' company is percent-encoded before it is appended.
+                urlbuilder += "?" & "company=" & garleDor.OAuth.OAuthBase.UrlEncode(company)
                 If String.IsNullOrEmpty(type) Then
                     Return Nothing
                 Else
@@ -536,7 +536,7 @@ Namespace Market
                 ' and the timestamp and nonce must be the ones signed above. Example: company
                 ' "abc" with type "EQ" gives
                 ' ".../productlookup?company=abc&type=EQ&oauth_consumer_key=...&oauth_signature=...".
-                queryString += "&oauth_token=" & oauth_access_token & _
+                queryString += "&oauth_token=" & garleDor.OAuth.OAuthBase.UrlEncode(oauth_access_token) & _
                                "&oauth_timestamp=" & timeStamp & _
                                "&oauth_nonce=" & nonce & _
                                "&oauth_version=1.0" &
@@ -645,7 +645,7 @@ Namespace Market
                 queryString += "?oauth_consumer_key=" & Broker.OAuth_Consumer_Key
             End If
 
-            queryString += "&oauth_token=" & oauth_access_token & _
+            queryString += "&oauth_token=" & garleDor.OAuth.OAuthBase.UrlEncode(oauth_access_token) & _
                            "&oauth_timestamp=" & timeStamp & _
                            "&oauth_nonce=" & nonce & _
                            "&oauth_version=1.0" &
@@ -703,7 +703,7 @@ Namespace Market
                 queryString += "?oauth_consumer_key=" & Broker.OAuth_Consumer_Key
             End If
 
-            queryString += "&oauth_token=" & oauth_access_token & _
+            queryString += "&oauth_token=" & garleDor.OAuth.OAuthBase.UrlEncode(oauth_access_token) & _
                            "&oauth_timestamp=" & timeStamp & _
                            "&oauth_nonce=" & nonce & _
                            "&oauth_version=1.0" &
@@ -713,10 +713,15 @@ Namespace Market
         End Function
 
         Private Function PlaceOrder_bd_Generate_p(ByVal element As String, ByVal value As Single) As String
-            ' Prices arrive narrowed to Single, about seven significant digits, and are formatted
-            ' with the current culture. A limit price of 123456.78 gives
-            ' "<limitPrice>123456.8</limitPrice>", while 0 gives "<limitPrice></limitPrice>".
+            ' Values arrive narrowed to Single, about seven significant digits, and are formatted
+            ' with the current culture. A value of 123456.78 gives "123456.8", while 0 gives an
+            ' empty element.
             Return [String].Format("<{1}>{0}</{1}>", If(value = 0, "", value), element)
+        End Function
+
+        Private Function PlaceOrder_bd_Generate_p(ByVal element As String, ByVal value As Decimal) As String
+            ' Keeps every digit of the value; 0 gives an empty element.
+            Return [String].Format("<{1}>{0}</{1}>", If(value = 0, "", value.ToString()), element)
         End Function
 
 #End Region
