@@ -24,6 +24,7 @@ Public NotInheritable Partial Class MarketToolsWorkspace
 
     'Flags
     Private _disposed As Boolean = False
+    Private _started As Boolean = False
 
     'Objects
 
@@ -399,8 +400,10 @@ Public NotInheritable Partial Class MarketToolsWorkspace
     End Sub
 
     Private Sub MarketToolsWorkspace_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
-        ' WPF can raise Loaded more than once, for example when the control is re-parented, and
-        ' each time the default or last layout is reopened.
+        ' WPF can raise Loaded more than once, for example when the control is re-parented, but
+        ' the default or last layout is opened only the first time.
+        If _started Then Exit Sub
+        _started = True
         Start()
     End Sub
 
