@@ -79,8 +79,8 @@ Public NotInheritable Class MenuItemEx
 				Image.Visibility = Visibility.Collapsed
 			Else
 				Image.Visibility = Visibility.Visible
-				Image.Source = value
 			End If
+			Image.Source = value
 		End Set
 	End Property
 
