@@ -198,11 +198,7 @@ Public NotInheritable Class Level_2_AnalysisInput
                 FalseList.Add(NameOf(Me.Side_Level_Type_2))
                 FalseList.Add(NameOf(Me.Books_Selection_Type_2))
                 RuleStor.AddToogleType(FalseList, Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point)
-                ' Of each statistics and index pair, only the one its type selects is shown.
-                RuleStor.AddToogleType(NameOf(Me.Side_Statistics_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Side_Level_Type_2 = EnumArrayType.All)
-                RuleStor.AddToogleType(NameOf(Me.Side_Level_Index_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Side_Level_Type_2 = EnumArrayType.Single)
-                RuleStor.AddToogleType(NameOf(Me.Books_Statistics_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Books_Selection_Type_2 = EnumArrayType.All)
-                RuleStor.AddToogleType(NameOf(Me.Books_Selection_Index_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Books_Selection_Type_2 = EnumArrayType.Single)
+                AddPoint2PairRules(RuleStor)
             Case NameOf(Me.Side_Level_Type_1)
                 ' Statistics and index are toggled by opposite conditions, so exactly one of
                 ' the pair is shown for each level type.
@@ -214,17 +210,24 @@ Public NotInheritable Class Level_2_AnalysisInput
                 RuleStor.AddToogleType(NameOf(Me.Books_Statistics_1), Me.Books_Selection_Type_1 = EnumArrayType.All)
                 RuleStor.AddToogleType(NameOf(Me.Books_Selection_Index_1), Me.Books_Selection_Type_1 = EnumArrayType.Single)
 
-            ' Point 2 mirrors the point 1 rules, and shows nothing for a single data point.
-            Case NameOf(Me.Side_Level_Type_2)
-                RuleStor.AddToogleType(NameOf(Me.Side_Statistics_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Side_Level_Type_2 = EnumArrayType.All)
-                RuleStor.AddToogleType(NameOf(Me.Side_Level_Index_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Side_Level_Type_2 = EnumArrayType.Single)
-            Case NameOf(Me.Books_Selection_Type_2)
-                RuleStor.AddToogleType(NameOf(Me.Books_Statistics_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Books_Selection_Type_2 = EnumArrayType.All)
-                RuleStor.AddToogleType(NameOf(Me.Books_Selection_Index_2), Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point AndAlso Me.Books_Selection_Type_2 = EnumArrayType.Single)
+            Case NameOf(Me.Side_Level_Type_2), NameOf(Me.Books_Selection_Type_2)
+                AddPoint2PairRules(RuleStor)
         End Select
         Return RuleStor
     End Function
 #Enable Warning BC40018
+
+    ''' <summary>
+    ''' Point 2 mirrors the point 1 rules: of each statistics and index pair only the one its type
+    ''' selects is shown, and neither is shown for a single data point.
+    ''' </summary>
+    Private Sub AddPoint2PairRules(RuleStor As DataFormDisplayRule)
+        Dim TwoPoints As Boolean = Me.Analysis_Type <> EnumLevel_2_AnalysisTypes.Single_Data_Point
+        RuleStor.AddToogleType(NameOf(Me.Side_Statistics_2), TwoPoints AndAlso Me.Side_Level_Type_2 = EnumArrayType.All)
+        RuleStor.AddToogleType(NameOf(Me.Side_Level_Index_2), TwoPoints AndAlso Me.Side_Level_Type_2 = EnumArrayType.Single)
+        RuleStor.AddToogleType(NameOf(Me.Books_Statistics_2), TwoPoints AndAlso Me.Books_Selection_Type_2 = EnumArrayType.All)
+        RuleStor.AddToogleType(NameOf(Me.Books_Selection_Index_2), TwoPoints AndAlso Me.Books_Selection_Type_2 = EnumArrayType.Single)
+    End Sub
 
     Friend Function GetBook(level1StreamingSnapShot As List(Of LimitOrderBook), t As EnumPointType) As LOBSide.EnumLOBSideType
 
