@@ -214,7 +214,7 @@ Public NotInheritable Class Swing_Point_Solutions_Input_Candlesticks
 				InnerDynamicSettings.Add(PropertyName, CStr(Value))
 			End If
 		Else
-			GetPropertyInfo(Me, PropertyName).SetValue(Me, Value, Nothing)
+			SuperSubBaseAbstract.SetPropertyByName(Me, PropertyName, Value)
 		End If
 	End Sub
 #End Region
