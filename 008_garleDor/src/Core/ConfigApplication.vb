@@ -166,13 +166,12 @@ Namespace Core
             End Get
         End Property
 
-        <NonSerialized> Private _saveError As Exception
         ''' <summary>
         ''' Writes one group as its own document: a root element for this application wrapping the
         ''' group's saved element, under the key that LoadSettings reads with slot 1. A failure is
-        ''' recorded rather than thrown, so one bad group does not stop the others from saving.
+        ''' returned rather than thrown, so one bad group does not stop the others from saving.
         ''' </summary>
-        Private Sub _SaveSetting(c As garleDor.Settings.ConfigSetting)
+        Private Function _SaveSetting(c As garleDor.Settings.ConfigSetting) As Exception
             Try
 
                 Dim nAllAppSettingDoc = New XDocument
@@ -190,14 +189,15 @@ Namespace Core
                 itemSetting = Nothing
 
             Catch ex As Exception
-                If _saveError Is Nothing Then _saveError = ex
+                Return ex
             End Try
-        End Sub
+            Return Nothing
+        End Function
 
         Private Sub _saveAll()
 
             Dim cSetting As Settings.ConfigSetting = Nothing
-            _saveError = Nothing
+            Dim saveError As Exception = Nothing
 
             ' Reading each property runs its getter, so any group not yet loaded is created and
             ' loaded from the store before it is written back. Properties whose value is not a
@@ -206,16 +206,13 @@ Namespace Core
 
                 If TypeOf prop.GetValue(Master.Applications.Config, Nothing) Is Settings.ConfigSetting Then
                     cSetting = CType(prop.GetValue(Master.Applications.Config, Nothing), Settings.ConfigSetting)
-                    _SaveSetting(cSetting)
+                    Dim failure As Exception = _SaveSetting(cSetting)
+                    If saveError Is Nothing Then saveError = failure
                 End If
 
             Next prop
 
-            If _saveError IsNot Nothing Then
-                Dim failure As Exception = _saveError
-                _saveError = Nothing
-                Throw New InvalidOperationException("A settings group could not be saved.", failure)
-            End If
+            If saveError IsNot Nothing Then Throw New InvalidOperationException("A settings group could not be saved.", saveError)
 
         End Sub
 
