@@ -94,8 +94,7 @@ Public MustInherit Class DataProviderBaseExtension
     Dim _HostSource As String
     Friend Function GetHost() As String
         If _HostSource = Nothing Then
-            Dim h = Master.HostSource
-            _HostSource = h.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
+            _HostSource = Master.GetHost()
         End If
         Return _HostSource
     End Function
