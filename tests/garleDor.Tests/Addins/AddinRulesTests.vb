@@ -124,12 +124,14 @@ Public Class AddinRulesTests
         Assert.Equal(9D, p1.High)
     End Sub
 
-    ' The program's order queue as an add-in's connection reaches it (Applications.Order); cancels are
-    ' recorded.
+    ' The program's order part as an add-in's connection reaches it (Applications.Order): the root
+    ' order and the queue; cancels and placed orders are recorded, and a placement may be rejected.
     Public Class AddinHostOrders
         Public Property Root As Abstracts.Order
         Public Property Queue As New List(Of Abstracts.Order)
         Public Property Cancelled As New List(Of String)
+        Public Property Placed As New List(Of Abstracts.Order)
+        Public Property Rejects As Boolean
         Public Function GetAssociatedRootOrder(e As Abstracts.OrderProxy) As Abstracts.Order
             Return Root
         End Function
@@ -139,6 +141,15 @@ Public Class AddinRulesTests
         Public Function CancelOrderInOrderQueueByOrderID(AccountID As String, ItemGUID As String) As Response.BasicResponse
             Cancelled.Add(ItemGUID)
             Return New Response.BasicResponse
+        End Function
+        Public Function CancelOrderInOrderQueue(o As Object) As Response.BasicResponse
+            Return New Response.BasicResponse
+        End Function
+        Public Function PlaceOrder(o As Object) As Response.GenericResponse(Of Abstracts.Order)
+            Placed.Add(CType(o, Abstracts.Order))
+            Dim r As New Response.GenericResponse(Of Abstracts.Order)
+            If Rejects Then r.Errors.Add("rejected")
+            Return r
         End Function
     End Class
     Public Class AddinHostApplications

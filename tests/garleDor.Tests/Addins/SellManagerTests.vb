@@ -5,33 +5,9 @@ Imports Xunit
 ''' <summary>007's sell managers on an order's history, through the program's order part (e.garleDor.Order).</summary>
 Public Class SellManagerTests
 
-    ''' <summary>The program's order part as a sell manager reaches it: the root order and the orders placed.</summary>
-    Public Class OrdersHost
-        Public Property Root As Order
-        Public Property Placed As New List(Of Order)
-        Public Property Rejects As Boolean
-        Public Function GetAssociatedRootOrder(e As Object) As Object
-            Return Root
-        End Function
-        Public Function PlaceOrder(o As Object) As Object
-            Placed.Add(CType(o, Order))
-            Dim r As New Global.garleDor.Response.GenericResponse(Of Order)
-            If Rejects Then r.Errors.Add("rejected")
-            Return r
-        End Function
-        Public Function CancelOrderInOrderQueue(o As Object) As Object
-            Return New Global.garleDor.Response.BasicResponse
-        End Function
-    End Class
-    Public Class OrdersApplications
-        Public ReadOnly Property Order As New OrdersHost
-    End Class
-    Public Class OrdersMaster
-        Public ReadOnly Property Applications As New OrdersApplications
-    End Class
-
-    ' A limit buy of 100 MSFT, filled, of which 30 were sold since.
-    Private ReadOnly m As New OrdersMaster
+    ' A limit buy of 100 MSFT, filled, of which 30 were sold since; the order part is the stand-in
+    ' the add-in rules tests use.
+    Private ReadOnly m As New AddinRulesTests.AddinHost
     Private ReadOnly leg As New Order With {.Quote = New Quote("MSFT"), .orderAction = OrderBase.enumOrderAction.Buy, .priceType = OrderBase.EnumPriceType.Limit, .limitPrice = 50D}
 
     Public Sub New()
