@@ -87,8 +87,12 @@ Module MyWpfExtenstionModule
 				' Marks T as under construction, so a T constructor that reads its own My.Windows
 				' property throws instead of recursing without end.
 				m_WindowBeingCreated.Add(GetType(T), Nothing)
-				Dim createdWindow As T = New T()
-				m_WindowBeingCreated.Remove(GetType(T))
+				Dim createdWindow As T
+				Try
+					createdWindow = New T()
+				Finally
+					m_WindowBeingCreated.Remove(GetType(T))
+				End Try
 				Return createdWindow
 			Else
 				' An existing instance is returned, so each window type stays a single instance
