@@ -96,7 +96,9 @@ Public NotInheritable Class NewsPlus_KeywordBuilder
     Private Sub btnAdd_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles btnAdd.Click
         Dim k As New KeyWord
         m_Workingset.Keywords.Add(CType(k.Copy, KeyWord))
-        m_Source.Keywords.Add(CType(k.Copy, KeyWord))
+        If (m_Source Is Nothing = False) Then
+            m_Source.Keywords.Add(CType(k.Copy, KeyWord))
+        End If
     End Sub
 
     Private Sub btnRemove_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles btnRemove.Click
@@ -104,7 +106,7 @@ Public NotInheritable Class NewsPlus_KeywordBuilder
             Try
                 ' Items are marked first because removing them here would change SelectedItems
                 ' during the loop.
-                For Each k As KeyWord In DataGrid1.SelectedItems
+                For Each k As KeyWord In DataGrid1.SelectedItems.OfType(Of KeyWord)()
                     k.MarkForRemoval()
                 Next
             Catch ex As Exception
