@@ -32,7 +32,7 @@ Public NotInheritable Class TradeKING_OAuth
         Dim nonce As String = oOAuth.GenerateNonce()
         ' The timestamp and nonce signed here must be the same values sent in the URL below. A new
         ' pair on either side makes the signature fail to verify.
-        Dim sig As String = OAuthBase.GenerateSignature(New Uri(OAuthBase.NormalizeURLBase(strRequestDataURL)), oauth_consumer_key, oauth_consumer_secret,
+        Dim sig As String = OAuthBase.GenerateSignature(strRequestDataURL, oauth_consumer_key, oauth_consumer_secret,
                 oauth_request_token, oauth_token_secret, HTTPMethod, timeStamp, nonce, normUrl, normParams, verifier)
 
         ' Base64 signatures can contain '+', '/' and '=', so the signature is URL-encoded before
@@ -121,7 +121,7 @@ Public NotInheritable Class TradeKING_OAuth
     End Function
 
         Public Overrides Function GetRenewAccessTokenURL(ByVal oauth_access_token As String, ByVal oauth_access_secret As String) As String
-            Dim strQuoteDetails As New Uri(APIHost & "/")
+            Dim strQuoteDetails As New Uri(APIHost)
             Dim normParams As String = Nothing
             Dim normUrl As String = Nothing
             Dim verifier As String = Nothing
