@@ -89,8 +89,8 @@ Partial Public NotInheritable Class OptionOrderLine
             If disposing Then
                 'remove any references to any data in the pool
                 With DD.GetMaster.DataManager
-                    .PoolOfProductLookUpRequest.Items.Clear()
-                    .PoolOfProductLookUp.Items.Clear()
+                    .PoolOfProductLookUpRequest.RemoveItemsByDataOwnerKey(ItemGUID)
+                    .PoolOfProductLookUp.RemoveItemsByDataOwnerKey(ItemGUID)
                 End With
                 ' The expiration handler is detached before the filter is cleared and set to
                 ' Nothing, which FillOptionsExpirationsOnThread checks.
@@ -313,7 +313,7 @@ Partial Public NotInheritable Class OptionOrderLine
                 ' This is compared before CopyFrom overwrites _LineQuote. Expirations, or the
                 ' stock quote, are reloaded only when the underlier actually changes.
                 Dim _sameSymbol As Boolean = _LineQuote.optionUnderlier = q.optionUnderlier
-                ClearQuotes()
+                If Not _sameSymbol Then ClearQuotes()
                 _LineQuote.CopyFrom(q)
 
                 Select Case _OptionConfiguration.ConditionGroup
@@ -637,7 +637,7 @@ Partial Public NotInheritable Class OptionOrderLine
                             For Each e As ComboBoxItem In sourceLine.StrikeCombo.Items
                                 _item = New ComboBoxItem
                                 _item.Content = e.Content
-                                _item.Tag = CType(e.Tag, Abstracts.OptionChain).Copy()
+                                _item.Tag = If(TypeOf e.Tag Is Abstracts.OptionChain, CType(e.Tag, Abstracts.OptionChain).Copy(), e.Tag)
 
                                 OptionStrike.Items.Add(_item)
                             Next
@@ -885,7 +885,7 @@ Partial Public NotInheritable Class OptionOrderLine
         ' Nothing is requested before expirations exist or while "Select" is chosen.
         If OptionExpiration.Items.Count = 0 Then Exit Sub
         'Kill Fluff items in ComboBox
-        If OptionExpiration.SelectedIndex = 0 Then Exit Sub
+        If OptionExpiration.SelectedIndex < 1 Then Exit Sub
 
         'ONLY RESET IF WE GET A NEW REQUEST FOR DATA TO AVOID RESET ISSUES
         RemoveDataKeys()
@@ -983,7 +983,7 @@ Partial Public NotInheritable Class OptionOrderLine
         If _baseFilter Is Nothing Then Exit Sub
         OptionExpiration.Items.Clear()
         Dim _ocb As New Abstracts.OptionChainSuperBase
-        _ocb.symbol = _LineQuote.optionUnderlier
+        _ocb.symbol = _LineQuote.optionUnderlier.Trim
         _baseFilter.Clear()
         _baseFilter.Add(_ocb)
 
@@ -994,7 +994,8 @@ Partial Public NotInheritable Class OptionOrderLine
             OptionsExpirations.View.Filter = AddressOf _baseFilter.FilterByUnderLier
         End If
         Dim _item As New ComboBoxItem
-        For Each oc In OptionsExpirations.View.SourceCollection
+        OptionsExpirations.View.Refresh()
+        For Each oc In OptionsExpirations.View
             _item = New ComboBoxItem
             _item.Content = CType(oc, Abstracts.OptionChainExpirationDate).GetDateDisplay
             _item.Tag = oc
