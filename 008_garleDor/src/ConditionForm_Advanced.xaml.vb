@@ -84,8 +84,8 @@ Partial Public NotInheritable Class ConditionForm_Advanced
         Select Case strSender
             Case mnCut.Name
                 Me._cm_ObjItm.CopyToClipBoard()
+                ' RemoveCondition saves and raises the remove events itself, here and for Delete.
                 RemoveCondition(Me._cm_ObjItm)
-                canRefresh = True
             ' Matched by literal text rather than by .Name, so this string must stay equal to the
             ' x:Name in the XAML.
             Case "mnNewAsParentFolder"
@@ -106,7 +106,6 @@ Partial Public NotInheritable Class ConditionForm_Advanced
             Case mnDelete.Name
                 Me._cm_ObjItm.Condition.MarkForRemoval()
                 RemoveCondition(Me._cm_ObjItm)
-                canRefresh = True
             ' Copy leaves the tree unchanged, so canRefresh stays False and no save or change
             ' events are raised.
             Case mnCopy.Name

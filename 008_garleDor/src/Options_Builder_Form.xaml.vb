@@ -30,8 +30,8 @@ Public NotInheritable Class Options_Builder_Form
 
     ''' <summary>
     ''' Cut and Delete call RemoveCondition, which already raises OnRemoveCondition and
-    ''' AfterAnyFormDataChange. The events below then fire again, so the host sees
-    ''' AfterAnyFormDataChange twice. Copy leaves DidChange False and raises no events.
+    ''' AfterAnyFormDataChange. They leave DidChange False, so the events below do not fire
+    ''' again. Copy leaves DidChange False and raises no events.
     ''' </summary>
     Private Sub MenuItem_Click(sender As Object, e As Windows.RoutedEventArgs)
         If _TreeviewContex_NodeObj Is Nothing Then Return
@@ -41,7 +41,7 @@ Public NotInheritable Class Options_Builder_Form
                 ' The copy must come before the removal so the clipboard holds the node being cut.
                 _TreeviewContex_NodeObj.CopyToClipBoard()
                 RemoveCondition(_TreeviewContex_NodeObj)
-                DidChange = True
+                DidChange = False
 
             Case mnNew.Name
                 _TreeviewContex_NodeObj.Add()
@@ -50,7 +50,7 @@ Public NotInheritable Class Options_Builder_Form
             Case mnDelete.Name
                 _TreeviewContex_NodeObj.Condition.MarkForRemoval()
                 RemoveCondition(_TreeviewContex_NodeObj)
-                DidChange = True
+                DidChange = False
 
             Case mnCopy.Name
                 _TreeviewContex_NodeObj.CopyToClipBoard()
