@@ -14,7 +14,7 @@ Public NotInheritable Class OrderFormSelector
     Implements Interfaces.ICondition
 
 #Region "IBacktestOrderForm"
-    Public Event OnCanAddFormType(ByVal i As EnumOrderForms, ByVal Cancel As Boolean)
+    Public Event OnCanAddFormType(ByVal i As EnumOrderForms, ByRef Cancel As Boolean)
     Public Enum EnumOrderForms
         Bracketed = 0
         Hedge_Pro = 20
@@ -107,7 +107,7 @@ Public NotInheritable Class OrderFormSelector
         ' the item's tag and rebuilds the form.
         SelectedForm = LoadAttributeShared(e, "SelectedForm", 0)
         ShowFormSelectionOptions = LoadAttributeShared(e, "ShowFormSelectionOptions", ShowFormSelectionOptions)
-        FormOptionsList.SelectedIndex = LoadAttributeShared(e, "FormOptionsList", SelectedForm)
+        FormOptionsList.SelectedIndex = LoadAttributeShared(e, "FormOptionsList", IndexOfForm(SelectedForm))
         ' Runs last, so the layout goes to the form created by the selection above.
         Form.LoadLayout(e)
     End Sub
@@ -222,7 +222,15 @@ Public NotInheritable Class OrderFormSelector
 
     End Sub
 
+    Private Function IndexOfForm(ByVal f As EnumOrderForms) As Integer
+        For n As Integer = 0 To FormOptionsList.Items.Count - 1
+            If CInt(CType(FormOptionsList.Items(n), ComboBoxItem).Tag) = CInt(f) Then Return n
+        Next
+        Return FormOptionsList.SelectedIndex
+    End Function
+
     Private Sub FormOptionsList_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles FormOptionsList.SelectionChanged
+        If FormOptionsList.SelectedItem Is Nothing Then Return
         ' SelectedForm is updated before the guard, so it follows the combo even while the list is
         ' being filled.
         SelectedForm = CInt(FormOptionsList.SelectedItem.tag)
