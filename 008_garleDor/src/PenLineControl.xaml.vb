@@ -11,17 +11,19 @@ Partial Public NotInheritable Class PenLineControl
         _dispatchItemsSourceChanged = False
     End Sub
     ''' <summary>
-    ''' The value is the list position plus one, not the item text. Index 0 gives 1, and index 11
-    ''' (item "15") gives 12.
+    ''' The value is the number shown by the selected item, so item "15" gives 15. With no
+    ''' selection it gives the Pen's own thickness, or 0 without a Pen.
     ''' </summary>
     Public Property PenThickness As Integer
         Get
-            Return PenThicknessPicker.SelectedIndex + 1
+            If PenThicknessPicker.SelectedItem Is Nothing Then Return If(Me.Pen Is Nothing, 0, CInt(Me.Pen.Thickness))
+            Return CInt(PenThicknessPicker.SelectedItem)
         End Get
         Set(value As Integer)
+            Dim idx As Integer = Array.IndexOf(CType(PenThicknessPicker.ItemsSource, String()), value.ToString())
             ' Returning when unchanged avoids a needless SelectionChanged and DispatchPen.
-            If PenThicknessPicker.SelectedIndex = (value - 1) Then Return
-            PenThicknessPicker.SelectedIndex = value - 1
+            If PenThicknessPicker.SelectedIndex = idx Then Return
+            PenThicknessPicker.SelectedIndex = idx
         End Set
     End Property
     Public Property Color As Color
@@ -91,10 +93,14 @@ Partial Public NotInheritable Class PenLineControl
 #End Region
 
     ''' <summary>
-    ''' A new Pen is built only when colour or thickness differ. That stops the cycle Pen change,
+    ''' A new Pen is built only when none is set or colour or thickness differ. That stops the cycle Pen change,
     ''' picker update, DispatchPen, Pen change once the values match.
     ''' </summary>
     Private Sub DispatchPen()
+        If Me.Pen Is Nothing Then
+            Me.Pen = New Media.Pen(New SolidColorBrush(Me.Color), Me.PenThickness)
+            Return
+        End If
         Dim sb As SolidColorBrush = CType(Me.Pen.Brush, SolidColorBrush)
         Dim b As Boolean = False
         ' A pen with no brush counts as a colour change.
