@@ -84,6 +84,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         ItemGUID = Guid.NewGuid().ToString
 
         ProductGridStack.Children.Add(ProductsGrid)
+        ProductsGrid.AddHandler(UIElement.MouseLeftButtonDownEvent, New MouseButtonEventHandler(AddressOf ProductsGrid_MouseLeftButtonDown), True)
 
         SetGridDefaults(ProductsGrid)
         SetGridDefaults(OptionChainGrid)
@@ -230,7 +231,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         Set_QuoteMessage("Loading dates...")
 
         Dim _quote = New OptionChainSuperBase()
-        _quote.symbol = OptionSearch.Text
+        _quote.symbol = OptionSearch.Text.Trim()
 
         ' The filter holds only the current underlying, so earlier symbols stop matching.
         _filter.Clear()
@@ -246,7 +247,8 @@ Public NotInheritable Class ProductLookUp_Dialog
         End If
 
         Dim comboboxitem = New ComboBoxItem()
-        For Each item In OptionsExpirations.View.SourceCollection
+        OptionsExpirations.View.Refresh()
+        For Each item In OptionsExpirations.View
 
             comboboxitem = New ComboBoxItem()
 
@@ -336,7 +338,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         FindProducts()
     End Sub
 
-    Private Sub ProductsGrid_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles ProductsGrid.MouseLeftButtonDown
+    Private Sub ProductsGrid_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs)
 
         If ProductsGrid.SelectedItem Is Nothing Then Exit Sub
 
@@ -476,7 +478,7 @@ Public NotInheritable Class ProductLookUp_Dialog
     End Sub
 
     Private Sub DatePicker1_SelectedDateChanged(sender As Object, e As SelectionChangedEventArgs) Handles DatePicker1.SelectedDateChanged
-        BindToContainer(DatePicker1.SelectedDate.Value)
+        If DatePicker1.SelectedDate.HasValue Then BindToContainer(DatePicker1.SelectedDate.Value)
     End Sub
     Private Sub BindToContainer(myDate As Date)
 

@@ -15,7 +15,7 @@ Namespace Abstracts
         Private Shared Function Underlier(o As Object) As String
             Dim q = TryCast(o, Quote)
             If q IsNot Nothing Then Return If(String.IsNullOrEmpty(q.optionUnderlier), q.symbol, q.optionUnderlier)
-            Dim c = TryCast(o, OptionChain)
+            Dim c = TryCast(o, OptionChainSuperBase)
             If c IsNot Nothing Then Return c.symbol
             Return Nothing
         End Function
