@@ -162,7 +162,7 @@ Partial Public NotInheritable Class QuoteEntry
         If ShowMulitpleSymbolSelector = Visibility.Visible Then
             mnuShowMulitpleSymobolSelector.Visibility = ShowMulitpleSymbolSelector
             mnuShowMulitpleSymobolSelector.IsEnabled = mnuShowMulitpleSymobolSelector.Visibility = Visibility.Visible
-            mnuShowOptionsSelector.Visibility = ShowMulitpleSymbolSelector
+            mnuShowOptionsSelector.Visibility = If(_ShowOptionsSymbolLookUp = Visibility.Visible, Visibility.Visible, Visibility.Hidden)
 
 
             If btnProductLookUp.ContextMenu IsNot Nothing Then
