@@ -101,6 +101,8 @@ Public NotInheritable Class QuoteView
 
     Public Property SuspendSubscriptionRemoval As Boolean
 
+    Private _underlierSubscribed As Boolean
+
     Private Sub RemoveSubscription()
         ' Lets the caller keep the data feed alive after this view lets go of the quote.
         If SuspendSubscriptionRemoval = True Then Exit Sub
@@ -110,8 +112,8 @@ Public NotInheritable Class QuoteView
         If BindedQuote IsNot Nothing Then
             DD.GetMaster.DataManager.UnSubscribe(BindedQuote, ItemGUID)
             If BindedQuote.IsOption = True Then
-                ' Mirrors the condition under which Bind requested the underlier.
-                If (DisplayMode = EnumDisplayMode.Grid) = True And IgnoreStockDataAssociatedWithOption = False Then
+                ' Set by Bind when it requested the underlier.
+                If _underlierSubscribed = True Then
                     DD.GetMaster.DataManager.UnSubscribe(New Quote(BindedQuote.optionUnderlier, Quote.Enumtype.Stock), ItemGUID)
                 End If
             End If
@@ -127,6 +129,7 @@ Public NotInheritable Class QuoteView
         RemoveSubscription()
         ' Copied so later changes to the caller's quote do not affect this view.
         BindedQuote = q.Copy
+        _underlierSubscribed = False
         DD.GetMaster.DataManager.AddToRequest(BindedQuote.Copy, ItemGUID)
         ' The shared quote pool is attached once. Later binds only change the filter.
         If _view.Source Is Nothing Then
@@ -138,6 +141,7 @@ Public NotInheritable Class QuoteView
             If (DisplayMode = EnumDisplayMode.Grid) = True And IgnoreStockDataAssociatedWithOption = False Then
                 Dim u As New Quote(q.optionUnderlier, Quote.Enumtype.Stock)
                 DD.GetMaster.DataManager.AddToRequest(u, ItemGUID)
+                _underlierSubscribed = True
                 _filter.Add(u.Copy)
                 u = Nothing
             End If
@@ -358,7 +362,7 @@ Public NotInheritable Class QuoteView
         If e.Element(SuperSubBaseAbstract.GetXElementName(Me)) Is Nothing Then Exit Sub
         Dim el As System.Xml.Linq.XElement = e.Element(SuperSubBaseAbstract.GetXElementName(Me))
         ' A missing attribute falls back to 0, which is NoneSet.
-        _eDisplayMode = SuperSubBaseAbstract.LoadAttributeShared(el, "DisplayMode", 0)
+        DisplayMode = SuperSubBaseAbstract.LoadAttributeShared(el, "DisplayMode", 0)
         If _eDisplayMode = EnumDisplayMode.Grid Then
             UpdateGrid()
             ' Saved columns replace the defaults that UpdateGrid applied.
