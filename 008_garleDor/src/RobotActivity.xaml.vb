@@ -63,6 +63,8 @@ Public NotInheritable Class RobotActivity
     Protected Sub Dispose(Disposing As Boolean)
         If Not Me.disposedValue Then
             If Disposing Then
+                _RootApp = Nothing
+                AutoUpdate.Stop()
                 AutoUpdate = Nothing
                 DataContext = Nothing
                 _Robot = Nothing
