@@ -148,7 +148,6 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
         If g.IsRobot AndAlso DirectCast(g, Robot).OrderModelLayout <> Nothing Then LoadLayout(XElement.Parse(DirectCast(g, Robot).OrderModelLayout))
 
         DataContext = g
-        _Robot = CType(DataContext, RobotBase)
 
         AccountSelector1.ShowGroupAccounts = True
 
@@ -158,6 +157,8 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
             AccountSelector1.SelectByNearestAccountID((DirectCast(g, Robot).Order.accountID))
             UIHelper.SetComboIndex(Routing, DirectCast(g, Robot).Order.routingDestination)
         End If
+
+        _Robot = CType(DataContext, RobotBase)
 
     End Sub
 
