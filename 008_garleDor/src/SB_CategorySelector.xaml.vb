@@ -59,6 +59,7 @@ Public NotInheritable Class SB_CategorySelector : Implements IDisposable
         ' The late-bound DataContext of the clicked element must be a SentimentCategory, or CType
         ' throws.
         Dim c = CType(sender.datacontext, Abstracts.SentimentCategory)
+        mSelectedCategory = c
         SentimentApp.SelectCategory(c)
     End Sub
 
