@@ -93,7 +93,7 @@ Public NotInheritable Class SB_Toolbar : Implements IDisposable
             Case Abstracts.SentimentEvent.EnumDateView.Month
                 SelectView(btnMonth)
             Case Abstracts.SentimentEvent.EnumDateView.Today
-                SelectView(btnDay)
+                SelectView(btnToday)
             Case Abstracts.SentimentEvent.EnumDateView.Week
                 SelectView(btnWeek)
             Case Abstracts.SentimentEvent.EnumDateView.Year
