@@ -402,6 +402,7 @@ Partial Public NotInheritable Class ScriptCodeView
                 ' free managed resources
                 Try
                     If (watcher IsNot Nothing) Then
+                        watcher.Dispose()
                         ' Assigning Nothing to a WithEvents field detaches its handler.
                         watcher = Nothing
                     End If
@@ -411,6 +412,7 @@ Partial Public NotInheritable Class ScriptCodeView
 
                 Try
                     If (GreenEyewatcher IsNot Nothing) Then
+                        GreenEyewatcher.Dispose()
                         GreenEyewatcher = Nothing
                     End If
                 Catch ex As Exception
@@ -478,7 +480,7 @@ Partial Public NotInheritable Class ScriptCodeView
                 ' the 7-character closing tag is kept. For example, "x<Form>a</Form>" has <Form>
                 ' at 1 and </Form> at 8, so the length is 8 - 1 + 7 = 14, which gives
                 ' "<Form>a</Form>".
-                If tmpCode.IndexOf("</Form>") > tmpCode.Trim.IndexOf("<Form>") Then tmpCode = tmpCode.Substring(tmpCode.IndexOf("<Form>"), tmpCode.Trim.IndexOf("</Form>") - tmpCode.IndexOf("<Form>") + "<Form>".Length + 1)
+                If tmpCode.IndexOf("</Form>") > tmpCode.Trim.IndexOf("<Form>") Then tmpCode = tmpCode.Substring(tmpCode.IndexOf("<Form>"), tmpCode.IndexOf("</Form>") - tmpCode.IndexOf("<Form>") + "<Form>".Length + 1)
             End If
 
             Dim tmpXMLDoc As XDocument
@@ -538,6 +540,7 @@ Partial Public NotInheritable Class ScriptCodeView
     End Sub
 
     Public Sub LoadCustomControlSetting(ByVal e As XElement) Implements Interfaces.ISaveLoadCustomControlSettingResponse.LoadCustomControlSetting
+        _StartUpLoading = True
         Try
             CType(Script, SuperSubBaseAbstract).LoadByKey(e, "Script")
         Catch
@@ -575,6 +578,7 @@ Partial Public NotInheritable Class ScriptCodeView
         Catch ex As Exception
 
         End Try
+        _StartUpLoading = False
     End Sub
 #End Region
 
@@ -606,6 +610,7 @@ Partial Public NotInheritable Class ScriptCodeView
         Select Case tmpResult.Item2.WatchMode
             Case Scripting.ScriptBase.EnumScriptWatcherMode.Off
                 ' Assigning Nothing to a WithEvents field also detaches its Changed handler.
+                If GreenEyewatcher IsNot Nothing Then GreenEyewatcher.Dispose()
                 GreenEyewatcher = Nothing
                 WatchScriptFile = Nothing
                 MessageBox.Show("Script watching is turned 'OFF'.")
@@ -652,6 +657,7 @@ Partial Public NotInheritable Class ScriptCodeView
 
             ' Nothing or an empty path counts as no file. Any earlier watcher is dropped and False
             ' is returned.
+            If GreenEyewatcher IsNot Nothing Then GreenEyewatcher.Dispose()
             If filepath = Nothing OrElse Not IO.File.Exists(filepath) Then
                 GreenEyewatcher = Nothing
                 Return False
@@ -697,6 +703,7 @@ Partial Public NotInheritable Class ScriptCodeView
     Private Sub OpenWithVisualStudio(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         ' Pushes the current editor text into Script first, so the connection info carries the
         ' latest code.
+        If watcher IsNot Nothing Then watcher.Dispose()
         watcher = Nothing
         OnScriptingCodeTextBoxLostFocus()
         Dim tmpScriptFileInfoResponse = A.DD.GetMaster.Applications.Scripting.OpenScriptWithVisualStudio(GetVisualStudioConnectionInfo())
@@ -728,6 +735,7 @@ Partial Public NotInheritable Class ScriptCodeView
         ' if watching failed.
         _BroughtVisualStudio = True
         Try
+            If watcher IsNot Nothing Then watcher.Dispose()
             watcher = New IO.FileSystemWatcher
             Dim tmpfile = New IO.FileInfo(tmpScriptFileInfoResponse.Data.ScriptFilePath)
 
@@ -752,7 +760,13 @@ Partial Public NotInheritable Class ScriptCodeView
             ' change. One save can raise several Changed events, and each one rereads the file.
             Dim fs As New IO.FileStream(filepath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             Dim sr As New IO.StreamReader(fs)
-            Dim lastcontent = Scripting.ScriptingHelper.ReplaceCodeHelpers(sr.ReadToEnd)
+            Dim lastcontent As String = Nothing
+            Try
+                lastcontent = Scripting.ScriptingHelper.ReplaceCodeHelpers(sr.ReadToEnd)
+            Finally
+                sr.Dispose()
+                fs.Dispose()
+            End Try
 
             Try
                 sr.Dispose()
