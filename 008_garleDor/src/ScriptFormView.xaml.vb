@@ -75,7 +75,7 @@ Partial Public NotInheritable Class ScriptFormView
                                                   Try
                                                       ' One value that cannot be written is skipped so the
                                                       ' rest of the layout still saves.
-                                                      SaveAttributeShared(xeParam, i.Key.Name, i.Value)
+                                                      SaveAttributeShared(xeParam, i.Key.Name, If(TypeOf i.Value Is Color, i.Value.ToString(), i.Value))
                                                   Catch
                                                   End Try
 
@@ -93,7 +93,9 @@ Partial Public NotInheritable Class ScriptFormView
         Dim ffff As Object
 
         Try
-            ffff = (From r In Me.parameterValues Where r.Key.Name = p.Name).FirstOrDefault().Value
+            Dim kv = (From r In Me.parameterValues Where r.Key.Name = p.Name).FirstOrDefault()
+            If kv.Key Is Nothing Then GoTo xxx
+            ffff = kv.Value
 
         Catch ex As Exception
             GoTo xxx
@@ -203,7 +205,7 @@ xxx:
         Select Case t.Name
 
             Case NameOf(Color)
-                v = ColorConverter.ConvertFromString(CStr(v))
+                v = If(TypeOf v Is Color, v, ColorConverter.ConvertFromString(CStr(v)))
             Case NameOf(DateTime)
                 If Not String.IsNullOrEmpty(v) Then
 
@@ -253,7 +255,7 @@ xxx:
             Me.parameterValues(ff) = GetPropertyValue(v, ff.ParameterType)
             ' The edit is also kept as text by name, so it survives a rebuild of the form for
             ' another signature and is read back through GetPropertyValue.
-            Me.SetSavedParameter(ff.Name, CStr(Me.parameterValues(ff)))
+            Me.SetSavedParameter(ff.Name, If(TypeOf Me.parameterValues(ff) Is Color, Me.parameterValues(ff).ToString(), CStr(Me.parameterValues(ff))))
 
         Catch ex As Exception
 
