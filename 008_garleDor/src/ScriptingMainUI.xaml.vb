@@ -109,7 +109,11 @@ Partial Public NotInheritable Class ScriptingMainUI
                     End If
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("The script could not be prepared to run." & vbCrLf & vbCrLf & ex.Message, "Error", MessageBoxButton.OK)
+            params = Nothing
+            SetStop()
+            Return
         End Try
         proc.WorkerSupportsCancellation = True
         ' DoWork reads this array by position (0 master, 1 script, 2 params), so the order must
