@@ -37,15 +37,20 @@ Namespace Settings
         Public Sub ProcessActionButton(PropertyName As String) Implements Interfaces.IDataformSupportActionButtonResponse.ProcessActionButton
 
             Dim M As New System.Net.Mail.MailMessage
+            Try
             With M
                 ' Email_To and Email_From must hold valid addresses. To.Add and the MailAddress
-                ' constructor throw on null, empty or malformed input, and nothing in this method
-                ' catches it.
+                ' constructor throw on null, empty or malformed input, which is caught below and
+                ' shown to the user.
                 .To.Add(Me.Email_To)
                 .From = New System.Net.Mail.MailAddress(Me.Email_From)
                 .Body = Me.Test_Message
                 .Subject = Me.Test_Message_Subject
             End With
+            Catch ex As Exception
+                System.Windows.MessageBox.Show(ex.Message)
+                Return
+            End Try
 
             If A.DD.GetMaster.Applications.Messaging.Send(M) Then
                 System.Windows.MessageBox.Show("Test email sent!")
@@ -266,7 +271,7 @@ Namespace Settings
                 Dim mPath As String = Me.InnerDynamicSettings(PropertyName)
 
                 ' Null and empty paths both compare equal to Nothing here.
-                If mPath = Nothing Then Return
+                If mPath = Nothing OrElse mPath = "None" Then Return
                 mArg.Media = mPath
 
                 A.DD.GetMaster.Applications.Media.PlaySound(mArg)
