@@ -110,7 +110,7 @@ Public NotInheritable Class DataSettings
             End Select
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
 End Class
