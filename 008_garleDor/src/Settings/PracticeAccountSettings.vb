@@ -82,10 +82,10 @@ Namespace Settings
 
         Public Sub CreditDebutAccount(ByVal BaseCost As Single, ByVal Lots As Integer, ByVal addTradeCost As Boolean, ByVal addOptionCost As Boolean, ByVal AddToAccount As Boolean)
             Dim Direction As Integer = If(AddToAccount, 1, -1)
-            ' The whole sum, fees included, takes the sign of Direction. Example: option debit of
-            ' BaseCost 2.5 and 10 lots gives (25 + 9.99 + 9.9) * -1 = -44.89. A credit of the same
-            ' trade adds 44.89.
-            _AccountSize += ((BaseCost * Lots) + If(addTradeCost, PerTradeCost, 0.0F) + If(addOptionCost, PerContractCost * Lots, 0.0F)) * Direction
+            ' Only the trade value takes the sign of Direction; fees are always deducted. Example: option debit of
+            ' BaseCost 2.5 and 10 lots gives -25 - 9.99 - 9.9 = -44.89. A credit of the same
+            ' trade adds 25 - 9.99 - 9.9 = 5.11.
+            _AccountSize += ((BaseCost * Lots) * Direction) - If(addTradeCost, PerTradeCost, 0.0F) - If(addOptionCost, PerContractCost * Lots, 0.0F)
         End Sub
 
         Public Function GetTotalPurchasingPower() As Single

@@ -45,6 +45,21 @@ Public Class PracticeFillTests
     End Sub
 
     <Fact>
+    Public Sub APracticeSaleCreditsTheCashLessTheBrokerFee()
+        Dim m = NewMaster()
+        Dim acct = OrderBase.GetPracticeAccountIDShared()
+        Dim cash = m.Applications.Config.Practice_Account
+        Dim q = QueueBuy(m, acct, 10D, 10.1D)
+        Dim afterBuy = cash.AccountSize
+        q.bid = 12D : q.ask = 12.1D : q.lastTrade = 12.05D
+        m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100})
+        RunPasses(m, acct)
+
+        ' The sale at the bid brings 100 × 12, less the fee of the trade.
+        Assert.Equal(1200.0 - cash.PerTradeCost, CDbl(cash.AccountSize - afterBuy), 0.01)
+    End Sub
+
+    <Fact>
     Public Sub AnOrderWithoutSymbolOrQuantityIsRefusedWithItsProblems()
         Dim o As New Order With {.accountID = "12345"}
         Assert.False(o.IsValid)
