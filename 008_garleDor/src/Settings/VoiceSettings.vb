@@ -129,6 +129,7 @@ Public NotInheritable Class VoiceSettings
                     For Each v As InstalledVoice In sp.GetInstalledVoices
                         ListOfVoices.Add(New KeyValuePair(Of String, String)(v.VoiceInfo.Name, v.VoiceInfo.Name))
                     Next
+                    sp.Dispose()
                     sp = Nothing
                 End If
                 Return ListOfVoices
