@@ -49,6 +49,8 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
     Private WithEvents Config As garleDor.Core.ConfigApplication
 
+    Private SaveFailed As Boolean
+
     Friend ReadOnly Property Master() As garleDor.Core.MasterApplication
         Get
             Return Global.A.DD.GetMaster
@@ -88,6 +90,7 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnOK.Click
         Me.ApplyChanges()
+        If SaveFailed Then Return
         Me.DialogResult = True
         Me.Close()
     End Sub
@@ -97,7 +100,7 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
     ''' <summary>
     ''' Each block swallows its own errors, so a failure in the debug step still lets the save
-    ''' run, and the dialog closes either way.
+    ''' run; a failed save is reported and keeps the dialog open.
     ''' </summary>
     Friend Sub ApplyChanges()
 
@@ -112,6 +115,7 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
         End Try
 
+        SaveFailed = False
         Try
             ' If the save throws, the reload and the notification are skipped.
             Config.SaveChanges()
@@ -120,7 +124,8 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
                 .NotifySaveChanges()
             End With
         Catch ex As Exception
-
+            SaveFailed = True
+            MessageBox.Show(ex.Message, Me.Title, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
     End Sub
