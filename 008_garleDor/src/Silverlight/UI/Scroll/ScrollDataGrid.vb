@@ -244,10 +244,10 @@ Public NotInheritable Class ScrollDataGrid
   End Function
   Public Function GetScrollbar(ByVal mode As ScrollMode) As System.Windows.Controls.Primitives.ScrollBar
     If mode = ScrollMode.Vertical Then
-      If SB_VERT Is Nothing Then SB_VERT = FindScrollBar(Me, "VerticalScrollbar")
+      If SB_VERT Is Nothing Then SB_VERT = FindScrollBar(Me, "PART_VerticalScrollBar")
       Return SB_VERT
     Else
-      If SB_HORIZ Is Nothing Then SB_HORIZ = FindScrollBar(Me, "HorizontalScrollBar")
+      If SB_HORIZ Is Nothing Then SB_HORIZ = FindScrollBar(Me, "PART_HorizontalScrollBar")
       Return SB_HORIZ
     End If
 
