@@ -43,7 +43,7 @@ Public NotInheritable Class BrokerFixedMessage
 
     Friend Sub StopWebBrowser()
         Me.WebBrowser1.Visibility = Windows.Visibility.Collapsed
-        Me.WebBrowser1.NavigateToString("about:blank")
+        Me.WebBrowser1.Navigate(New Uri("about:blank"))
     End Sub
 
     Protected Sub Dispose(ByVal disposing As Boolean)

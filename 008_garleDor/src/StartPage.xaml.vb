@@ -65,7 +65,7 @@ Public NotInheritable Class StartPage
         RaiseEvent BeforeStop()
         ' The browser stays collapsed until LoadCompleted makes it visible again.
         WebBrowser1.Visibility = Visibility.Collapsed
-        WebBrowser1.NavigateToString("about:blank")
+        WebBrowser1.Navigate(New Uri("about:blank"))
     End Sub
 
     Private Sub NavigateTo(u As Uri)
@@ -102,6 +102,7 @@ Public NotInheritable Class StartPage
         imageHeader.Margin = New Thickness(0)
         StackControls.Margin = New Thickness(0)
 
+        RemoveHandler _masterApplication.Applications.UI.OnUIEvent, AddressOf MasterApplication_OnUIEvent
         AddHandler _masterApplication.Applications.UI.OnUIEvent, AddressOf MasterApplication_OnUIEvent
         LabelYourName.Content = _masterApplication.CurrentUser.FullName
         StartWebBrowser()
