@@ -219,6 +219,7 @@ Public NotInheritable Class StreamingDataHelper
 
             'dispose of the client
             Me.DisConnect()
+            If Me._Client IsNot Nothing Then Me._Client.Dispose()
             Me._Client = Nothing
 
          End If
