@@ -346,6 +346,10 @@ Public NotInheritable Class SymbolSelectorDialog
         Me.AvoidOrderPendingWithSameSymbol.Visibility = Visiblity
         Me.AvoidOrderPositionsWithSameSymbol.Visibility = Visiblity
         Me.AvoidOrdersInQueueWithSameSymbol.Visibility = Visiblity
+        If Me._AddinList.SelectedIndex < 0 Then
+            Me.btnOKSetDirectly.Visibility = Visibility.Collapsed
+            Return
+        End If
         ' The add-in is loaded only to test whether it supports setting a symbol directly.
         Dim AddinTmp As Addin.SymbolSelectorBase = GetMaster.Applications.Strategy.LoadAddin(_SettingList(Me._AddinList.SelectedIndex).Addin)
 
