@@ -110,10 +110,11 @@ Partial Public NotInheritable Class ToolsPanel : Inherits UserControl
         ToolsMenu.Children.Add(sp)
     End Sub
     ''' <summary>
-    ''' This runs on every Loaded event, and LoadTools appends to ToolsMenu without clearing it
-    ''' first.
+    ''' This runs on every Loaded event, and LoadTools appends to ToolsMenu, so ToolsMenu is
+    ''' cleared first.
     ''' </summary>
     Private Sub ToolsPanel_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        ToolsMenu.Children.Clear()
         LoadTools()
     End Sub
     Private Sub MenuItem_Clicked(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
