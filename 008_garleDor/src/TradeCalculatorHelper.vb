@@ -145,18 +145,18 @@ Public NotInheritable Class TradeCalculatorHelper
 
 	End Function
 
-	Public Function GetShares() As Integer
+	Public Function GetShares() As Long
 		' Options count in contracts of 100, so 400 raw units give 4. Math.Round rounds halves
 		' to even, so 2.5 gives 2.
 		Return Math.Round(GetSharesNonEquityTypeCalcRaw() / If(EquityType = EnumEquityType.Stock, 1, 100), 0)
 	End Function
 
-	Public Function GetSharesNonEquityTypeCalcRaw() As Integer
-		' An entry price of 0 or less returns the Integer default, 0.
+	Public Function GetSharesNonEquityTypeCalcRaw() As Long
+		' An entry price of 0 or less returns the default, 0.
 		If PriceEntry > 0 Then
 			' With the defaults: 10,000 * 3% = 300, and 300 / 5 = 60 units.
 			Dim x As Decimal = ((TotalFunds * (RiskPCT / 100D)) / PriceEntry)
-			Return Convert.ToInt32(x)
+			Return Convert.ToInt64(x)
 		End If
 	End Function
 
