@@ -49,6 +49,8 @@ Public NotInheritable Class TriggerConfiguration
                 ' A custom form is assigned only when the input supplies its own interface.
                 If GetType(Interfaces.IHaveCustomUserInputInterface).IsAssignableFrom(a.Input.GetType) Then
                     Me.AddinSettings.CustomForm = CType(a.Input, Interfaces.IHaveCustomUserInputInterface).GetCustomUserInputInterface
+                Else
+                    Me.AddinSettings.CustomForm = Nothing
                 End If
                 Me.AddinSettings.DataFormItem = a.Input
                 a.UpdateTitle()
