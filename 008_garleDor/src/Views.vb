@@ -72,6 +72,7 @@ Public NotInheritable Class GridManager
         ' are ignored.
         If MemberName = Nothing Then Exit Sub
         Dim pa = o.GetPropertyInfo(MemberName)
+        If pa Is Nothing Then Exit Sub
         AddDataGridTextColumn(g, o.GetPropertyDisplayName(pa), pa.Name, o.GetStringFormat(pa))
     End Sub
 
@@ -116,7 +117,8 @@ Public NotInheritable Class GridManager
                 g_ColumnBindArgument.DisplayName = tq.GetPropertyDisplayName(dataColumn.Header)
 
                 tppr = tq.GetPropertyInfo(dataColumn.Header)
-                If Not tppr Is Nothing Then g_ColumnBindArgument.FieldName = tppr.Name
+                If tppr Is Nothing Then Continue For
+                g_ColumnBindArgument.FieldName = tppr.Name
 
                 ' Handlers may set UseDefault to False once they have added their own column. With
                 ' no handler attached, every field gets a text column.
