@@ -217,7 +217,7 @@ Public NotInheritable Class WatchListView
         If e.HasElements Then
             SymbolLinkHeader1.LoadLayout(e)
             abstract = New BaseAbstract
-            ListOfQuotes.Clear()
+            ClearAllQuotes()
             quotes = e.Element("Quotes")
             quote = New Quote
 
@@ -393,7 +393,7 @@ Public NotInheritable Class WatchListView
     End Sub
 
     Private Sub SymbolLinkHeader1_OnLinkNotificationDestination(sender As Object, l As LinkDataRouter) Handles SymbolLinkHeader1.OnLinkNotificationDestination
-        If TypeOf (l.Data) Is Quote Then
+        If TypeOf (l.Data) Is Quote OrElse TypeOf (l.Data) Is IQuote OrElse TypeOf (l.Data) Is IConvertToQuote Then
             Try
                 Dim Q As Quote = Nothing
                 If TypeOf (l.Data) Is IQuote Then
@@ -440,7 +440,7 @@ Public NotInheritable Class WatchListView
                 ControlsStack.Children.Clear()
                 DataGrid1.RemoveHandler(ListView.MouseLeftButtonDownEvent, New Input.MouseButtonEventHandler(AddressOf DataGrid1_MouseLeftButtonDown))
                 Me.DataGrid1.ItemsSource = Nothing
-                cvsDataGrid1.View.Filter = Nothing
+                If cvsDataGrid1.View IsNot Nothing Then cvsDataGrid1.View.Filter = Nothing
                 cvsDataGrid1.Source = Nothing
                 GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
                 GetMaster.DataManager.Pools(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.Equity_Top_List_Request).UnSubscribe(Me.ItemGUID)
