@@ -59,6 +59,7 @@ Partial Public NotInheritable Class AnalysisWindow : Inherits UserControl : Impl
             If disposing Then
                 DestroyAddinAnalysisObject()
                 If Not AddInAnalysisWindow Is Nothing Then AddInAnalysisWindow.Dispose() : AddInAnalysisWindow = Nothing
+                _master = Nothing : _UI = Nothing
             End If
 
         End If
@@ -133,6 +134,7 @@ Partial Public NotInheritable Class AnalysisWindow : Inherits UserControl : Impl
             Case MasterApplication.CommandRoute.Analysis
                 ' The parameter selects which optimization add-in of type
                 ' _8_AnalysisStrategyOptimizations to open.
+                DestroyAddinAnalysisObject()
                 LoadDetailedView(Master.Applications.Strategy.GetAddinClassInfo(AddinClassInfo.EnumAddinType._8_AnalysisStrategyOptimizations, parameter))
             Case Else
         End Select
