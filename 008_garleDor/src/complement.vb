@@ -190,7 +190,7 @@ Friend Class WC
             Me.Instrument.StrkPx = value
         End Set
     End Property '	Strike Price associated with an option contract.
-    <ZC(202)> Public Property TimeInForce As EnumOrderTerm = EnumOrderTerm.NoneSet
+    <ZC(59)> Public Property TimeInForce As EnumOrderTerm = EnumOrderTerm.NoneSet
     Enum EnumOrderTerm
         NoneSet = 999
         Day_0 = 0
