@@ -45,8 +45,8 @@ Public NotInheritable Class ErrorsView : Implements IDisposable
     Public ReadOnly Property TotalErrorsDisplayed As Integer
         Get
             ' For example, 120 errors with a limit of 50 gives 50. With the limit left at 0, this
-            ' gives 0.
-            Return Math.Min(_TotalErrors, MaxErrorsToDisplay)
+            ' gives the total.
+            Return If(MaxErrorsToDisplay > 0, Math.Min(_TotalErrors, MaxErrorsToDisplay), _TotalErrors)
         End Get
     End Property
 
