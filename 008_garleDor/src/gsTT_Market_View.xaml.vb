@@ -127,6 +127,7 @@ Partial Public NotInheritable Class gsTT_Market_View : Implements ILayout, ISubs
     Private Sub LoadQuotesToLaukui()
         ' Clearing first keeps the previous category's quotes out of the list.
         myFilter.Clear()
+        A.DD.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
         Dim doc = LoadXML()
         Dim CS As String
         Dim ItemID As String = ComboBox1.SelectedItem.tag
