@@ -6,8 +6,8 @@ Public NotInheritable Class SentimentCategoryItem
     Inherits UserControl
 
     ''' <summary>
-    ''' WPF does not call the changed callback for the default "New Catalyst", so Label1 is filled
-    ''' only once Title is actually set.
+    ''' WPF does not call the changed callback for the default "New Catalyst", so the constructor
+    ''' copies the initial Title into Label1.
     ''' </summary>
     Public Shared ReadOnly TitleProperty As DependencyProperty =
         DependencyProperty.Register("Title", GetType(String), GetType(SentimentCategoryItem), New PropertyMetadata("New Catalyst", New PropertyChangedCallback(AddressOf _TitleChanged)))
@@ -26,6 +26,7 @@ Public NotInheritable Class SentimentCategoryItem
 
         ' This call is required by the designer.
         Me.InitializeComponent()
+        Me.Label1.LabelControl.Content = Title
 
     End Sub
 

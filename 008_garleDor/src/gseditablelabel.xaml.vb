@@ -22,6 +22,7 @@ Public NotInheritable Class GSEditableLabel
         TextboxControl.Visibility = Windows.Visibility.Hidden
         Children.Add(TextboxControl)
         Children.Add(LabelControl)
+        _LabelControl.Content = Title
 
     End Sub
     Friend Function IsEditing() As Boolean
@@ -64,8 +65,8 @@ Public NotInheritable Class GSEditableLabel
     End Property
 
     Friend Sub TitleChanged(d As System.Windows.DependencyObject, e As System.Windows.DependencyPropertyChangedEventArgs)
-        ' WPF does not call this for the metadata default, so the label stays empty until Title is
-        ' first set.
+        ' WPF does not call this for the metadata default, so the constructor copies the initial
+        ' Title into the label.
         _LabelControl.Content = e.NewValue
     End Sub
 
@@ -110,7 +111,7 @@ Public NotInheritable Class GSEditableLabel
     Private Sub GSEditableLabel_MouseLeave(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
         ' After the text box selection has changed during an edit, moving the mouse out no longer
         ' ends the edit. StopEdit resets this flag.
-        If flglost Then Exit Sub
+        If disposed OrElse flglost Then Exit Sub
         StopEdit()
     End Sub
 
