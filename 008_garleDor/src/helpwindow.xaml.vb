@@ -25,9 +25,17 @@ Partial Public NotInheritable Class HelpWindow
     End Sub
 
     ''' <summary>
-    ''' Every internal-browser navigation raised on this UIApplication is shown in this window.
+    ''' Every internal-browser navigation raised on this UIApplication while this window is loaded is shown in this window.
     ''' </summary>
     Private Sub OnNavigateURLBrowser(ByVal url As System.uri) Handles _UI.OnNavigateURLBrowser
         Me.WebBrowser1.Navigate(url)
+    End Sub
+
+    Private Sub HelpWindow_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        _UI = _master.Applications.UI
+    End Sub
+
+    Private Sub HelpWindow_Unloaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
+        _UI = Nothing
     End Sub
 End Class
