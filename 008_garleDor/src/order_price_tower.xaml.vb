@@ -103,7 +103,7 @@ Public NotInheritable Class Order_Price_Tower
         End With
 
         dummyRowEntry.Height = New GridLength(48)
-        dummyRowEntry.Height = New GridLength(1, GridUnitType.Star)
+        dummyRowTower.Height = New GridLength(1, GridUnitType.Star)
 
         With PanelPriceTower
             .RowDefinitions.Add(dummyRowEntry)
@@ -668,6 +668,7 @@ Public NotInheritable Class Order_Price_Tower
             StackAccounts.Children.Clear()
             StackRouting.Children.Clear()
 
+            AutoUpdate.Stop()
             AutoUpdate = Nothing
 
             ConditionSelector1.Dispose()
@@ -994,7 +995,8 @@ Public NotInheritable Class Order_Price_Tower
             NumericPrecision.Minimum = 2
             ' Precision follows the decimal places of MinTick: 0.01 gives 2 and 0.0001 gives 4.
             ' The precision value is then forced to that maximum.
-            NumericPrecision.Maximum = q.MinTick.ToString.Split(".")(1).Length
+            Dim tickParts = q.MinTick.ToString(System.Globalization.CultureInfo.InvariantCulture).Split("."c)
+            NumericPrecision.Maximum = If(tickParts.Length > 1, tickParts(1).Length, 0)
             NumericPrecision.Increment = 1
 
             NumericIncrementRange.Minimum = q.MinTick
