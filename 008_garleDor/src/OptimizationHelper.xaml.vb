@@ -14,7 +14,7 @@ Public NotInheritable Class OptimizationHelper
 
     Private dIsposed As Boolean
 
-    Public Event OnBeforeOpen(Cancel As Boolean)
+    Public Event OnBeforeOpen(ByRef Cancel As Boolean)
     Public Event OnCancelled()
     Public Event OnFormClosed()
     Public Event OnUpdated()
@@ -87,11 +87,11 @@ Public NotInheritable Class OptimizationHelper
                     ' Another copy is stored so the target holds no reference to the disposed
                     ' dialog's setting.
                     Me.TargetObject.Optimizations.Add(Me.PropertyName, CType(CType(lvOptimize.Setting, SuperSubBaseAbstract).Copy, OptimizationSetting))
-                    If TypeOf Me.TargetObject Is SuperBaseAbstract Then
-                        CType(Me.TargetObject, SuperBaseAbstract).NotifyChange("Optimizations")
-                    End If
-                    RaiseEvent OnUpdated()
                 End If
+                If TypeOf Me.TargetObject Is SuperBaseAbstract Then
+                    CType(Me.TargetObject, SuperBaseAbstract).NotifyChange("Optimizations")
+                End If
+                RaiseEvent OnUpdated()
             End If
         Else
             RaiseEvent OnCancelled()
