@@ -296,11 +296,11 @@ Partial Public NotInheritable Class Packaged_Order_Form
             Try
                 Try
                     ' In VB, a String compared with "= Nothing" is also true for an empty string,
-                    ' so a blank symbol box skips the symbol sync. If the sync throws, the order
-                    ' is returned without its action, conditions, rules, origin or timestamp.
+                    ' so a blank symbol box skips the symbol sync. If the sync throws, an empty
+                    ' order is returned, as for any other step below.
                     If Not xOrder.symbol = Nothing Then xOrder.SyncOrderSymbol()
                 Catch ex As Exception
-                    Return xOrder
+                    Return New Abstracts.Order
                 End Try
 
                 xOrder.orderAction = garleDor.Abstracts.OrderBase.enumOrderAction.None  ' GroupOrders have no action; those actions are under each order in the group 
