@@ -236,7 +236,7 @@ Partial Public NotInheritable Class garleDorLogin
 
     Friend Shared Function GetHost() As String
         Dim mu As Uri = ToolSet.GetCurrentUri
-        Return mu.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
+        Return mu.GetLeftPart(UriPartial.Authority).ToLower
     End Function
 
     ''' <summary>
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class garleDorLogin
     Private ReadOnly Property TradeDeskService As TradeDeskWSSoapClient
         Get
             If _TradeDeskService Is Nothing Then
-                _TradeDeskService = New TradeDeskWSSoapClient(New BasicHttpBinding(), New EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx", GetHost)))
+                _TradeDeskService = New TradeDeskWSSoapClient(New BasicHttpBinding(If(GetHost.StartsWith(Uri.UriSchemeHttps & ":"), BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.None)), New EndpointAddress(String.Format("{0}/ws/TradeDeskWS.asmx", GetHost)))
             End If
             Return _TradeDeskService
         End Get
@@ -390,7 +390,7 @@ Partial Public NotInheritable Class garleDorLogin
                 'Check
                 EtradeTokenCode_Check()
                 'Try to LogOn
-                GetXMLAsync()
+                If BtnLogon.IsEnabled Then Button1_Click(BtnLogon, New RoutedEventArgs)
         End Select
     End Sub
 

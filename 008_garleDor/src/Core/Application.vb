@@ -119,11 +119,11 @@ Namespace Core
         Public Property DebugMode As Boolean = False
 
         ''' <summary>
-        ''' Gets current host with http
+        ''' Gets current host with its scheme
         ''' </summary>
         ''' <returns></returns>
         Public Function GetHost() As String
-            Return Me.HostSource.GetLeftPart(UriPartial.Authority).ToLower.Replace("https", "http")
+            Return Me.HostSource.GetLeftPart(UriPartial.Authority).ToLower
         End Function
 
         'session id for advisor dashboard part
