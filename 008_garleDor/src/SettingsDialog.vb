@@ -49,8 +49,6 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
     Private WithEvents Config As garleDor.Core.ConfigApplication
 
-    Private SaveFailed As Boolean
-
     Friend ReadOnly Property Master() As garleDor.Core.MasterApplication
         Get
             Return Global.A.DD.GetMaster
@@ -89,8 +87,7 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
     ''' only on a modal dialog.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnOK.Click
-        Me.ApplyChanges()
-        If SaveFailed Then Return
+        If Not Me.ApplyChanges() Then Return
         Me.DialogResult = True
         Me.Close()
     End Sub
@@ -100,9 +97,9 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
     ''' <summary>
     ''' Each block swallows its own errors, so a failure in the debug step still lets the save
-    ''' run; a failed save is reported and keeps the dialog open.
+    ''' run; a failed save is reported and returns False, which keeps the dialog open.
     ''' </summary>
-    Friend Sub ApplyChanges()
+    Friend Function ApplyChanges() As Boolean
 
         Try
             ' The debug flag is copied to Master and then cleared in the layout settings, so
@@ -115,7 +112,6 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
         End Try
 
-        SaveFailed = False
         Try
             ' If the save throws, the reload and the notification are skipped.
             Config.SaveChanges()
@@ -124,11 +120,12 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
                 .NotifySaveChanges()
             End With
         Catch ex As Exception
-            SaveFailed = True
             MessageBox.Show(ex.Message, Me.Title, MessageBoxButton.OK, MessageBoxImage.Error)
+            Return False
         End Try
+        Return True
 
-    End Sub
+    End Function
 
     Friend Sub SetupForm(ByVal f As DataForm)
         With f
