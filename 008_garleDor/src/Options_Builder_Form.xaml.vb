@@ -41,7 +41,6 @@ Public NotInheritable Class Options_Builder_Form
                 ' The copy must come before the removal so the clipboard holds the node being cut.
                 _TreeviewContex_NodeObj.CopyToClipBoard()
                 RemoveCondition(_TreeviewContex_NodeObj)
-                DidChange = False
 
             Case mnNew.Name
                 _TreeviewContex_NodeObj.Add()
@@ -50,7 +49,6 @@ Public NotInheritable Class Options_Builder_Form
             Case mnDelete.Name
                 _TreeviewContex_NodeObj.Condition.MarkForRemoval()
                 RemoveCondition(_TreeviewContex_NodeObj)
-                DidChange = False
 
             Case mnCopy.Name
                 _TreeviewContex_NodeObj.CopyToClipBoard()
