@@ -768,16 +768,6 @@ Partial Public NotInheritable Class ScriptCodeView
                 fs.Dispose()
             End Try
 
-            Try
-                sr.Dispose()
-                fs.Dispose()
-
-                fs = Nothing
-                sr = Nothing
-
-            Catch
-            End Try
-
 
           
             ' Watcher events arrive off the UI thread, so the editor and Script are updated
