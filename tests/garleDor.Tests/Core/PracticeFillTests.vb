@@ -27,36 +27,25 @@ Public Class PracticeFillTests
     End Function
 
     <Fact>
-    Public Sub APracticeSaleLeavesTheRestOfThePositionAndItsWinLossPairsTheSale()
-        Dim m = NewMaster()
-        Dim acct = OrderBase.GetPracticeAccountIDShared()
-        Dim q = QueueBuy(m, acct, 10D, 10.1D)
-        q.bid = 12D : q.ask = 12.1D : q.lastTrade = 12.05D
-        m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 60})
-        RunPasses(m, acct)
-
-        Assert.Equal(40D, CType(m.DataManager.PoolOfAccountPositions(acct).Items.Single, AccountPosition).qty)
-        ' The next queue pass works out the day the fill asked for: the buy filled at the ask, the
-        ' sale at the bid, 60 × (12 − 10.1).
-        m.Applications.Order.ProcessBackGroundService()
-        Dim day = m.Applications.Order.GetIntradayDetail(acct)
-        Assert.Equal(114D, day.IntradayMarketValue, 4)
-        Assert.Equal(1, day.Sells)
-    End Sub
-
-    <Fact>
-    Public Sub APracticeSaleCreditsTheCashLessTheBrokerFee()
+    Public Sub APracticeSaleLeavesTheRestOfThePositionCreditsTheCashLessTheBrokerFeeAndItsWinLossPairsTheSale()
         Dim m = NewMaster()
         Dim acct = OrderBase.GetPracticeAccountIDShared()
         Dim cash = m.Applications.Config.Practice_Account
         Dim q = QueueBuy(m, acct, 10D, 10.1D)
         Dim afterBuy = cash.AccountSize
         q.bid = 12D : q.ask = 12.1D : q.lastTrade = 12.05D
-        m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 100})
+        m.Applications.Order.AddToQue(New Order("MSFT") With {.accountID = acct, .orderAction = OrderBase.enumOrderAction.Sell, .priceType = OrderBase.EnumPriceType.Market, .orderedQuantity = 60})
         RunPasses(m, acct)
 
-        ' The sale at the bid brings 100 × 12, less the fee of the trade.
-        Assert.Equal(1200.0 - cash.PerTradeCost, CDbl(cash.AccountSize - afterBuy), 0.01)
+        Assert.Equal(40D, CType(m.DataManager.PoolOfAccountPositions(acct).Items.Single, AccountPosition).qty)
+        ' The sale at the bid brings 60 × 12, less the fee of the trade.
+        Assert.Equal(720.0 - cash.PerTradeCost, CDbl(cash.AccountSize - afterBuy), 0.01)
+        ' The next queue pass works out the day the fill asked for: the buy filled at the ask, the
+        ' sale at the bid, 60 × (12 − 10.1).
+        m.Applications.Order.ProcessBackGroundService()
+        Dim day = m.Applications.Order.GetIntradayDetail(acct)
+        Assert.Equal(114D, day.IntradayMarketValue, 4)
+        Assert.Equal(1, day.Sells)
     End Sub
 
     <Fact>
