@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Controls
-Imports A.DD
+Imports A.MasterHolder
 Imports System.Reflection
 Imports Microsoft.Win32
 Imports System.IO

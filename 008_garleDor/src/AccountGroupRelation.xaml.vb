@@ -95,7 +95,7 @@ Partial Public NotInheritable Class AccountGroupRelation : Inherits System.Windo
     Private cachedMaster As Core.MasterApplication
     Private ReadOnly Property Master As Core.MasterApplication
         Get
-            If cachedMaster Is Nothing Then Me.cachedMaster = A.DD.GetMaster
+            If cachedMaster Is Nothing Then Me.cachedMaster = A.MasterHolder.GetMaster
             Return Me.cachedMaster
         End Get
     End Property

@@ -20,7 +20,7 @@ Public NotInheritable Class AccountSelector
 
     Private ReadOnly Property Master As garleDor.Core.MasterApplication
         Get
-            Return Global.A.DD.GetMaster
+            Return Global.A.MasterHolder.GetMaster
         End Get
     End Property
 

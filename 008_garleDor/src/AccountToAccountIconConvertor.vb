@@ -10,7 +10,7 @@ Public NotInheritable Class AccountToAccountIconConvertor
     Implements IValueConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        Return A.DD.GetMaster.Applications.Providers.GetIcon16(value)
+        Return A.MasterHolder.GetMaster.Applications.Providers.GetIcon16(value)
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack

@@ -22,7 +22,7 @@ Public NotInheritable Class AccountWorkGroupList
     Private ReadOnly Property Master As MasterApplication
         Get
             ' Fetched once on first use and then cached; Dispose clears it.
-            If _master Is Nothing Then _master = A.DD.GetMaster
+            If _master Is Nothing Then _master = A.MasterHolder.GetMaster
             Return _master
         End Get
     End Property

@@ -93,7 +93,7 @@ Public NotInheritable Class Advanced_Options_Order_Form
     ''' <remarks></remarks>
     Private Sub Setup()
 
-        OrderApp = DD.GetMaster.Applications.Order
+        OrderApp = MasterHolder.GetMaster.Applications.Order
 
         StackQuoteEntry.Orientation = Orientation.Horizontal
         StackQuoteEntry.Children.Add(QuoteEntry1)
@@ -624,7 +624,7 @@ Public NotInheritable Class Advanced_Options_Order_Form
     Friend Sub LoadPriceType(ByVal e As Provider.ProviderBase.EnumPriceTypesMode)
         Me.PriceType.Items.Clear()
 
-        Dim l = DD.GetMaster.PrimaryProvider.GetListOfOrderPriceTypes(e)
+        Dim l = MasterHolder.GetMaster.PrimaryProvider.GetListOfOrderPriceTypes(e)
 
         For Each mVal In l
             Me.PriceType.Items.Add(UIHelper.GetListItemByEnum(mVal))
@@ -727,7 +727,7 @@ Public NotInheritable Class Advanced_Options_Order_Form
     Private Sub UpdateForm()
         ' Reading Me.Order builds the whole combined order, timestamp included, just to decide AON
         ' visibility. AON is shown only when both the order and the provider allow it.
-        Me.AON.Visibility = UIHelper.ToVisibilityCollasped(Me.Order.CanAllowAllOrNone And DD.GetMaster.PrimaryProvider.SupportsAONOrders)
+        Me.AON.Visibility = UIHelper.ToVisibilityCollasped(Me.Order.CanAllowAllOrNone And MasterHolder.GetMaster.PrimaryProvider.SupportsAONOrders)
         IChangedForm()
 
     End Sub

@@ -43,8 +43,8 @@ Public NotInheritable Class BT_Workspace
         ' The data source is routed to simulation so that tests never run against the live feed.
         _Master.DataSourceContext.Route = Addin.AddInDataApplication.EnumDataSourceRoute.Simulation
         ' This replaces the MasterApplication created by the field initializer with the one
-        ' returned by DD.GetMaster.
-        Me._RealMaster = DD.GetMaster
+        ' returned by MasterHolder.GetMaster.
+        Me._RealMaster = MasterHolder.GetMaster
 
 
         Me._BacktestApp = Me._Master.Applications.BackTest

@@ -495,7 +495,7 @@ Public NotInheritable Class BackTestingStatus
 #Region " Detail Report "
     Public Property Items_DetailedReport As New GSObservableCollection
     Public Function GetReportsPath() As String
-        Return DD.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Reports)
+        Return MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Reports)
     End Function
 
     Private Sub LoadDetailData(selectedRun As BackTestRun)

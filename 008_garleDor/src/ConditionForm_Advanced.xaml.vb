@@ -242,7 +242,7 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 
     Friend ReadOnly Property Master() As Core.MasterApplication
         Get
-            Return DD.GetMaster
+            Return MasterHolder.GetMaster
         End Get
     End Property
 
@@ -919,12 +919,12 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 #Region "Save and Load Conditions"
 
     Private Sub btnSaveCondition_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveCondition.Click
-        DD.GetMaster.Applications.IO.Export(Me._SelectedMarketCondition)
+        MasterHolder.GetMaster.Applications.IO.Export(Me._SelectedMarketCondition)
     End Sub
 
     Private Sub btnLoadCondition_Click(sender As Object, e As RoutedEventArgs) Handles btnLoadCondition.Click
         Dim c As New MarketCondition
-        If DD.GetMaster.Applications.IO.Import(c) = True Then
+        If MasterHolder.GetMaster.Applications.IO.Import(c) = True Then
             ImportCondition(c)
         End If
     End Sub

@@ -24,7 +24,7 @@ Partial Public NotInheritable Class ConditionPropertyForm
 
     Private ReadOnly Property Master As MasterApplication
         Get
-            Return DD.GetMaster
+            Return MasterHolder.GetMaster
         End Get
     End Property
 

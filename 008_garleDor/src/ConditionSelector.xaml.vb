@@ -89,7 +89,7 @@ Public NotInheritable Class ConditionSelector
             .MinHeight = 400
             .Title = .Title & If(ttle = Nothing, "", " - " & ttle)
 
-            .Master = DD.GetMaster
+            .Master = MasterHolder.GetMaster
             Try
                 If CondtionWindow = Nothing Then
                     .WindowStartupLocation = WindowStartupLocation.CenterOwner

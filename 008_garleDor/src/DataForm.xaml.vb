@@ -1128,7 +1128,7 @@ Public NotInheritable Class DataForm
     ''' </summary>
     Friend Shared Function GetFilteredEnumTypeNames(ByVal e As System.Type) As String()
         If e Is GetType(HistQuoteDataBaseRequest.EnumBarInterval) Then
-            Return DD.GetMaster.PrimaryProvider.GetFilteredEnumTypeNames(e)
+            Return MasterHolder.GetMaster.PrimaryProvider.GetFilteredEnumTypeNames(e)
         End If
 
         Return System.Enum.GetNames(e)
@@ -1190,7 +1190,7 @@ Public NotInheritable Class DataForm
                 ' else the ID.
                 thiscontrol = New ComboBox
                 CType(thiscontrol, ComboBox).Width = PreferedTextBoxWidth
-                Dim _al As List(Of AccountBase) = DD.GetMaster.Applications.Account.GetCombinedAccountsListPerLicenseAndAvailability()
+                Dim _al As List(Of AccountBase) = MasterHolder.GetMaster.Applications.Account.GetCombinedAccountsListPerLicenseAndAvailability()
                 For Each et In _al
                     ComboitemItem = New ComboBoxItem
                     With ComboitemItem
@@ -2158,7 +2158,7 @@ Public NotInheritable Class DataForm
     End Function
 
     Public Sub MakeDefault()
-        If DD.GetMaster.Applications.IO.SaveDefaultFormSetting(DataFormItem, GetDeafultSettingsName()) Then
+        If MasterHolder.GetMaster.Applications.IO.SaveDefaultFormSetting(DataFormItem, GetDeafultSettingsName()) Then
             If Not HideMakeDefaultSavedMessage Then Xceed.Wpf.Toolkit.MessageBox.Show("Settings saved!")
             ' Refreshes the buttons so Load appears once a default exists.
             ShowHideLoadSaveDefaultButtons()
@@ -2169,7 +2169,7 @@ Public NotInheritable Class DataForm
 
     Public Function LoadDefaultSettings() As Boolean
         If IOApplication.CanLoadSaveDefaults(DataFormItem) Then
-            Dim _obj As Object = DD.GetMaster.Applications.IO.LoadDefaultFormSetting(DataFormItem, GetDeafultSettingsName())
+            Dim _obj As Object = MasterHolder.GetMaster.Applications.IO.LoadDefaultFormSetting(DataFormItem, GetDeafultSettingsName())
             If _obj IsNot Nothing Then
                 DataFormItem = _obj
                 Return True
@@ -2185,9 +2185,9 @@ Public NotInheritable Class DataForm
         Try
             Select Case ButtonType
                 Case ImportExportMinButtonBar.ButtonTypes.Export
-                    DD.GetMaster.Applications.IO.Export(DataFormItem)
+                    MasterHolder.GetMaster.Applications.IO.Export(DataFormItem)
                 Case ImportExportMinButtonBar.ButtonTypes.Import
-                    If DD.GetMaster.Applications.IO.Import(DataFormItem, "Setting") Then
+                    If MasterHolder.GetMaster.Applications.IO.Import(DataFormItem, "Setting") Then
                         Xceed.Wpf.Toolkit.MessageBox.Show("Import Complete!")
                         DataFormItem = DataFormItem
                     End If
@@ -2278,7 +2278,7 @@ Public NotInheritable Class DataForm
     End Sub
 
     Private Sub ShowHideLoadSaveDefaultButtons()
-        With DD.GetMaster.Applications.IO
+        With MasterHolder.GetMaster.Applications.IO
             ' Load is offered only when a saved default already exists for this item.
             ShowLoadDefaultButton = IOApplication.CanLoadSaveDefaults(DataFormItem) AndAlso .DefaultFormSettingExist(DataFormItem)
             ShowMakeDefaultButton = IOApplication.CanLoadSaveDefaults(DataFormItem)

@@ -206,7 +206,7 @@ Partial Public Class GSChart
 
                 ' Must run before Charts is set to Nothing further down, because the data
                 ' owner key is read from Charts.
-                DD.GetMaster.Applications.Data.UnSubscribe(Charts.DataOwnerKey)
+                MasterHolder.GetMaster.Applications.Data.UnSubscribe(Charts.DataOwnerKey)
 
                 ResetDateBarsToRedraw()
                 TriggerMenu.Dispose()

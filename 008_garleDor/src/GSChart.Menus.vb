@@ -24,7 +24,7 @@ Partial Public Class GSChart
         Get
             ' The master is fetched once and then cached.
             If _Master Is Nothing Then
-                _Master = DD.GetMaster
+                _Master = MasterHolder.GetMaster
             End If
             Return _Master
         End Get
@@ -154,7 +154,7 @@ Partial Public Class GSChart
                     .MinWidth = 650
                     .MinHeight = 500
                     .WindowStyle = WindowStyle.ToolWindow
-                    .Form.Master = DD.GetMaster
+                    .Form.Master = MasterHolder.GetMaster
                     .ResizeMode = ResizeMode.CanResizeWithGrip
                     .Form.CombineSignals = _CombineSignals
                     .Form.UseChartInterval = _UseChartInterval

@@ -34,7 +34,7 @@ Public NotInheritable Class MainUI
     Friend ReadOnly Property Master() As MasterApplication
         Get
             If _Master Is Nothing Then
-                _Master = A.DD.GetMaster
+                _Master = A.MasterHolder.GetMaster
             End If
             Return _Master
         End Get
@@ -507,13 +507,13 @@ Public NotInheritable Class MainUI
                 Master.Applications.Order.ClearPracticeOrdersByUI(Me)
             Case ToolbarCommand.Commands.ToggleRobotSystem
                 Dim res As Boolean
-                If A.DD.GetMaster.Applications.Config.Robot.RobotTradingIsEnabled Then
+                If A.MasterHolder.GetMaster.Applications.Config.Robot.RobotTradingIsEnabled Then
                     res = MessagePlusBox.Show("Stop Robot Trading System?", "", MessageBoxButton.OKCancel) = MessageBoxResult.OK
                 Else
                     res = MessagePlusBox.Show("Start Robot Trading System?", "", MessageBoxButton.OKCancel) = MessageBoxResult.OK
                 End If
 
-                If res Then A.DD.GetMaster.Applications.Config.Robot.ToggleRobotTrading()
+                If res Then A.MasterHolder.GetMaster.Applications.Config.Robot.ToggleRobotTrading()
 
         End Select
 

@@ -15,7 +15,7 @@ Partial Public Class MainWindow
         LogOffUser()
 
         '' Stop all current clock processing. 
-        A.DD.GetMaster.ShutDown()
+        A.MasterHolder.GetMaster.ShutDown()
     End Sub
 
     Public Sub New()

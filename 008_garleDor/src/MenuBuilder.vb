@@ -21,7 +21,7 @@ Public NotInheritable Class MenuBuilder
     ''' </summary>
     Friend Shared Function IsLicenced(ByVal e As XElement) As Boolean
         If e.Attribute("LIC") IsNot Nothing Then
-            Return A.DD.GetMaster.Applications.LIC.HasAccess(e.Attribute("LIC").Value)
+            Return A.MasterHolder.GetMaster.Applications.LIC.HasAccess(e.Attribute("LIC").Value)
         End If
         Return True
     End Function
@@ -32,9 +32,9 @@ Public NotInheritable Class MenuBuilder
     Friend Shared Function SupportsTool(t As Core.UIApplication.EnumTools) As Boolean
         Select Case t
             Case Core.UIApplication.EnumTools.Options_Builder, Core.UIApplication.EnumTools.Options_Chain
-                Return (A.DD.GetMaster.PrimaryProvider.SupportsOptionsAdvancedOrders)
+                Return (A.MasterHolder.GetMaster.PrimaryProvider.SupportsOptionsAdvancedOrders)
             Case Core.UIApplication.EnumTools.Top_List
-                Return (A.DD.GetMaster.PrimaryProvider.SupportsEquityTopLists())
+                Return (A.MasterHolder.GetMaster.PrimaryProvider.SupportsEquityTopLists())
         End Select
         Return True
     End Function

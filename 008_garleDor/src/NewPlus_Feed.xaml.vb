@@ -11,7 +11,7 @@ Partial Public NotInheritable Class NewPlus_Feed
     Private ns As NewsSource = New NewsSource
     Private cvs As CollectionViewSource = New CollectionViewSource()
     Private NewsList As ObjectModel.ObservableCollection(Of SyndicationItem) = New ObjectModel.ObservableCollection(Of SyndicationItem)
-    Private WithEvents _News As NewsApplication = DD.GetMaster.Applications.News
+    Private WithEvents _News As NewsApplication = MasterHolder.GetMaster.Applications.News
     Public Event OnSydicationFeedLoaded(s As SyndicationFeed)
 
     Public Sub New()
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class NewPlus_Feed
                 If LoadFeedFromDisc(e) = False Then
                     Me.dt.Start()
                 End If
-                Me.ns = DD.GetMaster.Applications.News.GetByGUID(e.NewsSourceGUID)
+                Me.ns = MasterHolder.GetMaster.Applications.News.GetByGUID(e.NewsSourceGUID)
                 Try
                     ' Setting IsChecked raises Checked or Unchecked, which writes the same
                     ' value back to ns. Any failure, such as an unknown GUID leaving ns
@@ -117,20 +117,20 @@ Partial Public NotInheritable Class NewPlus_Feed
     End Sub
 
     Private Function LoadFeedFromDisc(ByVal s As Abstracts.NewsSourceNavigation) As Boolean
-        Dim f = DD.GetMaster.Applications.News.LoadFeedFromDisc(s.NewsSourceGUID)
+        Dim f = MasterHolder.GetMaster.Applications.News.LoadFeedFromDisc(s.NewsSourceGUID)
         If f Is Nothing Then
             ' Flags this source as wanted while the cache has no usable feed. It is cleared
             ' once a feed has been shown.
-            DD.GetMaster.Applications.News.LoadPriority = s.NewsSourceGUID
+            MasterHolder.GetMaster.Applications.News.LoadPriority = s.NewsSourceGUID
             dt.Start()
 
         Else
             If f.RawData = Nothing Then
-                DD.GetMaster.Applications.News.LoadPriority = s.NewsSourceGUID
+                MasterHolder.GetMaster.Applications.News.LoadPriority = s.NewsSourceGUID
 
                 dt.Start()
             Else
-                DD.GetMaster.Applications.News.LoadPriority = Nothing
+                MasterHolder.GetMaster.Applications.News.LoadPriority = Nothing
                 Feedcompl(f.Feed)
 
             End If

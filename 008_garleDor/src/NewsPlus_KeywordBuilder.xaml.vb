@@ -59,7 +59,7 @@ Public NotInheritable Class NewsPlus_KeywordBuilder
                 StackControls.Visibility = Visibility.Collapsed
             Case NewsSourceNavigation.EnumType.Search, NewsSourceNavigation.EnumType.Source
                 StackControls.Visibility = Visibility.Visible
-                m_Source = A.DD.GetMaster.Applications.News.GetByGUID(e.NewsSourceGUID)
+                m_Source = A.MasterHolder.GetMaster.Applications.News.GetByGUID(e.NewsSourceGUID)
                 If (m_Source Is Nothing = False) Then
                     m_Source.RemoveKeywordsThatAreEmpty()
                     m_Workingset.CopyFrom(m_Source)
@@ -148,7 +148,7 @@ Public NotInheritable Class NewsPlus_KeywordBuilder
             SaveKeywords()
             ' This runs after the copy, so UpdateRank receives the source with the working
             ' keywords already written in.
-            A.DD.GetMaster.Applications.News.UpdateRank(m_Source)
+            A.MasterHolder.GetMaster.Applications.News.UpdateRank(m_Source)
             RaiseEvent KeyWordsChanged()
         End If
     End Sub

@@ -196,7 +196,7 @@ Partial Public NotInheritable Class OnDemandDataView
     End Sub
 
     Private Sub AddQuoteToRequest(ByVal q As garleDor.Abstracts.Quote)
-        DD.GetMaster.DataManager.AddToRequest(q, ItemGUID)
+        MasterHolder.GetMaster.DataManager.AddToRequest(q, ItemGUID)
     End Sub
 
     Public Property IsLoadingPages As Boolean
@@ -353,7 +353,7 @@ Partial Public NotInheritable Class OnDemandDataView
             ' The list is filled only once per view. Later calls only ensure a selection.
             If Me.Providers.Items.Count = 0 Then
                 ' Only entries whose AddinType is OnDemandDataProvider are listed.
-                Dim lst As List(Of Addin.AddinClassInfo) = ((From o As Addin.AddinClassInfo In DD.GetMaster.Applications.Strategy.OnDemandDataProvider Where o.AddinType = Addin.AddinClassInfo.EnumAddinType.OnDemandDataProvider).ToList)
+                Dim lst As List(Of Addin.AddinClassInfo) = ((From o As Addin.AddinClassInfo In MasterHolder.GetMaster.Applications.Strategy.OnDemandDataProvider Where o.AddinType = Addin.AddinClassInfo.EnumAddinType.OnDemandDataProvider).ToList)
                 For Each wa As garleDor.Addin.AddinClassInfo In lst
                     Me.Providers.Items.Add(New ComboBoxItem())
                     With CType(Me.Providers.Items.Item(Me.Providers.Items.Count - 1), ComboBoxItem)
@@ -390,8 +390,8 @@ Partial Public NotInheritable Class OnDemandDataView
         ' none is loaded, no input exists, or the GUID differs. Otherwise the existing
         ' instance and input are kept.
         If Me.AddinObject Is Nothing Or Me.ProviderInputData Is Nothing OrElse DirectCast(Me.AddinObject, Addin.AddinBase).AddinInfo.UniqueGUID <> wa.UniqueGUID Then
-            Me.ProviderInputData = DD.GetMaster.Applications.Strategy.GetAddinInputObject(wa)
-            Me.AddinObject = DD.GetMaster.Applications.Strategy.LoadAddin(wa)
+            Me.ProviderInputData = MasterHolder.GetMaster.Applications.Strategy.GetAddinInputObject(wa)
+            Me.AddinObject = MasterHolder.GetMaster.Applications.Strategy.LoadAddin(wa)
         End If
     End Sub
 
@@ -480,10 +480,10 @@ Partial Public NotInheritable Class OnDemandDataView
 
     Private Sub LoadSaveExport(ByVal SaveExport As Boolean)
         If SaveExport Then
-            DD.GetMaster.Applications.IO.ExportWithOptions(Me, DD.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.OnDemandDataProvider))
+            MasterHolder.GetMaster.Applications.IO.ExportWithOptions(Me, MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.OnDemandDataProvider))
         Else
             Dim data As New Addin.OnDemandDataSetting
-            If DD.GetMaster.Applications.IO.Import(data, DD.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.OnDemandDataProvider)) Then
+            If MasterHolder.GetMaster.Applications.IO.Import(data, MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.OnDemandDataProvider)) Then
                 Me.LoadProvider(data.ProviderInfo)
                 Me.LoadDataFormProvider(data.Input, data.ProviderInfo)
                 ' Setting IsSelected raises Providers_SelectionChanged, which reloads the form
@@ -518,7 +518,7 @@ Partial Public NotInheritable Class OnDemandDataView
                 data.Input = CType(CType(Me.ProviderInputData, Provider.ScannerProviderInput).Copy, Provider.ScannerProviderInput)
                 data.ProviderInfo = CType(CType(Me.Providers.SelectedItem.tag, Addin.AddinClassInfo).Copy, Addin.AddinClassInfo)
                 data.Provider = CType(Me.AddinObject, garleDor.Provider.ScannerProvider)
-                Return DD.GetMaster.Applications.IO.SaveDirect(data, Path)
+                Return MasterHolder.GetMaster.Applications.IO.SaveDirect(data, Path)
         End Select
         Return False
     End Function

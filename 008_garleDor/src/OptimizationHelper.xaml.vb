@@ -39,7 +39,7 @@ Public NotInheritable Class OptimizationHelper
         RaiseEvent OnBeforeOpen(lvCancel)
         If lvCancel Then Return
 
-        Dim lvLastPos As String = DD.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing)
+        Dim lvLastPos As String = MasterHolder.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing)
         Dim lvOptimize As New OptimizeDialog
         With lvOptimize
             .MinWidth = 400
@@ -97,7 +97,7 @@ Public NotInheritable Class OptimizationHelper
             RaiseEvent OnCancelled()
         End If
 
-        DD.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing) = lvOptimize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Height.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Top.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Left.ToString(Globalization.CultureInfo.InvariantCulture)
+        MasterHolder.GetMaster.Applications.IO("OptimizationHelper_LastPosition", Nothing) = lvOptimize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Height.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Top.ToString(Globalization.CultureInfo.InvariantCulture) & "," & lvOptimize.Left.ToString(Globalization.CultureInfo.InvariantCulture)
         lvOptimize.Dispose()
         lvOptimize = Nothing
         RaiseEvent OnFormClosed()

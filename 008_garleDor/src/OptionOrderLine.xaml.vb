@@ -88,13 +88,13 @@ Partial Public NotInheritable Class OptionOrderLine
         If Not Me._IsDisposed Then
             If disposing Then
                 'remove any references to any data in the pool
-                With DD.GetMaster.DataManager
+                With MasterHolder.GetMaster.DataManager
                     .PoolOfProductLookUpRequest.RemoveItemsByDataOwnerKey(ItemGUID)
                     .PoolOfProductLookUp.RemoveItemsByDataOwnerKey(ItemGUID)
                 End With
                 ' The expiration handler is detached before the filter is cleared and set to
                 ' Nothing, which FillOptionsExpirationsOnThread checks.
-                RemoveHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+                RemoveHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
                 RemoveDataKeys()
                 _baseFilter.Clear()
                 If OptionsExpirations.View IsNot Nothing Then OptionsExpirations.View.Filter = Nothing
@@ -840,11 +840,11 @@ Partial Public NotInheritable Class OptionOrderLine
         ' Once the chain has arrived, the request entries owned by this line (keyed by ItemGUID)
         ' are dropped.
         OptionChainDataSource1.UnBind()
-        With DD.GetMaster.DataManager
+        With MasterHolder.GetMaster.DataManager
             .PoolOfOptionChainRequest.RemoveItemsByDataOwnerKey(ItemGUID)
         End With
 
-        OptionChainDataSource1.UpdateData(DD.GetMaster.DataManager.PoolOfOptionChain)
+        OptionChainDataSource1.UpdateData(MasterHolder.GetMaster.DataManager.PoolOfOptionChain)
         OptionStrike.Items.Clear()
 
 
@@ -876,7 +876,7 @@ Partial Public NotInheritable Class OptionOrderLine
 
     End Sub
     Public Sub RemoveDataKeys()
-        With DD.GetMaster.DataManager
+        With MasterHolder.GetMaster.DataManager
             .PoolOfOptionChainRequest.RemoveItemsByDataOwnerKey(ItemGUID)
             .PoolOfOptionChain.RemoveItemsByDataOwnerKey(ItemGUID)
         End With
@@ -902,7 +902,7 @@ Partial Public NotInheritable Class OptionOrderLine
             .RequiresStrikesOnly = True
         End With
 
-        OptionChainDataSource1.FilterByTypeAndExpiration(DD.GetMaster.DataManager, _ocr)
+        OptionChainDataSource1.FilterByTypeAndExpiration(MasterHolder.GetMaster.DataManager, _ocr)
 
     End Sub
     Private Sub OptionStrike_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles OptionStrike.SelectionChanged
@@ -963,9 +963,9 @@ Partial Public NotInheritable Class OptionOrderLine
 
         ' The handler is attached before the request is queued and detached by the first reply, so
         ' each symbol change listens for one update.
-        AddHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+        AddHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
 
-        DD.GetMaster.DataManager.Pools(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(_oce, ItemGUID)
+        MasterHolder.GetMaster.DataManager.Pools(Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(_oce, ItemGUID)
     End Sub
     Private WithEvents OptionsExpirations As New CollectionViewSource
     Private _baseFilter As New Abstracts.BaseFilter
@@ -977,7 +977,7 @@ Partial Public NotInheritable Class OptionOrderLine
     Private Sub FillOptionsExpirationsOnThread(sender As Object, e As NotifyCollectionChangedEventArgs)
         ' This is detached first, so later pool updates do not refill this line unless a new
         ' request is made.
-        RemoveHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+        RemoveHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
         If _LineQuote.optionUnderlier = vbNullString Then Exit Sub
         ' Dispose sets _baseFilter to Nothing, so a reply that arrives after disposal stops here.
         If _baseFilter Is Nothing Then Exit Sub
@@ -990,7 +990,7 @@ Partial Public NotInheritable Class OptionOrderLine
         ' The view and its filter are bound once. Later fills only replace the filter contents
         ' with the current underlier.
         If OptionsExpirations.Source Is Nothing Then
-            OptionsExpirations.Source = DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items
+            OptionsExpirations.Source = MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items
             OptionsExpirations.View.Filter = AddressOf _baseFilter.FilterByUnderLier
         End If
         Dim _item As New ComboBoxItem

@@ -101,7 +101,7 @@ Public NotInheritable Class Options_Builder_Form
 
     Friend ReadOnly Property Master() As MasterApplication
         Get
-            Return A.DD.GetMaster
+            Return A.MasterHolder.GetMaster
         End Get
     End Property
 

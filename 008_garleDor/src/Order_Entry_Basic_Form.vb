@@ -193,7 +193,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
         PriceType.Items.Clear()
         Dim pt As OrderBase.EnumPriceType
         Dim ptco As ProviderBase.EnumPriceTypesMode = If(DisplayMode = enumDisplayMode.Order_Form, ProviderBase.EnumPriceTypesMode.Normal, ProviderBase.EnumPriceTypesMode.Conditional)
-        Dim pts As List(Of OrderBase.EnumPriceType) = DD.GetMaster.PrimaryProvider.GetListOfOrderPriceTypes(ptco)
+        Dim pts As List(Of OrderBase.EnumPriceType) = MasterHolder.GetMaster.PrimaryProvider.GetListOfOrderPriceTypes(ptco)
         For Each pt In pts
             PriceType.Items.Add(UIHelper.GetListItemByEnum(pt))
         Next

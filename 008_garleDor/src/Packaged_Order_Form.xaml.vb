@@ -180,7 +180,7 @@ Partial Public NotInheritable Class Packaged_Order_Form
         ' The source is set before the grid binds to myCVS.View below.
         myCVS.Source = OrderPairs
 
-        OrderApp = A.DD.GetMaster.Applications.Order
+        OrderApp = A.MasterHolder.GetMaster.Applications.Order
         ConditionSelector1.Tip = "Click to associate strategies with entire 'Packaged Order'."
 
         With DataGrid1

@@ -79,7 +79,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         ' to Options mode.
         TabProductSearch.Visibility = Visibility.Collapsed
 
-        DatePicker1.Visibility = DD.GetMaster.PrimaryProvider.SupportsOptionSelectionViaCalendarToo.ToVisibilityCollasped
+        DatePicker1.Visibility = MasterHolder.GetMaster.PrimaryProvider.SupportsOptionSelectionViaCalendarToo.ToVisibilityCollasped
 
         ItemGUID = Guid.NewGuid().ToString
 
@@ -89,7 +89,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         SetGridDefaults(ProductsGrid)
         SetGridDefaults(OptionChainGrid)
 
-        DD.GetMaster.DataManager.CleanUpProductLookUpData()
+        MasterHolder.GetMaster.DataManager.CleanUpProductLookUpData()
 
         ComboBox1.Items.Clear()
         Dim cbItem = New ComboBoxItem()
@@ -139,7 +139,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         _wrOptionChainGrid = New WeakReference(OptionChainGrid)
         _wrProductLookUpGrid = New WeakReference(ProductsGrid)
 
-        ProductLookup_dataSource.Source = DD.GetMaster.DataManager.PoolOfProductLookUp.Items
+        ProductLookup_dataSource.Source = MasterHolder.GetMaster.DataManager.PoolOfProductLookUp.Items
         ProductsGrid.ItemsSource = ProductLookup_dataSource.View
 
         If TabProductSearch.Visibility = Visibility.Collapsed Then
@@ -167,7 +167,7 @@ Public NotInheritable Class ProductLookUp_Dialog
     End Property
 
     Public Sub RemoveDataKeys()
-        Dim DM As DataPoolManager = DD.GetMaster.DataManager
+        Dim DM As DataPoolManager = MasterHolder.GetMaster.DataManager
 
         DM.PoolOfOptionChainRequest.RemoveItemsByDataOwnerKey(ItemGUID)
         DM.PoolOfOptionChain.RemoveItemsByDataOwnerKey(ItemGUID)
@@ -184,14 +184,14 @@ Public NotInheritable Class ProductLookUp_Dialog
                                  OptionChainDataSource1.UnBind()
 
 
-                                 Dim DM As DataPoolManager = DD.GetMaster.DataManager
+                                 Dim DM As DataPoolManager = MasterHolder.GetMaster.DataManager
 
                                  ' The strikes have arrived, so this dialog's pending chain
                                  ' requests are dropped and the chain data is kept.
                                  DM.PoolOfOptionChainRequest.RemoveItemsByDataOwnerKey(ItemGUID)
                                  DM = Nothing
 
-                                 OptionChainDataSource1.UpdateData(DD.GetMaster.DataManager.PoolOfOptionChain)
+                                 OptionChainDataSource1.UpdateData(MasterHolder.GetMaster.DataManager.PoolOfOptionChain)
 
                                  ' The grid is bound once. Later updates reach it through the same
                                  ' source.
@@ -217,7 +217,7 @@ Public NotInheritable Class ProductLookUp_Dialog
     Private Sub FillOptionsExpirations_Thread(sender As Object, e As NotifyCollectionChangedEventArgs)
         ' The handler removes itself, so each search fills the dates once. FindOptionsExpirations
         ' adds it again for every search.
-        RemoveHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+        RemoveHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
         Set_QuoteMessage(Nothing)
 
         ' Comparing with Nothing is also true for an empty string.
@@ -241,7 +241,7 @@ Public NotInheritable Class ProductLookUp_Dialog
         ' The source and filter are attached on the first fill only. Later searches reuse them and
         ' change only the filter contents.
         If OptionsExpirations.Source Is Nothing Then
-            OptionsExpirations.Source = DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items
+            OptionsExpirations.Source = MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items
 
             OptionsExpirations.View.Filter = AddressOf _filter.FilterByUnderLier
         End If
@@ -306,9 +306,9 @@ Public NotInheritable Class ProductLookUp_Dialog
 
         ' The handler is attached before the request is queued, so a fast response still fills the
         ' list.
-        AddHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+        AddHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
 
-        DD.GetMaster.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(request, ItemGUID)
+        MasterHolder.GetMaster.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest).AddIfNotExist(request, ItemGUID)
 
     End Sub
     Private Sub FindProducts()
@@ -320,7 +320,7 @@ Public NotInheritable Class ProductLookUp_Dialog
             findProductLookup.company = SymbolSearch.Text
             findProductLookup.Type = CType(CType(ComboBox1.SelectedItem, ComboBoxItem).Tag, ProductLookUp.EnumSecurityType)
 
-            dm = DD.GetMaster.DataManager
+            dm = MasterHolder.GetMaster.DataManager
             ' The product pools are shared and cleared before every request, so only the latest
             ' search shows. A request is sent on every keystroke.
             dm.PoolOfProductLookUpRequest.Items.Clear()
@@ -429,12 +429,12 @@ Public NotInheritable Class ProductLookUp_Dialog
             If disposing Then
                 ' The product pools are cleared outright, not by owner key. The option data below
                 ' is removed only for this ItemGUID.
-                DD.GetMaster.DataManager.PoolOfProductLookUpRequest.Items.Clear()
-                DD.GetMaster.DataManager.PoolOfProductLookUp.Items.Clear()
+                MasterHolder.GetMaster.DataManager.PoolOfProductLookUpRequest.Items.Clear()
+                MasterHolder.GetMaster.DataManager.PoolOfProductLookUp.Items.Clear()
 
                 ' The handler may still be attached if no expiration response arrived.
-                RemoveHandler DD.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
-                DD.GetMaster.DataManager.PoolOfOptionExpiredates.RemoveItemsByDataOwnerKey(ItemGUID)
+                RemoveHandler MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.Items.CollectionChangedEndUpdate, AddressOf FillOptionsExpirations
+                MasterHolder.GetMaster.DataManager.PoolOfOptionExpiredates.RemoveItemsByDataOwnerKey(ItemGUID)
 
                 RemoveDataKeys()
 
@@ -509,7 +509,7 @@ Public NotInheritable Class ProductLookUp_Dialog
             .RequiresStrikesOnly = True
         End With
 
-        OptionChainDataSource1.FilterByTypeAndExpiration(DD.GetMaster.DataManager, request)
+        OptionChainDataSource1.FilterByTypeAndExpiration(MasterHolder.GetMaster.DataManager, request)
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As RoutedEventArgs) Handles btnOK.Click

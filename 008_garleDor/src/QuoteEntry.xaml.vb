@@ -204,14 +204,14 @@ Partial Public NotInheritable Class QuoteEntry
     ''' provider setting over any value the host set earlier.
     ''' </summary>
     Private Sub QuoteEntry_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        ' Skips in the designer, where DD.GetMaster is not reached.
+        ' Skips in the designer, where MasterHolder.GetMaster is not reached.
         If DesignerProperties.GetIsInDesignMode(Me) Then
             Return
         End If
 
         If AutoSetupSymbolLookUp Then
 
-            ShowOptionsSymbolLookUp = DD.GetMaster.PrimaryProvider.SupportsEquityOptions.ToVisibilityCollasped
+            ShowOptionsSymbolLookUp = MasterHolder.GetMaster.PrimaryProvider.SupportsEquityOptions.ToVisibilityCollasped
 
 
             ' Gives the host a point after the automatic setting to override the visibility again.

@@ -110,11 +110,11 @@ Public NotInheritable Class QuoteView
         ' Bind never subscribes an invalid quote, so there is nothing to release.
         If BindedQuote IsNot Nothing AndAlso (Not BindedQuote.IsValid) Then Exit Sub
         If BindedQuote IsNot Nothing Then
-            DD.GetMaster.DataManager.UnSubscribe(BindedQuote, ItemGUID)
+            MasterHolder.GetMaster.DataManager.UnSubscribe(BindedQuote, ItemGUID)
             If BindedQuote.IsOption = True Then
                 ' Set by Bind when it requested the underlier.
                 If _underlierSubscribed = True Then
-                    DD.GetMaster.DataManager.UnSubscribe(New Quote(BindedQuote.optionUnderlier, Quote.Enumtype.Stock), ItemGUID)
+                    MasterHolder.GetMaster.DataManager.UnSubscribe(New Quote(BindedQuote.optionUnderlier, Quote.Enumtype.Stock), ItemGUID)
                 End If
             End If
         End If
@@ -130,17 +130,17 @@ Public NotInheritable Class QuoteView
         ' Copied so later changes to the caller's quote do not affect this view.
         BindedQuote = q.Copy
         _underlierSubscribed = False
-        DD.GetMaster.DataManager.AddToRequest(BindedQuote.Copy, ItemGUID)
+        MasterHolder.GetMaster.DataManager.AddToRequest(BindedQuote.Copy, ItemGUID)
         ' The shared quote pool is attached once. Later binds only change the filter.
         If _view.Source Is Nothing Then
-            _view.Source = DD.GetMaster.DataManager.PoolOfQuotes.Items
+            _view.Source = MasterHolder.GetMaster.DataManager.PoolOfQuotes.Items
         End If
         _filter.Clear()
         _filter.Add(BindedQuote.Copy)
         If q.IsOption = True Then
             If (DisplayMode = EnumDisplayMode.Grid) = True And IgnoreStockDataAssociatedWithOption = False Then
                 Dim u As New Quote(q.optionUnderlier, Quote.Enumtype.Stock)
-                DD.GetMaster.DataManager.AddToRequest(u, ItemGUID)
+                MasterHolder.GetMaster.DataManager.AddToRequest(u, ItemGUID)
                 _underlierSubscribed = True
                 _filter.Add(u.Copy)
                 u = Nothing
@@ -300,7 +300,7 @@ Public NotInheritable Class QuoteView
                 PanelDataGrid.Children.Clear()
                 gm = Nothing
                 RemoveSubscription()
-                DD.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(ItemGUID)
+                MasterHolder.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(ItemGUID)
 
 
                 ' The filter is detached before the source is released.

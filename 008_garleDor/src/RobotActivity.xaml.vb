@@ -13,7 +13,7 @@ Public NotInheritable Class RobotActivity
         DataContext = Nothing
         ErrorsView1.MaxErrorsToDisplay = 3
 
-        _RootApp = DD.GetMaster.Applications.Robot
+        _RootApp = MasterHolder.GetMaster.Applications.Robot
 
     End Sub
 

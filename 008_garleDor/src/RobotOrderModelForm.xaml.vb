@@ -43,7 +43,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
         ' never push changes back to a robot.
         Loading = True
 
-        AccountSelector1 = New AccountSelector(A.DD.GetMaster.Applications.LIC.IsAtLeastRobot, False)
+        AccountSelector1 = New AccountSelector(A.MasterHolder.GetMaster.Applications.LIC.IsAtLeastRobot, False)
 
         Order_Entry_Basic_Form.LoadRouting(Me.Routing)
         Me.Routing.Width = 80
@@ -53,7 +53,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
 
         ' The routing combo is shown only for providers that route, yet Order still reads its
         ' selection.
-        If UIHelper.ToVisibilityCollasped(A.DD.GetMaster.PrimaryProvider.SupportsOrderRouting) = Windows.Visibility.Visible Then
+        If UIHelper.ToVisibilityCollasped(A.MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting) = Windows.Visibility.Visible Then
             Order_Entry_Basic_Form1.AddRouting(Me.Routing)
         End If
 
@@ -116,7 +116,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
                         tmpOrder.BrokerID = 0
                     End If
 
-                    Dim brokerDescription As String = A.DD.GetMaster.Applications.Providers.GetByGUID(tmpOrder.BrokerID).AddinInfo.Title
+                    Dim brokerDescription As String = A.MasterHolder.GetMaster.Applications.Providers.GetByGUID(tmpOrder.BrokerID).AddinInfo.Title
                     tmpOrder.PermissionState = PermissionRequest.EnumPermissionState.Open
                     ' Placeholders are out of sequence. The output reads: title, broker and
                     ' account line ({4}), action ({1}), symbol, quantity, date and time ({5}).

@@ -12,7 +12,7 @@ Imports garleDor.Interfaces
 Public NotInheritable Class RobotWorkSpace
     Implements ILayout, IDisposable
 
-    Private ReadOnly RobotRoot As RobotGroupRoot = DD.GetMaster.Applications.Robot.RobotRoot
+    Private ReadOnly RobotRoot As RobotGroupRoot = MasterHolder.GetMaster.Applications.Robot.RobotRoot
     Private _Selected As RobotBase
     Private WithEvents Activity As New RobotActivity
     Private WithEvents SettingsForm As New DataForm

@@ -242,7 +242,7 @@ Partial Public NotInheritable Class ScreenerView
     End Sub
 
     Private Sub AddNewItems(ByVal q As Abstracts.Quote)
-        DD.GetMaster.DataManager.AddToRequest(q, ItemGUID)
+        MasterHolder.GetMaster.DataManager.AddToRequest(q, ItemGUID)
     End Sub
 
     Public Property IsLoadingPages As Boolean
@@ -415,7 +415,7 @@ Partial Public NotInheritable Class ScreenerView
 
             ' Providers are listed only once per view.
             If ScreenerProviders.Items.Count = 0 Then
-                AddinsProvider = DD.GetMaster.Applications.Strategy.StrategyScannerProvider.Where(Function(o) o.AddinType = Addin.AddinClassInfo.EnumAddinType.ScannerProvider).ToList
+                AddinsProvider = MasterHolder.GetMaster.Applications.Strategy.StrategyScannerProvider.Where(Function(o) o.AddinType = Addin.AddinClassInfo.EnumAddinType.ScannerProvider).ToList
 
                 For Each addinInfo In AddinsProvider
                     ScreenerProviders.Items.Add(New ComboBoxItem)
@@ -452,8 +452,8 @@ Partial Public NotInheritable Class ScreenerView
         ' (loaded provider's GUID differs). Reselecting the same provider keeps the current input
         ' and its edited values. Only a missing object or a different provider creates new ones.
         If ProviderObject Is Nothing Or ProviderInputObject Is Nothing OrElse CType(ProviderObject, Provider.ScannerProvider).AddinInfo.UniqueGUID <> info.UniqueGUID Then
-            ProviderInputObject = DD.GetMaster.Applications.Strategy.GetAddinInputObject(info)
-            ProviderObject = DD.GetMaster.Applications.Strategy.LoadAddin(info)
+            ProviderInputObject = MasterHolder.GetMaster.Applications.Strategy.GetAddinInputObject(info)
+            ProviderObject = MasterHolder.GetMaster.Applications.Strategy.LoadAddin(info)
         End If
 
     End Sub
@@ -548,10 +548,10 @@ Partial Public NotInheritable Class ScreenerView
     Private Sub ImportExportHandling(Optional isExport As Boolean = False)
 
         If isExport Then
-            DD.GetMaster.Applications.IO.ExportWithOptions(Me, DD.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.ScannerSettings))
+            MasterHolder.GetMaster.Applications.IO.ExportWithOptions(Me, MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.ScannerSettings))
         Else
             Dim input = New Addin.ScannerSetting()
-            If DD.GetMaster.Applications.IO.Import(input, DD.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.ScannerSettings)) Then
+            If MasterHolder.GetMaster.Applications.IO.Import(input, MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.ScannerSettings)) Then
                 ' The imported provider and input are loaded before the combo item is selected.
                 ' The selection change then finds a matching GUID and keeps the imported input
                 ' instead of creating a default one.
@@ -592,7 +592,7 @@ Partial Public NotInheritable Class ScreenerView
                 input.ProviderInfo = CType(ScreenerProviders.SelectedItem.tag, Addin.AddinClassInfo).Copy
                 input.Provider = ProviderObject
 
-                Return DD.GetMaster.Applications.IO.SaveDirect(input, Path)
+                Return MasterHolder.GetMaster.Applications.IO.SaveDirect(input, Path)
         End Select
         Return False
     End Function

@@ -7,7 +7,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.ComponentModel
-Imports A.DD.GetMaster
+Imports A.MasterHolder.GetMaster
 
 Partial Public NotInheritable Class ScriptCodeView
     Implements garleDor.Interfaces.IDialogFilter, garleDor.Interfaces.ILayout, garleDor.Interfaces.ISaveLoadCustomControlSettingResponse, IDisposable
@@ -345,9 +345,9 @@ Partial Public NotInheritable Class ScriptCodeView
 
         Select Case HostType
             Case EnumCodeHostType.Full_Script_Access
-                A.DD.GetMaster.Applications.IO.Export(CType(Script, garleDor.Scripting.Script))
+                A.MasterHolder.GetMaster.Applications.IO.Export(CType(Script, garleDor.Scripting.Script))
             Case EnumCodeHostType.MarketConditionForm
-                A.DD.GetMaster.Applications.IO.Export(CType(Script, garleDor.Scripting.ScriptMC))
+                A.MasterHolder.GetMaster.Applications.IO.Export(CType(Script, garleDor.Scripting.ScriptMC))
         End Select
     End Sub
     Private Sub openFileClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
@@ -358,11 +358,11 @@ Partial Public NotInheritable Class ScriptCodeView
         Select Case HostType
             Case EnumCodeHostType.Full_Script_Access
                 tmpBackup = New Scripting.Script
-                tmpResult = A.DD.GetMaster.Applications.IO.Import(CType(tmpBackup, Scripting.Script))
+                tmpResult = A.MasterHolder.GetMaster.Applications.IO.Import(CType(tmpBackup, Scripting.Script))
             Case EnumCodeHostType.MarketConditionForm
 
                 tmpBackup = New Scripting.ScriptMC
-                tmpResult = A.DD.GetMaster.Applications.IO.Import(CType(tmpBackup, Scripting.ScriptMC))
+                tmpResult = A.MasterHolder.GetMaster.Applications.IO.Import(CType(tmpBackup, Scripting.ScriptMC))
         End Select
 
         If Not (tmpResult) Then Return
@@ -433,8 +433,8 @@ Partial Public NotInheritable Class ScriptCodeView
     End Sub
 
     Private Sub BtnCodeSyntaxCheck_Click(sender As Object, e As RoutedEventArgs) Handles BtnCodeSyntaxCheck.Click
-        Dim tmpErrors = A.DD.GetMaster.Applications.Scripting.CheckSyntax(Script)
-        A.DD.GetMaster.Applications.Scripting.ShowSyntaxErrors(tmpErrors)
+        Dim tmpErrors = A.MasterHolder.GetMaster.Applications.Scripting.CheckSyntax(Script)
+        A.MasterHolder.GetMaster.Applications.Scripting.ShowSyntaxErrors(tmpErrors)
     End Sub
 
 
@@ -616,7 +616,7 @@ Partial Public NotInheritable Class ScriptCodeView
                 MessageBox.Show("Script watching is turned 'OFF'.")
             Case Scripting.ScriptBase.EnumScriptWatcherMode.Shared, Scripting.ScriptBase.EnumScriptWatcherMode.Dedicated
 
-                Dim tmpOpenDLGCSV = A.DD.GetMaster.Applications.IO.GetOpenFileDialog(Me, A.DD.GetMaster.Applications.Scripting.GetScriptingFilesRootFolder())
+                Dim tmpOpenDLGCSV = A.MasterHolder.GetMaster.Applications.IO.GetOpenFileDialog(Me, A.MasterHolder.GetMaster.Applications.Scripting.GetScriptingFilesRootFolder())
                 If tmpOpenDLGCSV.ShowDialog() Then
 
                     ' On a failed start or a cancelled file dialog the method returns before the
@@ -685,7 +685,7 @@ Partial Public NotInheritable Class ScriptCodeView
 
     Public Sub WatchViusalStudioScriptFileIfExist()
 
-        Dim tmpScriptFileInfoResponse = A.DD.GetMaster.Applications.Scripting.GetViusalStudioConnectionInfo(GetVisualStudioConnectionInfo())
+        Dim tmpScriptFileInfoResponse = A.MasterHolder.GetMaster.Applications.Scripting.GetViusalStudioConnectionInfo(GetVisualStudioConnectionInfo())
         ' Returns silently when there is no connection info or its file does not exist.
         If tmpScriptFileInfoResponse.HasErrors Then Return
         If Not IO.File.Exists(tmpScriptFileInfoResponse.Data.ScriptFilePath) Then Return
@@ -706,7 +706,7 @@ Partial Public NotInheritable Class ScriptCodeView
         If watcher IsNot Nothing Then watcher.Dispose()
         watcher = Nothing
         OnScriptingCodeTextBoxLostFocus()
-        Dim tmpScriptFileInfoResponse = A.DD.GetMaster.Applications.Scripting.OpenScriptWithVisualStudio(GetVisualStudioConnectionInfo())
+        Dim tmpScriptFileInfoResponse = A.MasterHolder.GetMaster.Applications.Scripting.OpenScriptWithVisualStudio(GetVisualStudioConnectionInfo())
         If tmpScriptFileInfoResponse.HasErrors Then
             MessageBox.Show(tmpScriptFileInfoResponse.Errors.First.Problem)
             Return
@@ -795,7 +795,7 @@ Partial Public NotInheritable Class ScriptCodeView
     Public Sub CloseAssociatedWindows()
         ' Closes only a window this panel opened or attached to, and only when the option is on.
         If _BroughtVisualStudio AndAlso CloseVisualStudioWhenScriptingIsDone Then
-            A.DD.GetMaster.Applications.Scripting.CloseVisualStudioAssociatedWindow(Script.ItemGUID)
+            A.MasterHolder.GetMaster.Applications.Scripting.CloseVisualStudioAssociatedWindow(Script.ItemGUID)
             _BroughtVisualStudio = False
         End If
 

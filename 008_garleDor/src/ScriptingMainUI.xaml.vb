@@ -118,7 +118,7 @@ Partial Public NotInheritable Class ScriptingMainUI
         proc.WorkerSupportsCancellation = True
         ' DoWork reads this array by position (0 master, 1 script, 2 params), so the order must
         ' match.
-        proc.RunWorkerAsync(New Object() {DD.GetMaster, ScriptCodeView1.Script, params})
+        proc.RunWorkerAsync(New Object() {MasterHolder.GetMaster, ScriptCodeView1.Script, params})
         params = Nothing
 
         ' Runs after RunWorkerAsync so IsBusy is already true and the button switches to Stop.
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class ScriptingMainUI
         Get
             ' Assigning the WithEvents fields hooks the progress and start/stop handlers. They
             ' fire only after this property has been read once.
-            If _AddInConnection Is Nothing Then _AddInConnection = New Addin.AddInConnection(DD.GetMaster)
+            If _AddInConnection Is Nothing Then _AddInConnection = New Addin.AddInConnection(MasterHolder.GetMaster)
             If _AddInScriptConnection Is Nothing Then _AddInScriptConnection = _AddInConnection.Script
             Return _AddInConnection
         End Get

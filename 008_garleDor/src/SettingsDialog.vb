@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SettingsDialog : Inherits Window
 
     Friend ReadOnly Property Master() As garleDor.Core.MasterApplication
         Get
-            Return Global.A.DD.GetMaster
+            Return Global.A.MasterHolder.GetMaster
         End Get
     End Property
 

@@ -85,7 +85,7 @@ Public NotInheritable Class StartPage
         Dim u As Uri = ToolSet.GetCurrentUri()
         Dim theurl As String = u.GetLeftPart(UriPartial.Authority).ToLower()
         ' The broker id is the primary provider's ProviderID sent as an integer.
-        theurl &= "/Pages/HomePage/garleDor_Application_StartPage.aspx?Broker=" & CStr(CInt(CType(A.DD.GetMaster.PrimaryProvider, Provider.ProviderBase).ProviderID))
+        theurl &= "/Pages/HomePage/garleDor_Application_StartPage.aspx?Broker=" & CStr(CInt(CType(A.MasterHolder.GetMaster.PrimaryProvider, Provider.ProviderBase).ProviderID))
         theurl &= "&garleDorVersion=" + GetVersion()
         Return theurl
     End Function

@@ -188,7 +188,7 @@ Public NotInheritable Class SymbolLinkHeader : Inherits UserControl : Implements
     Public Sub SendLink(ByVal q As AccountBase)
         ' Account selections are only broadcast when the layout setting to sync account drop-downs
         ' is on. Quotes are always sent.
-        If DD.GetMaster.Applications.Config.Layout.SyncAccountsDropDownAction = False Then Return
+        If MasterHolder.GetMaster.Applications.Config.Layout.SyncAccountsDropDownAction = False Then Return
         PrivateSendLink(q)
     End Sub
     Public Sub SendLink(ByVal q As Quote)

@@ -119,7 +119,7 @@ Partial Public NotInheritable Class ToolsPanel : Inherits UserControl
     End Sub
     Private Sub MenuItem_Clicked(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         ' The tag holds the enum as an Integer, which is converted back to EnumTools here.
-        A.DD.GetMaster.Applications.UI.AddTool(CType(sender.Tag, UIApplication.EnumTools))
+        A.MasterHolder.GetMaster.Applications.UI.AddTool(CType(sender.Tag, UIApplication.EnumTools))
     End Sub
 
     Private Function IsValidTool(ByVal t As UIApplication.EnumTools) As Boolean

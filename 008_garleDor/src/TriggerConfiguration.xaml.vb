@@ -43,7 +43,7 @@ Public NotInheritable Class TriggerConfiguration
                 Me.Addin = a
                 ' The input object is looked up only when missing, so an existing input on the
                 ' reference is kept and edited.
-                If a.Input Is Nothing Then a.Input = DD.GetMaster.Applications.Strategy.GetAddinInputObject(a.Addin)
+                If a.Input Is Nothing Then a.Input = MasterHolder.GetMaster.Applications.Strategy.GetAddinInputObject(a.Addin)
                 Me.AddinSettings.LoadAnyPublicProperty = True
                 Me.AddinSettings.ValidatePropertyBeforeAdding = True
                 ' A custom form is assigned only when the input supplies its own interface.

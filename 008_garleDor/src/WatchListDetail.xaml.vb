@@ -27,7 +27,7 @@ Partial Public NotInheritable Class WatchListDetail
         If q IsNot Nothing Then
             ' Rebuilt on each mouse enter so the link follows the current quote. The configured
             ' Link is a format string whose {0} receives the symbol.
-            HyperlinkButton1.NavigateUri = New System.Uri(String.Format(A.DD.GetMaster.Applications.Config.General.Link, q.symbol))
+            HyperlinkButton1.NavigateUri = New System.Uri(String.Format(A.MasterHolder.GetMaster.Applications.Config.General.Link, q.symbol))
         End If
 
     End Sub

@@ -2,7 +2,7 @@ Imports garleDor.Abstracts
 Imports garleDor.Interfaces
 Imports System.Xml.Linq
 Imports System.Windows.Controls
-Imports A.DD
+Imports A.MasterHolder
 
 Partial Public NotInheritable Class gsTT_Account_Manager
     Inherits UserControl
@@ -56,7 +56,7 @@ Partial Public NotInheritable Class gsTT_Account_Manager
 
         ' Tabs are built only for the highest licence level. Below it TabView stays empty, so the
         ' layout and dispose loops below do nothing.
-        If (Not A.DD.GetMaster.Applications.LIC.IsAtLeastMax) Then Exit Sub
+        If (Not A.MasterHolder.GetMaster.Applications.LIC.IsAtLeastMax) Then Exit Sub
 
         Me.TabView.Items.Clear()
 

@@ -56,7 +56,7 @@ Partial Public NotInheritable Class gsTT_Account_View
             DataGrid1.ItemsSource = Nothing
             Exit Sub
         End If
-        With DD.GetMaster.DataManager
+        With MasterHolder.GetMaster.DataManager
             If _DisplayMode = EnumDisplayMode.OrderView Then
                 .AddToRequest(New OrderListRequest(acc), ItemGUID)
                 DataGrid1.ItemsSource = .PoolOfOrderList(acc.accountID).Items
@@ -73,11 +73,11 @@ Partial Public NotInheritable Class gsTT_Account_View
 
     ''' <summary>The orders' action menu: the selected order is cancelled or opened for modification (OrderApplication.ProcessCommand).</summary>
     Private Sub CancelOrder_Click(sender As Object, e As RoutedEventArgs)
-        DD.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Cancel, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
+        MasterHolder.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Cancel, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
     End Sub
 
     Private Sub ModifyOrder_Click(sender As Object, e As RoutedEventArgs)
-        DD.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Modify, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
+        MasterHolder.GetMaster.Applications.Order.ProcessCommand(TryCast(DataGrid1.SelectedItem, OrderList), OrderCommand.EnumOrderCommands.Modify, Data.DataContainers.DataPoolManager.EnumServicesSubTypes.OrderList)
     End Sub
 
     Private Sub Attach_AccountPosition_Templates(A As DataGrid, B As GridManagerColumnBindArgument, ByRef C As Boolean) Handles gm.BeforeAddBindedColumns

@@ -14,7 +14,7 @@ Partial Public NotInheritable Class gsTT_Alerts
 
     Public Sub New()
         InitializeComponent()
-        ListAlerts.ItemsSource = DD.GetMaster.Applications.Alerts.Items
+        ListAlerts.ItemsSource = MasterHolder.GetMaster.Applications.Alerts.Items
     End Sub
 
     Public ReadOnly Property WindowSetup As Abstracts.WindowsSetup Implements IWindowsSetup.WindowSetup
@@ -26,12 +26,12 @@ Partial Public NotInheritable Class gsTT_Alerts
     ''' <summary>The workspace first writes its conditions back to the alert it leaves, so the store is written after it.</summary>
     Private Sub ListAlerts_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListAlerts.SelectionChanged
         AlertWorkspace1.SetDataContext(TryCast(ListAlerts.SelectedItem, AlertItem))
-        DD.GetMaster.Applications.Alerts.SaveItems()
+        MasterHolder.GetMaster.Applications.Alerts.SaveItems()
     End Sub
 
     Private Sub btnAddAlert_Click(sender As Object, e As RoutedEventArgs) Handles btnAddAlert.Click
         Dim a As New AlertItem With {.Title = "New Alert"}
-        DD.GetMaster.Applications.Alerts.Items.Add(a)
+        MasterHolder.GetMaster.Applications.Alerts.Items.Add(a)
         ListAlerts.SelectedItem = a
     End Sub
 
@@ -39,17 +39,17 @@ Partial Public NotInheritable Class gsTT_Alerts
         Dim a = TryCast(ListAlerts.SelectedItem, AlertItem)
         If a Is Nothing Then Exit Sub
         ListAlerts.SelectedItem = Nothing
-        DD.GetMaster.Applications.Alerts.RemoveAlert(a)
-        DD.GetMaster.Applications.Alerts.SaveItems()
+        MasterHolder.GetMaster.Applications.Alerts.RemoveAlert(a)
+        MasterHolder.GetMaster.Applications.Alerts.SaveItems()
     End Sub
 
     Private Sub AlertWorkspace1_OnItemSettingChange() Handles AlertWorkspace1.OnItemSettingChange
-        DD.GetMaster.Applications.Alerts.SaveItems()
+        MasterHolder.GetMaster.Applications.Alerts.SaveItems()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         AlertWorkspace1.SetDataContext(Nothing)
-        DD.GetMaster.Applications.Alerts.SaveItems()
+        MasterHolder.GetMaster.Applications.Alerts.SaveItems()
         AlertWorkspace1.Dispose()
     End Sub
 End Class

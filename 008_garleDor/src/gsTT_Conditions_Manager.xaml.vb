@@ -17,7 +17,7 @@ Partial Public NotInheritable Class gsTT_Conditions_Manager
     End Sub
 
     Private Sub ConditionForm_Advanced1_OnSave() Handles ConditionForm_Advanced1.OnSave, ConditionForm_Advanced1.OnConditionChanged
-        With DD.GetMaster.Applications.Conditions
+        With MasterHolder.GetMaster.Applications.Conditions
             .ConditionRoot = CType(ConditionForm_Advanced1.RootCondition.Copy, Abstracts.MarketCondition)
             .SyncGlobalConditions()
             .SaveChanges()

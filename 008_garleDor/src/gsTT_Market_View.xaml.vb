@@ -64,7 +64,7 @@ Partial Public NotInheritable Class gsTT_Market_View : Implements ILayout, ISubs
         ItemGUID = Guid.NewGuid.ToString
 
         ' The pool is shared, so only the filter limits the list to this panel's quotes.
-        cvs.Source = A.DD.GetMaster.DataManager.PoolOfQuotes.Items
+        cvs.Source = A.MasterHolder.GetMaster.DataManager.PoolOfQuotes.Items
 
         cvs.View.Filter = AddressOf myFilter.IsFiltered
         MarketList.ItemsSource = cvs.View
@@ -120,14 +120,14 @@ Partial Public NotInheritable Class gsTT_Market_View : Implements ILayout, ISubs
         quote.Title = quote.Title.Replace("Dynamic", "").Replace("Portfolio", "").Trim
         myFilter.Add(quote)
         ' Requests are tagged with ItemGUID so Dispose can unsubscribe them all at once.
-        A.DD.GetMaster.DataManager.AddToRequest(quote, False, ItemGUID)
+        A.MasterHolder.GetMaster.DataManager.AddToRequest(quote, False, ItemGUID)
 
     End Sub
 
     Private Sub LoadQuotesToLaukui()
         ' Clearing first keeps the previous category's quotes out of the list.
         myFilter.Clear()
-        A.DD.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
+        A.MasterHolder.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
         Dim doc = LoadXML()
         Dim CS As String
         Dim ItemID As String = ComboBox1.SelectedItem.tag
@@ -182,7 +182,7 @@ Partial Public NotInheritable Class gsTT_Market_View : Implements ILayout, ISubs
                 cvs.Source = Nothing
                 myFilter = Nothing
 
-                A.DD.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
+                A.MasterHolder.GetMaster.DataManager.PoolOfQuotes.UnSubscribe(Me.ItemGUID)
                 Me.LayoutRoot.Children.Clear()
             End If
         End If

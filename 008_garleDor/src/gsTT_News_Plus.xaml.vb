@@ -99,7 +99,7 @@ Public NotInheritable Class gsTT_News_Plus
 
         ' This reads the value SaveLayout writes under the same type name and primary provider
         ' key, so the last selected node is restored.
-        Dim strCookieGUID As String = Core.IOApplication.CookiePerBroker(Me.GetType.FullName, DD.GetMaster.PrimaryProvider.KeyName, "ROOT")
+        Dim strCookieGUID As String = Core.IOApplication.CookiePerBroker(Me.GetType.FullName, MasterHolder.GetMaster.PrimaryProvider.KeyName, "ROOT")
 
         Try
             ' Items(0) is treated as the root navigation everywhere in this class. If the saved
@@ -123,9 +123,9 @@ Public NotInheritable Class gsTT_News_Plus
     Public Sub SaveLayout(e As XElement) Implements Interfaces.ILayout.SaveLayout
         If DataContext IsNot Nothing Then
             ' The GUID stored here is what LoadLayout looks up on the next load.
-            Core.IOApplication.CookiePerBroker(Me.GetType.FullName, DD.GetMaster.PrimaryProvider.KeyName, Nothing) = DirectCast(DataContext, NewsSourceNavigation).ItemGUID
+            Core.IOApplication.CookiePerBroker(Me.GetType.FullName, MasterHolder.GetMaster.PrimaryProvider.KeyName, Nothing) = DirectCast(DataContext, NewsSourceNavigation).ItemGUID
         End If
-        DD.GetMaster.Applications.News.SaveItems()
+        MasterHolder.GetMaster.Applications.News.SaveItems()
         NewPlus_Feed1.SaveLayout(e)
         NewsPlus_KeywordBuilder1.SaveLayout(e)
     End Sub
@@ -169,7 +169,7 @@ Public NotInheritable Class gsTT_News_Plus
 
         ' The tree binds to a view over the shared Navigation collection, so changes made
         ' elsewhere show up here.
-        ViewSource.Source = DD.GetMaster.Applications.News.Navigation
+        ViewSource.Source = MasterHolder.GetMaster.Applications.News.Navigation
         Treeview1.ItemsSource = ViewSource.View
         LoadTriggerMenus(TriggerMenu)
         Treeview1.ContextMenu = TriggerMenu
@@ -214,7 +214,7 @@ Public NotInheritable Class gsTT_News_Plus
             DataContext = navigation
             ' _NewsSource is WithEvents, so this assignment moves the PropertyChanged handler to
             ' the new source. A Nothing result makes UpdateGUI hide the indicator.
-            _NewsSource = DD.GetMaster.Applications.News.GetByGUID(navigation.NewsSourceGUID)
+            _NewsSource = MasterHolder.GetMaster.Applications.News.GetByGUID(navigation.NewsSourceGUID)
 
             TabItemKeywords.Visibility = If(navigation.NavigationType = Abstracts.NewsSourceNavigation.EnumType.Category, Visibility.Collapsed, Visibility.Visible)
 
@@ -361,7 +361,7 @@ Public NotInheritable Class gsTT_News_Plus
 
                             Dim nvg = DirectCast(Treeview1.SelectedItem, NewsSourceNavigation)
 
-                            DD.GetMaster.Applications.News.RemoveNewsSourceNavigation(nvg)
+                            MasterHolder.GetMaster.Applications.News.RemoveNewsSourceNavigation(nvg)
                             ' The node is dropped from the model first. Then it is taken out of
                             ' whichever parent in the tree holds its GUID.
                             Dim parent = DirectCast(Treeview1.Items(0), NewsSourceNavigation).FindParent(DirectCast(Treeview1.Items(0), NewsSourceNavigation), nvg.ItemGUID)
@@ -447,7 +447,7 @@ Public NotInheritable Class gsTT_News_Plus
 
                 ' The tree node and the source are linked only by NewsSourceGUID. The source is
                 ' registered after the node is placed.
-                DD.GetMaster.Applications.News.Items.Add(add)
+                MasterHolder.GetMaster.Applications.News.Items.Add(add)
 
         End Select
 

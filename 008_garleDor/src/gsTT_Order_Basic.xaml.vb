@@ -24,8 +24,8 @@ Partial Public NotInheritable Class gsTT_Order_Basic
             .LoadAccountsList()
         End With
         PanelButtons.Children.Insert(0, AccountSelector1)
-        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then Order_Entry_Basic_Form.LoadRouting(Routing)
-        Routing.Visibility = UIHelper.ToVisibilityCollasped(DD.GetMaster.PrimaryProvider.SupportsOrderRouting)
+        If MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting Then Order_Entry_Basic_Form.LoadRouting(Routing)
+        Routing.Visibility = UIHelper.ToVisibilityCollasped(MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting)
     End Sub
 
     Private Sub btnPlaceOrder_Click(sender As Object, e As RoutedEventArgs) Handles btnPlaceOrder.Click
@@ -51,9 +51,9 @@ Partial Public NotInheritable Class gsTT_Order_Basic
         oOrder.SyncRouting()
         If oOrder.IsValid Then
             If preview Then
-                DD.GetMainUI.ShowPreviewOrderDialog(host, oOrder)
+                MasterHolder.GetMainUI.ShowPreviewOrderDialog(host, oOrder)
             Else
-                DD.GetMaster.Applications.Order.PlaceOrder(oOrder)
+                MasterHolder.GetMaster.Applications.Order.PlaceOrder(oOrder)
             End If
         Else
             MessagePlusBox.Show(oOrder.Errors(0).Problem, "Order Issue", MessageBoxButton.OK)
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class gsTT_Order_Basic
     End Sub
 
     Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete
-        If e.Continue Then DD.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
+        If e.Continue Then MasterHolder.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
     End Sub
 
     Public ReadOnly Property WindowSetup As WindowsSetup Implements IWindowsSetup.WindowSetup

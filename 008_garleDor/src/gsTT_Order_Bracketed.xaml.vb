@@ -24,7 +24,7 @@ Partial Public NotInheritable Class gsTT_Order_Bracketed
             .LoadAccountsList()
         End With
         Order_Price_Tower1.AddAccountSelector(AccountSelector1)
-        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then
+        If MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting Then
             Order_Entry_Basic_Form.LoadRouting(Routing)
             Order_Price_Tower1.AddRouting(Routing)
         End If
@@ -43,7 +43,7 @@ Partial Public NotInheritable Class gsTT_Order_Bracketed
     End Sub
 
     Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete
-        If e.Continue Then DD.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
+        If e.Continue Then MasterHolder.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
     End Sub
 
     Public ReadOnly Property WindowSetup As WindowsSetup Implements IWindowsSetup.WindowSetup

@@ -26,8 +26,8 @@ Partial Public NotInheritable Class gsTT_Order_Entry
             .LoadAccountsList()
         End With
         PanelButtons.Children.Insert(0, AccountSelector1)
-        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then Order_Entry_Basic_Form.LoadRouting(Routing)
-        Routing.Visibility = UIHelper.ToVisibilityCollasped(DD.GetMaster.PrimaryProvider.SupportsOrderRouting)
+        If MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting Then Order_Entry_Basic_Form.LoadRouting(Routing)
+        Routing.Visibility = UIHelper.ToVisibilityCollasped(MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting)
     End Sub
 
     ''' <summary>The order keeps its account; the form, routing and button show the order to change.</summary>
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class gsTT_Order_Entry
     End Sub
 
     Public Sub OnComplete(ByVal e As PreviewOrderArgument) Implements IPreviewOrder.OnComplete
-        If e.Continue Then DD.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
+        If e.Continue Then MasterHolder.GetMaster.Applications.Order.PlaceOrder(e.OrderInfo)
     End Sub
 
     Public ReadOnly Property WindowSetup As WindowsSetup Implements IWindowsSetup.WindowSetup

@@ -51,11 +51,11 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
         PanelButtons.Children.Insert(0, AccountSelector1)
         ' The routing list is loaded and shown only when the primary provider supports order
         ' routing.
-        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then
+        If MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting Then
 
             LoadRouting()
         End If
-        Routing.Visibility = UIHelper.ToVisibilityCollasped(DD.GetMaster.PrimaryProvider.SupportsOrderRouting)
+        Routing.Visibility = UIHelper.ToVisibilityCollasped(MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting)
         ' Hidden, not Collapsed, so the button still keeps its space in the button row.
         btnCancelClose.Visibility = Visibility.Hidden
 
@@ -100,7 +100,7 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
             ' With Preview on, the dialog gets this panel as IPreviewOrder, and the order is
             ' placed only through OnComplete(PreviewOrderArgument).
             If Preview.IsChecked Then
-                DD.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
+                MasterHolder.GetMainUI.ShowPreviewOrderDialog(Me, oOrder)
             Else
                 OnComplete(oOrder)
             End If
@@ -117,7 +117,7 @@ Partial Public NotInheritable Class gsTT_Order_Options : Inherits UserControl : 
         If Prepare.IsChecked Then
             i.orderStatus = OrderBase.EnumOrderStatus.Prepared
         End If
-        DD.GetMaster.Applications.Order.PlaceOrder(i)
+        MasterHolder.GetMaster.Applications.Order.PlaceOrder(i)
     End Sub
     Public ReadOnly Property WindowSetup As WindowsSetup Implements IWindowsSetup.WindowSetup
         Get

@@ -279,7 +279,7 @@ Partial Public NotInheritable Class gsWindow
     Friend Sub SavePosition()
         Dim gsWindowPoint = New Point(Margin.Left, Margin.Top)
         ' Stored as the text "X,Y". LoadPosition splits this same text on the comma.
-        Global.A.DD.GetMaster.Applications.IO(gsWindowKey(), Nothing) = gsWindowPoint.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & gsWindowPoint.Y.ToString(Globalization.CultureInfo.InvariantCulture)
+        Global.A.MasterHolder.GetMaster.Applications.IO(gsWindowKey(), Nothing) = gsWindowPoint.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & gsWindowPoint.Y.ToString(Globalization.CultureInfo.InvariantCulture)
     End Sub
 
     Friend Sub LoadPosition()
@@ -289,10 +289,10 @@ Partial Public NotInheritable Class gsWindow
     Friend Sub LoadPosition(SavePositionOnClose As Boolean)
         ' Also decides whether closing the panel writes its position back.
         SaveOnClose = SavePositionOnClose
-        Dim gsWindowPoint As String = Global.A.DD.GetMaster.Applications.IO(gsWindowKey(), Nothing)
+        Dim gsWindowPoint As String = Global.A.MasterHolder.GetMaster.Applications.IO(gsWindowKey(), Nothing)
         If gsWindowPoint <> Nothing Then
             Dim TmpPoint = New Point(Double.Parse(gsWindowPoint.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(gsWindowPoint.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
-            Dim MainUI = A.DD.GetMainUI
+            Dim MainUI = A.MasterHolder.GetMainUI
             ' A stored point past the main view's right or bottom edge is pulled back so the
             ' panel's far edge meets that edge. Example: view width 1000, stored X 1200 and Width
             ' 300 give X 700. Negative values become 0.
@@ -398,8 +398,8 @@ Partial Public NotInheritable Class gsWindow
                     If temp = Nothing Then
                         CreatedObject = ADASE.CreateObjectInstance(gsLayout.Elements.First.Name.LocalName)
                     Else
-                        CreatedObject = A.DD.GetMaster.Applications.Strategy.LoadCustomWindowsAddinByGUID(temp)
-                        A.DD.GetMaster.Applications.Strategy.AttachAddinConnection(CreatedObject)
+                        CreatedObject = A.MasterHolder.GetMaster.Applications.Strategy.LoadCustomWindowsAddinByGUID(temp)
+                        A.MasterHolder.GetMaster.Applications.Strategy.AttachAddinConnection(CreatedObject)
                     End If
 
 

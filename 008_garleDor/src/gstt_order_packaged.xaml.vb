@@ -57,8 +57,8 @@ Public NotInheritable Class gsTT_Order_Packaged
 
         ' Routing is loaded only when the primary provider supports it. Otherwise the combo is
         ' collapsed.
-        If DD.GetMaster.PrimaryProvider.SupportsOrderRouting Then _loadRouting()
-        Routing.Visibility = UIHelper.ToVisibilityCollasped(DD.GetMaster.PrimaryProvider.SupportsOrderRouting)
+        If MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting Then _loadRouting()
+        Routing.Visibility = UIHelper.ToVisibilityCollasped(MasterHolder.GetMaster.PrimaryProvider.SupportsOrderRouting)
 
         ' Hidden keeps the button's space in the row, which Collapsed would not.
         btnCancelClose.Visibility = Visibility.Hidden
@@ -107,7 +107,7 @@ Public NotInheritable Class gsTT_Order_Packaged
             End If
             ' With Preview checked, placement waits for the dialog to call OnComplete.
             If Preview.IsChecked Then
-                DD.GetMainUI.ShowPreviewOrderDialog(Me, i)
+                MasterHolder.GetMainUI.ShowPreviewOrderDialog(Me, i)
             Else
                 _PlaceOrderFinalStep(i)
             End If
@@ -121,7 +121,7 @@ Public NotInheritable Class gsTT_Order_Packaged
     Private Sub _PlaceOrderFinalStep(i As Order)
         ' The direct path and the preview path both end here, so Prepare applies to either.
         If Prepare.IsChecked Then i.orderStatus = Order.EnumOrderStatus.Prepare
-        DD.GetMaster.Applications.Order.PlaceOrder(i)
+        MasterHolder.GetMaster.Applications.Order.PlaceOrder(i)
     End Sub
 
 #End Region

@@ -9,7 +9,7 @@ Imports System.Windows.Media.Animation
 Imports System.Windows.Shapes
 Imports System.Xml
 Imports System.Xml.Linq
-Imports A.DD
+Imports A.MasterHolder
 
 Partial Public NotInheritable Class gsTT_Robot
     Implements ILayout, IDisposable, ISubscribe, IWindowsSetup

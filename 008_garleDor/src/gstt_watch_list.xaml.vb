@@ -7,7 +7,7 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Animation
 Imports System.Xml
 Imports System.Xml.Linq
-Imports A.DD
+Imports A.MasterHolder
 
 Partial Public NotInheritable Class gsTT_Watch_List
 

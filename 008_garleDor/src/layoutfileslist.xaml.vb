@@ -26,7 +26,7 @@ Public NotInheritable Class FilesList
 
         Dim lListFilesParameters As New ClsListFilesParameters
         With lListFilesParameters
-            .Path = Global.A.DD.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Workspaces_Layout)
+            .Path = Global.A.MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(garleDor.Addin.AddInSystemInfoApplication.EnumSubDirectory.Workspaces_Layout)
             .PathPattern = "*.iwl"
         End With
 

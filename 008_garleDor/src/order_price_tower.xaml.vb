@@ -89,7 +89,7 @@ Public NotInheritable Class Order_Price_Tower
         bisFormLoading = True
         StackConditions.Children.Add(ConditionSelector1)
         ' All-or-none is offered only when the primary provider supports it.
-        AONStackPanel.Visibility = UIHelper.ToVisibilityCollasped(DD.GetMaster.PrimaryProvider.SupportsAONOrders)
+        AONStackPanel.Visibility = UIHelper.ToVisibilityCollasped(MasterHolder.GetMaster.PrimaryProvider.SupportsAONOrders)
         ConditionSelector1.MinWidth = 80
         ' Accounts and routing stay hidden until AddAccountSelector or AddRouting adds a control.
         StackAccounts.Visibility = Windows.Visibility.Collapsed
@@ -170,7 +170,7 @@ Public NotInheritable Class Order_Price_Tower
     ''' symbol does not poll forever.
     ''' </summary>
     Private Sub AutoUpdate_Tick(sender As Object, e As EventArgs) Handles AutoUpdate.Tick
-        Dim Q = DirectCast(DD.GetMaster.DataManager.PoolOfQuotes.GetByRowID(Quote.RowID), Quote)
+        Dim Q = DirectCast(MasterHolder.GetMaster.DataManager.PoolOfQuotes.GetByRowID(Quote.RowID), Quote)
         If Q IsNot Nothing AndAlso
            Q.IsAnyDataReady AndAlso
            Tower.CanUpdate Then
@@ -282,7 +282,7 @@ Public NotInheritable Class Order_Price_Tower
 
     Friend Sub ExportOrder(path As String, base_Name As String)
         path = IO.Path.Combine(path, base_Name & ".ids_BracketedOrder")
-        DD.GetMaster.Applications.IO.SaveDirect(Save, path)
+        MasterHolder.GetMaster.Applications.IO.SaveDirect(Save, path)
     End Sub
 
     ''' <summary>
@@ -494,7 +494,7 @@ Public NotInheritable Class Order_Price_Tower
                     Catch
                     End Try
 
-                    Dim SmartQuote As Quote = DD.GetMaster.Applications.Data.GetQuoteOrAdd(QuoteEntry1.Quote.symbol)
+                    Dim SmartQuote As Quote = MasterHolder.GetMaster.Applications.Data.GetQuoteOrAdd(QuoteEntry1.Quote.symbol)
 
                     ' In money mode the typed value is turned into shares here for the top-level
                     ' order, using a copy of the pooled quote; with no last trade the result is 0.
@@ -1709,11 +1709,11 @@ Public NotInheritable Class Order_Price_Tower
     Private Sub ImportExport1_OnToolButtonClick(e As ImportExportMinButtonBar.ButtonTypes) Handles ImportExport1.OnToolButtonClick
         Select Case e
             Case ImportExportMinButtonBar.ButtonTypes.Export
-                DD.GetMaster.Applications.IO.ExportWithOptions(Me)
+                MasterHolder.GetMaster.Applications.IO.ExportWithOptions(Me)
 
             Case ImportExportMinButtonBar.ButtonTypes.Import
 
-                If DD.GetMaster.Applications.IO.Import(Me, "BracketedOrder") Then
+                If MasterHolder.GetMaster.Applications.IO.Import(Me, "BracketedOrder") Then
                     MessageBox.Show("Import Complete!")
                 End If
 
@@ -1804,15 +1804,15 @@ Public NotInheritable Class Order_Price_Tower
     Public Function SaveExport(Index As Integer, path As String, f As List(Of DialogFilter)) As Boolean Implements IExport.SaveExport
         Select Case Index
             Case 0
-                Return DD.GetMaster.Applications.IO.SaveDirect(Save, path)
+                Return MasterHolder.GetMaster.Applications.IO.SaveDirect(Save, path)
             Case 1
-                Return DD.GetMaster.Applications.IO.SaveDirect(Order, path)
+                Return MasterHolder.GetMaster.Applications.IO.SaveDirect(Order, path)
         End Select
         Return False
     End Function
 
     Private Function ConvertValueToShares(Value As Integer) As Integer
-        Dim q = DD.GetMaster.Applications.Data.GetQuoteOrAdd(QuoteEntry1.Quote.symbol)
+        Dim q = MasterHolder.GetMaster.Applications.Data.GetQuoteOrAdd(QuoteEntry1.Quote.symbol)
         Return ConvertValueToShares(Value, q)
     End Function
 

@@ -112,7 +112,7 @@ Partial Public NotInheritable Class OrderApplication
                                                                                                          End Sub)
         ' Every file in the options folder whose path contains "OptionOrderType" is read as XML; a
         ' file that fails to parse stops the whole load.
-        For Each fs In System.IO.Directory.GetFiles(DD.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Options)).Where(Function(s) s.Contains("OptionOrderType"))
+        For Each fs In System.IO.Directory.GetFiles(MasterHolder.GetMaster.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Options)).Where(Function(s) s.Contains("OptionOrderType"))
             Dim Config As New OptionConfiguration
             Config.LoadFromXMLPart(IO.File.ReadAllText(fs))
             Data2.Add(Config)

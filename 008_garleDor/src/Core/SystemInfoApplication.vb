@@ -47,8 +47,8 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
                 ' TotalCore counts only non-null busy workers, while runningcore counts every
                 ' non-null worker, so runningcore is never below TotalCore. For example, four
                 ' slots with one null and two busy give TotalCore 2 and runningcore 3.
-                Dim TotalCore = (From w In DD.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing AndAlso w.IsBusy, 1, 0)).Sum
-                Dim runningcore = (From w In DD.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing, 1, 0)).Sum
+                Dim TotalCore = (From w In MasterHolder.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing AndAlso w.IsBusy, 1, 0)).Sum
+                Dim runningcore = (From w In MasterHolder.GetMainUI.DataProviderProcessor.Workers Select If(w IsNot Nothing, 1, 0)).Sum
 
                 .Add(New SystemStateReportItem("Total Core Processes", runningcore))
                 .Add(New SystemStateReportItem("Core Processes Running", TotalCore))

@@ -246,7 +246,7 @@ Public NotInheritable Class UIApplication
             .MinWidth = 650
             .MinHeight = 500
             .WindowStyle = Windows.WindowStyle.ToolWindow
-            .Form.Master = DD.GetMaster
+            .Form.Master = MasterHolder.GetMaster
             .ResizeMode = Windows.ResizeMode.CanResizeWithGrip
             .Form.CombineSignals = False
             .Form.UseChartInterval = False

@@ -84,7 +84,7 @@ Public MustInherit Class DataProviderBaseExtension
         Get
             ' The field is not serialized, so after deserialization the master is fetched again on
             ' first use.
-            If xp Is Nothing Then xp = A.DD.GetMaster
+            If xp Is Nothing Then xp = A.MasterHolder.GetMaster
             Return xp
         End Get
     End Property

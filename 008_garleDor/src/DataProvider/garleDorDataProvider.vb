@@ -57,7 +57,7 @@ Namespace DataProvider
 
         Private ReadOnly Property Master As MasterApplication
             Get
-                If _Master Is Nothing Then _Master = DD.GetMaster
+                If _Master Is Nothing Then _Master = MasterHolder.GetMaster
                 Return _Master
             End Get
         End Property

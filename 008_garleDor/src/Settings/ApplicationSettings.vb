@@ -52,10 +52,10 @@ Namespace Settings
                 Return
             End Try
 
-            If A.DD.GetMaster.Applications.Messaging.Send(M) Then
+            If A.MasterHolder.GetMaster.Applications.Messaging.Send(M) Then
                 System.Windows.MessageBox.Show("Test email sent!")
             Else
-                System.Windows.MessageBox.Show(A.DD.GetMaster.Applications.Messaging.Errors.Last.Problem)
+                System.Windows.MessageBox.Show(A.MasterHolder.GetMaster.Applications.Messaging.Errors.Last.Problem)
             End If
 
         End Sub
@@ -239,7 +239,7 @@ Namespace Settings
                     ' use, so sound files added later appear only on a new instance.
                     If ListofSoundFiles.Count = 0 Then
 
-                        Dim mList As List(Of String) = A.DD.GetMaster.Applications.Media.GetSoundFileNames()
+                        Dim mList As List(Of String) = A.MasterHolder.GetMaster.Applications.Media.GetSoundFileNames()
 
                         ' "None" goes first so an event can be set to play nothing.
                         ListofSoundFiles.Add(New KeyValuePair(Of String, String)("None", "None"))
@@ -274,7 +274,7 @@ Namespace Settings
                 If mPath = Nothing OrElse mPath = "None" Then Return
                 mArg.Media = mPath
 
-                A.DD.GetMaster.Applications.Media.PlaySound(mArg)
+                A.MasterHolder.GetMaster.Applications.Media.PlaySound(mArg)
 
             Catch ex As Exception
                 Debug.Assert(False)

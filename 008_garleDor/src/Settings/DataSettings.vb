@@ -95,7 +95,7 @@ Public NotInheritable Class DataSettings
                     ' closing the dialog leaves the data as it is.
                     If MessageBox.Show("Remove all chart data?", "Warning!!!", MessageBoxButton.OKCancel) = MessageBoxResult.OK Then
 
-                        Dd.GetMaster.Applications.Data.FlushAllCharts()
+                        MasterHolder.GetMaster.Applications.Data.FlushAllCharts()
                     End If
                 Case NameOf(Initialize_Datasource)
                 Case NameOf(Clean_Datasource)
@@ -105,7 +105,7 @@ Public NotInheritable Class DataSettings
                     ' Quotes are flushed only on OK, the same as chart data.
                     If MessageBox.Show("Remove all quote data?", "Warning!!!", MessageBoxButton.OKCancel) = MessageBoxResult.OK Then
 
-                        Dd.GetMaster.Applications.Data.FlushAllQuotes()
+                        MasterHolder.GetMaster.Applications.Data.FlushAllQuotes()
                     End If
             End Select
 

@@ -13,13 +13,13 @@ Public NotInheritable Class ToolBarSettings : Inherits ConfigSetting
     Public Event OnEndEdit As OnEndEditEventHandler
 
     ''' <summary>
-    ''' The default quotes are read from DD.GetMaster.PrimaryProvider, so that provider must be
+    ''' The default quotes are read from MasterHolder.GetMaster.PrimaryProvider, so that provider must be
     ''' reachable whenever a ToolBarSettings is constructed.
     ''' </summary>
     Public Sub New()
         ShowQuoteHeader = True
 
-        With DD.GetMaster.PrimaryProvider
+        With MasterHolder.GetMaster.PrimaryProvider
             Quote1 = .QuoteDJI
             Quote2 = .QuoteNASD
             Quote3 = .QuoteSPX

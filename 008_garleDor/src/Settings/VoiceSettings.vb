@@ -153,7 +153,7 @@ Public NotInheritable Class VoiceSettings
 
             Select Case PropertyName
                 Case NameOf(Volume), NameOf(Rate)
-                    media.Media = [Dd].GetMaster.CurrentUser.FullName & ", Welcome to garleDor!"
+                    media.Media = MasterHolder.GetMaster.CurrentUser.FullName & ", Welcome to garleDor!"
                 Case Else
                     Dim m As String = Nothing
                     If InnerDynamicSettings.ContainsKey(PropertyName) Then
@@ -168,7 +168,7 @@ Public NotInheritable Class VoiceSettings
                     End If
             End Select
 
-            [Dd].GetMaster.Applications.Media.PlayTextToSpeech(media)
+            MasterHolder.GetMaster.Applications.Media.PlayTextToSpeech(media)
             media = Nothing
         Catch ex As Exception
 

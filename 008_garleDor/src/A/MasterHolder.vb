@@ -2,7 +2,7 @@ Imports garleDor
 Imports System.Windows.Controls
 
 Namespace Global.A
-Friend Class DD
+Friend Class MasterHolder
 
     Friend Shared GetMaster As New garleDor.Core.MasterApplication
     Friend Shared HTMLLink As New garleDor.HyperLankEx
