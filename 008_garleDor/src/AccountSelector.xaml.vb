@@ -149,7 +149,7 @@ Public NotInheritable Class AccountSelector
         ' Only accounts whose accountID is not yet listed are added. Nothing is removed here, so
         ' repeated loads cause no duplicates.
         For Each acc In accs
-            If Not Global.A.EC.Any(_accountdata, Function(m) m IsNot Nothing AndAlso acc IsNot Nothing AndAlso m.accountID = acc.accountID) Then
+            If Not Global.A.SafeEnumerableExtensions.Any(_accountdata, Function(m) m IsNot Nothing AndAlso acc IsNot Nothing AndAlso m.accountID = acc.accountID) Then
                 _accountdata.Add(acc)
             End If
         Next

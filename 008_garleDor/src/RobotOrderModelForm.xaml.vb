@@ -109,7 +109,7 @@ Public NotInheritable Class RobotOrderModelForm : Inherits UserControl : Impleme
                     If tmpOrder.ContainsEntryOrder() Then
                         orderAction = tmpOrder.Orders.First(Function(c As Order) c.IsEnteringTrade()).orderAction
                     Else
-                        If A.EC.Any(tmpOrder.Orders) Then orderAction = tmpOrder.Orders.First().orderAction
+                        If A.SafeEnumerableExtensions.Any(tmpOrder.Orders) Then orderAction = tmpOrder.Orders.First().orderAction
                     End If
 
                     If tmpOrder.BrokerID = Nothing Then

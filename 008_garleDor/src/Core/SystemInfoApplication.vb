@@ -109,7 +109,7 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
             If Not WatchFileExist(OwnerGUID, f) Then
                 Dim w As New IOUtil.ScriptFileWatcherReferenence(OwnerGUID, f)
                 ' A watcher whose construction produced errors is never stored.
-                If EC.Any(w.Errors) Then
+                If SafeEnumerableExtensions.Any(w.Errors) Then
                     res.AddError(w.Errors)
                 Else
                     FileWatcher.Add(w)
@@ -126,7 +126,7 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
         Try
             ' Each matching entry is disconnected before it leaves the list, and every match is
             ' removed. No match still returns success.
-            EC.ToList(FileWatcher).ForEach(Sub(r)
+            SafeEnumerableExtensions.ToList(FileWatcher).ForEach(Sub(r)
                                                If r.IsTheSame(OwnerGUID, f) Then
                                                    r.DisconnectWatcher()
                                                    FileWatcher.Remove(r)
@@ -139,7 +139,7 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
     End Function
 
     Public Function WatchFileExist(OwnerGUID As String, f As IO.FileInfo) As Boolean Implements IAddInSystemInfoInterface.WatchFileExist
-        Return EC.Any(FileWatcher, Function(w)
+        Return SafeEnumerableExtensions.Any(FileWatcher, Function(w)
                                        Return w.OwnerGUID = OwnerGUID AndAlso
                                        w.File.FullName = f.FullName
                                    End Function)
@@ -149,7 +149,7 @@ Public NotInheritable Class SystemInfoApplication : Inherits BaseApplication : I
     ''' False means either not watched or unchanged; use WatchFileExist to tell them apart.
     ''' </summary>
     Public Function WatchFileChanged(OwnerGUID As String, f As IO.FileInfo) As Boolean Implements IAddInSystemInfoInterface.WatchFileChanged
-        Dim l = EC.FirstOrDefault(FileWatcher, Function(w)
+        Dim l = SafeEnumerableExtensions.FirstOrDefault(FileWatcher, Function(w)
                                                    Return w.OwnerGUID = OwnerGUID AndAlso
                                                    w.File.FullName = f.FullName
                                                End Function)

@@ -14,7 +14,7 @@ Namespace Global.A
     ''' These extensions share names with the LINQ ones. Most of them read items by position and
     ''' skip any item whose read or callback throws.
     ''' </summary>
-    Module EC
+    Module SafeEnumerableExtensions
 
         <System.Runtime.CompilerServices.Extension()>
         Public Function Median(ByVal source As IEnumerable(Of Double)) As Double
