@@ -594,7 +594,7 @@ Namespace DataProvider
 
                     Dim q As AccountPosition
                     Dim i As Integer
-                    Dim s As New PC
+                    Dim s As New AccountHolding
 
                     ' each element
                     For Each xd As XElement In xe.Elements

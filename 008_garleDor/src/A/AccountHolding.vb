@@ -3,7 +3,7 @@ Namespace Global.A
 ''' A holding of an account (accountholdings/holding): its figures, read from the child elements of
 ''' the same names, and its instrument.
 ''' </summary>
-Friend Class PC
+Friend Class AccountHolding
     Inherits NC
 
     Public Property costbasis As Decimal
