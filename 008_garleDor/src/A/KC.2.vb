@@ -1,7 +1,7 @@
 Namespace Global.A
     Partial Friend Class KC
         ''' <summary>Set once Dispose has run.</summary>
-        Private aco As Boolean
+        Private disposedValue As Boolean
         Friend Property ControlName As String
         Friend Property DependacyName As String
         Friend Property Convertor As System.Windows.Data.IValueConverter

@@ -12,16 +12,16 @@ Namespace Global.A
         Friend Property ItemGUID As String Implements garleDor.Interfaces.IItemGUID.ItemGUID
 
         Protected Sub Dispose(disposing As Boolean)
-            ' Only the first call clears the references; aco is set afterwards, so later calls to
+            ' Only the first call clears the references; disposedValue is set afterwards, so later calls to
             ' Dispose do nothing.
-            If Not aco Then
+            If Not disposedValue Then
                 If disposing Then
                     ControlName = Nothing
                     DependacyName = Nothing
                     Convertor = Nothing
                 End If
             End If
-            aco = True
+            disposedValue = True
         End Sub
 
         Public Sub Dispose() Implements System.IDisposable.Dispose
