@@ -499,7 +499,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
 
                 ' Historical candles are loaded only when the style is not the selection
                 ' window, because only the target style reads candles.
-                If .avn Then
+                If .NeedsHistoricalCandles Then
                     historical = .garleDor.Data.OHLC(Me)
                     ' There must be at least as many candles as signals.
                     If historical.Errors.Any OrElse historical.Data.Count < Signals.Data.Count Then
@@ -679,7 +679,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
         End Select
         Return True
     End Function
-    Private Function avn() As Boolean
+    Private Function NeedsHistoricalCandles() As Boolean
         ' True for every style except the selection window.
         Return Price_Level_Selection_Style <> EnumSignalSelectionStyle.Use_Selection_Window
     End Function
