@@ -168,8 +168,9 @@ Namespace Core
 
         ''' <summary>
         ''' Writes one group as its own document: a root element for this application wrapping the
-        ''' group's saved element, under the key that LoadSettings reads with slot 1. A failure is
-        ''' returned rather than thrown, so one bad group does not stop the others from saving.
+        ''' group's saved element, under the key and subdirectory (Import_Export) that LoadSettings
+        ''' reads. A failure is returned rather than thrown, so one bad group does not stop the
+        ''' others from saving.
         ''' </summary>
         Private Function _SaveSetting(c As garleDor.Settings.ConfigSetting) As Exception
             Try
@@ -182,7 +183,7 @@ Namespace Core
 
                 nAllAppSettingDoc.Add(xApp)
 
-                Master.Applications.IO.SaveStore(itemSetting, CType(1, Addin.AddInSystemInfoApplication.EnumSubDirectory), nAllAppSettingDoc.ToString())
+                Master.Applications.IO.SaveStore(itemSetting, Addin.AddInSystemInfoApplication.EnumSubDirectory.Import_Export, nAllAppSettingDoc.ToString())
 
                 nAllAppSettingDoc = Nothing
                 xApp = Nothing
@@ -240,7 +241,7 @@ Namespace Core
                 Dim fileName As String = m.GetType.Name
                 ' Nothing here means no stored document, and the group keeps the defaults from its
                 ' constructor.
-                Dim xroot As XDocument = Master.Applications.IO.loadStoreAsXML(fileName, 1)
+                Dim xroot As XDocument = Master.Applications.IO.loadStoreAsXML(fileName, Addin.AddInSystemInfoApplication.EnumSubDirectory.Import_Export)
                 If xroot IsNot Nothing Then
                     ' Each child of the root is loaded in turn, and start-up rules are applied
                     ' after every element, not once at the end.
