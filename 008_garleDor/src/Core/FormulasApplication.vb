@@ -20,8 +20,7 @@ Namespace Core
                 res.Errors.Add("No data returned from addin.")
                 Return res
             End If
-            Dim vvv = oOutput.Data(0).Data
-            Dim itm = vvv.LastOrDefault
+            Dim itm = oOutput.Data(0).Data.LastOrDefault
             If itm Is Nothing Then
                 res.Errors.Add("No data returned from addin.")
                 Return res
