@@ -856,7 +856,7 @@ Namespace DataProvider
 
         End Function
 
-        Private Function B64(s As String) As String
+        Private Function UrlEncode(s As String) As String
 
             Return OAuth.OAuthBase.UrlEncode(s)
 
@@ -880,24 +880,24 @@ Namespace DataProvider
                     Return op
 
                 Case EnumServicesSubTypes.OptionChainRequest
-                    Dim zza As OptionChainBase = CType(dr.Data, OptionChainBase)
+                    Dim chainRequest As OptionChainBase = CType(dr.Data, OptionChainBase)
 
-                    If zza.RequiresStrikesOnly = True Then
+                    If chainRequest.RequiresStrikesOnly = True Then
 
-                        ResourcePath = String.Format("/market/options/strikes.xml?symbol={0}", zza.symbol)
+                        ResourcePath = String.Format("/market/options/strikes.xml?symbol={0}", chainRequest.symbol)
 
                     Else
 
-                        ResourcePath = String.Format("/market/options/search.xml?symbol={0}", zza.symbol)
+                        ResourcePath = String.Format("/market/options/search.xml?symbol={0}", chainRequest.symbol)
 
                     End If
 
                 Case EnumServicesSubTypes.OptionExpiredatesRequest
-                    Dim zzb As OptionChainExpirationDateRequest = CType(dr.Data, OptionChainExpirationDateRequest)
+                    Dim expirationRequest As OptionChainExpirationDateRequest = CType(dr.Data, OptionChainExpirationDateRequest)
 
-                    ResourcePath = String.Format("/market/chains.xml?underlying={0}&type={1}&expiration=ALL&range=AT_THE_MONEY", zzb.symbol, ToTKChainType(OptionChainBase.EnumchainType.Call))
+                    ResourcePath = String.Format("/market/chains.xml?underlying={0}&type={1}&expiration=ALL&range=AT_THE_MONEY", expirationRequest.symbol, ToTKChainType(OptionChainBase.EnumchainType.Call))
 
-                    ResourcePath = String.Format("/market/options/expirations?symbol={0}", zzb.symbol)
+                    ResourcePath = String.Format("/market/options/expirations?symbol={0}", expirationRequest.symbol)
 
                 Case EnumServicesSubTypes.Order_Que
 
@@ -930,7 +930,7 @@ Namespace DataProvider
 
                     Dim l As List(Of String) = zz.Select(Function(q) q.symbol).ToList
 
-                    ResourcePath = String.Format("/market/ext/quotes.xml?symbols={0}", B64(String.Join(",", l.Distinct.ToArray).Replace("$", "")))
+                    ResourcePath = String.Format("/market/ext/quotes.xml?symbols={0}", UrlEncode(String.Join(",", l.Distinct.ToArray).Replace("$", "")))
 
             End Select
 
