@@ -463,9 +463,9 @@ Public NotInheritable Class EtradeDataProvider
         Try
 
 
-            Dim whe As System.Net.WebHeaderCollection = New System.Net.WebHeaderCollection
+            Dim headers As System.Net.WebHeaderCollection = New System.Net.WebHeaderCollection
             ' Every request carries the consumer key in a reqid header.
-            whe.Item("reqid") = OAuth_Consumer_Key
+            headers.Item("reqid") = OAuth_Consumer_Key
             Select Case t
                 Case DataPoolManager.EnumServicesSubTypes.Order_Que, DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel
 
@@ -486,16 +486,16 @@ Public NotInheritable Class EtradeDataProvider
                                 dr1.Quote.CopyFrom(Master.DataManager.GetQuoteOrAdd(dr1.Quote))
                             End If
                             Dim opp = md.PlaceOrder(dr1)
-                            whe(HttpRequestHeader.Authorization) = opp.authHeader
-                            ret = req.UploadStringSync(New Uri(opp.URL), opp.Data, whe).Result
+                            headers(HttpRequestHeader.Authorization) = opp.authHeader
+                            ret = req.UploadStringSync(New Uri(opp.URL), opp.Data, headers).Result
                             If ret.ToLower.Contains("not found") Then
 
                             End If
                         Case DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel
                             With DirectCast(dr.Data, OrderBase)
                                 Dim opp = md.CancelOrder(DirectCast(dr.Data, OrderBase))
-                                whe(HttpRequestHeader.Authorization) = opp.authHeader
-                                ret = req.UploadStringSync(New Uri(opp.URL), opp.Data, whe).Result
+                                headers(HttpRequestHeader.Authorization) = opp.authHeader
+                                ret = req.UploadStringSync(New Uri(opp.URL), opp.Data, headers).Result
                             End With
                     End Select
                 Case Else
@@ -512,9 +512,9 @@ Public NotInheritable Class EtradeDataProvider
                             ' example, "a=1&b=2" becomes "OAuth a=1,b=2". The query also stays on
                             ' the request URL. A URL with no "?" throws here; the Try below
                             ' catches it and ret stays Nothing.
-                            whe(HttpRequestHeader.Authorization) = "OAuth " & URL.Split("?"c)(1).Replace("&", ",")
+                            headers(HttpRequestHeader.Authorization) = "OAuth " & URL.Split("?"c)(1).Replace("&", ",")
 
-                            Dim dcea = req.GetStringSyncUsingRequest(New Uri(URL), Nothing, whe)
+                            Dim dcea = req.GetStringSyncUsingRequest(New Uri(URL), Nothing, headers)
 
 
                             If dcea IsNot Nothing Then

@@ -903,7 +903,7 @@ Public NotInheritable Class TradierDataProvider
 
                     If httpp IsNot Nothing Then
                         If httpp.URL <> Nothing Then
-                            Dim cj As DataCompletedEventArgs
+                            Dim reply As DataCompletedEventArgs
                             Dim b As New DataPostArguments
                             With b
                                 ' The URL is split at "?": the left part is the target URI and the
@@ -919,14 +919,14 @@ Public NotInheritable Class TradierDataProvider
 
                             End With
 
-                            cj = w.UploadStringSync(b)
+                            reply = w.UploadStringSync(b)
                             b.Header = Nothing
                             ' Headers are cleared once the synchronous upload has returned, so the
                             ' token is not kept on these parameters.
                             httpp.Headers.Clear()
-                            If cj IsNot Nothing Then Fullresponse = cj.Result
+                            If reply IsNot Nothing Then Fullresponse = reply.Result
                             b = Nothing
-                            cj = Nothing
+                            reply = Nothing
                         End If
                     End If
                     Exit Select
@@ -944,9 +944,9 @@ Public NotInheritable Class TradierDataProvider
                                         Fullresponse = w.GetStringSync(New Uri(httpp.URL)).Result
                                     Case Else
 
-                                        Dim cj As DataCompletedEventArgs = w.GetStringSyncUsingRequest(New Uri(httpp.URL), Nothing, httpp.Headers)
-                                        If cj IsNot Nothing Then Fullresponse = cj.Result
-                                        cj = Nothing
+                                        Dim reply As DataCompletedEventArgs = w.GetStringSyncUsingRequest(New Uri(httpp.URL), Nothing, httpp.Headers)
+                                        If reply IsNot Nothing Then Fullresponse = reply.Result
+                                        reply = Nothing
 
                                 End Select
                             End If
@@ -1026,12 +1026,12 @@ Public NotInheritable Class TradierDataProvider
                 End Try
                 Return m
             Case EnumServicesSubTypes.Quote, EnumServicesSubTypes.Quote_Pending_Approval
-                Dim omx = New Quote
+                Dim quoteResponse = New Quote
                 Try
                     ' An invalid-symbol reply marks the quote for removal and skips the "all"
                     ' block. Product and time are still loaded.
-                    omx.MarkedForRemoval = obj.ToString.Contains("<errorMessage>Invalid Symbol</errorMessage>")
-                    With omx
+                    quoteResponse.MarkedForRemoval = obj.ToString.Contains("<errorMessage>Invalid Symbol</errorMessage>")
+                    With quoteResponse
                         If Not .MarkedForRemoval Then .LoadChildren(obj.Element("all"))
                         .LoadChildren(obj.Element("product"))
                         .Load(obj.Element("dateTime"))
@@ -1039,7 +1039,7 @@ Public NotInheritable Class TradierDataProvider
                 Catch ex As Exception
 
                 End Try
-                Return omx
+                Return quoteResponse
         End Select
 
         Return Nothing
