@@ -95,16 +95,16 @@ Namespace Core
             ' Leftovers are removed first so HasOrders reflects only live children.
             QueOrder.RemoveAllMarkedForRemoval()
 
-            Dim uhm As Order = QueOrder.GetHistoricalOrderByOrderID(CheckOrder.orderId)
+            Dim historicalOrder As Order = QueOrder.GetHistoricalOrderByOrderID(CheckOrder.orderId)
             ' An order id not found in history is treated as KeepPending.
             Dim pob As Abstracts.OrderBase.EnumPendingOrderBehavior = Abstracts.OrderBase.EnumPendingOrderBehavior.KeepPending
-            If uhm IsNot Nothing Then
-                pob = uhm.PendingOrderBehavior
+            If historicalOrder IsNot Nothing Then
+                pob = historicalOrder.PendingOrderBehavior
             End If
             'CASE Scale
-            If QueOrder.HasOrders AndAlso uhm IsNot Nothing Then
+            If QueOrder.HasOrders AndAlso historicalOrder IsNot Nothing Then
 
-                Select Case uhm.groupOrderType
+                Select Case historicalOrder.groupOrderType
                     Case OrderBaseSupersub.EnumGroupOrderType.OSO_Groups
                         'The historycal order is the root order of the OSO Group
                         If pob = Abstracts.OrderBase.EnumPendingOrderBehavior.KeepPending Then
@@ -118,12 +118,12 @@ Namespace Core
                     Case OrderBaseSupersub.EnumGroupOrderType.MESO_Groups
                         QueOrder.UnpackInnerFolderOrders()
                     Case Else
-                        If uhm IsNot Nothing Then
-                            If uhm.IsEnteringTrade Then
+                        If historicalOrder IsNot Nothing Then
+                            If historicalOrder.IsEnteringTrade Then
                                 QueOrder.UnpackInnerFolderOrders()
                             Else
                                 If pob = Abstracts.OrderBase.EnumPendingOrderBehavior.KeepPending Then
-                                    QueOrder.MarkNonFolderChildOrdersForRemovalByParentID(uhm.ParentGUID)
+                                    QueOrder.MarkNonFolderChildOrdersForRemovalByParentID(historicalOrder.ParentGUID)
                                 End If
                                 QueOrder.UnpackInnerFolderOrders()
                             End If
@@ -137,7 +137,7 @@ Namespace Core
             QueOrder.RemoveAllMarkedForRemoval()
 
             'Update the Robot
-            If uhm IsNot Nothing AndAlso uhm.IsRobotOrder Then
+            If historicalOrder IsNot Nothing AndAlso historicalOrder.IsRobotOrder Then
                 ' When no children remain, the robot info is dropped before the robot is told. The
                 ' last argument tells the robot whether the group has finished.
                 If Not QueOrder.HasOrders Then
@@ -145,7 +145,7 @@ Namespace Core
                     QueOrder.LastAssociatedOrderStatus = Abstracts.OrderBase.EnumOrderStatus.Robot_Working
                     QueOrder.GroupPartiallyProcessed = False
                 End If
-                Master.Applications.Robot.ProcessOrderResponse(CheckOrder, uhm, Not QueOrder.HasOrders)
+                Master.Applications.Robot.ProcessOrderResponse(CheckOrder, historicalOrder, Not QueOrder.HasOrders)
             End If
 
 

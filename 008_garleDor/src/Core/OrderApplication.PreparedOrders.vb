@@ -29,18 +29,18 @@ Partial Public NotInheritable Class OrderApplication
     ''' <summary>
     ''' A missing add-in or any exception returns an empty list, never Nothing.
     ''' </summary>
-    Private Function GetPriceFromSymbolSelector(ByVal sss As SymbolSelectorSetting) As List(Of String)
+    Private Function GetPriceFromSymbolSelector(ByVal selectorSetting As SymbolSelectorSetting) As List(Of String)
 
         Dim l As New List(Of String)
         Try
-            Dim strategy = Master.Applications.Strategy.LoadAddin(sss.Addin)
+            Dim strategy = Master.Applications.Strategy.LoadAddin(selectorSetting.Addin)
             If strategy Is Nothing Then
                 Return l
             End If
             ' A new instance of the mapped input type is made and filled from the setting, so the
             ' strategy gets a fresh object of the right type.
-            Dim InputBaseObject As InputBase = Abstracts.SuperSubBaseAbstract.CreateObjectInstance(sss.Input.MappedAssemblyReferenceDLL, sss.Input.MappedAssemblyReferenceTypeName)
-            InputBaseObject.CopyFrom(sss.Input)
+            Dim InputBaseObject As InputBase = Abstracts.SuperSubBaseAbstract.CreateObjectInstance(selectorSetting.Input.MappedAssemblyReferenceDLL, selectorSetting.Input.MappedAssemblyReferenceTypeName)
+            InputBaseObject.CopyFrom(selectorSetting.Input)
 
             Dim gc = strategy.GetData(InputBaseObject)
             l = gc.Data

@@ -321,16 +321,16 @@ Partial Public NotInheritable Class OrderApplication
                     Else
                         ProcessSpecialTaskPriorToSendingToMarket(o)
                         o.DropAllConditions()
-                        Dim olo = New OrderList(o)
+                        Dim listedOrder = New OrderList(o)
                         ' For a String, "= Nothing" is also true for an empty string, so both get
                         ' a practice id. The client id defaults to the order id.
-                        If olo.orderId = Nothing Then olo.orderId = GetNextPracticeOrderID()
-                        If olo.clientOrderId = Nothing Then olo.clientOrderId = olo.orderId
+                        If listedOrder.orderId = Nothing Then listedOrder.orderId = GetNextPracticeOrderID()
+                        If listedOrder.clientOrderId = Nothing Then listedOrder.clientOrderId = listedOrder.orderId
                         ' The queued order is marked for removal once its order-list copy has been
                         ' added to the pool.
                         o.MarkForRemoval()
-                        AddToPool(olo, DataPoolManager.EnumServicesSubTypes.OrderList)
-                        ProcessOrderResponse(olo, o, Nothing)
+                        AddToPool(listedOrder, DataPoolManager.EnumServicesSubTypes.OrderList)
+                        ProcessOrderResponse(listedOrder, o, Nothing)
                     End If
                 End If
             End If
