@@ -75,10 +75,10 @@ Public NotInheritable Class ConditionSelector
         Dim cnd As New ConditionDialog
         ' Stays an empty element when no state is saved or it fails to parse, so LoadLayout always
         ' gets an element.
-        Dim sstwdw As XElement = SuperSubBaseAbstract.CreateNewByName("WindowState")
+        Dim stateElement As XElement = SuperSubBaseAbstract.CreateNewByName("WindowState")
         If WIndowstate <> Nothing Then
             Try
-                sstwdw = XDocument.Load(New StringReader(WIndowstate)).FirstNode
+                stateElement = XDocument.Load(New StringReader(WIndowstate)).FirstNode
             Catch ex As Exception
 
             End Try
@@ -114,7 +114,7 @@ Public NotInheritable Class ConditionSelector
             .ResizeMode = ResizeMode.CanResize
             .WindowStyle = WindowStyle.ToolWindow
             .Topmost = False
-            .LoadLayout(sstwdw)
+            .LoadLayout(stateElement)
         End With
         cnd.EnsureVisible()
         ' Handlers fill the dialog's Conditions before ConditionsLoaded runs, so this order must
@@ -134,9 +134,9 @@ Public NotInheritable Class ConditionSelector
         ' Fields are stored as Width,Height,Top,Left,SplitterHeight, the same order the split
         ' above reads them; this runs after OK and after cancel alike.
         CondtionWindow = Convert.ToString(cnd.Width, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Height, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Top, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.Left, CultureInfo.InvariantCulture) & "," & Convert.ToString(cnd.SplitterHeight, CultureInfo.InvariantCulture)
-        sstwdw = SuperSubBaseAbstract.CreateNewByName("WindowState")
-        cnd.SaveLayout(sstwdw)
-        WIndowstate = sstwdw.ToString
+        stateElement = SuperSubBaseAbstract.CreateNewByName("WindowState")
+        cnd.SaveLayout(stateElement)
+        WIndowstate = stateElement.ToString
 
         RaiseEvent OnFormClosed()
 

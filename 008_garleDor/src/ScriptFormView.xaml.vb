@@ -90,20 +90,20 @@ Partial Public NotInheritable Class ScriptFormView
 #End Region
 
     Friend Function GetParameterValue(p As ParameterInfo, DefaultValue As Object) As Object
-        Dim ffff As Object
+        Dim storedValue As Object
 
         Try
             Dim kv = (From r In Me.parameterValues Where r.Key.Name = p.Name).FirstOrDefault()
-            If kv.Key Is Nothing Then GoTo xxx
-            ffff = kv.Value
+            If kv.Key Is Nothing Then GoTo ReturnDefault
+            storedValue = kv.Value
 
         Catch ex As Exception
-            GoTo xxx
+            GoTo ReturnDefault
         End Try
 
-        Return ffff
+        Return storedValue
 
-xxx:
+ReturnDefault:
 
         Return DefaultValue
 

@@ -373,30 +373,30 @@ Partial Public NotInheritable Class gsWindow
     End Sub
 
     Private Sub gsadLoadLayout(ByVal gsLayout As XElement)
-        Dim ADASE As New Abstracts.BaseAbstract
-        IsMaximized = ADASE.LoadAttribute(gsLayout, "IsMaximized", IsMaximized)
-        CanResize = ADASE.LoadAttribute(gsLayout, "CanResize", CanResize)
-        MinWidth = ADASE.LoadAttribute(gsLayout, "MinWidth", MinWidth)
-        MinHeight = ADASE.LoadAttribute(gsLayout, "MinHeight", MinHeight)
-        TitleContent = ADASE.LoadAttribute(gsLayout, "TitleContent", TitleContent)
-        SaveOnClose = ADASE.LoadAttribute(gsLayout, "SaveOnClose", SaveOnClose)
-        WindowSettingsKey = ADASE.LoadAttribute(gsLayout, "WindowSettingsKey", WindowSettingsKey)
+        Dim attributeHelper As New Abstracts.BaseAbstract
+        IsMaximized = attributeHelper.LoadAttribute(gsLayout, "IsMaximized", IsMaximized)
+        CanResize = attributeHelper.LoadAttribute(gsLayout, "CanResize", CanResize)
+        MinWidth = attributeHelper.LoadAttribute(gsLayout, "MinWidth", MinWidth)
+        MinHeight = attributeHelper.LoadAttribute(gsLayout, "MinHeight", MinHeight)
+        TitleContent = attributeHelper.LoadAttribute(gsLayout, "TitleContent", TitleContent)
+        SaveOnClose = attributeHelper.LoadAttribute(gsLayout, "SaveOnClose", SaveOnClose)
+        WindowSettingsKey = attributeHelper.LoadAttribute(gsLayout, "WindowSettingsKey", WindowSettingsKey)
 
-        IsNativeWindow = ADASE.LoadAttribute(gsLayout, "IsNativeWindow", IsNativeWindow)
-        Width = ADASE.LoadAttribute(gsLayout, "Width", Nothing)
-        Height = ADASE.LoadAttribute(gsLayout, "Height", Nothing)
-        Z = ADASE.LoadAttribute(gsLayout, "Z", Nothing)
-        Margin = New Thickness(ADASE.LoadAttribute(gsLayout, "X", Nothing), ADASE.LoadAttribute(gsLayout, "Y", Nothing), 0, 0)
+        IsNativeWindow = attributeHelper.LoadAttribute(gsLayout, "IsNativeWindow", IsNativeWindow)
+        Width = attributeHelper.LoadAttribute(gsLayout, "Width", Nothing)
+        Height = attributeHelper.LoadAttribute(gsLayout, "Height", Nothing)
+        Z = attributeHelper.LoadAttribute(gsLayout, "Z", Nothing)
+        Margin = New Thickness(attributeHelper.LoadAttribute(gsLayout, "X", Nothing), attributeHelper.LoadAttribute(gsLayout, "Y", Nothing), 0, 0)
 
         If gsLayout IsNot Nothing Then
             If gsLayout.HasElements Then
-                Dim temp As String = ADASE.LoadAttribute(gsLayout, "AddInPlatformWindowInfo", Nothing)
+                Dim temp As String = attributeHelper.LoadAttribute(gsLayout, "AddInPlatformWindowInfo", Nothing)
                 Try
                     Dim CreatedObject As Object
                     ' Without an add-in id, the content type is taken from the name of the first
                     ' child element.
                     If temp = Nothing Then
-                        CreatedObject = ADASE.CreateObjectInstance(gsLayout.Elements.First.Name.LocalName)
+                        CreatedObject = attributeHelper.CreateObjectInstance(gsLayout.Elements.First.Name.LocalName)
                     Else
                         CreatedObject = A.MasterHolder.GetMaster.Applications.Strategy.LoadCustomWindowsAddinByGUID(temp)
                         A.MasterHolder.GetMaster.Applications.Strategy.AttachAddinConnection(CreatedObject)
@@ -424,11 +424,11 @@ Partial Public NotInheritable Class gsWindow
             End If
         End If
 
-        Dim bBufferWindow As String = ADASE.LoadAttribute(gsLayout, "NativeWindowSize", Nothing)
+        Dim bBufferWindow As String = attributeHelper.LoadAttribute(gsLayout, "NativeWindowSize", Nothing)
         If bBufferWindow <> Nothing Then
             NativeWindowSize = New Size(Double.Parse(bBufferWindow.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(bBufferWindow.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
         End If
-        bBufferWindow = ADASE.LoadAttribute(gsLayout, "NativeWindowPosition", Nothing)
+        bBufferWindow = attributeHelper.LoadAttribute(gsLayout, "NativeWindowPosition", Nothing)
         If bBufferWindow <> Nothing Then
             NativeWindowPosition = New Point(Double.Parse(bBufferWindow.Split(",")(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(bBufferWindow.Split(",")(1), Globalization.CultureInfo.InvariantCulture))
         End If
@@ -451,29 +451,29 @@ Partial Public NotInheritable Class gsWindow
     ''' child, an element named by the content's type that the content fills through ILayout.
     ''' </summary>
     Private Sub gsadSaveLayout(ByVal e As XElement)
-        Dim ADASE As New Abstracts.BaseAbstract
+        Dim attributeHelper As New Abstracts.BaseAbstract
         Dim gsLayout As XElement = Abstracts.SuperBaseAbstract.CreateNewXElement(Me)
-        ADASE.SaveAttribute(gsLayout, "IsMaximized", IsMaximized)
-        ADASE.SaveAttribute(gsLayout, "CanResize", CanResize)
-        ADASE.SaveAttribute(gsLayout, "MinWidth", MinWidth)
-        ADASE.SaveAttribute(gsLayout, "MinHeight", MinHeight)
-        ADASE.SaveAttribute(gsLayout, "TitleContent", TitleContent)
-        ADASE.SaveAttribute(gsLayout, "SaveOnClose", SaveOnClose)
-        ADASE.SaveAttribute(gsLayout, "WindowSettingsKey", WindowSettingsKey)
-        ADASE.SaveAttribute(gsLayout, "IsNativeWindow", IsNativeWindow)
-        ADASE.SaveAttribute(gsLayout, "Width", Width)
-        ADASE.SaveAttribute(gsLayout, "Height", Height)
-        ADASE.SaveAttribute(gsLayout, "Z", Z)
-        ADASE.SaveAttribute(gsLayout, "X", Margin.Left)
-        ADASE.SaveAttribute(gsLayout, "Y", Margin.Top)
+        attributeHelper.SaveAttribute(gsLayout, "IsMaximized", IsMaximized)
+        attributeHelper.SaveAttribute(gsLayout, "CanResize", CanResize)
+        attributeHelper.SaveAttribute(gsLayout, "MinWidth", MinWidth)
+        attributeHelper.SaveAttribute(gsLayout, "MinHeight", MinHeight)
+        attributeHelper.SaveAttribute(gsLayout, "TitleContent", TitleContent)
+        attributeHelper.SaveAttribute(gsLayout, "SaveOnClose", SaveOnClose)
+        attributeHelper.SaveAttribute(gsLayout, "WindowSettingsKey", WindowSettingsKey)
+        attributeHelper.SaveAttribute(gsLayout, "IsNativeWindow", IsNativeWindow)
+        attributeHelper.SaveAttribute(gsLayout, "Width", Width)
+        attributeHelper.SaveAttribute(gsLayout, "Height", Height)
+        attributeHelper.SaveAttribute(gsLayout, "Z", Z)
+        attributeHelper.SaveAttribute(gsLayout, "X", Margin.Left)
+        attributeHelper.SaveAttribute(gsLayout, "Y", Margin.Top)
         If IsNativeWindow AndAlso _NativeWindow IsNot Nothing Then
             NativeWindowSize = New Size(_NativeWindow.Width, _NativeWindow.Height)
             NativeWindowPosition = New Point(_NativeWindow.Left, _NativeWindow.Top)
         End If
-        ADASE.SaveAttribute(gsLayout, "NativeWindowSize", NativeWindowSize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowSize.Height.ToString(Globalization.CultureInfo.InvariantCulture))
-        ADASE.SaveAttribute(gsLayout, "NativeWindowPosition", NativeWindowPosition.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowPosition.Y.ToString(Globalization.CultureInfo.InvariantCulture))
+        attributeHelper.SaveAttribute(gsLayout, "NativeWindowSize", NativeWindowSize.Width.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowSize.Height.ToString(Globalization.CultureInfo.InvariantCulture))
+        attributeHelper.SaveAttribute(gsLayout, "NativeWindowPosition", NativeWindowPosition.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & NativeWindowPosition.Y.ToString(Globalization.CultureInfo.InvariantCulture))
         If TypeOf WindowContent Is Addin.AddInPlatformWindow Then
-            ADASE.SaveAttribute(gsLayout, "AddInPlatformWindowInfo", CType(WindowContent, Addin.AddInPlatformWindow).AddinInfo.UniqueGUID)
+            attributeHelper.SaveAttribute(gsLayout, "AddInPlatformWindowInfo", CType(WindowContent, Addin.AddInPlatformWindow).AddinInfo.UniqueGUID)
         End If
         If WindowContent IsNot Nothing Then
             Dim content As XElement = Abstracts.SuperBaseAbstract.CreateNewXElement(WindowContent)

@@ -1436,15 +1436,15 @@ Public NotInheritable Class BackTestApplication
                                                       If o.IsExitingTrade AndAlso HighLowPrices.Any Then
                                                           If HighLowPrices.ContainsKey(o.orderExecutedTime) Then
 
-                                                              Dim xxc = HighLowPrices(o.orderExecutedTime)
+                                                              Dim highLowEntry = HighLowPrices(o.orderExecutedTime)
 
                                                               ' Index 2 is the last entry price stored by
                                                               ' UpdateDayHighLowPrices, not the exit's own fill
                                                               ' price. Draw figures are measured from the entry.
-                                                              Dim execPrice As Single = xxc(2)
+                                                              Dim execPrice As Single = highLowEntry(2)
 
-                                                              ta.HighestPrice = xxc(0)
-                                                              ta.LowestPrice = xxc(1)
+                                                              ta.HighestPrice = highLowEntry(0)
+                                                              ta.LowestPrice = highLowEntry(1)
 
 
                                                               'get draw up and draw down

@@ -554,13 +554,13 @@ Public NotInheritable Class IOApplication
         If d.ShowDialog = Forms.DialogResult.OK Then
             Try
                 Dim fInfo As New FileInfo(d.FileName)
-                Dim ddd As XDocument = loadStoreAsXML(fInfo)
+                Dim document As XDocument = loadStoreAsXML(fInfo)
                 Dim dated As Date = fInfo.LastWriteTime
                 fInfo = Nothing
-                If Not ddd Is Nothing Then
+                If Not document Is Nothing Then
                     ' Only the first node of the file is returned as the data, along with the path
                     ' and the file's last write time.
-                    Return New IOImportExportArgument(ddd.FirstNode, d.FileName, dated)
+                    Return New IOImportExportArgument(document.FirstNode, d.FileName, dated)
                 Else
                     Return Nothing
                 End If
