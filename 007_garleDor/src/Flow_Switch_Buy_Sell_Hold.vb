@@ -95,18 +95,18 @@ Public NotInheritable Class Flow_Switch_Buy_Sell_Hold
                     e.Output_Value = Flow_Switch_Buy_Sell_HoldInput.EnumBSHTargetType.Hold
                 Else
                     Dim SignalType_Reponse As Addin.SignalOutputItem.EnumSignalType = Addin.SignalOutputItem.EnumSignalType.Hold
-                    Dim xz As Boolean = False
+                    Dim isKnownOutput As Boolean = False
                     If TypeOf response.Data Is Addin.SignalOutput Then
                         ' Only the last item of the signal series decides the directive.
                         SignalType_Reponse = CType(response.Data, Addin.SignalOutput).Data.Last.SignalType
-                        xz = True
+                        isKnownOutput = True
                     End If
                     If TypeOf response.Data Is Addin.QuoteSignalOutput Then
                         SignalType_Reponse = CType(response.Data, Addin.QuoteSignalOutput).Data.SignalType
-                        xz = True
+                        isKnownOutput = True
                     End If
                     ' Child output of neither known type is treated as Buy.
-                    If xz = False Then
+                    If isKnownOutput = False Then
                         SignalType_Reponse = Addin.SignalOutputItem.EnumSignalType.Buy
                     End If
 

@@ -100,14 +100,14 @@ Public NotInheritable Class KalmanFilterLineIndicator
         ' shift interval.
         If l IsNot Nothing AndAlso l.Count > 1 Then
 
-            Dim tkf As New VerySimpleKalman.Kalman1D()
-            Dim tsd As HistoricalDataPoint.EnumPricePointType = e.PriceType
+            Dim kalman As New VerySimpleKalman.Kalman1D()
+            Dim pointType As HistoricalDataPoint.EnumPricePointType = e.PriceType
             Output.Data.Add(New TechnicalDataChain("Values"))
 
 
             ' Reset runs once before the loop. The first bar is then also fed to Update inside the
             ' loop.
-            tkf.Reset(e.Min_Position_Variance, e.Min_Velocity_Variance, e.Min_Gain_Variance, 0, l(0).GetPricePointValue(tsd))
+            kalman.Reset(e.Min_Position_Variance, e.Min_Velocity_Variance, e.Min_Gain_Variance, 0, l(0).GetPricePointValue(pointType))
 
 
             Dim up = e.Use_Prediction
@@ -123,10 +123,10 @@ Public NotInheritable Class KalmanFilterLineIndicator
 
             For Each dp In l
 
-                Dim p As Decimal = tkf.Update(dp.GetPricePointValue(tsd), 1)
+                Dim p As Decimal = kalman.Update(dp.GetPricePointValue(pointType), 1)
                 ' Update must run first, so the prediction includes the newest bar.
                 If up Then
-                    p = tkf.Predicition(1)
+                    p = kalman.Predicition(1)
                 End If
 
                 ' One item per input bar. MoveLengthTicks stays 0 when Shift is 0.

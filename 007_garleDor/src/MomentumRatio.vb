@@ -83,7 +83,7 @@ Public NotInheritable Class MomentumRatio
                     Where(Function(x) x IsNot Nothing). _
                     ToList()
                 If rlist.Any Then
-                    Dim ody As Data.HistoricalDataPoint = HD.Data(i)
+                    Dim currentBar As Data.HistoricalDataPoint = HD.Data(i)
 
                     ' Bullish holds the combined magnitude of both sides and is the denominator of
                     ' both ratios, so the buy and sell ratios add up to 1. Example: bullishness 3
@@ -94,18 +94,18 @@ Public NotInheritable Class MomentumRatio
                     ' A window with no momentum either way would divide by zero, so it emits
                     ' nothing.
                     If Bullish > 0 Then
-                        If ody IsNot Nothing Then
+                        If currentBar IsNot Nothing Then
 
                             Value = BullishAbs / Bullish
                             ' Buy points sit at the bar's low and sell points at its high. One bar
                             ' can get both.
                             If [Operator](Value, e.Bullish_Operator, e.Bullish_Value_1, e.Bullish_Value_2) Then
-                                Output.Data.Add(New Addin.SignalOutputItem(ody.Low, ody.Date, Addin.SignalOutputItem.EnumSignalType.Buy))
+                                Output.Data.Add(New Addin.SignalOutputItem(currentBar.Low, currentBar.Date, Addin.SignalOutputItem.EnumSignalType.Buy))
                             End If
 
                             Value = Bearish / Bullish
                             If [Operator](Value, e.Bearish_Operator, e.Bearish_Value_1, e.Bearish_Value_2) Then
-                                Output.Data.Add(New Addin.SignalOutputItem(ody.High, ody.Date, Addin.SignalOutputItem.EnumSignalType.Sell))
+                                Output.Data.Add(New Addin.SignalOutputItem(currentBar.High, currentBar.Date, Addin.SignalOutputItem.EnumSignalType.Sell))
                             End If
                         End If
                     End If

@@ -42,10 +42,10 @@ Public NotInheritable Class SpreadSignal
         End If
 
         'Get Data points to reference for this signal
-        Dim odj = e.garleDor.Data.OHLC(e)
+        Dim chartData = e.garleDor.Data.OHLC(e)
         ' Without ready chart bars, no spread value could be mapped to a price, so this stops
         ' before the spread data is requested.
-        If (Not odj.IsDataReady) Then
+        If (Not chartData.IsDataReady) Then
             result.Errors.Add("Chart data is not ready")
             Return result
         End If
@@ -70,7 +70,7 @@ Public NotInheritable Class SpreadSignal
                                   If (e.MeetsTargets(d.Value)) Then
 
                                       'Get the datapoint on the chart which matched the date and time of the value processed
-                                      Dim cpt = odj.Data.FirstOrDefault(Function(p) CommonShared.IsSameDateHourMinute(p.Date, d.Date))
+                                      Dim cpt = chartData.Data.FirstOrDefault(Function(p) CommonShared.IsSameDateHourMinute(p.Date, d.Date))
 
                                       'Add signal onto the chart
                                       If (cpt IsNot Nothing) Then
