@@ -502,7 +502,8 @@ Namespace Core
             Return ConditionPriceCheck(A.IsEnteringTrade, A.IsSoldShort, Convert.ToSingle(A.limitPrice), Convert.ToSingle(B.bid), Convert.ToSingle(B.ask), Convert.ToSingle(B.lastTrade), True)
         End Function
 
-        '#964, #941 , add condition for trail buy
+        ' A trailing order, buy or sell, is checked against its trail condition price; any other stop
+        ' order against the last trade.
         Private Function CanExecuteStop(A As OrderBase, B As Quote) As Boolean
             Dim res As Boolean
 
@@ -526,7 +527,6 @@ Namespace Core
             Return True
         End Function
 
-        '#660 formally in condition class but now in order app
         Friend Function IsPriceConditionMet(o As OrderBase) As Boolean
 
             If o Is Nothing Then Return False
@@ -565,7 +565,7 @@ Namespace Core
 
             If o.IsMarketPriceType Then Return True
 
-            If o.IsAdvancedOptionPriceType Then '#943
+            If o.IsAdvancedOptionPriceType Then
                 Return CanExecuteMarket(o)
             End If
 
