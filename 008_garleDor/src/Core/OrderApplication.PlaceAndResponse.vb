@@ -114,7 +114,7 @@ Namespace Core
                     Else
                         'here we must check any possibility of a syymbol selector
                         If o.HasSelectionSymbols AndAlso o.SymbolSelector.Filter = SymbolSelectorInput.EnumFinalSymbolSelectionFilterType.SelectorCurrentSymbol Then
-                            Dim nSymbols = GetPriceFromSymbolSelector(o.SymbolSelector)
+                            Dim nSymbols = GetSymbolsFromSymbolSelector(o.SymbolSelector)
                             If nSymbols IsNot Nothing And nSymbols.Any Then
                                 ' The selector is dropped before copying, so the per-symbol clones
                                 ' carry no selector and are not expanded again. The original order

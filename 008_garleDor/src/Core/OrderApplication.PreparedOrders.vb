@@ -29,7 +29,7 @@ Partial Public NotInheritable Class OrderApplication
     ''' <summary>
     ''' A missing add-in or any exception returns an empty list, never Nothing.
     ''' </summary>
-    Private Function GetPriceFromSymbolSelector(ByVal selectorSetting As SymbolSelectorSetting) As List(Of String)
+    Private Function GetSymbolsFromSymbolSelector(ByVal selectorSetting As SymbolSelectorSetting) As List(Of String)
 
         Dim l As New List(Of String)
         Try
