@@ -329,7 +329,6 @@ Public NotInheritable Class IOApplication
         Dim DD As Addin.AddInSystemInfoApplication.EnumSubDirectory = Addin.AddInSystemInfoApplication.EnumSubDirectory.DEBUG
         Dim t As String = GetSubDirectory(DD)
         Dim fname As String = GetSubDirectory(DD) & FileName
-        Dim csm As String = Nothing
         Dim d As New XDocument()
 
         If s.FileExists(fname) Then
