@@ -110,15 +110,15 @@ Public NotInheritable Class GridManager
         ' One argument object is reused for every column. A FieldNameKey set by a handler (such as
         ' "Quote") stays in place for the columns that follow in the same pass.
         Dim g_ColumnBindArgument As New GridManagerColumnBindArgument With {.FieldNameKey = FieldNameKey}
-        Dim tppr As PropertyInfo
+        Dim columnProperty As PropertyInfo
         For Each dataColumn In d
             Try
                 UseDefault = True
                 g_ColumnBindArgument.DisplayName = tq.GetPropertyDisplayName(dataColumn.Header)
 
-                tppr = tq.GetPropertyInfo(dataColumn.Header)
-                If tppr Is Nothing Then Continue For
-                g_ColumnBindArgument.FieldName = tppr.Name
+                columnProperty = tq.GetPropertyInfo(dataColumn.Header)
+                If columnProperty Is Nothing Then Continue For
+                g_ColumnBindArgument.FieldName = columnProperty.Name
 
                 ' Handlers may set UseDefault to False once they have added their own column. With
                 ' no handler attached, every field gets a text column.

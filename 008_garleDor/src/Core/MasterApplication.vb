@@ -256,11 +256,11 @@ Namespace Core
                         ' with ID "abc" becomes "script.abc.csproj". The Contains check stops a
                         ' reopen from adding the ID a second time, and the window lookup matches
                         ' titles on this same ID.
-                        Dim sff = $".{a.ID}{r.Data.ProjectExtension}"
-                        If Not (r.Data.ScriptFileProjectPath.Contains(sff)) Then
-                            Dim sfff = r.Data.ScriptFileProjectPath.Replace(r.Data.ProjectExtension, sff)
-                            File.Move(r.Data.ScriptFileProjectPath, sfff)
-                            r.Data.ScriptFileProjectPath = sfff
+                        Dim idSuffix = $".{a.ID}{r.Data.ProjectExtension}"
+                        If Not (r.Data.ScriptFileProjectPath.Contains(idSuffix)) Then
+                            Dim renamedProjectPath = r.Data.ScriptFileProjectPath.Replace(r.Data.ProjectExtension, idSuffix)
+                            File.Move(r.Data.ScriptFileProjectPath, renamedProjectPath)
+                            r.Data.ScriptFileProjectPath = renamedProjectPath
 
                         End If
 

@@ -273,7 +273,7 @@ Public NotInheritable Class TradierDataProvider
                 Dim expd As XElement
                 Dim expday As Date = OriginalOptionRequest.GetExpiration
                 Dim currdate As Date = Now
-                Dim lclstk As New List(Of Decimal)
+                Dim seenStrikes As New List(Of Decimal)
                 If OriginalOptionRequest.RequiresStrikesOnly Then
                     b = m.FirstNode
                     For Each node In b.Elements
@@ -281,7 +281,7 @@ Public NotInheritable Class TradierDataProvider
                         listitem.strikePrice = GetValueByType(node, "strike", 0)
                         ' In strikes-only mode the first item for each strike is kept and later
                         ' duplicates are skipped.
-                        If lclstk.Contains(listitem.strikePrice) Then
+                        If seenStrikes.Contains(listitem.strikePrice) Then
                             Continue For
                         End If
                         With listitem
@@ -290,7 +290,7 @@ Public NotInheritable Class TradierDataProvider
                             .symbol = OriginalOptionRequest.symbol
                             .OptionType = OriginalOptionRequest.OptionType
                         End With
-                        lclstk.Add(listitem.strikePrice)
+                        seenStrikes.Add(listitem.strikePrice)
                         d.Add(listitem)
                     Next
                 Else
@@ -306,9 +306,9 @@ Public NotInheritable Class TradierDataProvider
                                 DeSerializeOptionsFromOptionExpirationResponse(expd, listitem)
                                 ' Duplicate strikes for the requested expiry keep only the first
                                 ' item.
-                                If Not lclstk.Contains(listitem.strikePrice) Then
+                                If Not seenStrikes.Contains(listitem.strikePrice) Then
                                     listitem.DataOwnerKey = OriginalOptionRequest.DataOwnerKey
-                                    lclstk.Add(listitem.strikePrice)
+                                    seenStrikes.Add(listitem.strikePrice)
                                     d.Add(listitem)
                                 End If
                             End If
@@ -322,7 +322,7 @@ Public NotInheritable Class TradierDataProvider
                         End If
                     Next
                 End If
-                lclstk = Nothing
+                seenStrikes = Nothing
                 expd = Nothing
                 b = Nothing
                 listitem = Nothing
