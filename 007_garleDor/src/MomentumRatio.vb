@@ -50,7 +50,6 @@ Public NotInheritable Class MomentumRatio
             Dim Bullish As Decimal
             Dim Bearish As Decimal
             Dim BullishAbs As Decimal
-            Dim BearishAbs As Decimal
             Dim Value As Decimal
 
             ' Each bar is scored from its own selection window. Bars with no window are skipped.
