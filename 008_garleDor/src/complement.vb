@@ -11,7 +11,7 @@ Namespace Global.A
 ''' aliases over one stored value, so one tag number can appear on more than one property.
 ''' </summary>
 Friend Class WC
-    Inherits NC
+    Inherits BrokerXmlMessage
     Sub New()
     End Sub
 
@@ -307,7 +307,7 @@ End Class
 ''' Quantity wrapper. Qty reads and writes Quantity.
 ''' </summary>
 Friend Class XC
-    Inherits NC
+    Inherits BrokerXmlMessage
     <ZC(38)>
     Public Property Quantity As Integer
     <ZC(38)>

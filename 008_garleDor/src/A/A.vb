@@ -5,7 +5,7 @@ Imports gsCommunication
 Imports ION = garleDor.Linx.Server
 
 Namespace Global.A
-Friend Class AccountBalance : Inherits NC
+Friend Class AccountBalance : Inherits BrokerXmlMessage
     Public Property accountvalue As Decimal
     Public Property shortmv As Decimal
     Public Property longmv As Decimal
@@ -21,7 +21,7 @@ Friend Class AccountBalance : Inherits NC
     Public Property Money As New MoneyBalance
     Public Property Securities As New SecuritiesBalance
 End Class
-Friend Class BuyingPowerBalance : Inherits NC
+Friend Class BuyingPowerBalance : Inherits BrokerXmlMessage
     Public Property cashavailableforwithdrawal As Decimal
     Public Property daytrading As Decimal
     ''' <summary>
@@ -34,7 +34,7 @@ Friend Class BuyingPowerBalance : Inherits NC
     Public Property sodstock As Decimal
     Public Property stock As Decimal
 End Class
-Friend Class MoneyBalance : Inherits NC
+Friend Class MoneyBalance : Inherits BrokerXmlMessage
     Public Property accruedinterest As Decimal
     Public Property cash As Decimal
     Public Property cashavailable As Decimal
@@ -45,7 +45,7 @@ Friend Class MoneyBalance : Inherits NC
     Public Property unsettledfunds As Decimal
     Public Property [yield] As Decimal
 End Class
-Friend Class SecuritiesBalance : Inherits NC
+Friend Class SecuritiesBalance : Inherits BrokerXmlMessage
     Public Property longoptions As Decimal
     Public Property longstocks As Decimal
     Public Property options As Decimal

@@ -4,7 +4,7 @@ Namespace Global.A
 ''' the same names, and its instrument.
 ''' </summary>
 Friend Class AccountHolding
-    Inherits NC
+    Inherits BrokerXmlMessage
 
     Public Property costbasis As Decimal
     Public Property marketvalue As Decimal

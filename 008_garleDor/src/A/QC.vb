@@ -4,7 +4,7 @@ Namespace Global.A
 ''' write Symbol, SymbolDescription, SecurityType, CFICode and MaturityDate.
 ''' </summary>
 Friend Class QC
-    Inherits NC
+    Inherits BrokerXmlMessage
 
     <ZC(55)> Public Property Symbol As String
     <ZC(55)> Public Property Sym As String

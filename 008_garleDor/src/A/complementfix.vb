@@ -13,7 +13,7 @@ Friend Class ZC : Inherits System.Attribute
     End Sub
 End Class
 
-Friend Class YC : Inherits NC
+Friend Class YC : Inherits BrokerXmlMessage
 
     <ZC(35)>
     Public Property MsgType As String

@@ -7,7 +7,7 @@ Namespace Global.A
 ''' (LoadChildren). An enum takes the member whose name is the value or ends in "_" and the value
 ''' (the wire code, e.g. "2" gives Limit_2, "C" gives Expired_C); values that don't fit are skipped.
 ''' </summary>
-Friend Class NC
+Friend Class BrokerXmlMessage
 
     Friend Sub Load(ByVal e As XElement)
         If e Is Nothing Then Exit Sub
