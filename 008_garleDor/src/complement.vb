@@ -231,7 +231,7 @@ Friend Class WC
         End Set
     End Property
 
-    Public Property Instrument As QC = New QC
+    Public Property Instrument As FixInstrument = New FixInstrument
     Public Property OrderQty As XC = New XC
     <ZC(77)> Public Property PositionEffect As EnumPositionEffect = EnumPositionEffect.NoneSet
     ''' <summary>

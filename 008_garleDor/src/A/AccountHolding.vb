@@ -10,7 +10,7 @@ Friend Class AccountHolding
     Public Property marketvalue As Decimal
     Public Property purchaseprice As Decimal
     Public Property qty As Decimal
-    Public Property instrument As New QC
+    Public Property instrument As New FixInstrument
 
 End Class
 End Namespace

@@ -167,10 +167,10 @@ Friend Class FixOrderConverter
 
         ' Every order starts as common stock, and only option order actions switch it to
         ' Option_OPT below.
-        o1.Instrument.SecurityType = QC.EnumSecurityType.CommonStock_CS
+        o1.Instrument.SecurityType = FixInstrument.EnumSecurityType.CommonStock_CS
 
         If garleDor.Abstracts.OrderBase.IsOptionOrderAction(o.orderAction) Then
-            o1.Instrument.SecurityType = QC.EnumSecurityType.Option_OPT
+            o1.Instrument.SecurityType = FixInstrument.EnumSecurityType.Option_OPT
 
             ' Only Call_ and Put_ set a CFI code. Any other option type leaves CFICode unset.
             Select Case o.Quote.OptionType
@@ -190,7 +190,7 @@ Friend Class FixOrderConverter
 
             o1.PositionEffect = ToPositionEffect(o.orderAction)
 
-            o1.Instrument.SecurityType = QC.EnumSecurityType.Option_OPT
+            o1.Instrument.SecurityType = FixInstrument.EnumSecurityType.Option_OPT
         End If
 
 
@@ -337,7 +337,7 @@ Friend Class FixOrderConverter
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 
-    Friend Shared Function ConvertEnumToValuePart(ByVal o As QC.EnumSecurityType) As String
+    Friend Shared Function ConvertEnumToValuePart(ByVal o As FixInstrument.EnumSecurityType) As String
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 

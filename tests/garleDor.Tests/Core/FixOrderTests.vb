@@ -2,7 +2,7 @@ Imports A
 Imports garleDor.Abstracts
 Imports Xunit
 
-' FIX order conversion (A.FixOrderConverter with the FIX messages WC/QC/XC): what the program
+' FIX order conversion (A.FixOrderConverter with the FIX messages WC/FixInstrument/XC): what the program
 ' sends a FIXML broker and how it reads the broker's orders back (TradeKING's order list).
 Public Class FixOrderTests
     <Fact>

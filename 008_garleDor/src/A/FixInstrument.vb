@@ -3,7 +3,7 @@ Namespace Global.A
 ''' The instrument of an order message (FIXML Instrmt). Sym, Desc, SecTyp, CFI and MatDt read and
 ''' write Symbol, SymbolDescription, SecurityType, CFICode and MaturityDate.
 ''' </summary>
-Friend Class QC
+Friend Class FixInstrument
     Inherits BrokerXmlMessage
 
     <ZC(55)> Public Property Symbol As String
