@@ -11,7 +11,7 @@ Friend Class FixOrderConverter
     ''' Converts a FIX order into the internal OrderList. Strike price, expiration and option type
     ''' are filled only when the instrument is an option.
     ''' </summary>
-    Friend Shared Function ToOrderList(ByVal o As WC) As garleDor.Abstracts.OrderList
+    Friend Shared Function ToOrderList(ByVal o As FixOrder) As garleDor.Abstracts.OrderList
         Dim o1 = New garleDor.Abstracts.OrderList()
         With o1
             .accountID = o.Account
@@ -61,69 +61,69 @@ Friend Class FixOrderConverter
     ''' Only used for option orders. Open actions give Open_O, close actions give Close_C, and any
     ''' other action gives NoneSet.
     ''' </summary>
-    Private Shared Function ToPositionEffect(ByVal action As garleDor.Abstracts.OrderBase.enumOrderAction) As WC.EnumPositionEffect
+    Private Shared Function ToPositionEffect(ByVal action As garleDor.Abstracts.OrderBase.enumOrderAction) As FixOrder.EnumPositionEffect
         Select Case action
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Open, garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Open, _
             garleDor.Abstracts.OrderBase.enumOrderAction.BuyToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToOpen_Option
 
-                Return WC.EnumPositionEffect.Open_O
+                Return FixOrder.EnumPositionEffect.Open_O
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Close, garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Close, _
             garleDor.Abstracts.OrderBase.enumOrderAction.BuyToClose_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToClose_Option
 
-                Return WC.EnumPositionEffect.Close_C
+                Return FixOrder.EnumPositionEffect.Close_C
             Case Else
-                Return WC.EnumPositionEffect.NoneSet
+                Return FixOrder.EnumPositionEffect.NoneSet
         End Select
     End Function
 
-    Private Shared Function ToFixSide(ByVal action As garleDor.Abstracts.OrderBase.enumOrderAction) As WC.EnumSide
+    Private Shared Function ToFixSide(ByVal action As garleDor.Abstracts.OrderBase.enumOrderAction) As FixOrder.EnumSide
         Select Case action
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Open, garleDor.Abstracts.OrderBase.enumOrderAction.BuyToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.BuyToClose_Option
-                Return WC.EnumSide.Buy_1
+                Return FixOrder.EnumSide.Buy_1
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Close, garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Close, _
             garleDor.Abstracts.OrderBase.enumOrderAction.SellToOpen_Option, garleDor.Abstracts.OrderBase.enumOrderAction.SellToClose_Option
-                Return WC.EnumSide.Sell_2
+                Return FixOrder.EnumSide.Sell_2
             Case garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Open
-                Return WC.EnumSide.SellShort_5
+                Return FixOrder.EnumSide.SellShort_5
             Case Else
-                Return WC.EnumSide.NotSupported
+                Return FixOrder.EnumSide.NotSupported
         End Select
     End Function
 
-    Private Shared Function ToFixOrderType(ByVal priceType As garleDor.Abstracts.OrderBase.EnumPriceType) As WC.EnumOrderType
+    Private Shared Function ToFixOrderType(ByVal priceType As garleDor.Abstracts.OrderBase.EnumPriceType) As FixOrder.EnumOrderType
         Select Case priceType
             Case garleDor.Abstracts.OrderBase.EnumPriceType.Limit
-                Return WC.EnumOrderType.Limit_2
+                Return FixOrder.EnumOrderType.Limit_2
             Case garleDor.Abstracts.OrderBase.EnumPriceType.Market
-                Return WC.EnumOrderType.Market_1
+                Return FixOrder.EnumOrderType.Market_1
             Case garleDor.Abstracts.OrderBase.EnumPriceType.Stop
-                Return WC.EnumOrderType.Stop_3
+                Return FixOrder.EnumOrderType.Stop_3
             Case garleDor.Abstracts.OrderBase.EnumPriceType.StopLimit
-                Return WC.EnumOrderType.StopLimit_4
+                Return FixOrder.EnumOrderType.StopLimit_4
             Case garleDor.Abstracts.OrderBase.EnumPriceType.StoplimitMOC
-                Return WC.EnumOrderType.MarketOnClose_5
+                Return FixOrder.EnumOrderType.MarketOnClose_5
             Case Else
-                Return WC.EnumOrderType.NotSupported
+                Return FixOrder.EnumOrderType.NotSupported
         End Select
     End Function
 
-    Private Shared Function ToFixOrderTerm(ByVal term As garleDor.Abstracts.OrderBase.EnumOrderTerm, ByVal defaultTerm As WC.EnumOrderTerm) As WC.EnumOrderTerm
+    Private Shared Function ToFixOrderTerm(ByVal term As garleDor.Abstracts.OrderBase.EnumOrderTerm, ByVal defaultTerm As FixOrder.EnumOrderTerm) As FixOrder.EnumOrderTerm
         Select Case term
             ' AllOrNone and Day both become Day_0, and FAK and ImmediateOrCancel both become
             ' ImmediateOrCancel_3. Because of this, FromFixOrderTerm can never restore AllOrNone
             ' or FAK. Terms not listed take defaultTerm.
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.AllOrNone
-                Return WC.EnumOrderTerm.Day_0
+                Return FixOrder.EnumOrderTerm.Day_0
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.FAK
-                Return WC.EnumOrderTerm.ImmediateOrCancel_3
+                Return FixOrder.EnumOrderTerm.ImmediateOrCancel_3
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.FillOrKill
-                Return WC.EnumOrderTerm.FillOrKill_4
+                Return FixOrder.EnumOrderTerm.FillOrKill_4
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.Day
-                Return WC.EnumOrderTerm.Day_0
+                Return FixOrder.EnumOrderTerm.Day_0
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.GTC
-                Return WC.EnumOrderTerm.GoodTillCancel_1
+                Return FixOrder.EnumOrderTerm.GoodTillCancel_1
             Case garleDor.Abstracts.OrderBase.EnumOrderTerm.ImmediateOrCancel
-                Return WC.EnumOrderTerm.ImmediateOrCancel_3
+                Return FixOrder.EnumOrderTerm.ImmediateOrCancel_3
 
             Case Else
                 Return defaultTerm
@@ -136,10 +136,10 @@ Friend Class FixOrderConverter
     ''' Maps an internal order to a FIX order. Both message builders start from this result and then
     ''' overwrite ClOrdID.
     ''' </summary>
-    Friend Shared Function ToFIXOrder(ByVal o As garleDor.Abstracts.OrderBase) As WC
-        Dim o1 = New WC()
+    Friend Shared Function ToFIXOrder(ByVal o As garleDor.Abstracts.OrderBase) As FixOrder
+        Dim o1 = New FixOrder()
         With o1
-            .TimeInForce = ToFixOrderTerm(o.orderTerm, WC.EnumOrderTerm.Day_0)
+            .TimeInForce = ToFixOrderTerm(o.orderTerm, FixOrder.EnumOrderTerm.Day_0)
             .OrdType = ToFixOrderType(o.priceType)
             .Side = ToFixSide(o.orderAction)
             .ClOrdID = o.clientOrderId
@@ -161,7 +161,7 @@ Friend Class FixOrderConverter
         ' would be overwritten.
         If o.orderAction = garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Close Then
             o1.AcctTyp = 5
-            o1.Side = WC.EnumSide.Buy_1
+            o1.Side = FixOrder.EnumSide.Buy_1
         End If
 
 
@@ -329,11 +329,11 @@ Friend Class FixOrderConverter
         Return ToFixmlString(xd)
     End Function
 
-    Friend Shared Function ConvertEnumToValuePart(ByVal o As WC.EnumOrderType) As String
+    Friend Shared Function ConvertEnumToValuePart(ByVal o As FixOrder.EnumOrderType) As String
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 
-    Friend Shared Function ConvertEnumToValuePart(ByVal o As WC.EnumSide) As String
+    Friend Shared Function ConvertEnumToValuePart(ByVal o As FixOrder.EnumSide) As String
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 
@@ -341,7 +341,7 @@ Friend Class FixOrderConverter
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 
-    Friend Shared Function ConvertEnumToValuePart(ByVal o As WC.EnumOrderTerm) As String
+    Friend Shared Function ConvertEnumToValuePart(ByVal o As FixOrder.EnumOrderTerm) As String
         Return ConvertEnumToValuePart(o.ToString())
     End Function
 
@@ -369,32 +369,32 @@ Friend Class FixOrderConverter
     ''' <summary>
     ''' Any FIX term not listed here, including NotSupported, becomes NoneSet.
     ''' </summary>
-    Private Shared Function FromFixOrderTerm(ByVal term As WC.EnumOrderTerm) As garleDor.Abstracts.OrderBase.EnumOrderTerm
+    Private Shared Function FromFixOrderTerm(ByVal term As FixOrder.EnumOrderTerm) As garleDor.Abstracts.OrderBase.EnumOrderTerm
         Select Case term
-            Case WC.EnumOrderTerm.Day_0
+            Case FixOrder.EnumOrderTerm.Day_0
                 Return garleDor.Abstracts.OrderBase.EnumOrderTerm.Day
-            Case WC.EnumOrderTerm.FillOrKill_4
+            Case FixOrder.EnumOrderTerm.FillOrKill_4
                 Return garleDor.Abstracts.OrderBase.EnumOrderTerm.FillOrKill
-            Case WC.EnumOrderTerm.GoodTillCancel_1
+            Case FixOrder.EnumOrderTerm.GoodTillCancel_1
                 Return garleDor.Abstracts.OrderBase.EnumOrderTerm.GTC
-            Case WC.EnumOrderTerm.ImmediateOrCancel_3
+            Case FixOrder.EnumOrderTerm.ImmediateOrCancel_3
                 Return garleDor.Abstracts.OrderBase.EnumOrderTerm.ImmediateOrCancel
             Case Else
                 Return garleDor.Abstracts.OrderBase.EnumOrderTerm.NoneSet
         End Select
     End Function
 
-    Private Shared Function FromFixOrderType(ByVal orderType As WC.EnumOrderType) As garleDor.Abstracts.OrderBase.EnumPriceType
+    Private Shared Function FromFixOrderType(ByVal orderType As FixOrder.EnumOrderType) As garleDor.Abstracts.OrderBase.EnumPriceType
         Select Case orderType
-            Case WC.EnumOrderType.Limit_2
+            Case FixOrder.EnumOrderType.Limit_2
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.Limit
-            Case WC.EnumOrderType.Market_1
+            Case FixOrder.EnumOrderType.Market_1
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.Market
-            Case WC.EnumOrderType.Stop_3
+            Case FixOrder.EnumOrderType.Stop_3
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.Stop
-            Case WC.EnumOrderType.StopLimit_4
+            Case FixOrder.EnumOrderType.StopLimit_4
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.StopLimit
-            Case WC.EnumOrderType.MarketOnClose_5
+            Case FixOrder.EnumOrderType.MarketOnClose_5
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.StoplimitMOC
             Case Else
                 Return garleDor.Abstracts.OrderBase.EnumPriceType.AllOrNone
@@ -403,67 +403,67 @@ Friend Class FixOrderConverter
 
 
     ' convert ordstatus real to OMS Xdesk
-    Friend Shared Function FromFIXOrderStatus(ByVal e As WC.EnumOrdStatus) As garleDor.Abstracts.OrderBase.EnumOrderStatus
+    Friend Shared Function FromFIXOrderStatus(ByVal e As FixOrder.EnumOrdStatus) As garleDor.Abstracts.OrderBase.EnumOrderStatus
         ' DoneForDay, Suspended and Rejected all become Rejected, so ToFIXOrderStatus sends each
         ' of them back as Rejected_8.
         Select Case e
-            Case WC.EnumOrdStatus.New_0
+            Case FixOrder.EnumOrdStatus.New_0
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.Submitted
-            Case WC.EnumOrdStatus.Canceled_4
+            Case FixOrder.EnumOrdStatus.Canceled_4
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.Cancelled
-            Case WC.EnumOrdStatus.Expired_C
+            Case FixOrder.EnumOrdStatus.Expired_C
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.Expired
-            Case WC.EnumOrdStatus.PendingCancel_6
+            Case FixOrder.EnumOrdStatus.PendingCancel_6
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.PendingCancel
-            Case WC.EnumOrdStatus.DoneForDay_3, WC.EnumOrdStatus.Suspended_9, WC.EnumOrdStatus.Rejected_8
+            Case FixOrder.EnumOrdStatus.DoneForDay_3, FixOrder.EnumOrdStatus.Suspended_9, FixOrder.EnumOrdStatus.Rejected_8
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.Rejected
-            Case WC.EnumOrdStatus.Filled_2
+            Case FixOrder.EnumOrdStatus.Filled_2
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.FilledFully
-            Case WC.EnumOrdStatus.Stopped_7, WC.EnumOrdStatus.UnderReview
+            Case FixOrder.EnumOrdStatus.Stopped_7, FixOrder.EnumOrdStatus.UnderReview
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.NoneSet
-            Case WC.EnumOrdStatus.PartiallyFilled_1
+            Case FixOrder.EnumOrdStatus.PartiallyFilled_1
                 Return garleDor.Abstracts.OrderBase.EnumOrderStatus.FilledPartially
             ' Replaced_5 has no Return and falls through to Unknown, as does any status not
             ' listed.
-            Case WC.EnumOrdStatus.Replaced_5
+            Case FixOrder.EnumOrdStatus.Replaced_5
         End Select
         Return garleDor.Abstracts.OrderBase.EnumOrderStatus.Unknown
     End Function
 
     ' convert ordstatus from OMS Xdesk to real
-    Friend Shared Function ToFIXOrderStatus(ByVal e As garleDor.Abstracts.OrderBase.EnumOrderStatus) As WC.EnumOrdStatus
+    Friend Shared Function ToFIXOrderStatus(ByVal e As garleDor.Abstracts.OrderBase.EnumOrderStatus) As FixOrder.EnumOrdStatus
         ' Only these seven statuses have a FIX value. NoneSet, Unknown and all others are sent as
         ' NotSupported.
         Select Case e
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.Submitted
-                Return WC.EnumOrdStatus.New_0
+                Return FixOrder.EnumOrdStatus.New_0
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.Cancelled
-                Return WC.EnumOrdStatus.Canceled_4
+                Return FixOrder.EnumOrdStatus.Canceled_4
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.Expired
-                Return WC.EnumOrdStatus.Expired_C
+                Return FixOrder.EnumOrdStatus.Expired_C
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.PendingCancel
-                Return WC.EnumOrdStatus.PendingCancel_6
+                Return FixOrder.EnumOrdStatus.PendingCancel_6
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.Rejected
-                Return WC.EnumOrdStatus.Rejected_8
+                Return FixOrder.EnumOrdStatus.Rejected_8
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.FilledFully
-                Return WC.EnumOrdStatus.Filled_2
+                Return FixOrder.EnumOrdStatus.Filled_2
             Case garleDor.Abstracts.OrderBase.EnumOrderStatus.FilledPartially
-                Return WC.EnumOrdStatus.PartiallyFilled_1
+                Return FixOrder.EnumOrdStatus.PartiallyFilled_1
             Case Else
-                Return WC.EnumOrdStatus.NotSupported
+                Return FixOrder.EnumOrdStatus.NotSupported
         End Select
     End Function
 
     ' convert orderaction from FIX to OMS Xdesk
-    Private Shared Function FromFixSide(ByVal order As WC) As garleDor.Abstracts.OrderBase.enumOrderAction
+    Private Shared Function FromFixSide(ByVal order As FixOrder) As garleDor.Abstracts.OrderBase.enumOrderAction
         ' Buy always becomes Buy_Open and Sell always becomes Sell_Close. The option actions are
         ' never produced from a FIX side.
         Select Case order.Side
-            Case WC.EnumSide.Buy_1
+            Case FixOrder.EnumSide.Buy_1
                 Return garleDor.Abstracts.OrderBase.enumOrderAction.Buy_Open
-            Case WC.EnumSide.Sell_2
+            Case FixOrder.EnumSide.Sell_2
                 Return garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Close
-            Case WC.EnumSide.SellShort_5
+            Case FixOrder.EnumSide.SellShort_5
                 Return garleDor.Abstracts.OrderBase.enumOrderAction.Sell_Open
             Case Else
                 Return garleDor.Abstracts.OrderBase.enumOrderAction.NoneSet

@@ -662,7 +662,7 @@ Namespace DataProvider
 
                     Dim o As OrderList
                     Dim xml As String
-                    Dim w As WC = New WC()
+                    Dim w As FixOrder = New FixOrder()
 
                     For Each xi As XElement In xe.Elements
 
@@ -675,7 +675,7 @@ Namespace DataProvider
                         If xml = Nothing Then
 
                             o = New OrderList
-                            w = New WC()
+                            w = New FixOrder()
 
                             instrument = ordering.Element("Instrmt")
                             orderqty = ordering.Element("OrdQty")
@@ -710,7 +710,7 @@ Namespace DataProvider
                         Dim o As New OrderList
                         o.BrokerID = MyBase.ProviderID
 
-                        Dim w As New WC
+                        Dim w As New FixOrder
 
                         w.LoadChildren(doc.Root)
 
@@ -736,7 +736,7 @@ Namespace DataProvider
 
                     Try
 
-                        Dim w As New WC
+                        Dim w As New FixOrder
 
                         w.LoadChildren(doc.Root)
 

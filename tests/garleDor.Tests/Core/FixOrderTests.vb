@@ -2,7 +2,7 @@ Imports A
 Imports garleDor.Abstracts
 Imports Xunit
 
-' FIX order conversion (A.FixOrderConverter with the FIX messages WC/FixInstrument/XC): what the program
+' FIX order conversion (A.FixOrderConverter with the FIX messages FixOrder/FixInstrument/XC): what the program
 ' sends a FIXML broker and how it reads the broker's orders back (TradeKING's order list).
 Public Class FixOrderTests
     <Fact>
@@ -36,8 +36,8 @@ Public Class FixOrderTests
         Dim o As New Order With {.accountID = "A1", .orderAction = OrderBase.enumOrderAction.SellToOpen_Option, .priceType = OrderBase.EnumPriceType.Limit,
                                  .limitPrice = 1.25D, .orderedQuantity = 3, .Quote = q}
         Dim f = FixOrderConverter.ToFIXOrder(o)
-        Assert.Equal(WC.EnumSide.Sell_2, f.Side)
-        Assert.Equal(WC.EnumPositionEffect.Open_O, f.PositionEffect)
+        Assert.Equal(FixOrder.EnumSide.Sell_2, f.Side)
+        Assert.Equal(FixOrder.EnumPositionEffect.Open_O, f.PositionEffect)
     End Sub
 
     <Fact>
@@ -45,7 +45,7 @@ Public Class FixOrderTests
         Dim x = XElement.Parse("<Order Acct=""A1"" Stat=""2"" Typ=""2"" Side=""5"" Px=""1.25"" OrdID=""9"" TrdDt=""2013-01-02T10:00:00"" LeavesQty=""0"">" &
                                "<Instrmt SecTyp=""OPT"" Sym=""SPY"" Desc=""SPY Jan 19 2013 150.00 Call"" MatDt=""2013-01-19T00:00:00.000-05:00"" StrkPx=""150""/>" &
                                "<OrdQty Qty=""3""/></Order>")
-        Dim w As New WC
+        Dim w As New FixOrder
         w.Load(x)
         w.Instrument.Load(x.Element("Instrmt"))
         w.OrderQty.Load(x.Element("OrdQty"))
@@ -62,8 +62,8 @@ Public Class FixOrderTests
 
     <Fact>
     Public Sub StatusesWithoutAFixValueAreNotSupportedAndUnknownFixStatusesAreUnknown()
-        Assert.Equal(WC.EnumOrdStatus.NotSupported, FixOrderConverter.ToFIXOrderStatus(OrderBase.EnumOrderStatus.NoneSet))
-        Assert.Equal(OrderBase.EnumOrderStatus.Unknown, FixOrderConverter.FromFIXOrderStatus(WC.EnumOrdStatus.Replaced_5))
-        Assert.Null(FixOrderConverter.ConvertEnumToValuePart(WC.EnumSide.NotSupported))
+        Assert.Equal(FixOrder.EnumOrdStatus.NotSupported, FixOrderConverter.ToFIXOrderStatus(OrderBase.EnumOrderStatus.NoneSet))
+        Assert.Equal(OrderBase.EnumOrderStatus.Unknown, FixOrderConverter.FromFIXOrderStatus(FixOrder.EnumOrdStatus.Replaced_5))
+        Assert.Null(FixOrderConverter.ConvertEnumToValuePart(FixOrder.EnumSide.NotSupported))
     End Sub
 End Class

@@ -10,7 +10,7 @@ Namespace Global.A
 ''' Order message whose properties carry protocol field numbers through ZC. Several properties are
 ''' aliases over one stored value, so one tag number can appear on more than one property.
 ''' </summary>
-Friend Class WC
+Friend Class FixOrder
     Inherits BrokerXmlMessage
     Sub New()
     End Sub
