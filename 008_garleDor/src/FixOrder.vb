@@ -232,7 +232,7 @@ Friend Class FixOrder
     End Property
 
     Public Property Instrument As FixInstrument = New FixInstrument
-    Public Property OrderQty As XC = New XC
+    Public Property OrderQty As FixOrderQuantity = New FixOrderQuantity
     <ZC(77)> Public Property PositionEffect As EnumPositionEffect = EnumPositionEffect.NoneSet
     ''' <summary>
     ''' Letter codes are stored as character values, e.g. C = 67, O = 79.
@@ -306,7 +306,7 @@ End Class
 ''' <summary>
 ''' Quantity wrapper. Qty reads and writes Quantity.
 ''' </summary>
-Friend Class XC
+Friend Class FixOrderQuantity
     Inherits BrokerXmlMessage
     <ZC(38)>
     Public Property Quantity As Integer
