@@ -7,7 +7,7 @@ End Class
 
 Namespace Global.A
 ''' <summary>
-''' Order message whose properties carry protocol field numbers through ZC. Several properties are
+''' Order message whose properties carry protocol field numbers through FixTag. Several properties are
 ''' aliases over one stored value, so one tag number can appear on more than one property.
 ''' </summary>
 Friend Class FixOrder
@@ -15,9 +15,9 @@ Friend Class FixOrder
     Sub New()
     End Sub
 
-    <ZC(35)> Public Property MsgType As String
-    <ZC(21)> Public Property HandInst As String = "1"
-    <ZC(39)> Public Property OrdStatus As EnumOrdStatus = EnumOrdStatus.NoneSet
+    <FixTag(35)> Public Property MsgType As String
+    <FixTag(21)> Public Property HandInst As String = "1"
+    <FixTag(39)> Public Property OrdStatus As EnumOrdStatus = EnumOrdStatus.NoneSet
     ''' <summary>
     ''' Letter codes are stored as their character values, e.g. A = 65, E = 69.
     ''' </summary>
@@ -56,7 +56,7 @@ Friend Class FixOrder
             Me.OrdStatus = value
         End Set
     End Property
-    <ZC(39)> Public Property Stat As EnumOrdStatus
+    <FixTag(39)> Public Property Stat As EnumOrdStatus
         Get
             Return Me.OrdStatus
         End Get
@@ -65,13 +65,13 @@ Friend Class FixOrder
         End Set
     End Property
 
-    <ZC(581)> Public Property AcctTyp As String
-    <ZC(11)> Public Property ClOrdID As String 'unique identifier for Order as assigned by the buy-side (institution, broker, intermediary etc.) (identified by the firm field (9298)). Uniqueness must be guaranteed within a single trading day. 
+    <FixTag(581)> Public Property AcctTyp As String
+    <FixTag(11)> Public Property ClOrdID As String 'unique identifier for Order as assigned by the buy-side (institution, broker, intermediary etc.) (identified by the firm field (9298)). Uniqueness must be guaranteed within a single trading day. 
     ''' <summary>
     ''' clientorderid and OrdID both read and write ClOrdID, so setting OrdID replaces the client
     ''' order id.
     ''' </summary>
-    <ZC(11)> Public Property clientorderid As String
+    <FixTag(11)> Public Property clientorderid As String
         Get
             Return Me.ClOrdID
         End Get
@@ -80,7 +80,7 @@ Friend Class FixOrder
         End Set
     End Property
 
-    <ZC(11)> Public Property OrdID As String
+    <FixTag(11)> Public Property OrdID As String
         Get
             Return Me.ClOrdID
         End Get
@@ -89,11 +89,11 @@ Friend Class FixOrder
         End Set
     End Property
 
-    <ZC(1)> Public Property Account As String
+    <FixTag(1)> Public Property Account As String
     ''' <summary>
     ''' Acct reads and writes Account.
     ''' </summary>
-    <ZC(1)> Public Property Acct As String
+    <FixTag(1)> Public Property Acct As String
         Get
             Return Me.Account
         End Get
@@ -102,7 +102,7 @@ Friend Class FixOrder
         End Set
     End Property
 
-    <ZC(54)> Public Property Side As EnumSide = EnumSide.NoneSet
+    <FixTag(54)> Public Property Side As EnumSide = EnumSide.NoneSet
     Enum EnumSide
         NoneSet = 999
         Buy_1 = 1
@@ -125,8 +125,8 @@ Friend Class FixOrder
         NotSupported = 1000
     End Enum
 
-    <ZC(40)> Public Property OrdType As EnumOrderType = EnumOrderType.NoneSet
-    <ZC(40)> Public Property Typ As EnumOrderType
+    <FixTag(40)> Public Property OrdType As EnumOrderType = EnumOrderType.NoneSet
+    <FixTag(40)> Public Property Typ As EnumOrderType
         Get
             Return Me.OrdType
         End Get
@@ -159,8 +159,8 @@ Friend Class FixOrder
 
         NotSupported = 1000
     End Enum
-    <ZC(44)> Public Property Price As Decimal  'Limit Price
-    <ZC(44)> Public Property Px As Decimal
+    <FixTag(44)> Public Property Price As Decimal  'Limit Price
+    <FixTag(44)> Public Property Px As Decimal
         Get
             Return Me.Price
         End Get
@@ -169,8 +169,8 @@ Friend Class FixOrder
         End Set
     End Property
 
-    <ZC(31)> Public Property LastPx As Decimal   ' Price of this execution.
-    <ZC(31)> Public Property ExecutedPrice As Decimal
+    <FixTag(31)> Public Property LastPx As Decimal   ' Price of this execution.
+    <FixTag(31)> Public Property ExecutedPrice As Decimal
         Get
             Return Me.LastPx
         End Get
@@ -178,11 +178,11 @@ Friend Class FixOrder
             Me.LastPx = value
         End Set
     End Property
-    <ZC(99)> Public Property StopPx As Decimal ' stopPrice
+    <FixTag(99)> Public Property StopPx As Decimal ' stopPrice
     ''' <summary>
     ''' Reads and writes through Instrument, so Instrument must not be Nothing when this is used.
     ''' </summary>
-    <ZC(202)> Public Property StrikePrice As Decimal
+    <FixTag(202)> Public Property StrikePrice As Decimal
         Get
             Return Me.Instrument.StrkPx
         End Get
@@ -190,7 +190,7 @@ Friend Class FixOrder
             Me.Instrument.StrkPx = value
         End Set
     End Property '	Strike Price associated with an option contract.
-    <ZC(59)> Public Property TimeInForce As EnumOrderTerm = EnumOrderTerm.NoneSet
+    <FixTag(59)> Public Property TimeInForce As EnumOrderTerm = EnumOrderTerm.NoneSet
     Enum EnumOrderTerm
         NoneSet = 999
         Day_0 = 0
@@ -206,15 +206,15 @@ Friend Class FixOrder
         NotSupported_1000 = 1000
     End Enum
 
-    <ZC(100)> Public Property ExecDestination As String = "MBTX"
+    <FixTag(100)> Public Property ExecDestination As String = "MBTX"
 
-    <ZC(553)> Public Property Username As String
+    <FixTag(553)> Public Property Username As String
     ''' <summary>
     ''' Set once, when the object is built, from the current UTC time formatted with the current
     ''' culture. TrdDt and SendingTime read and write this same value.
     ''' </summary>
-    <ZC(60)> Public Property TransactTime As String = Date.UtcNow.ToString ' time stamp
-    <ZC(60)> Public Property TrdDt As String
+    <FixTag(60)> Public Property TransactTime As String = Date.UtcNow.ToString ' time stamp
+    <FixTag(60)> Public Property TrdDt As String
         Get
             Return Me.TransactTime
         End Get
@@ -222,7 +222,7 @@ Friend Class FixOrder
             Me.TransactTime = value
         End Set
     End Property
-    <ZC(52)> Public Property SendingTime As String
+    <FixTag(52)> Public Property SendingTime As String
         Get
             Return Me.TransactTime
         End Get
@@ -233,7 +233,7 @@ Friend Class FixOrder
 
     Public Property Instrument As FixInstrument = New FixInstrument
     Public Property OrderQty As FixOrderQuantity = New FixOrderQuantity
-    <ZC(77)> Public Property PositionEffect As EnumPositionEffect = EnumPositionEffect.NoneSet
+    <FixTag(77)> Public Property PositionEffect As EnumPositionEffect = EnumPositionEffect.NoneSet
     ''' <summary>
     ''' Letter codes are stored as character values, e.g. C = 67, O = 79.
     ''' </summary>
@@ -308,9 +308,9 @@ End Class
 ''' </summary>
 Friend Class FixOrderQuantity
     Inherits BrokerXmlMessage
-    <ZC(38)>
+    <FixTag(38)>
     Public Property Quantity As Integer
-    <ZC(38)>
+    <FixTag(38)>
     Public Property Qty As Integer
         Get
             Return Me.Quantity

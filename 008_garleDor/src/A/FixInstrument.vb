@@ -6,8 +6,8 @@ Namespace Global.A
 Friend Class FixInstrument
     Inherits BrokerXmlMessage
 
-    <ZC(55)> Public Property Symbol As String
-    <ZC(55)> Public Property Sym As String
+    <FixTag(55)> Public Property Symbol As String
+    <FixTag(55)> Public Property Sym As String
         Get
             Return Me.Symbol
         End Get
@@ -16,8 +16,8 @@ Friend Class FixInstrument
         End Set
     End Property
 
-    <ZC(107)> Public Property SymbolDescription As String
-    <ZC(107)> Public Property Desc As String
+    <FixTag(107)> Public Property SymbolDescription As String
+    <FixTag(107)> Public Property Desc As String
         Get
             Return Me.SymbolDescription
         End Get
@@ -26,8 +26,8 @@ Friend Class FixInstrument
         End Set
     End Property
 
-    <ZC(167)> Public Property SecurityType As EnumSecurityType = EnumSecurityType.NoneSet
-    <ZC(167)> Public Property SecTyp As EnumSecurityType
+    <FixTag(167)> Public Property SecurityType As EnumSecurityType = EnumSecurityType.NoneSet
+    <FixTag(167)> Public Property SecTyp As EnumSecurityType
         Get
             Return Me.SecurityType
         End Get
@@ -42,8 +42,8 @@ Friend Class FixInstrument
         NotSupported = 1000
     End Enum
 
-    <ZC(461)> Public Property CFICode As String
-    <ZC(461)> Public Property CFI As String
+    <FixTag(461)> Public Property CFICode As String
+    <FixTag(461)> Public Property CFI As String
         Get
             Return Me.CFICode
         End Get
@@ -52,8 +52,8 @@ Friend Class FixInstrument
         End Set
     End Property
 
-    <ZC(541)> Public Property MaturityDate As String
-    <ZC(541)> Public Property MatDt As String
+    <FixTag(541)> Public Property MaturityDate As String
+    <FixTag(541)> Public Property MatDt As String
         Get
             Return Me.MaturityDate
         End Get
@@ -62,7 +62,7 @@ Friend Class FixInstrument
         End Set
     End Property
 
-    <ZC(202)> Public Property StrkPx As Decimal
+    <FixTag(202)> Public Property StrkPx As Decimal
 
     Public Property OptionType As garleDor.Abstracts.OptionChainBase.EnumchainType = garleDor.Abstracts.OptionChainBase.EnumchainType.none
 

@@ -4,7 +4,7 @@ Namespace Global.A
 ''' Tag holds the protocol field number of the member it marks.
 ''' </summary>
 <AttributeUsage(AttributeTargets.All)> _
-Friend Class ZC : Inherits System.Attribute
+Friend Class FixTagAttribute : Inherits System.Attribute
 
     Public Tag As Integer
     Public HasSpecialCondition As Boolean
@@ -15,22 +15,22 @@ End Class
 
 Friend Class YC : Inherits BrokerXmlMessage
 
-    <ZC(35)>
+    <FixTag(35)>
     Public Property MsgType As String
-    <ZC(1)>
+    <FixTag(1)>
     Public Property Account As String
-    <ZC(263)>
+    <FixTag(263)>
     Public Property SubscriptionReqType As String
-    <ZC(347)>
+    <FixTag(347)>
     Public Property MessageEncoding As String
-    <ZC(553)>
+    <FixTag(553)>
     Public Property Username As String
-    <ZC(554)>
+    <FixTag(554)>
     Public Property Password As String
 
-    <ZC(710)>
+    <FixTag(710)>
     Public Property PosReqID As String = System.Guid.NewGuid.ToString
-    <ZC(724)>
+    <FixTag(724)>
     Public Property PosReqType As Integer = 0
 
 End Class
