@@ -13,7 +13,7 @@ Friend Class FixTagAttribute : Inherits System.Attribute
     End Sub
 End Class
 
-Friend Class YC : Inherits BrokerXmlMessage
+Friend Class FixRequestForPositions : Inherits BrokerXmlMessage
 
     <FixTag(35)>
     Public Property MsgType As String
