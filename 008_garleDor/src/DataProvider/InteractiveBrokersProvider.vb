@@ -374,7 +374,7 @@ Namespace DataProvider
         ''' <summary>
         ''' Values are what custom service keys convert to.
         ''' </summary>
-        Private Enum HC
+        Private Enum EnumCustomService
             SymbolUpdate = 1
         End Enum
 
@@ -421,8 +421,8 @@ Namespace DataProvider
             Dim res As New Market.OrderProcessParameters
             Select Case dr.ServicePath
                 Case DataContainers.DataPoolManager.EnumServicesSubTypes.Custom_Request_Route
-                    Select Case CType(dr.CustomServicePathID, HC)
-                        Case HC.SymbolUpdate
+                    Select Case CType(dr.CustomServicePathID, EnumCustomService)
+                        Case EnumCustomService.SymbolUpdate
                             objr = String.Format("/v1/symbols?ids={0}", EncodeUrl(String.Join(",", SymbolSearches.Select(Function(s) s.Value).Distinct.ToArray).Replace("$", "")))
 
                             dr.AdditionalParameters.Add("Type", "symbols")
@@ -702,15 +702,15 @@ Namespace DataProvider
         End Function
 
         ''' <summary>
-        ''' The key is converted to HC numerically, so "1" means SymbolUpdate, and a non-numeric key
+        ''' The key is converted to EnumCustomService numerically, so "1" means SymbolUpdate, and a non-numeric key
         ''' throws InvalidCastException. The work runs synchronously on the caller's thread, and
         ''' success is reported regardless of its outcome.
         ''' </summary>
         Public Overrides Function RequestCustomService(ByVal CustomServiceKey As String) As ProviderDataResponse(Of Boolean)
-            Select Case CType(CustomServiceKey, HC)
-                Case HC.SymbolUpdate
+            Select Case CType(CustomServiceKey, EnumCustomService)
+                Case EnumCustomService.SymbolUpdate
                     Dim dr As New DataRouter(DataContainers.DataPoolManager.EnumServicesSubTypes.Custom_Request_Route)
-                    dr.CustomServicePathID = CInt(CType(CustomServiceKey, HC))
+                    dr.CustomServicePathID = CInt(CType(CustomServiceKey, EnumCustomService))
                     Services_DoWork_Thread(Nothing, New System.ComponentModel.DoWorkEventArgs(dr))
             End Select
             Return New ProviderDataResponse(Of Boolean)(True, ProviderDataResponseStatus.EnumResponseStatus.Request_Success)
