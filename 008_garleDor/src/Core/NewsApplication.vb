@@ -18,7 +18,7 @@ Namespace Core
 
 		Public Navigation As New ObservableCollection(Of BaseAbstract)
 
-		Friend Class DC
+		Friend Class FeedContent
 			Friend RawData As String
 			Friend Feed As New SyndicationFeed
 
@@ -90,7 +90,7 @@ Namespace Core
 			Next
 		End Sub
 
-		Friend Function LoadFeedNow(e As Uri) As DC
+		Friend Function LoadFeedNow(e As Uri) As FeedContent
 			Dim as1 = httpCall.GetStringSyncUsingRequest(e, Nothing, Nothing, True)
 			If as1 Is Nothing Then Return Nothing
 			If as1.Cancelled OrElse as1.Result = Nothing Then Return Nothing
@@ -103,11 +103,11 @@ Namespace Core
 				ProcessRSSNodes(doc.FirstNode)
 				S = doc.FirstNode.ToString
 
-				Dim d As New DC(S)
+				Dim d As New FeedContent(S)
 				Return d
 			Catch
 				' If the XML cannot be processed, the raw download is cached as is.
-				Dim d As New DC(as1.Result)
+				Dim d As New FeedContent(as1.Result)
 				Return d
 			End Try
 
@@ -148,8 +148,8 @@ Namespace Core
 			Return X
 		End Function
 
-        Friend Sub SetRank(ByVal n As NewsSource, DC As DC)
-            n.Rank = GetRank(n.Keywords, DC.Feed)
+        Friend Sub SetRank(ByVal n As NewsSource, FeedContent As FeedContent)
+            n.Rank = GetRank(n.Keywords, FeedContent.Feed)
         End Sub
 
 		Friend Sub RemoveFeed(n As NewsSource)
@@ -157,11 +157,11 @@ Namespace Core
 			Items.Remove(n)
 		End Sub
 
-		Private Sub SaveToDisc(DC As DC, NewsSource As NewsSource)
-			Master.Applications.IO.SaveStore(NewsSource.GetFilename(), EnumSubDirectory.GarleDorAppDataNews, DC.RawData)
+		Private Sub SaveToDisc(FeedContent As FeedContent, NewsSource As NewsSource)
+			Master.Applications.IO.SaveStore(NewsSource.GetFilename(), EnumSubDirectory.GarleDorAppDataNews, FeedContent.RawData)
 		End Sub
 
-		Friend Function LoadFeedFromDisc(NewsSourceGUID As String) As DC
+		Friend Function LoadFeedFromDisc(NewsSourceGUID As String) As FeedContent
 			Dim ns As NewsSource = GetByGUID(NewsSourceGUID)
 			NewsSourceGUID = Nothing
 
@@ -169,12 +169,12 @@ Namespace Core
 			Return LoadFeedFromDisc(ns)
 		End Function
 
-		Friend Function LoadFeedFromDisc(n As NewsSource) As DC
+		Friend Function LoadFeedFromDisc(n As NewsSource) As FeedContent
 			Dim S = Master.Applications.IO.LoadStore(n.GetFilename(), EnumSubDirectory.GarleDorAppDataNews)
-			Dim DC As New DC(S)
-			SetRank(n, DC)
-			SetTitle(n, DC)
-			Return DC
+			Dim FeedContent As New FeedContent(S)
+			SetRank(n, FeedContent)
+			SetTitle(n, FeedContent)
+			Return FeedContent
 		End Function
 
 		Private Function LoadFeedFromParsedSyndication(e As String) As SyndicationFeed
@@ -191,7 +191,7 @@ Namespace Core
 			Return GetByGUID(CStr("ROOT"))
 		End Function
 
-		Friend Function LoadFeedIfRequiredByLastUpdated(e As NewsSource) As DC
+		Friend Function LoadFeedIfRequiredByLastUpdated(e As NewsSource) As FeedContent
 			If e.RequiresUpdate Then
 				Return LoadFeed(e)
 			Else
@@ -199,23 +199,23 @@ Namespace Core
 			End If
 		End Function
 
-		Private Sub SetTitle(NewsSource As NewsSource, DC As DC)
+		Private Sub SetTitle(NewsSource As NewsSource, FeedContent As FeedContent)
 			Try
-				If NewsSource.Title = Nothing Then NewsSource.Title = DC.Feed.Title.Text
+				If NewsSource.Title = Nothing Then NewsSource.Title = FeedContent.Feed.Title.Text
 			Catch
 			End Try
 		End Sub
 
-		Private Function LoadFeed(e As NewsSource) As DC
-			Dim DC = LoadFeedNow(New Uri(e.URL))
-			If DC Is Nothing Then Return Nothing
-			SaveToDisc(DC, e)
+		Private Function LoadFeed(e As NewsSource) As FeedContent
+			Dim FeedContent = LoadFeedNow(New Uri(e.URL))
+			If FeedContent Is Nothing Then Return Nothing
+			SaveToDisc(FeedContent, e)
 			e.TimeStampLastUpdated()
-			SetTitle(e, DC)
-			SetRank(e, DC)
+			SetTitle(e, FeedContent)
+			SetRank(e, FeedContent)
 			' Each successful download also deletes cached news files older than four hours.
 			Master.Applications.IO.CleanStaleFiles(EnumSubDirectory.GarleDorAppDataNews, "*.*", New TimeSpan(4, 0, 0))
-			Return DC
+			Return FeedContent
 		End Function
 
 		Public Overrides Sub Start()
