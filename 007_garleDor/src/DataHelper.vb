@@ -470,7 +470,7 @@ Public Module DataHelper
     ''' A size from ATR settings: the absolute size for Absolute_Size and Use_Static_Value, else the
     ''' mean true range of the chain times the factor, held between Minimum and Maximum (0: no bound).
     ''' </summary>
-    Friend Function GetATR(e As A.P, h As HistoricalDataPointChain) As Decimal
+    Friend Function GetATR(e As A.ATRBasedConstraintSettings, h As HistoricalDataPointChain) As Decimal
         Select Case e.Selection_Method
             Case EnumATRBasedContraintSelection.Absolute_Size, EnumATRBasedContraintSelection.Use_Static_Value
                 Return e.Absolute_Size
@@ -481,7 +481,7 @@ Public Module DataHelper
 
     ''' <summary>The brick size of a Renko input.</summary>
     Public Function GetATR(e As RenkoBaseInput, h As HistoricalDataPointChain) As Decimal
-        Return GetATR(New A.P With {.Selection_Method = e.Brick_Size_Selection_Method, .Absolute_Size = e.Absolute_Brick_Size, .ATR_Type = e.ATR_Type,
+        Return GetATR(New A.ATRBasedConstraintSettings With {.Selection_Method = e.Brick_Size_Selection_Method, .Absolute_Size = e.Absolute_Brick_Size, .ATR_Type = e.ATR_Type,
                       .Average_True_Range_Factor = e.Average_True_Range_Factor, .Minimum = e.Minimum_Brick_Size, .Maximum = e.Maximum_Brick_Size}, h)
     End Function
 

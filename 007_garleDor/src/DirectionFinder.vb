@@ -27,7 +27,7 @@ Public NotInheritable Class DirectionFinder
     ''' Copies the input's ATR settings into the parameters DataHelper.GetATR takes.
     ''' </summary>
     Friend Shared Function GetATR(e As garleDor.DirectionFinderInput, h As garleDor.Data.HistoricalDataPointChain) As Decimal
-        Return DataHelper.GetATR(New A.P With {.Absolute_Size = e.ATR_Absolute_Size, .Selection_Method = e.ATR_Size_Selection_Method, .ATR_Type = e.ATR_Type, .Average_True_Range_Factor = e.ATR_Factor, .Maximum = e.ATR_Maximum_Size, .Minimum = e.ATR_Minimum_Size}, h)
+        Return DataHelper.GetATR(New A.ATRBasedConstraintSettings With {.Absolute_Size = e.ATR_Absolute_Size, .Selection_Method = e.ATR_Size_Selection_Method, .ATR_Type = e.ATR_Type, .Average_True_Range_Factor = e.ATR_Factor, .Maximum = e.ATR_Maximum_Size, .Minimum = e.ATR_Minimum_Size}, h)
     End Function
 
     ''' <summary>

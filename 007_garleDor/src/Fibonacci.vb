@@ -102,7 +102,7 @@ Public NotInheritable Class Fibonacci
             Case Else
 
                 'get the ATR
-                Dim _ATR = DataHelper.GetATR(New A.P With {.Average_True_Range_Factor = 1,
+                Dim _ATR = DataHelper.GetATR(New A.ATRBasedConstraintSettings With {.Average_True_Range_Factor = 1,
                                              .Selection_Method = e.Peak_To_Valley_Selection,
                                              .ATR_Type = e.ATR_Type,
                                              .Maximum = 0,

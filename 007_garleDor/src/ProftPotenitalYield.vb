@@ -107,7 +107,7 @@ Imports garleDor.Interfaces
     End Function
 
     Friend Shared Function GetATR(ByVal e As ProftPotenitalYieldInput, ByVal h As Data.HistoricalDataPointChain) As Decimal
-        Return DataHelper.GetATR(New A.P With {
+        Return DataHelper.GetATR(New A.ATRBasedConstraintSettings With {
        .Absolute_Size = e.ATR_Absolute_Size,
        .Selection_Method = e.ATR_Size_Selection_Method,
        .ATR_Type = e.ATR_Type,

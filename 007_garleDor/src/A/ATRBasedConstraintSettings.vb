@@ -5,7 +5,7 @@ Namespace Global.A
     ''' absolute size. The properties are plain storage with no checks, so Minimum above Maximum or
     ''' a negative factor is kept as given.
     ''' </summary>
-    Friend Class P
+    Friend Class ATRBasedConstraintSettings
         Private _selectionMethod As garleDor.Enums.EnumATRBasedContraintSelection
         Public Property Selection_Method() As garleDor.Enums.EnumATRBasedContraintSelection
             Get
