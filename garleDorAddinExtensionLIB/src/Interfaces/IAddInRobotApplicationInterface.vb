@@ -1,7 +1,7 @@
 Namespace Interfaces
 
     ''' <summary>
-    ''' The robot services of the running program. Nothing calls a member of it yet.
+    ''' The robot services of the running program; it declares no member.
     ''' </summary>
     Public Interface IAddInRobotApplicationInterface
     End Interface

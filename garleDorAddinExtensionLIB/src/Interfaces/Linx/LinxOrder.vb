@@ -3,8 +3,8 @@ Imports System.ServiceModel
 Namespace Interfaces
 
     ''' <summary>
-    ''' The Linx order service. It names no operation yet (no caller uses one), so the host serves
-    ''' it once it has one.
+    ''' The Linx order service. It has no operation, so the host does not serve it (LinxUtility
+    ''' picks only contracts with operations).
     ''' </summary>
     <ServiceContract()>
     Public Interface LinxOrder
