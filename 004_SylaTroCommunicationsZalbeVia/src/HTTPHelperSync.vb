@@ -19,7 +19,7 @@ Public Class HttpHelperSync
 
     Public ReadOnly Property InnerClient() As WebClient
         Get
-            Return CType(w, HttpHelper).InnerClient
+            Return w.InnerClient
         End Get
     End Property
     ''' <summary>
@@ -81,8 +81,8 @@ Public Class HttpHelperSync
     ''' </summary>
     Public Function UploadStringSync(ByVal d As DataPostArguments) As DataCompletedEventArgs
         v = Nothing
-        CType(w, HttpHelper).UploadStringAsync(d)
-        While CType(w, HttpHelper).IsBusy
+        w.UploadStringAsync(d)
+        While w.IsBusy
             System.Threading.Thread.Sleep(1)
         End While
         If v Is Nothing Then
@@ -92,8 +92,8 @@ Public Class HttpHelperSync
     End Function
     Public Function UploadStringSync(ByVal u As Uri, ByVal data As String, ByVal h As WebHeaderCollection) As DataCompletedEventArgs
         v = Nothing
-        CType(w, HttpHelper).UploadStringAsync(u, data, Nothing, h)
-        While CType(w, HttpHelper).IsBusy
+        w.UploadStringAsync(u, data, Nothing, h)
+        While w.IsBusy
             System.Threading.Thread.Sleep(1)
         End While
         If v Is Nothing Then

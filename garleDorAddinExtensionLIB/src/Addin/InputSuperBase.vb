@@ -91,7 +91,7 @@ Namespace Addin
                 If Attribute.IsDefined(p, GetType(Attributes.HideSettingFromAddinAutoTitleDisplay), True) Then Continue For
                 If p.DeclaringType Is GetType(InputSuperBase) OrElse p.DeclaringType Is GetType(Abstracts.BaseAbstract) OrElse p.DeclaringType Is GetType(Abstracts.SuperBaseAbstract) Then Continue For
                 Dim v = p.GetValue(Me, Nothing)
-                If v Is Nothing OrElse CStr(v.ToString) = "" Then Continue For
+                If v Is Nothing OrElse v.ToString = "" Then Continue For
                 parts.Add(p.Name.Replace("_", " ") & ": " & v.ToString.Replace("_", " "))
             Next
             Return String.Join(", ", parts)

@@ -97,7 +97,7 @@ Namespace garleDor.Linx.Host
             ' The provider is connected before its host exists, so a failure here stops the whole
             ' scan.
             obj.ConnectService(c)
-            Dim uriBaseAddress As New Uri(garleDor.Linx.Utility.LinxUtility.GetServiceFullAddress(CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase), t))
+            Dim uriBaseAddress As New Uri(garleDor.Linx.Utility.LinxUtility.GetServiceFullAddress(c, t))
             ' A host built around an existing instance requires InstanceContextMode.Single. This
             ' is why the PerSession mode declared on the service class is overwritten below.
             Dim serviceHost As New ServiceModel.ServiceHost(obj, New Uri() {uriBaseAddress})
@@ -160,11 +160,11 @@ Namespace garleDor.Linx.Host
             CType(svcBehaviorDEG, ServiceModel.Description.ServiceDebugBehavior).IncludeExceptionDetailInFaults = c.IncludeExceptionDetailInFaults
             ' HTTP metadata GET is enabled only when the flag is set and the binding is net.tcp.
             ' HTTPS GET is enabled only when its flag is set and the binding is net.pipe.
-            CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpGetEnabled = CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).HttpGetEnabled AndAlso CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_tcp_binding
-            CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpsGetEnabled = CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).HttpsGetEnabled AndAlso CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_pipe_binding
+            CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpGetEnabled = c.HttpGetEnabled AndAlso c.BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_tcp_binding
+            CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpsGetEnabled = c.HttpsGetEnabled AndAlso c.BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_pipe_binding
 
             ' For any other binding type, both metadata GET URLs are cleared.
-            If ((CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_tcp_binding) Or CType(c, garleDor.Linx.API.Configuration.LinxServiceConfigurationBase).BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_pipe_binding) = False Then
+            If ((c.BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_tcp_binding) Or c.BindingType = garleDor.Linx.API.Configuration.LinxServiceConfigurationBase.EnumBindingType.net_pipe_binding) = False Then
                 CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpsGetUrl = Nothing
                 CType(svcBehaviorMEG, ServiceModel.Description.ServiceMetadataBehavior).HttpGetUrl = Nothing
             End If
