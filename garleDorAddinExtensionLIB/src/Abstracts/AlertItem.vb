@@ -74,7 +74,7 @@ Namespace Abstracts
         End Function
 
         Public Sub SetAsProcessingQuietly()
-            _IsProcessingQuiet(True)
+            SetProcessingQuietly(True)
         End Sub
 
         Public Sub TakeOfflineQuietly()
@@ -85,7 +85,7 @@ Namespace Abstracts
             SetQuietly(True)
         End Sub
 
-        Private Sub _IsProcessingQuiet(value As Boolean)
+        Private Sub SetProcessingQuietly(value As Boolean)
             SupressNotifyChange()
             IsProcessing = value
             ResumeNotifyChange()
