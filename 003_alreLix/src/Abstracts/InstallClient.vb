@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the install model of InstallClient.vb for the updater: writes the local install instructions,
+''' Runs the install model of InstallSources.vb for the updater: writes the local install instructions,
 ''' compares the server's with them, downloads the changed files in the background into the install
 ''' folder and moves them into the program's folder.
 ''' </summary>
