@@ -755,8 +755,7 @@ Namespace Abstracts
 
         ''' <summary>The side that enters a position of the given type on the quote (buy to open / sell to open for options).</summary>
         Public Shared Function GetEnteringOrderAction(q As Quote, e As AccountPosition.EnumLongShort) As enumOrderAction
-            Dim a = If(e = AccountPosition.EnumLongShort.Short, enumOrderAction.SellShort, enumOrderAction.Buy)
-            Return ConvertOrderAction(a, If(q Is Nothing, Quote.EnumType.Stock, q.type))
+            Return ConvertOrderAction(If(e = AccountPosition.EnumLongShort.Short, enumOrderAction.SellShort, enumOrderAction.Buy), If(q Is Nothing, Quote.EnumType.Stock, q.type))
         End Function
 
         ''' <summary>The trigger type of a price type (the stop-if-touched and if-trade types have one each; stop limit and stop their own).</summary>
