@@ -1,9 +1,4 @@
 Imports garleDor
-Public NotInheritable Class GridManagerColumnBindArgument
-    Public FieldName As String
-    Public DisplayName As String
-    Public FieldNameKey As String
-End Class
 
 Namespace Global.A
 ''' <summary>
