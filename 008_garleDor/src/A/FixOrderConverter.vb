@@ -208,9 +208,9 @@ Friend Class FixOrderConverter
 
         Dim xd = garleDor.Abstracts.CommonShared.CreateNewXDocument()
         Dim x0 = CreateFixmlRoot()
-        Dim x1 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdCxlReq"), XElement)
-        Dim x2 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Instrmt"), XElement)
-        Dim x3 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdQty"), XElement)
+        Dim x1 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdCxlReq")
+        Dim x2 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Instrmt")
+        Dim x3 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdQty")
 
         garleDor.Abstracts.SuperSubBaseAbstract.SaveAttributeShared(x1, "TmInForce", ConvertEnumToValuePart(f.TimeInForce))
         garleDor.Abstracts.SuperSubBaseAbstract.SaveAttributeShared(x1, "Typ", ConvertEnumToValuePart(f.OrdType))
@@ -269,9 +269,9 @@ Friend Class FixOrderConverter
         Dim xd = garleDor.Abstracts.CommonShared.CreateNewXDocument()
 
         Dim x0 = CreateFixmlRoot()
-        Dim x1 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Order"), XElement)
-        Dim x2 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Instrmt"), XElement)
-        Dim x3 = CType(garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdQty"), XElement)
+        Dim x1 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Order")
+        Dim x2 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("Instrmt")
+        Dim x3 = garleDor.Abstracts.SuperSubBaseAbstract.CreateNewByName("OrdQty")
 
         garleDor.Abstracts.SuperSubBaseAbstract.SaveAttributeShared(x1, "TmInForce", ConvertEnumToValuePart(f.TimeInForce))
         garleDor.Abstracts.SuperSubBaseAbstract.SaveAttributeShared(x1, "Typ", ConvertEnumToValuePart(f.OrdType))
