@@ -188,7 +188,7 @@ Namespace Core
 		End Function
 
 		Public Function GetRoot() As NewsSource
-			Return GetByGUID(CStr("ROOT"))
+			Return GetByGUID("ROOT")
 		End Function
 
 		Friend Function LoadFeedIfRequiredByLastUpdated(e As NewsSource) As FeedContent
