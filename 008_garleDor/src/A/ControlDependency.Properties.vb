@@ -1,5 +1,5 @@
 Namespace Global.A
-    Partial Friend Class KC
+    Partial Friend Class ControlDependency
         ''' <summary>Set once Dispose has run.</summary>
         Private disposedValue As Boolean
         Friend Property ControlName As String

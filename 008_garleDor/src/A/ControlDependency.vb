@@ -1,6 +1,6 @@
 Imports garleDor
 Namespace Global.A
-    Partial Friend Class KC
+    Partial Friend Class ControlDependency
         Implements garleDor.Interfaces.IItemGUID
         Implements IDisposable
 
