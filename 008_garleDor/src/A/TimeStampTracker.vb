@@ -1,6 +1,6 @@
 Imports garleDor
 Namespace Global.A
-Friend Class AD
+Friend Class TimeStampTracker
     Public Event AfterTimeStamp(d As DateTime)
     Public Sub New(ByVal d As DateTime)
         Me._LastChanged = d
@@ -13,10 +13,10 @@ Friend Class AD
     ''' very large.
     ''' </summary>
     Private _LastChanged As DateTime = Date.MinValue.AddHours(1)
-    Private _SubItems As Dictionary(Of String, AD)
-    Friend ReadOnly Property SubItems As Dictionary(Of String, AD)
+    Private _SubItems As Dictionary(Of String, TimeStampTracker)
+    Friend ReadOnly Property SubItems As Dictionary(Of String, TimeStampTracker)
         Get
-            If Me._SubItems Is Nothing Then Me._SubItems = New Dictionary(Of String, AD)
+            If Me._SubItems Is Nothing Then Me._SubItems = New Dictionary(Of String, TimeStampTracker)
             Return Me._SubItems
         End Get
     End Property
@@ -49,8 +49,8 @@ Friend Class AD
     ''' The first request for a key creates a sub-stamp, which carries the default time until it is
     ''' stamped.
     ''' </summary>
-    Friend Function GetSubStamp(ByVal Key As String) As AD
-        If Not Me.SubItems.ContainsKey(Key) Then Me.SubItems.Add(Key, New AD)
+    Friend Function GetSubStamp(ByVal Key As String) As TimeStampTracker
+        If Not Me.SubItems.ContainsKey(Key) Then Me.SubItems.Add(Key, New TimeStampTracker)
         Return Me.SubItems(Key)
     End Function
     Friend Sub TimeStampAndSubStamp(ByVal Key As String, ByVal stamp As DateTime, ByVal SubStamp As DateTime)
