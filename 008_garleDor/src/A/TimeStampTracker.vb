@@ -72,7 +72,7 @@ Friend Class TimeStampTracker
     End Function
 End Class
 
-Friend Class BD
+Friend Class NotificationChannelEventArgs
     Inherits EventArgs
     Public Arg As Object
     Sub New(ByVal e As Object)
@@ -80,16 +80,16 @@ Friend Class BD
     End Sub
 End Class
 
-Friend Class CD
+Friend Class NotificationChannel
 
-    Public Event OnNotification(ByVal sender As Object, ByVal l As BD)
+    Public Event OnNotification(ByVal sender As Object, ByVal l As NotificationChannelEventArgs)
     Private S As System.Reactive.Subjects.Subject(Of Object) = New System.Reactive.Subjects.Subject(Of Object)
     Private IsSubscribed As Boolean
     Sub SendNotification(ByVal l As Object)
         ' The subject is subscribed on the first send, before OnNext. Each item then raises
         ' OnNotification synchronously with a Nothing sender.
         If Not Me.IsSubscribed Then
-            Me.S.Subscribe(Sub(item) RaiseEvent OnNotification(Nothing, New BD(item)))
+            Me.S.Subscribe(Sub(item) RaiseEvent OnNotification(Nothing, New NotificationChannelEventArgs(item)))
             Me.IsSubscribed = True
         End If
         Me.S.OnNext(l)
