@@ -6,7 +6,7 @@ Imports System.ComponentModel.DataAnnotations
 
 Namespace Global.A
     <Bindable(False)>
-    Friend Class AC
+    Friend Class RobotCancelledOrders
         Friend RobotOrdersCancelled As New List(Of garleDor.Abstracts.Order)
 
     End Class
