@@ -604,34 +604,34 @@ Public NotInheritable Class DataForm
             End Function
 
         Dim PropertyInfoShellAddOn As Action(Of PropertyInfoShell) =
-            Sub(zz As PropertyInfoShell)
+            Sub(propertyShell As PropertyInfoShell)
                 Try
-                    thisControl = Me.GetControlForProperty(zz, zz.SourceObject)
+                    thisControl = Me.GetControlForProperty(propertyShell, propertyShell.SourceObject)
                     If thisControl IsNot Nothing Then
 
                         If _IsBaseSetupInterface Then
                             ' DisplayTriggers is keyed by name. A second shell with the same
                             ' name throws here, and the surrounding Try then skips the whole
                             ' row for that shell.
-                            If Attribute.IsDefined(zz, GetType(FormDisplayTrigger), True) Then DisplayTriggers.Add(zz.Name, zz)
+                            If Attribute.IsDefined(propertyShell, GetType(FormDisplayTrigger), True) Then DisplayTriggers.Add(propertyShell.Name, propertyShell)
                         End If
 
                         AtLateOneControlAdded = True
                         _thisFormSeparator = Nothing
                         _addedFormSeparator = False
-                        If (Attribute.IsDefined(zz, GetType(FormSeparatorAttribute), True) OrElse zz.UseCustomSeparator) And Not zz.HideOriginalSeparator Then
+                        If (Attribute.IsDefined(propertyShell, GetType(FormSeparatorAttribute), True) OrElse propertyShell.UseCustomSeparator) And Not propertyShell.HideOriginalSeparator Then
 
-                            If zz.UseCustomSeparator Then
-                                _thisFormSeparator = zz.GetCustomFormSeparatorAttribute
+                            If propertyShell.UseCustomSeparator Then
+                                _thisFormSeparator = propertyShell.GetCustomFormSeparatorAttribute
                             Else
-                                _thisFormSeparator = CType(Attribute.GetCustomAttribute(zz, GetType(FormSeparatorAttribute), True), FormSeparatorAttribute)
+                                _thisFormSeparator = CType(Attribute.GetCustomAttribute(propertyShell, GetType(FormSeparatorAttribute), True), FormSeparatorAttribute)
                             End If
 
                             ' The object may alter the attribute taken from the property
                             ' before its title is compared. Separators supplied by the shell
                             ' itself are never altered.
-                            If Not zz.UseCustomSeparator AndAlso AltersFormSeparator AndAlso Attribute.IsDefined(zz, GetType(DataFormAltersFormSeparatorAttribute), True) Then
-                                CType(zz.SourceObject, IDataFormAltersFormSeparator).ProcessAltersFormSeparator(zz, _thisFormSeparator)
+                            If Not propertyShell.UseCustomSeparator AndAlso AltersFormSeparator AndAlso Attribute.IsDefined(propertyShell, GetType(DataFormAltersFormSeparatorAttribute), True) Then
+                                CType(propertyShell.SourceObject, IDataFormAltersFormSeparator).ProcessAltersFormSeparator(propertyShell, _thisFormSeparator)
                             End If
 
 
@@ -652,7 +652,7 @@ Public NotInheritable Class DataForm
                             .Height = New GridLength(1, GridUnitType.Auto)
                             ' This name is the key ApplyDisplayRule looks for. Example: a
                             ' property "Stop_Loss" gets the row "RowStop_Loss".
-                            .Name = "Row" & zz.Name
+                            .Name = "Row" & propertyShell.Name
                         End With
 
                         With thisControl
@@ -672,17 +672,17 @@ Public NotInheritable Class DataForm
                         ' OnInputPropertyExtenderHandlerTest above. With no listener it stays
                         ' False and no extension controls are added.
                         If HasPropertyMappingHandler Then
-                            AddExtensionControl(formGrid, rowIndex, _1stColumnIndexForInputItem, thisControl, zz, zz.SourceObject)
+                            AddExtensionControl(formGrid, rowIndex, _1stColumnIndexForInputItem, thisControl, propertyShell, propertyShell.SourceObject)
                         End If
-                        If AllowsActionControl AndAlso Attribute.IsDefined(zz, GetType(ActionButtonAttribute), True) Then
-                            AddActionButton(formGrid, rowIndex, _1stColumnIndexForInputItem, thisControl, zz, zz.SourceObject)
+                        If AllowsActionControl AndAlso Attribute.IsDefined(propertyShell, GetType(ActionButtonAttribute), True) Then
+                            AddActionButton(formGrid, rowIndex, _1stColumnIndexForInputItem, thisControl, propertyShell, propertyShell.SourceObject)
                         End If
 
 
                         Try
                             ' Binding errors are ignored, so the row still appears with an
                             ' unbound control.
-                            BindControl(thisControl, zz.SourceObject, thisControl.Tag, False, zz)
+                            BindControl(thisControl, propertyShell.SourceObject, thisControl.Tag, False, propertyShell)
 
                         Catch ex As Exception
 
@@ -692,7 +692,7 @@ Public NotInheritable Class DataForm
                         ' on the same row.
                         If AppendCustomColumnsPerMember Then
                             Dim _userControl As Control = Nothing
-                            BindCustomControl(_userControl, zz)
+                            BindCustomControl(_userControl, propertyShell)
                             If _userControl IsNot Nothing Then
                                 Grid.SetColumn(_userControl, 3)
                                 Grid.SetRow(_userControl, rowIndex)
@@ -704,9 +704,9 @@ Public NotInheritable Class DataForm
                         ' The help icon text is the shell Description when it has one, else
                         ' the DisplayAttribute description. No icon is added when neither
                         ' gives text.
-                        If Attribute.IsDefined(zz, GetType(DisplayAttribute), True) OrElse zz.Description <> Nothing Then
-                            If zz.Description = Nothing Then Title = CType(Attribute.GetCustomAttribute(zz, GetType(DisplayAttribute), True), DisplayAttribute).GetDescription
-                            If zz.Description <> Nothing Then Title = zz.Description
+                        If Attribute.IsDefined(propertyShell, GetType(DisplayAttribute), True) OrElse propertyShell.Description <> Nothing Then
+                            If propertyShell.Description = Nothing Then Title = CType(Attribute.GetCustomAttribute(propertyShell, GetType(DisplayAttribute), True), DisplayAttribute).GetDescription
+                            If propertyShell.Description <> Nothing Then Title = propertyShell.Description
                             If Title <> Nothing Then
                                 _DataFormImage = New Image
                                 With _DataFormImage
@@ -736,19 +736,19 @@ Public NotInheritable Class DataForm
                         ' then the property name with underscores as spaces. Prefix and suffix
                         ' are joined with single spaces. Example: name "Stop_Loss" with no
                         ' attribute and TitlePrefix "Long" gives "Long Stop Loss".
-                        If AtLateOneControlAdded OrElse zz.Title <> Nothing Then
+                        If AtLateOneControlAdded OrElse propertyShell.Title <> Nothing Then
                             _TitleBlock = New TextBlock
                             Title = Nothing
-                            If Attribute.IsDefined(zz, GetType(DisplayAttribute), True) Then Title = CType(Attribute.GetCustomAttribute(zz, GetType(DisplayAttribute), True), DisplayAttribute).Name
+                            If Attribute.IsDefined(propertyShell, GetType(DisplayAttribute), True) Then Title = CType(Attribute.GetCustomAttribute(propertyShell, GetType(DisplayAttribute), True), DisplayAttribute).Name
 
-                            If zz.Title <> Nothing Then Title = zz.Title
-                            If Title = Nothing Then Title = zz.Name.Replace("_", " ")
+                            If propertyShell.Title <> Nothing Then Title = propertyShell.Title
+                            If Title = Nothing Then Title = propertyShell.Name.Replace("_", " ")
 
-                            If zz.TitlePrefix <> Nothing Then
-                                Title = zz.TitlePrefix & " " & Title
+                            If propertyShell.TitlePrefix <> Nothing Then
+                                Title = propertyShell.TitlePrefix & " " & Title
                             End If
-                            If zz.TitleSuffix <> Nothing Then
-                                Title = Title & " " & zz.TitleSuffix
+                            If propertyShell.TitleSuffix <> Nothing Then
+                                Title = Title & " " & propertyShell.TitleSuffix
                             End If
 
                             With _TitleBlock
@@ -880,9 +880,9 @@ Public NotInheritable Class DataForm
     ''' <summary>
     ''' False when no listener answers.
     ''' </summary>
-    Private Function IsPropertyInfoShellMappedInPropertyExtenderHandler(ByVal zz As PropertyInfoShell) As Boolean
+    Private Function IsPropertyInfoShellMappedInPropertyExtenderHandler(ByVal propertyShell As PropertyInfoShell) As Boolean
         Dim _NowExist As Boolean
-        RaiseEvent OnRequestPropertyInfoShellValidateOfExistence(zz, _NowExist)
+        RaiseEvent OnRequestPropertyInfoShellValidateOfExistence(propertyShell, _NowExist)
         Return _NowExist
 
     End Function
@@ -890,9 +890,9 @@ Public NotInheritable Class DataForm
     ''' <summary>
     ''' With no listener the answer stays False and no extension control is shown.
     ''' </summary>
-    Private Function ShouldAddExtensionControl(ByVal zz As PropertyInfoShell, ByVal d As Object) As Boolean
+    Private Function ShouldAddExtensionControl(ByVal propertyShell As PropertyInfoShell, ByVal d As Object) As Boolean
         Dim _addExtension As Boolean
-        RaiseEvent OnCanShowPropertyExtensionControlRequest(zz, d, _addExtension)
+        RaiseEvent OnCanShowPropertyExtensionControlRequest(propertyShell, d, _addExtension)
         Return _addExtension
     End Function
 
@@ -1139,7 +1139,7 @@ Public NotInheritable Class DataForm
     ''' FormCustomControlAttribute, a custom list from the object, then the property type name.
     ''' Types not listed return Nothing and get no row.
     ''' </summary>
-    Private Function GetControlForProperty(ByVal zz As PropertyInfoShell, ByVal d As Object) As Control
+    Private Function GetControlForProperty(ByVal propertyShell As PropertyInfoShell, ByVal d As Object) As Control
         Dim ComboitemItem As ComboBoxItem = Nothing
         Dim thiscontrol As Control = Nothing
         Dim PreferedTextBoxWidth As Integer = 150
@@ -1152,31 +1152,31 @@ Public NotInheritable Class DataForm
             thiscontrol = New Label
             With CType(thiscontrol, Label)
                 .Width = PreferedTextBoxWidth
-                If Attribute.IsDefined(zz, GetType(DisplayFormatAttribute), False) Then
-                    .ContentStringFormat = CType(Attribute.GetCustomAttribute(zz, GetType(DisplayFormatAttribute), False), DisplayFormatAttribute).DataFormatString
+                If Attribute.IsDefined(propertyShell, GetType(DisplayFormatAttribute), False) Then
+                    .ContentStringFormat = CType(Attribute.GetCustomAttribute(propertyShell, GetType(DisplayFormatAttribute), False), DisplayFormatAttribute).DataFormatString
                 End If
             End With
             cbI.DependacyName = ContentControl.ContentProperty
 
-            cbI.ControlName = zz.Name
+            cbI.ControlName = propertyShell.Name
 
             thiscontrol.Tag = cbI
             Return thiscontrol
 
         Else
-            If zz.PropertyType.IsEnum AndAlso Not Attribute.IsDefined(zz, GetType(GeneratesCustomListOnDataFormAttribute), True) Then
+            If propertyShell.PropertyType.IsEnum AndAlso Not Attribute.IsDefined(propertyShell, GetType(GeneratesCustomListOnDataFormAttribute), True) Then
 
 
                 thiscontrol = New ComboBox
                 With CType(thiscontrol, ComboBox)
                     .Width = PreferedTextBoxWidth
                 End With
-                For Each et In GetFilteredEnumTypeNames(zz.PropertyType)
+                For Each et In GetFilteredEnumTypeNames(propertyShell.PropertyType)
                     ComboitemItem = New ComboBoxItem
                     With ComboitemItem
                         .Content = et
                         Try
-                            .Tag = DirectCast([Enum].Parse(zz.PropertyType, et, True), Integer)
+                            .Tag = DirectCast([Enum].Parse(propertyShell.PropertyType, et, True), Integer)
                         Catch
                         End Try
                     End With
@@ -1184,8 +1184,8 @@ Public NotInheritable Class DataForm
 
                 Next
                 cbI.DependacyName = System.Windows.Controls.Primitives.Selector.SelectedIndexProperty
-                cbI.Convertor = New EnumerationComboxSelectedIndexConvertor(zz.PropertyType)
-            ElseIf Attribute.IsDefined(zz, GetType(DisplayAsAccountList), True) Then
+                cbI.Convertor = New EnumerationComboxSelectedIndexConvertor(propertyShell.PropertyType)
+            ElseIf Attribute.IsDefined(propertyShell, GetType(DisplayAsAccountList), True) Then
                 ' Items carry the account ID in Tag and show the display name for an Account,
                 ' else the ID.
                 thiscontrol = New ComboBox
@@ -1207,10 +1207,10 @@ Public NotInheritable Class DataForm
 
 
 
-            ElseIf Attribute.IsDefined(zz, GetType(FormCustomControlAttribute), True) Then
+            ElseIf Attribute.IsDefined(propertyShell, GetType(FormCustomControlAttribute), True) Then
                 ' An attribute value not listed here leaves thiscontrol as Nothing, so the
                 ' property gets no row.
-                Select Case CType(Attribute.GetCustomAttribute(zz, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute).CustomControl
+                Select Case CType(Attribute.GetCustomAttribute(propertyShell, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute).CustomControl
                     Case FormCustomControlAttribute.EnumCustomControl.DecimalUpDown
                         thiscontrol = New Xceed.Wpf.Toolkit.DecimalUpDown
                         cbI.DependacyName = Xceed.Wpf.Toolkit.Primitives.UpDownBase(Of Decimal?).ValueProperty
@@ -1267,8 +1267,8 @@ Public NotInheritable Class DataForm
                 ' defaults.
                 If TypeOf thiscontrol Is ISaveLoadCustomControlSettingResponse Then
                     Try
-                        Dim _CtrlAtt = CType(Attribute.GetCustomAttribute(zz, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute)
-                        Dim pp As String = _CtrlAtt.GetPropertyNameForControlStateManagement(zz)
+                        Dim _CtrlAtt = CType(Attribute.GetCustomAttribute(propertyShell, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute)
+                        Dim pp As String = _CtrlAtt.GetPropertyNameForControlStateManagement(propertyShell)
                         If pp <> Nothing Then
                             Dim _ss As Object
                             If TypeOf d Is IGetValueByName Then
@@ -1297,19 +1297,19 @@ Public NotInheritable Class DataForm
 
                     End Try
                 End If
-            ElseIf Attribute.IsDefined(zz, GetType(GeneratesCustomListOnDataFormAttribute), True) AndAlso TypeOf zz.SourceObject Is ICreateCustomDataFormList Then
+            ElseIf Attribute.IsDefined(propertyShell, GetType(GeneratesCustomListOnDataFormAttribute), True) AndAlso TypeOf propertyShell.SourceObject Is ICreateCustomDataFormList Then
                 thiscontrol = New ComboBox
                 With CType(thiscontrol, ComboBox)
                     .Width = PreferedTextBoxWidth
                 End With
                 Dim bb As New List(Of KeyValuePair(Of String, String))
                 Try
-                    bb = CType(zz.SourceObject, ICreateCustomDataFormList).GetCustomDataFormList(zz.Name)
+                    bb = CType(propertyShell.SourceObject, ICreateCustomDataFormList).GetCustomDataFormList(propertyShell.Name)
                 Catch
                 End Try
                 ' A list built by the object can back an enum property. It then converts
                 ' through the enum converter; otherwise the values are treated as strings.
-                Dim IsTypeEnumerator As Boolean = zz.PropertyType.IsEnum
+                Dim IsTypeEnumerator As Boolean = propertyShell.PropertyType.IsEnum
                 If bb IsNot Nothing Then
                     bb.ForEach(Sub(et)
                                    ComboitemItem = New ComboBoxItem
@@ -1324,12 +1324,12 @@ Public NotInheritable Class DataForm
                 cbI.DependacyName = System.Windows.Controls.Primitives.Selector.SelectedIndexProperty
 
                 If IsTypeEnumerator Then
-                    cbI.Convertor = New EnumerationComboxSelectedIndexConvertor(zz.PropertyType)
+                    cbI.Convertor = New EnumerationComboxSelectedIndexConvertor(propertyShell.PropertyType)
                 Else
                     cbI.Convertor = New CustomListFromStringComboxSelectedIndexConvertor
                 End If
             Else
-                Select Case zz.PropertyType.Name
+                Select Case propertyShell.PropertyType.Name
                     Case "Pen"
                         thiscontrol = New PenLineControl
                         With CType(thiscontrol, PenLineControl)
@@ -1370,7 +1370,7 @@ Public NotInheritable Class DataForm
             End If
             ' The name equals the property name. BindControl uses it as the binding path, and
             ' OnSaveCustomControlSettingRequestHandler finds the property by it.
-            If thiscontrol IsNot Nothing Then thiscontrol.Name = zz.Name
+            If thiscontrol IsNot Nothing Then thiscontrol.Name = propertyShell.Name
 
             If cbI IsNot Nothing And thiscontrol IsNot Nothing Then
                 cbI.ControlName = thiscontrol.Name
@@ -1378,10 +1378,10 @@ Public NotInheritable Class DataForm
             End If
             ' The hook runs after name and tag are set. The readonly and hide attributes are
             ' applied after it, so they win over anything the hook sets.
-            If TypeOf zz.SourceObject Is IConfigureDataFormCustomControl Then CType(zz.SourceObject, IConfigureDataFormCustomControl).ConfigureDataFormCustomControl(zz, thiscontrol)
-            If TypeOf thiscontrol Is Control AndAlso Attribute.IsDefined(zz, GetType(FormDisplayReadonly), True) Then thiscontrol.IsEnabled = False
+            If TypeOf propertyShell.SourceObject Is IConfigureDataFormCustomControl Then CType(propertyShell.SourceObject, IConfigureDataFormCustomControl).ConfigureDataFormCustomControl(propertyShell, thiscontrol)
+            If TypeOf thiscontrol Is Control AndAlso Attribute.IsDefined(propertyShell, GetType(FormDisplayReadonly), True) Then thiscontrol.IsEnabled = False
             ' Hidden keeps the row at its height even though the input is not shown.
-            If TypeOf thiscontrol Is Control AndAlso Attribute.IsDefined(zz, GetType(FormHideInputControl), True) Then thiscontrol.Visibility = Visibility.Hidden
+            If TypeOf thiscontrol Is Control AndAlso Attribute.IsDefined(propertyShell, GetType(FormHideInputControl), True) Then thiscontrol.Visibility = Visibility.Hidden
 
             Return thiscontrol
         End If
