@@ -764,8 +764,8 @@ Namespace DataProvider
 
 #Region "URL API functions"
 
-        Private Function ServicesCleanup(xxx As String) As String
-            Return xxx.Replace("xmlns", "XXXXX_xmlns")
+        Private Function ServicesCleanup(xmlText As String) As String
+            Return xmlText.Replace("xmlns", "XXXXX_xmlns")
         End Function
 
         Private Function ProcessTag(xd As XElement, TagName As String, DefaultValue As String) As String
@@ -926,9 +926,9 @@ Namespace DataProvider
                     ResourcePath = "accounts/rest/alerts"
 
                 Case EnumServicesSubTypes.Quote, EnumServicesSubTypes.Quote_Pending_Approval
-                    Dim zz As List(Of Quote) = CType(dr.Data, List(Of Quote))
+                    Dim quotes As List(Of Quote) = CType(dr.Data, List(Of Quote))
 
-                    Dim l As List(Of String) = zz.Select(Function(q) q.symbol).ToList
+                    Dim l As List(Of String) = quotes.Select(Function(q) q.symbol).ToList
 
                     ResourcePath = String.Format("/market/ext/quotes.xml?symbols={0}", UrlEncode(String.Join(",", l.Distinct.ToArray).Replace("$", "")))
 
