@@ -34,8 +34,6 @@ Public NotInheritable Class MomentumRatio
 
 
         If IsDataReady(e, HD) Then
-            Dim CurrentPattern As New List(Of Decimal)
-            Dim lb As Int32 = e.UsesLookBack
             Dim start As Int32 = 1 + e.Selection_Shift
 
 
