@@ -251,11 +251,11 @@ ReturnDefault:
 
     Private Sub DataForm1_OnIsDirty(o As Object, key As String, v As Object) Handles DataForm1.OnIsDirty
         Try
-            Dim ff = (From r In Me.parameterValues Where r.Key.Name = key).FirstOrDefault().Key
-            Me.parameterValues(ff) = GetPropertyValue(v, ff.ParameterType)
+            Dim changedParameter = (From r In Me.parameterValues Where r.Key.Name = key).FirstOrDefault().Key
+            Me.parameterValues(changedParameter) = GetPropertyValue(v, changedParameter.ParameterType)
             ' The edit is also kept as text by name, so it survives a rebuild of the form for
             ' another signature and is read back through GetPropertyValue.
-            Me.SetSavedParameter(ff.Name, If(TypeOf Me.parameterValues(ff) Is Color, Me.parameterValues(ff).ToString(), CStr(Me.parameterValues(ff))))
+            Me.SetSavedParameter(changedParameter.Name, If(TypeOf Me.parameterValues(changedParameter) Is Color, Me.parameterValues(changedParameter).ToString(), CStr(Me.parameterValues(changedParameter))))
 
         Catch ex As Exception
 
