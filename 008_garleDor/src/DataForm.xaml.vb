@@ -1268,27 +1268,27 @@ Public NotInheritable Class DataForm
                 If TypeOf thiscontrol Is ISaveLoadCustomControlSettingResponse Then
                     Try
                         Dim _CtrlAtt = CType(Attribute.GetCustomAttribute(propertyShell, GetType(FormCustomControlAttribute), True), FormCustomControlAttribute)
-                        Dim pp As String = _CtrlAtt.GetPropertyNameForControlStateManagement(propertyShell)
-                        If pp <> Nothing Then
-                            Dim _ss As Object
+                        Dim statePropertyName As String = _CtrlAtt.GetPropertyNameForControlStateManagement(propertyShell)
+                        If statePropertyName <> Nothing Then
+                            Dim savedState As Object
                             If TypeOf d Is IGetValueByName Then
-                                _ss = CType(d, IGetValueByName).GetValueByName(pp)
+                                savedState = CType(d, IGetValueByName).GetValueByName(statePropertyName)
 
                             Else
-                                _ss = SuperSubBaseAbstract.GetValueByName(d, pp)
+                                savedState = SuperSubBaseAbstract.GetValueByName(d, statePropertyName)
                             End If
 
                             Dim xe As XElement = Nothing
-                            If TypeOf _ss Is BaseAbstract Then
-                                xe = CType(_ss, BaseAbstract).Save
+                            If TypeOf savedState Is BaseAbstract Then
+                                xe = CType(savedState, BaseAbstract).Save
                             Else
-                                If Not _ss = Nothing Then
-                                    xe = XDocument.Load(New System.IO.StringReader(_ss))?.FirstNode
+                                If Not savedState = Nothing Then
+                                    xe = XDocument.Load(New System.IO.StringReader(savedState))?.FirstNode
                                 End If
 
 
                             End If
-                            If xe IsNot Nothing AndAlso Not _ss = Nothing Then
+                            If xe IsNot Nothing AndAlso Not savedState = Nothing Then
                                 CType(thiscontrol, ISaveLoadCustomControlSettingResponse).LoadCustomControlSetting(xe)
                             End If
                         End If
@@ -1302,16 +1302,16 @@ Public NotInheritable Class DataForm
                 With CType(thiscontrol, ComboBox)
                     .Width = PreferedTextBoxWidth
                 End With
-                Dim bb As New List(Of KeyValuePair(Of String, String))
+                Dim customList As New List(Of KeyValuePair(Of String, String))
                 Try
-                    bb = CType(propertyShell.SourceObject, ICreateCustomDataFormList).GetCustomDataFormList(propertyShell.Name)
+                    customList = CType(propertyShell.SourceObject, ICreateCustomDataFormList).GetCustomDataFormList(propertyShell.Name)
                 Catch
                 End Try
                 ' A list built by the object can back an enum property. It then converts
                 ' through the enum converter; otherwise the values are treated as strings.
                 Dim IsTypeEnumerator As Boolean = propertyShell.PropertyType.IsEnum
-                If bb IsNot Nothing Then
-                    bb.ForEach(Sub(et)
+                If customList IsNot Nothing Then
+                    customList.ForEach(Sub(et)
                                    ComboitemItem = New ComboBoxItem
                                    With ComboitemItem
                                        .Content = et.Value
