@@ -190,8 +190,8 @@ Public NotInheritable Class TradingTradingAboveBelowExecutedOrder
                         ' Positions come from the root order's account and are matched to the
                         ' quote's symbol with CommonShared.StringEquals. The first match wins,
                         ' and its PricePaid becomes the level.
-                        Dim FirstCurrentPositionPrice As Abstracts.AccountPosition = Enumerable.FirstOrDefault(Of Abstracts.AccountPosition)(e.garleDor.Order.GetAccountPositionsPerAccountID(RootOrder.accountID), Function(aa As Abstracts.AccountPosition)
-                                                                                                                                                                                                          Return CommonShared.StringEquals(aa.symbol, .symbol)
+                        Dim FirstCurrentPositionPrice As Abstracts.AccountPosition = Enumerable.FirstOrDefault(Of Abstracts.AccountPosition)(e.garleDor.Order.GetAccountPositionsPerAccountID(RootOrder.accountID), Function(position As Abstracts.AccountPosition)
+                                                                                                                                                                                                          Return CommonShared.StringEquals(position.symbol, .symbol)
                                                                                                                                                                                                       End Function)
 
                         If FirstCurrentPositionPrice Is Nothing Then
@@ -203,8 +203,8 @@ Public NotInheritable Class TradingTradingAboveBelowExecutedOrder
 
                     Case TradingAboveBelowExecutedOrderInput.EnumExecutedOrderSource.Last_Current_Open_Position_With_Same_Symbol_Avg_Price
                         ' Same as the case above, but the last matching position wins.
-                        Dim LastCurrentPositionPrice As Abstracts.AccountPosition = Enumerable.LastOrDefault(Of Abstracts.AccountPosition)(e.garleDor.Order.GetAccountPositionsPerAccountID(RootOrder.accountID), Function(aa As Abstracts.AccountPosition)
-                                                                                                                                                                                                         Return CommonShared.StringEquals(aa.symbol, .symbol)
+                        Dim LastCurrentPositionPrice As Abstracts.AccountPosition = Enumerable.LastOrDefault(Of Abstracts.AccountPosition)(e.garleDor.Order.GetAccountPositionsPerAccountID(RootOrder.accountID), Function(position As Abstracts.AccountPosition)
+                                                                                                                                                                                                         Return CommonShared.StringEquals(position.symbol, .symbol)
                                                                                                                                                                                                      End Function)
 
                         If LastCurrentPositionPrice Is Nothing Then
@@ -218,11 +218,11 @@ Public NotInheritable Class TradingTradingAboveBelowExecutedOrder
                         ' Open means not completely filled, and orders without a limit price
                         ' above 0 are excluded. The limit price, not a fill price, becomes the
                         ' level.
-                        Dim LastEnteringOrder As Abstracts.OrderList = Enumerable.LastOrDefault(Of Abstracts.OrderList)(e.garleDor.Order.GetOrderList(RootOrder.accountID), Function(aa As Abstracts.OrderList)
-                                                                                                                                                                                  Return aa.IsCompletelyFilled = False _
-                                                                                                                                                                                          AndAlso CommonShared.StringEquals(aa.symbol, .symbol) _
-                                                                                                                                                                                          AndAlso aa.limitPrice > 0 _
-                                                                                                                                                                                          AndAlso aa.IsEnteringTrade
+                        Dim LastEnteringOrder As Abstracts.OrderList = Enumerable.LastOrDefault(Of Abstracts.OrderList)(e.garleDor.Order.GetOrderList(RootOrder.accountID), Function(listedOrder As Abstracts.OrderList)
+                                                                                                                                                                                  Return listedOrder.IsCompletelyFilled = False _
+                                                                                                                                                                                          AndAlso CommonShared.StringEquals(listedOrder.symbol, .symbol) _
+                                                                                                                                                                                          AndAlso listedOrder.limitPrice > 0 _
+                                                                                                                                                                                          AndAlso listedOrder.IsEnteringTrade
                                                                                                                                                                               End Function)
 
                         If LastEnteringOrder Is Nothing Then
@@ -234,11 +234,11 @@ Public NotInheritable Class TradingTradingAboveBelowExecutedOrder
 
                     Case TradingAboveBelowExecutedOrderInput.EnumExecutedOrderSource.Last_Exiting_Open_Limit_Order_With_Same_Symbol
                         ' Mirrors the entering case, for exiting orders.
-                        Dim LastExitingOrder As Abstracts.OrderList = Enumerable.LastOrDefault(Of Abstracts.OrderList)(e.garleDor.Order.GetOrderList(RootOrder.accountID), Function(aa As Abstracts.OrderList)
-                                                                                                                                                                                 Return aa.IsCompletelyFilled = False _
-                                                                                                                                                                                         AndAlso CommonShared.StringEquals(aa.symbol, .symbol) _
-                                                                                                                                                                                         AndAlso aa.limitPrice > 0 _
-                                                                                                                                                                                         AndAlso aa.IsExitingTrade
+                        Dim LastExitingOrder As Abstracts.OrderList = Enumerable.LastOrDefault(Of Abstracts.OrderList)(e.garleDor.Order.GetOrderList(RootOrder.accountID), Function(listedOrder As Abstracts.OrderList)
+                                                                                                                                                                                 Return listedOrder.IsCompletelyFilled = False _
+                                                                                                                                                                                         AndAlso CommonShared.StringEquals(listedOrder.symbol, .symbol) _
+                                                                                                                                                                                         AndAlso listedOrder.limitPrice > 0 _
+                                                                                                                                                                                         AndAlso listedOrder.IsExitingTrade
                                                                                                                                                                              End Function)
 
                         If LastExitingOrder Is Nothing Then
