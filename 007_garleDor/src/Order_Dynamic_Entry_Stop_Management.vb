@@ -264,7 +264,7 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
         End If
         Dim LPrice As Decimal
         Dim lf As Single
-        Dim bb As Boolean = EntryOrder.IsSoldShort
+        Dim isShort As Boolean = EntryOrder.IsSoldShort
         Select Case ip.Relative_Price_Constraint_Type
             ' The stop stays fixed and the long limit is held in [stop+min, stop+max], mirrored
             ' for shorts. Example: stop 95, min 2, max 5, limit 96. max(97,96)=97, then
@@ -274,8 +274,8 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 If ip.Minimum_Relative_Price <> 0.0 Then
                     'Limit must be at least ip.Minimum_Relative_Price greater than stop
                     LPrice = Abstracts.MarketMath.GetOffsetPrice(lf, ip.Minimum_Relative_Price, ip.Relative_Price_Unit, Quote)
-                    LPrice = StopOrder.stopPrice + (LPrice * If(bb, -1, 1))
-                    If bb Then
+                    LPrice = StopOrder.stopPrice + (LPrice * If(isShort, -1, 1))
+                    If isShort Then
                         EntryOrder.limitPrice = Math.Min(LPrice, EntryOrder.limitPrice)
                     Else
                         EntryOrder.limitPrice = Math.Max(LPrice, EntryOrder.limitPrice)
@@ -283,8 +283,8 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 End If
                 If ip.Maximum_Relative_Price > 0.0 Then
                     LPrice = Abstracts.MarketMath.GetOffsetPrice(lf, ip.Maximum_Relative_Price, ip.Relative_Price_Unit, Quote)
-                    LPrice = StopOrder.stopPrice + (LPrice * If(bb, -1, 1))
-                    If bb Then
+                    LPrice = StopOrder.stopPrice + (LPrice * If(isShort, -1, 1))
+                    If isShort Then
                         EntryOrder.limitPrice = Math.Max(LPrice, EntryOrder.limitPrice)
                     Else
                         EntryOrder.limitPrice = Math.Min(LPrice, EntryOrder.limitPrice)
@@ -298,8 +298,8 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 If ip.Minimum_Relative_Price <> 0.0 Then
                     'Stop must be at least ip.Minimum_Relative_Price less than limit
                     LPrice = Abstracts.MarketMath.GetOffsetPrice(lf, ip.Minimum_Relative_Price, ip.Relative_Price_Unit, Quote)
-                    LPrice = EntryOrder.limitPrice - (LPrice * If(bb, -1, 1))
-                    If bb Then
+                    LPrice = EntryOrder.limitPrice - (LPrice * If(isShort, -1, 1))
+                    If isShort Then
                         StopOrder.stopPrice = Math.Max(LPrice, StopOrder.stopPrice)
                     Else
                         StopOrder.stopPrice = Math.Min(LPrice, StopOrder.stopPrice)
@@ -307,8 +307,8 @@ Public NotInheritable Class Order_Dynamic_Entry_Stop_Management
                 End If
                 If ip.Maximum_Relative_Price > 0.0 Then
                     LPrice = Abstracts.MarketMath.GetOffsetPrice(lf, ip.Maximum_Relative_Price, ip.Relative_Price_Unit, Quote)
-                    LPrice = EntryOrder.limitPrice - (LPrice * If(bb, -1, 1))
-                    If bb Then
+                    LPrice = EntryOrder.limitPrice - (LPrice * If(isShort, -1, 1))
+                    If isShort Then
                         StopOrder.stopPrice = Math.Min(LPrice, StopOrder.stopPrice)
                     Else
                         StopOrder.stopPrice = Math.Max(LPrice, StopOrder.stopPrice)
