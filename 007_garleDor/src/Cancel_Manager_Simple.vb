@@ -135,18 +135,18 @@ Public NotInheritable Class Cancel_Manager_Simple
                             ' An empty selection counts as an error rather than a no-op.
                             If legstocancel IsNot Nothing AndAlso legstocancel.Count > 0 Then
                                 If usingorderlist Then
-                                    legstocancel.ForEach(Sub(oo)
+                                    legstocancel.ForEach(Sub(leg)
                                                              ' Each leg is checked against the input's CanCancel
                                                              ' rule as well as the filter above.
-                                                             If e.CanCancel(oo) Then
-                                                                 lastresult = e.garleDor.Order.CancelOrderInOrderListByOrderIDWithRootOption(oo.accountID, oo.orderId, False)
+                                                             If e.CanCancel(leg) Then
+                                                                 lastresult = e.garleDor.Order.CancelOrderInOrderListByOrderIDWithRootOption(leg.accountID, leg.orderId, False)
                                                                  If lastresult.Errors.Any Then output.Errors.Add(lastresult.Errors)
                                                              End If
                                                          End Sub)
                                 Else
-                                    legstocancel.ForEach(Sub(oo)
-                                                             If e.CanCancel(oo) Then
-                                                                 lastresult = e.garleDor.Order.CancelOrderInOrderQueueByOrderID(oo.accountID, oo.ItemGUID)
+                                    legstocancel.ForEach(Sub(leg)
+                                                             If e.CanCancel(leg) Then
+                                                                 lastresult = e.garleDor.Order.CancelOrderInOrderQueueByOrderID(leg.accountID, leg.ItemGUID)
                                                                  If lastresult.Errors.Any Then output.Errors.Add(lastresult.Errors)
                                                              End If
                                                          End Sub)
