@@ -9,14 +9,14 @@ Public NotInheritable Class CandlesToMATrendLineProjection : Inherits LocalSigna
 
         Get
 
-            Dim aa As New AddinClassInfo With {.Title = "[i] Candles & Moving Average Trendline Intersection", .Description = "Determines if the intersection of candles and moving average trendline will intersect before a given point in time."}
-            aa.UniqueGUID = "231CA636-5CF3-4F2A-B4BF-F5E5C7196A6A"
+            Dim info As New AddinClassInfo With {.Title = "[i] Candles & Moving Average Trendline Intersection", .Description = "Determines if the intersection of candles and moving average trendline will intersect before a given point in time."}
+            info.UniqueGUID = "231CA636-5CF3-4F2A-B4BF-F5E5C7196A6A"
 
-            aa.AddinType = AddinClassInfo.EnumAddinType.Signal
+            info.AddinType = AddinClassInfo.EnumAddinType.Signal
 
-            aa.Released = #8/9/2013#
-            aa.QuickInfoURL = "http://help.example/Manual/Strategy_Reference/Signals/20_Candles_Moving_Average_Trendline_Intersection.htm"
-            Return aa
+            info.Released = #8/9/2013#
+            info.QuickInfoURL = "http://help.example/Manual/Strategy_Reference/Signals/20_Candles_Moving_Average_Trendline_Intersection.htm"
+            Return info
         End Get
     End Property
 
