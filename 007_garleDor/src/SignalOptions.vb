@@ -225,8 +225,8 @@ Public NotInheritable Class MACandleCrosses
         Dim _mas As Decimal
 
         Dim _currSignal As SignalOutputItem = New SignalOutputItem
-        Dim _predint As Data.HistoricalDataPoint
-        Dim _nowPrey As Data.HistoricalDataPoint
+        Dim _candle As Data.HistoricalDataPoint
+        Dim _previousBar As Data.HistoricalDataPoint
         Dim _prevdate As DateTime = Me.Now
 
         For Each pnt In _data.Data
@@ -239,25 +239,25 @@ Public NotInheritable Class MACandleCrosses
             _prevdate = pnt.Date
             ' The candle is matched to the moving-average point by exact date. If no bar has
             ' that date, the result is Nothing.
-            _predint = histdata.Data.Where(Function(i) i IsNot Nothing AndAlso i.Date = _prevdate).FirstOrDefault
+            _candle = histdata.Data.Where(Function(i) i IsNot Nothing AndAlso i.Date = _prevdate).FirstOrDefault
 
             ' The bar just before the matched candle is the comparison bar for the cross test.
-            If _predint Is Nothing OrElse histdata.IndexOf(_predint) < 1 Then Continue For
-            _nowPrey = histdata.Data(histdata.IndexOf(_predint) - 1)
-            If _predint Is Nothing OrElse _nowPrey Is Nothing Then Continue For
+            If _candle Is Nothing OrElse histdata.IndexOf(_candle) < 1 Then Continue For
+            _previousBar = histdata.Data(histdata.IndexOf(_candle) - 1)
+            If _candle Is Nothing OrElse _previousBar Is Nothing Then Continue For
 
 
             ' The size filters apply to the crossing candle only, not to the bar before it.
-            If Not DataHelper.MeetsMaximumCandleSize(_predint, e.Maximum_Bar_Size) Then Continue For
-            If Not DataHelper.MeetsMinimumCandleSize(_predint, e.Minimum_Bar_Size) Then Continue For
+            If Not DataHelper.MeetsMaximumCandleSize(_candle, e.Maximum_Bar_Size) Then Continue For
+            If Not DataHelper.MeetsMinimumCandleSize(_candle, e.Minimum_Bar_Size) Then Continue For
 
-            If DataHelper.CrossesAbove(_nowPrey, _predint, _mas) Then
+            If DataHelper.CrossesAbove(_previousBar, _candle, _mas) Then
                 ' In VB, "/" is floating-point division, so 40 gives 0.4 and not 0. Example:
                 ' High 105, Low 95, MA 100. Then 5 > 10 * 0.4 = 4, so a buy is signalled.
-                If Math.Abs(_predint.High - _mas) > Math.Abs(_predint.High - _predint.Low) * (e.Penatration_1_to_100 / 100) Then
+                If Math.Abs(_candle.High - _mas) > Math.Abs(_candle.High - _candle.Low) * (e.Penatration_1_to_100 / 100) Then
                     _currSignal = New SignalOutputItem
                     With _currSignal
-                        .Value = _predint.Low
+                        .Value = _candle.Low
                         .Date = pnt.Date
                         .SignalType = EnumSignalType.Buy
 
@@ -265,13 +265,13 @@ Public NotInheritable Class MACandleCrosses
                     _result.Data.Add(_currSignal)
                 End If
 
-            ElseIf DataHelper.CrossesBelow(_nowPrey, _predint, _mas) Then
+            ElseIf DataHelper.CrossesBelow(_previousBar, _candle, _mas) Then
                 ' This mirrors the buy test, but measures from the Low down to the moving
                 ' average.
-                If Math.Abs(_predint.Low - _mas) > Math.Abs(_predint.High - _predint.Low) * (e.Penatration_1_to_100 / 100) Then
+                If Math.Abs(_candle.Low - _mas) > Math.Abs(_candle.High - _candle.Low) * (e.Penatration_1_to_100 / 100) Then
                     _currSignal = New SignalOutputItem
                     With _currSignal
-                        .Value = _predint.High
+                        .Value = _candle.High
                         .Date = pnt.Date
                         .SignalType = EnumSignalType.Sell
                     End With
