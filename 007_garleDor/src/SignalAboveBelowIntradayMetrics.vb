@@ -218,21 +218,21 @@ End Class
     Private Function Behavior(ByVal Value As Decimal, ByVal Candle As HistoricalDataPoint, ByVal [Input] As AboveBelowIntradayMetricsInput, ByVal Quote As Quote) As DataHelper.BullBearBehavior3Options
 
         Dim IsValid As Boolean
-        Dim TheApples As Decimal = Value
+        Dim Level As Decimal = Value
         ' The offset amount is added to the metric, so the comparison level is metric plus
         ' offset.
-        TheApples += Abstracts.MarketMath.GetOffsetPrice(TheApples, [Input].Offset, [Input].Offset_Unit, Quote)
-        Dim TheOranges As Decimal = Candle.GetPricePointValue([Input].Trigger_Price)
+        Level += Abstracts.MarketMath.GetOffsetPrice(Level, [Input].Offset, [Input].Offset_Unit, Quote)
+        Dim TriggerPrice As Decimal = Candle.GetPricePointValue([Input].Trigger_Price)
 
         Select Case [Input].[When]
 
             ' Both comparisons are strict. With a level of 100.50 and a trigger price of
             ' 100.50, neither Above nor Below fires.
             Case DataHelper.EnumLevelAboveBelowType.Above
-                IsValid = TheApples < TheOranges
+                IsValid = Level < TriggerPrice
 
             Case DataHelper.EnumLevelAboveBelowType.Below
-                IsValid = TheApples > TheOranges
+                IsValid = Level > TriggerPrice
 
         End Select
 
