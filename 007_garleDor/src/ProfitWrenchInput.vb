@@ -438,14 +438,14 @@ Public NotInheritable Class ProfitWrenchInput
         Dim x As XElement = MyBase.Save()
 
 
-        Dim nn As XElement = Abstracts.SuperSubBaseAbstract.CreateNewByName("Items")
+        Dim itemsElement As XElement = Abstracts.SuperSubBaseAbstract.CreateNewByName("Items")
         Wrenchs.ToList.ForEach(Sub(c)
                                    ' This copies the key into Stage so that Load, which keys by
                                    ' sp.Stage, rebuilds the same dictionary.
                                    c.Value.Stage = c.Key
-                                   nn.Add(c.Value.Save)
+                                   itemsElement.Add(c.Value.Save)
                                End Sub)
-        x.Add(nn)
+        x.Add(itemsElement)
         Return x
     End Function
 
