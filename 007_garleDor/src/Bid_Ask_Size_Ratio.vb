@@ -99,18 +99,18 @@ Public NotInheritable Class BidAskSizeRatio
             Return n
         End If
 
-        Dim bpt As Abstracts.Quote = e.garleDor.Data.Quote(e.Symbol)
+        Dim currentQuote As Abstracts.Quote = e.garleDor.Data.Quote(e.Symbol)
 
         ' Both sizes must be positive. A zero ask size would divide by zero. Otherwise "Data not
         ' ready!" is returned and Data is left unset.
-        If bpt.bidSize > 0 AndAlso bpt.askSize > 0 Then
+        If currentQuote.bidSize > 0 AndAlso currentQuote.askSize > 0 Then
 
             Dim CurrentSignal As Addin.SignalOutputItem.EnumSignalType = Addin.SignalOutputItem.EnumSignalType.NOTSET
 
             ' Example: bid 800 and ask 200 give 4. With factors 4/1 and Greater_Than_or_Equal,
             ' this emits Signals. When the condition fails the signal stays NOTSET, but Value
             ' still carries the ratio.
-            Dim checkVal As Decimal = CDec(bpt.bidSize / bpt.askSize)
+            Dim checkVal As Decimal = CDec(currentQuote.bidSize / currentQuote.askSize)
             Dim buyVal As Decimal = e.Bid_Factor / e.Ask_Factor
 
             If CompareValues(checkVal, CType(e.Condition, EnumOperatorTypes), buyVal) Then
