@@ -143,14 +143,14 @@ Public NotInheritable Class TrendSpider
             rv = rv1
         Else
             IDR = l.Count
-            Dim asp As HistoricalDataPoint = CType(l.Last, HistoricalDataPoint)
+            Dim lastCandle As HistoricalDataPoint = CType(l.Last, HistoricalDataPoint)
 
             Dim bullishCount As Integer, bearishCount As Integer
 
             Select Case e.Version
                 Case TrendSpiderInput.EnumVersion.Version_1
                     Dim ct = e.Compare_Type
-                    Dim Last = asp.GetPricePointValue(ct)
+                    Dim Last = lastCandle.GetPricePointValue(ct)
                     ' Equal prices count toward neither side. Only candles strictly below the
                     ' current value are bullish, and only those strictly above it are bearish.
                     bullishCount = (From p As HistoricalDataPoint In l.Take(IDR - 1) Where p.GetPricePointValue(ct) < Last).Count()
@@ -158,8 +158,8 @@ Public NotInheritable Class TrendSpider
                 Case TrendSpiderInput.EnumVersion.Version_2
                     ' The fixed 0.5 means more than half of the nine price-pair comparisons
                     ' must agree.
-                    bullishCount = (From p As HistoricalDataPoint In l.Take(IDR - 1) Where IsFullSpider(p, asp, DataHelper.BullBearBehavior2Options.Bullish, 0.5D)).Count()
-                    bearishCount = (From p As HistoricalDataPoint In l.Take(IDR - 1) Where IsFullSpider(p, asp, DataHelper.BullBearBehavior2Options.Bearish, 0.5D)).Count()
+                    bullishCount = (From p As HistoricalDataPoint In l.Take(IDR - 1) Where IsFullSpider(p, lastCandle, DataHelper.BullBearBehavior2Options.Bullish, 0.5D)).Count()
+                    bearishCount = (From p As HistoricalDataPoint In l.Take(IDR - 1) Where IsFullSpider(p, lastCandle, DataHelper.BullBearBehavior2Options.Bearish, 0.5D)).Count()
             End Select
 
             ' The divisor IDR includes the current candle, so the highest ratio is
