@@ -68,15 +68,15 @@ Public NotInheritable Class Renko
             Else
                 'We need renko indicator data in directional mode
                 'Case 1 Patterns
-                Dim rvs As New RenkoLineIndicatorInput()
-                rvs.CopyFrom(e)
-                rvs.ConnectFrom(e)
+                Dim indicatorInput As New RenkoLineIndicatorInput()
+                indicatorInput.CopyFrom(e)
+                indicatorInput.ConnectFrom(e)
                 'is it in directional mode
-                rvs.IncludeRenkoDirectionalData = True
-                Dim results As TechnicalOutput = RenkoLineIndicator.GetDataShared(rvs)
-                ' This detaches the connection from rvs once the results are in hand; rvs is
+                indicatorInput.IncludeRenkoDirectionalData = True
+                Dim results As TechnicalOutput = RenkoLineIndicator.GetDataShared(indicatorInput)
+                ' This detaches the connection from indicatorInput once the results are in hand; indicatorInput is
                 ' not used afterwards.
-                rvs.garleDor = Nothing
+                indicatorInput.garleDor = Nothing
                 ' Index 1 is read as the directional brick chain, so the indicator output must
                 ' hold at least two chains when directional data is requested.
                 Dim renkoData As TechnicalDataChain = results.Data(1)
