@@ -23,7 +23,7 @@ Public NotInheritable Class QuandlOnDemandProvider
         Dim DataOutput As New Provider.OnDemandDataProviderOutput()
         Try
             ' API_Key = Nothing is also True for an empty string.
-            Dim SomeService As New Quandl(If(e.API_Key = Nothing, e.Base_API_Key, e.API_Key))
+            Dim quandlClient As New Quandl(If(e.API_Key = Nothing, e.Base_API_Key, e.API_Key))
             Dim settings As New Dictionary(Of String, String)
 
             ' Zero means unset, so at most 365 rows are requested.
@@ -40,7 +40,7 @@ Public NotInheritable Class QuandlOnDemandProvider
             settings.Add("transformation", "normalize")
             settings.Add("sort_order", "asc")
 
-            Dim raw = SomeService.GetRawData(e.Dataset_Code, settings, Quandl.EnumQuandlDataFormats.csv)
+            Dim raw = quandlClient.GetRawData(e.Dataset_Code, settings, Quandl.EnumQuandlDataFormats.csv)
 
             If raw.Errors.HasErrors Then
                 DataOutput.Errors.Add(raw.Errors)
