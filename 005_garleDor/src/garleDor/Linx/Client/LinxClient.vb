@@ -151,19 +151,19 @@ Namespace garleDor.Linx.Client
             Dim strMethod As String = LinxUtility.GetServiceFullAddress(Configuration, t)
 
             If _CanCallBackChannel(t) Then
-                Dim _tcp As ServiceModel.Channels.Binding = Configuration.CreateBinding
+                Dim channelBinding As ServiceModel.Channels.Binding = Configuration.CreateBinding
                 Dim factory = New DuplexChannelFactory(Of manager)(
                     GetCallbackHandler,
-                    _tcp,
+                    channelBinding,
                     New EndpointAddress(strMethod)
                 )
                 Dim channel As Object = factory.CreateChannel()
                 AddHandler DirectCast(channel, ICommunicationObject).Closed, Sub() factory.Abort()
                 Return channel
             Else
-                Dim _tcp As ServiceModel.Channels.Binding = Configuration.CreateBinding
+                Dim channelBinding As ServiceModel.Channels.Binding = Configuration.CreateBinding
                 Dim factory = New ChannelFactory(Of manager)(
-                    _tcp,
+                    channelBinding,
                     New EndpointAddress(strMethod)
                 )
                 Dim channel As Object = factory.CreateChannel()
