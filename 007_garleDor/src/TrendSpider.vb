@@ -143,7 +143,7 @@ Public NotInheritable Class TrendSpider
             rv = rv1
         Else
             IDR = l.Count
-            Dim lastCandle As HistoricalDataPoint = CType(l.Last, HistoricalDataPoint)
+            Dim lastCandle As HistoricalDataPoint = l.Last
 
             Dim bullishCount As Integer, bearishCount As Integer
 
