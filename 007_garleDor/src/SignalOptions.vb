@@ -227,7 +227,7 @@ Public NotInheritable Class MACandleCrosses
         Dim _currSignal As SignalOutputItem = New SignalOutputItem
         Dim _candle As Data.HistoricalDataPoint
         Dim _previousBar As Data.HistoricalDataPoint
-        Dim _prevdate As DateTime = Me.Now
+        Dim _pointDate As DateTime = Me.Now
 
         For Each pnt In _data.Data
             _mas = pnt.Value
@@ -236,10 +236,10 @@ Public NotInheritable Class MACandleCrosses
             If _mas <= 0 Then Continue For
 
 
-            _prevdate = pnt.Date
+            _pointDate = pnt.Date
             ' The candle is matched to the moving-average point by exact date. If no bar has
             ' that date, the result is Nothing.
-            _candle = histdata.Data.Where(Function(i) i IsNot Nothing AndAlso i.Date = _prevdate).FirstOrDefault
+            _candle = histdata.Data.Where(Function(i) i IsNot Nothing AndAlso i.Date = _pointDate).FirstOrDefault
 
             ' The bar just before the matched candle is the comparison bar for the cross test.
             If _candle Is Nothing OrElse histdata.IndexOf(_candle) < 1 Then Continue For
