@@ -23,10 +23,10 @@ Public NotInheritable Class EtradeDataProvider
     Inherits BrokersInternalBase
     Private Const HOST As String = "https://etws.etrade.com/"
     ''' <summary>
-    ''' Not serialized. Because every OAuth property reads and writes xu, the consumer key and
+    ''' Not serialized. Because every OAuth property reads and writes oauthClient, the consumer key and
     ''' tokens are not part of the serialized provider.
     ''' </summary>
-    <NonSerialized> Private xu As New OAuthSilverLight.Etrade_OAuthBase
+    <NonSerialized> Private oauthClient As New OAuthSilverLight.Etrade_OAuthBase
 
     Sub New()
         SupportsEquityOptions = True
@@ -114,10 +114,10 @@ Public NotInheritable Class EtradeDataProvider
     End Function
 
     ''' <summary>
-    ''' The token and secret are taken from xu, the same object the OAuth properties write to.
+    ''' The token and secret are taken from oauthClient, the same object the OAuth properties write to.
     ''' </summary>
     Public Function SignURL(url As String, HttpMethod As String) As String
-        Return xu.GetDataResourceURL(url, OAuth_Consumer_Key, OAuth_Consumer_Secret, OAuth_Token, OAuth_Token_Secret, HttpMethod)
+        Return oauthClient.GetDataResourceURL(url, OAuth_Consumer_Key, OAuth_Consumer_Secret, OAuth_Token, OAuth_Token_Secret, HttpMethod)
     End Function
 
     Friend Overrides Function ProcessXMLError(e As DataPoolManager.EnumServicesSubTypes, Message As String, dr As DataRouter) As Object
@@ -570,11 +570,11 @@ Public NotInheritable Class EtradeDataProvider
     End Sub
 
     Public Overrides Function GetAccessTokenURL(oauth_consumer_key As String, oauth_consumer_secret As String, oauth_request_token As String, oauth_token_secret As String, oauth_verifier As String) As String
-        Return xu.GetAccessTokenURL(oauth_consumer_key, oauth_consumer_secret, oauth_request_token, oauth_token_secret, oauth_verifier)
+        Return oauthClient.GetAccessTokenURL(oauth_consumer_key, oauth_consumer_secret, oauth_request_token, oauth_token_secret, oauth_verifier)
     End Function
 
     Public Overrides Function GetRequestTokenURL(oauth_consumer_key As String, oauth_consumer_secret As String) As String
-        Return xu.GetRequestTokenURL(oauth_consumer_key, oauth_consumer_secret)
+        Return oauthClient.GetRequestTokenURL(oauth_consumer_key, oauth_consumer_secret)
     End Function
 
     Public Overrides Sub GetAccessTokenAsync()
@@ -588,12 +588,12 @@ Public NotInheritable Class EtradeDataProvider
     End Sub
 
     Private Function GetRefreshTokenURL() As String
-        Return xu.GetRenewAccessTokenURL(OAuth_Token, OAuth_Token_Secret)
+        Return oauthClient.GetRenewAccessTokenURL(OAuth_Token, OAuth_Token_Secret)
 
     End Function
 
     Public Overrides Function GetAccessTokenRedirectURL(oauth_consumer_key As String, request_token As String) As String
-        Return xu.GetAccessTokenRedirectURL(oauth_consumer_key, request_token)
+        Return oauthClient.GetAccessTokenRedirectURL(oauth_consumer_key, request_token)
     End Function
 
     Private Sub WebClient_DataStringCompletedHandler(sender As Object, e As DataCompletedEventArgs) Handles webClient.DataStringCompleted
@@ -640,10 +640,10 @@ Public NotInheritable Class EtradeDataProvider
     ''' </summary>
     Public Overrides Property OAuth_Consumer_Key As String
         Get
-            Return xu.oauth_consumer_key
+            Return oauthClient.oauth_consumer_key
         End Get
         Set(value As String)
-            xu.oauth_consumer_key = value
+            oauthClient.oauth_consumer_key = value
         End Set
     End Property
     ''' <summary>
@@ -651,10 +651,10 @@ Public NotInheritable Class EtradeDataProvider
     ''' </summary>
     Public Overrides Property OAuth_Consumer_Secret As String
         Get
-            Return xu.oauth_consumer_secret
+            Return oauthClient.oauth_consumer_secret
         End Get
         Set(value As String)
-            xu.oauth_consumer_secret = value
+            oauthClient.oauth_consumer_secret = value
         End Set
     End Property
     ''' <summary>
@@ -663,10 +663,10 @@ Public NotInheritable Class EtradeDataProvider
     Public Overrides Property OAuth_Token As String
 
         Get
-            Return xu.oauth_token
+            Return oauthClient.oauth_token
         End Get
         Set(value As String)
-            xu.oauth_token = value
+            oauthClient.oauth_token = value
         End Set
     End Property
     ''' <summary>
@@ -675,10 +675,10 @@ Public NotInheritable Class EtradeDataProvider
     Public Overrides Property OAuth_Token_Secret As String
 
         Get
-            Return xu.oauth_token_secret
+            Return oauthClient.oauth_token_secret
         End Get
         Set(value As String)
-            xu.oauth_token_secret = value
+            oauthClient.oauth_token_secret = value
         End Set
     End Property
     ''' <summary>
@@ -687,10 +687,10 @@ Public NotInheritable Class EtradeDataProvider
     Public Overrides Property OAuth_Verifier As String
 
         Get
-            Return xu.oauth_verifier
+            Return oauthClient.oauth_verifier
         End Get
         Set(value As String)
-            xu.oauth_verifier = value
+            oauthClient.oauth_verifier = value
         End Set
     End Property
 
