@@ -41,8 +41,8 @@ Namespace DataProvider
             Me.OAuth_Consumer_Key = "YOUR_CONSUMER_KEY"
             Me.OAuth_Consumer_Secret = "YOUR_CONSUMER_SECRET"
 
-            Me.xw.oauth_consumer_key = Me.OAuth_Consumer_Key
-            Me.xw.oauth_consumer_secret = Me.OAuth_Consumer_Secret
+            Me.oauthClient.oauth_consumer_key = Me.OAuth_Consumer_Key
+            Me.oauthClient.oauth_consumer_secret = Me.OAuth_Consumer_Secret
 
             Me.Fees.Add(EnumCommssionBasedAssetClass.ASSET_CLASS_EQUITY, New BrokerCommissionStructure(4.95D, 4.95D, 0, 0, False))
             Me.Fees.Add(EnumCommssionBasedAssetClass.ASSET_CLASS_OPTIONS, New BrokerCommissionStructure(0.65D, 0.65D, 0, 0, True))
@@ -54,46 +54,46 @@ Namespace DataProvider
 
         Public Overrides Property OAuth_Consumer_Key() As String
             Get
-                Return Me.xw.oauth_consumer_key
+                Return Me.oauthClient.oauth_consumer_key
             End Get
             Set(value As String)
-                Me.xw.oauth_consumer_key = value
+                Me.oauthClient.oauth_consumer_key = value
             End Set
         End Property
 
         Public Overrides Property OAuth_Consumer_Secret() As String
             Get
-                Return Me.xw.oauth_consumer_secret
+                Return Me.oauthClient.oauth_consumer_secret
             End Get
             Set(value As String)
-                Me.xw.oauth_consumer_secret = value
+                Me.oauthClient.oauth_consumer_secret = value
             End Set
         End Property
 
         Public Overrides Property OAuth_Token() As String
             Get
-                Return Me.xw.oauth_token
+                Return Me.oauthClient.oauth_token
             End Get
             Set(value As String)
-                Me.xw.oauth_token = value
+                Me.oauthClient.oauth_token = value
             End Set
         End Property
 
         Public Overrides Property OAuth_Token_Secret() As String
             Get
-                Return Me.xw.oauth_token_secret
+                Return Me.oauthClient.oauth_token_secret
             End Get
             Set(value As String)
-                Me.xw.oauth_token_secret = value
+                Me.oauthClient.oauth_token_secret = value
             End Set
         End Property
 
         Public Overrides Property OAuth_Verifier() As String
             Get
-                Return Me.xw.oauth_verifier
+                Return Me.oauthClient.oauth_verifier
             End Get
             Set(value As String)
-                Me.xw.oauth_verifier = value
+                Me.oauthClient.oauth_verifier = value
             End Set
         End Property
 
@@ -106,7 +106,7 @@ Namespace DataProvider
         Private TestWebClientIsRunning As Boolean
 
         <NonSerialized()> _
-        Private xw As New TradeKING_OAuth()
+        Private oauthClient As New TradeKING_OAuth()
 
 #End Region
 
@@ -135,12 +135,12 @@ Namespace DataProvider
         End Function
 
         Private Function SignURL(url As String, oauth_consumer_key As String, oauth_consumer_secret As String, oauth_token As String, oauth_token_secret As String, HttpMethod As String) As OrderProcessParameters
-            Return Me.SignURL(xw.APIHost, url, oauth_consumer_key, oauth_consumer_secret, oauth_token, oauth_token_secret, HttpMethod)
+            Return Me.SignURL(oauthClient.APIHost, url, oauth_consumer_key, oauth_consumer_secret, oauth_token, oauth_token_secret, HttpMethod)
         End Function
 
         Private Function SignURL(APIHost As String, url As String, oauth_consumer_key As String, oauth_consumer_secret As String, oauth_token As String, oauth_token_secret As String, HttpMethod As String) As OrderProcessParameters
             If url.StartsWith("/") Then url = url.Substring(1)
-            Dim s As String = String.Format(xw.APIHost & "{0}", url)
+            Dim s As String = String.Format(oauthClient.APIHost & "{0}", url)
             Dim FullURI As New Uri(s)
             Dim normalizedRequestParameters As String = ""
             Dim normalizedUrl As String = ""
@@ -470,7 +470,7 @@ Namespace DataProvider
                     Dim changeMultiplier As Single = 1
 
                     ' each quote node
-                    For Each zns As XElement In xe.Elements
+                    For Each quoteNode As XElement In xe.Elements
 
                         If isTopList Then
                             nq = New EquityTopListQuote
@@ -482,7 +482,7 @@ Namespace DataProvider
 
                         If CBool(addData) = True Then
 
-                            rootElement = zns
+                            rootElement = quoteNode
 
                             changeMultiplier = If(ProcessTag(rootElement, "chg_sign", "d") = "d", -1.0F, 1.0F)
                             change = ProcessTag(rootElement, "chg", 0) * changeMultiplier
@@ -535,14 +535,14 @@ Namespace DataProvider
 
                         Else
 
-                            quoteElement = zns.Element("quote")
-                            instrument = zns.Element("instrument")
+                            quoteElement = quoteNode.Element("quote")
+                            instrument = quoteNode.Element("instrument")
                             extendedquote = quoteElement.Element("extendedquote")
 
                             With nq
                                 .symbol = ProcessTag(instrument, "sym", "")
 
-                                If CBool(zns.Element("unknownsymbol").Value) = False Then
+                                If CBool(quoteNode.Element("unknownsymbol").Value) = False Then
                                     .symbolDesc = ProcessTag(instrument, "desc", "")
                                     .lastTrade = ProcessTag(quoteElement, "lastprice", 0)
                                     .ask = ProcessTag(quoteElement, "askprice", 0)
@@ -863,7 +863,7 @@ Namespace DataProvider
         End Function
 
         Public Overrides Function GetURLBasedOnSubService(dr As Data.DataContainers.DataRouter) As OrderProcessParameters
-            Return GetURLBasedOnSubService(dr, xw.APIHost)
+            Return GetURLBasedOnSubService(dr, oauthClient.APIHost)
         End Function
 
         Public Overloads Function GetURLBasedOnSubService(dr As Data.DataContainers.DataRouter, HostURL As String) As OrderProcessParameters
@@ -1074,11 +1074,11 @@ Namespace DataProvider
         Private WithEvents webClient As New HttpHelper()
 
         Public Overrides Function GetAccessTokenURL(oauth_consumer_key As String, oauth_consumer_secret As String, oauth_request_token As String, oauth_token_secret As String, oauth_verifier As String) As String
-            Return xw.GetAccessTokenURL(oauth_consumer_key, oauth_consumer_secret, oauth_request_token, oauth_token_secret, oauth_verifier)
+            Return oauthClient.GetAccessTokenURL(oauth_consumer_key, oauth_consumer_secret, oauth_request_token, oauth_token_secret, oauth_verifier)
         End Function
 
         Public Overrides Function GetRequestTokenURL(oauth_consumer_key As String, oauth_consumer_secret As String) As String
-            Return xw.GetRequestTokenURL(oauth_consumer_key, oauth_consumer_secret)
+            Return oauthClient.GetRequestTokenURL(oauth_consumer_key, oauth_consumer_secret)
         End Function
 
         ''' <summary>
@@ -1114,7 +1114,7 @@ Namespace DataProvider
         End Function
 
         Public Overrides Function GetAccessTokenRedirectURL(oauth_consumer_key As String, request_token As String) As String
-            Return xw.GetAccessTokenRedirectURL(oauth_consumer_key, request_token)
+            Return oauthClient.GetAccessTokenRedirectURL(oauth_consumer_key, request_token)
         End Function
 
         Private Sub webClient_DataStringCompleted(sender As Object, e As DataCompletedEventArgs) Handles webClient.DataStringCompleted
@@ -1138,11 +1138,11 @@ Namespace DataProvider
                     Dim d As Dictionary(Of String, String) = BrokersInternalBase.ParseQuerystring(s)
 
                     ' Success!  Now, store the keys!
-                    Me.xw.oauth_token = d("oauth_token")
-                    Me.xw.oauth_token_secret = d("oauth_token_secret")
+                    Me.oauthClient.oauth_token = d("oauth_token")
+                    Me.oauthClient.oauth_token_secret = d("oauth_token_secret")
 
-                    Me.OAuth_Token = Me.xw.oauth_token
-                    Me.OAuth_Token_Secret = Me.xw.oauth_token_secret
+                    Me.OAuth_Token = Me.oauthClient.oauth_token
+                    Me.OAuth_Token_Secret = Me.oauthClient.oauth_token_secret
 
                 Else
 
