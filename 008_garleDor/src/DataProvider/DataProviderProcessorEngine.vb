@@ -91,7 +91,7 @@ Namespace DataProvider
 
             ' The service list is fixed when the worker starts. Services added to the map later
             ' are not picked up by this loop.
-            Dim ServicesToUse = (From cc In mService.Services Where cc IsNot Nothing AndAlso Not cc.Disabled).ToList
+            Dim ServicesToUse = (From service In mService.Services Where service IsNot Nothing AndAlso Not service.Disabled).ToList
 
             ' With no usable services, the worker ends at once and Content_Completed logs a normal
             ' closing.
@@ -180,13 +180,13 @@ Namespace DataProvider
                     Case ProviderBase.EnumProviderServices.Order_Que
                         ''======================================================================
                         ''This covers orders
-                        Dim GetActiveOrderQue = From cc In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que)
-                                                Where cc.Value.Items.Any(Function(o As Order) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval AndAlso o.IsExecutableLiveSingularOrder AndAlso Not o.HasAnyRealConditions AndAlso (Not o.ProcessAfter.HasValue OrElse o.ProcessAfter.Value <= Now))
+                        Dim GetActiveOrderQue = From accountPool In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que)
+                                                Where accountPool.Value.Items.Any(Function(o As Order) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval AndAlso o.IsExecutableLiveSingularOrder AndAlso Not o.HasAnyRealConditions AndAlso (Not o.ProcessAfter.HasValue OrElse o.ProcessAfter.Value <= Now))
 
                         ' The account pool chosen is the one whose lowest PlacementAttempt, over
                         ' all its items, is smallest. This lets orders that failed less often go
                         ' before retried ones.
-                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of Order).Min(Function(oo As Order) oo.PlacementAttempt)).FirstOrDefault
+                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of Order).Min(Function(queuedOrder As Order) queuedOrder.PlacementAttempt)).FirstOrDefault
 
                         Dim DataAfterWhere As Order = Nothing
 
@@ -196,7 +196,7 @@ Namespace DataProvider
 
                             ' The filter is applied again because Any above only proves the pool
                             ' holds at least one eligible order.
-                            DataAfterWhere = GetPoolByAccount.Value.Items.Where(Function(oo As Order) oo IsNot Nothing AndAlso oo.BrokerID = mBroker.ProviderID AndAlso Not oo.MarkedForRemoval AndAlso oo.IsExecutableLiveSingularOrder AndAlso Not oo.HasAnyRealConditions AndAlso (Not oo.ProcessAfter.HasValue OrElse oo.ProcessAfter.Value <= Now)).OrderBy(Function(oo As Order) oo.PlacementAttempt).FirstOrDefault
+                            DataAfterWhere = GetPoolByAccount.Value.Items.Where(Function(queuedOrder As Order) queuedOrder IsNot Nothing AndAlso queuedOrder.BrokerID = mBroker.ProviderID AndAlso Not queuedOrder.MarkedForRemoval AndAlso queuedOrder.IsExecutableLiveSingularOrder AndAlso Not queuedOrder.HasAnyRealConditions AndAlso (Not queuedOrder.ProcessAfter.HasValue OrElse queuedOrder.ProcessAfter.Value <= Now)).OrderBy(Function(queuedOrder As Order) queuedOrder.PlacementAttempt).FirstOrDefault
 
                         End If
 
@@ -385,16 +385,16 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.Order_Que_Cancel
 
-                        Dim GetActiveOrderQue = From cc In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
-                                                Where cc.Value.Items.Any(Function(o As OrderList) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval)
+                        Dim GetActiveOrderQue = From accountPool In Master.DataManager(DataPoolManager.EnumServicesSubTypes.Order_Que_Cancel)
+                                                Where accountPool.Value.Items.Any(Function(o As OrderList) o IsNot Nothing AndAlso o.BrokerID = mBroker.ProviderID AndAlso Not o.MarkedForRemoval)
 
-                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of OrderList).Min(Function(oo As OrderList) oo.PlacementAttempt)).FirstOrDefault
+                        Dim GetPoolByAccount = GetActiveOrderQue.OrderBy(Function(v) v.Value.Items.Cast(Of OrderList).Min(Function(queuedOrder As OrderList) queuedOrder.PlacementAttempt)).FirstOrDefault
 
                         Dim DataAfterWhere As OrderList = Nothing
 
                         If Not GetPoolByAccount.Value Is Nothing Then
 
-                            DataAfterWhere = GetPoolByAccount.Value.Items.Where(Function(oo As OrderList) oo IsNot Nothing AndAlso oo.BrokerID = mBroker.ProviderID AndAlso Not oo.MarkedForRemoval).OrderBy(Function(oo As OrderList) oo.PlacementAttempt).FirstOrDefault
+                            DataAfterWhere = GetPoolByAccount.Value.Items.Where(Function(queuedOrder As OrderList) queuedOrder IsNot Nothing AndAlso queuedOrder.BrokerID = mBroker.ProviderID AndAlso Not queuedOrder.MarkedForRemoval).OrderBy(Function(queuedOrder As OrderList) queuedOrder.PlacementAttempt).FirstOrDefault
 
                         End If
 
@@ -480,9 +480,9 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.Order_List_Request
 
-                        Dim _GetOPQR = (From oo As OrderListRequest In Master.DataManager.PoolOfOrderListRequest.Items
-                                        Where oo IsNot Nothing AndAlso oo.BrokerID = mBroker.ProviderID AndAlso Not oo.MarkedForRemoval
-                                        Select oo.accountID Distinct).ToList
+                        Dim _GetOPQR = (From request As OrderListRequest In Master.DataManager.PoolOfOrderListRequest.Items
+                                        Where request IsNot Nothing AndAlso request.BrokerID = mBroker.ProviderID AndAlso Not request.MarkedForRemoval
+                                        Select request.accountID Distinct).ToList
 
                         If _GetOPQR.Count > 0 Then
 
@@ -547,12 +547,12 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.SERVICE_PROVIDER_ACCOUNT_BALANCE
 
-                        Dim _GetOPQR = From oo As AccountBalanceRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountBalanceRequest).Items
-                                       Where oo IsNot Nothing AndAlso oo.BrokerID = mBroker.ProviderID AndAlso Not oo.MarkedForRemoval
+                        Dim _GetOPQR = From request As AccountBalanceRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountBalanceRequest).Items
+                                       Where request IsNot Nothing AndAlso request.BrokerID = mBroker.ProviderID AndAlso Not request.MarkedForRemoval
                         Dim _List = _GetOPQR.ToList
 
-                        Dim _Accounts = (From oo As AccountBalanceRequest In _List
-                                         Select oo.accountID).Distinct.ToList
+                        Dim _Accounts = (From request As AccountBalanceRequest In _List
+                                         Select request.accountID).Distinct.ToList
 
 
                         If _Accounts.Count > 0 Then
@@ -566,8 +566,8 @@ Namespace DataProvider
                             _Response = mBroker.RequestAccountBalance(_Accounts(0))
 
                             'Here You can remove it
-                            Dim _Balances As List(Of BaseAbstract) = (From oo In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountBalanceRequest).Items
-                                                                      Where oo IsNot Nothing AndAlso CType(oo, AccountBalanceRequest).accountID = _Accounts(0)).ToList
+                            Dim _Balances As List(Of BaseAbstract) = (From request In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountBalanceRequest).Items
+                                                                      Where request IsNot Nothing AndAlso CType(request, AccountBalanceRequest).accountID = _Accounts(0)).ToList
 
                             ' Requests are marked before the response is checked, so a failed
                             ' balance request is not retried. The filter matches on account ID
@@ -578,11 +578,11 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.SERVICE_PROVIDER_ACCOUNT_POSITION
 
-                        Dim _GetOPQR = From oo As AccountPositionRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountPositionsRequest).Items
-                                       Where oo IsNot Nothing AndAlso oo.BrokerID = mBroker.ProviderID
+                        Dim _GetOPQR = From request As AccountPositionRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.AccountPositionsRequest).Items
+                                       Where request IsNot Nothing AndAlso request.BrokerID = mBroker.ProviderID
                         Dim _List = _GetOPQR.ToList
-                        Dim _Accounts = (From oo As AccountPositionRequest In _List
-                                         Select oo.accountID).Distinct.ToList
+                        Dim _Accounts = (From request As AccountPositionRequest In _List
+                                         Select request.accountID).Distinct.ToList
 
                         If _Accounts.Count > 0 Then
 
@@ -768,7 +768,7 @@ Namespace DataProvider
 
                     Case ProviderBase.EnumProviderServices.SERVICE_PROVIDER_CHARTSREQUEST
 
-                        Dim DataAfterWhere = (From oo As HistQuoteDataBaseRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.ChartsRequest).Items Where oo IsNot Nothing AndAlso Not oo.MarkedForRemoval AndAlso Not oo.IgnoreRequest)
+                        Dim DataAfterWhere = (From request As HistQuoteDataBaseRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.ChartsRequest).Items Where request IsNot Nothing AndAlso Not request.MarkedForRemoval AndAlso Not request.IgnoreRequest)
 
                         If DataAfterWhere.Count > 0 Then
 
@@ -781,7 +781,7 @@ Namespace DataProvider
                             ' Picks the first request that is neither ignored nor marked. The
                             ' DataAfterWhere query is re-evaluated on each use, so the purge above
                             ' is reflected.
-                            Dim FirstQuote As HistQuoteDataBaseRequest = (From oo As HistQuoteDataBaseRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.ChartsRequest).Items Where oo IsNot Nothing AndAlso Not oo.MarkedForRemoval AndAlso Not oo.IgnoreRequest).FirstOrDefault
+                            Dim FirstQuote As HistQuoteDataBaseRequest = (From request As HistQuoteDataBaseRequest In Master.DataManager.Pools(DataPoolManager.EnumServicesSubTypes.ChartsRequest).Items Where request IsNot Nothing AndAlso Not request.MarkedForRemoval AndAlso Not request.IgnoreRequest).FirstOrDefault
 
                             If FirstQuote IsNot Nothing Then
                                 _DataRouter.OriginalRequestObject = FirstQuote.Copy
