@@ -108,18 +108,18 @@ Namespace Core
     ''' There is no order here, so Order is Nothing in the request passed down to the evaluators.
     ''' </summary>
     Public Function GetGlobalConditionStatus(q As Quote, IsEntering As Boolean, ContextRoute As EnumDataSourceRoute) As MarketConditionStatus
-        Dim rr As New MarketConditonRequestArgument(CType(Nothing, Order))
-        With rr
+        Dim request As New MarketConditonRequestArgument(CType(Nothing, Order))
+        With request
             .Quote = q
             .ContextRoute = ContextRoute
             .Items = GetGlobalConditon.Items
             .IsEntering = IsEntering
         End With
-        Return GetConditionStatus(rr)
+        Return GetConditionStatus(request)
     End Function
 
     Public Function GetConditionStatus(c As MarketConditonRequestArgument) As MarketConditionStatus
-        Dim rr As New MarketConditionStatus
+        Dim status As New MarketConditionStatus
         Try
             If c.Items IsNot Nothing AndAlso c.Items.Count > 0 Then
                 Dim bResult As CommonShared.EnumBooleanOperatorTypes
@@ -211,14 +211,14 @@ Namespace Core
                             End If
                         End If
                     End Sub)
-                ' With no eligible items nothing is added, and an empty list leaves rr without
+                ' With no eligible items nothing is added, and an empty list leaves status without
                 ' errors, which counts as passing.
-                ProcessOperatorResult(bResultsProcessing, rr)
+                ProcessOperatorResult(bResultsProcessing, status)
             End If
         Catch ex As Exception
-            rr.Errors.Add("Exception " & ex.Message)
+            status.Errors.Add("Exception " & ex.Message)
         End Try
-        Return rr
+        Return status
     End Function
 
     ''' <summary>
@@ -235,7 +235,7 @@ Namespace Core
             If results.Valid Then
 
 
-                Dim pp As PropertyExtensionOutput = CType(results.DataResult, PropertyExtensionOutput)
+                Dim propertyOutput As PropertyExtensionOutput = CType(results.DataResult, PropertyExtensionOutput)
                 Master.Applications.Strategy.LoadAddinInputObject(SourceStrategy.Input, r.Quote, r)
                 Master.Applications.Strategy.LoadAddinInputObject(TargetStrategy.Input, r.Quote, r)
 
@@ -245,9 +245,9 @@ Namespace Core
                     If TypeOf SourceStrategy.Input Is IDataFormAlternateDataBindingSource Then
                         Dim pc As PropertyExtensionInput = CType(TargetStrategy.Input, PropertyExtensionInput)
                         Dim pstring As String = pc.Target_Property
-                        CType(SourceStrategy.Input, IDataFormAlternateDataBindingSource).SetPropertyValue(pstring, pp.Data.PropertyExtensionValue)
+                        CType(SourceStrategy.Input, IDataFormAlternateDataBindingSource).SetPropertyValue(pstring, propertyOutput.Data.PropertyExtensionValue)
                     Else
-                        CType(SourceStrategy.Input, SuperSubBaseAbstract).SetPropertyByName(CType(TargetStrategy.Input, PropertyExtensionInput).Target_Property, pp.Data.PropertyExtensionValue)
+                        CType(SourceStrategy.Input, SuperSubBaseAbstract).SetPropertyByName(CType(TargetStrategy.Input, PropertyExtensionInput).Target_Property, propertyOutput.Data.PropertyExtensionValue)
                     End If
                 Else
                     results.Errors.Add("Either the target or source input object is null. Target addin's property can't be set.")
@@ -263,7 +263,7 @@ Namespace Core
     Public Function GetConditionStatusDirect(c As MarketCondition, OrderQuote As Quote, ContextRoute As EnumDataSourceRoute,
                                              e As MarketConditonRequestArgument) As MarketConditionStatus
 
-        Dim rr As New MarketConditionStatus
+        Dim status As New MarketConditionStatus
         Try
 
 
@@ -275,9 +275,9 @@ Namespace Core
                 e.ItemGUID = c.ItemGUID
                 Select Case c.ConditionType
                     Case MarketCondition.EnumConditionTypes.ScriptStrategyType
-                        rr = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
+                        status = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
                     Case MarketCondition.EnumConditionTypes.Data_Mining
-                        rr = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
+                        status = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
                     Case MarketCondition.EnumConditionTypes.AddinStrategy
                         If c.HasEnabledConditions Then
                             Dim lPoolOfData As New List(Of DataMiningSource)
@@ -286,28 +286,28 @@ Namespace Core
                             ' on that pool with the flag cleared.
                             e.RequiresDataOutputOnly = True
 
-                            For Each ccs In c.Items
-                                If ccs.IsEnabled Then
+                            For Each child In c.Items
+                                If child.IsEnabled Then
                                     'Run the Check
 
-                                    Dim cr As New MarketConditonRequestArgument(ccs.Items, c.Quote, ContextRoute, e.Order, ccs.ItemGUID)
+                                    Dim cr As New MarketConditonRequestArgument(child.Items, c.Quote, ContextRoute, e.Order, child.ItemGUID)
                                     cr.RequiresDataOutputOnly = True
-                                    Dim mRes As MarketConditionStatus = GetConditionStatusDirect(ccs, c.Quote, ContextRoute, cr)
+                                    Dim mRes As MarketConditionStatus = GetConditionStatusDirect(child, c.Quote, ContextRoute, cr)
                                     Dim dm As New DataMiningSource
                                     dm.DataSource = mRes.DataResult
-                                    dm.Input = ccs.Input
+                                    dm.Input = child.Input
                                     dm.ConditionStatus = mRes
                                     lPoolOfData.Add(dm)
                                 End If
                             Next
 
-                            If Not rr.Errors.Any Then
+                            If Not status.Errors.Any Then
                                 e.ChildData = lPoolOfData
                                 e.RequiresDataOutputOnly = False
-                                rr.Errors.Add(Master.Applications.Strategy.GetConditionResultForTechnical(c, e).Errors)
+                                status.Errors.Add(Master.Applications.Strategy.GetConditionResultForTechnical(c, e).Errors)
                             End If
                         Else
-                            rr.Errors.Add("Data_Mining - No child strategy found")
+                            status.Errors.Add("Data_Mining - No child strategy found")
                         End If
 
                     ' QuoteAbove compares against the condition's own quote, and QuoteBelow
@@ -322,22 +322,22 @@ Namespace Core
                         End Select
 
                         If mMainQuote.IsDataReady Then
-                            rr.Errors.Add(c.GetConditionStatus(mMainQuote).Errors)
+                            status.Errors.Add(c.GetConditionStatus(mMainQuote).Errors)
                         Else
-                            rr.Errors.Add("Quote data is not ready to compare.")
+                            status.Errors.Add("Quote data is not ready to compare.")
                         End If
 
                     Case MarketCondition.EnumConditionTypes.TimeNow
-                        rr.Errors.Add(c.GetConditionStatus(Master.GetCurrentTime(ContextRoute, False)).Errors)
+                        status.Errors.Add(c.GetConditionStatus(Master.GetCurrentTime(ContextRoute, False)).Errors)
                     Case MarketCondition.EnumConditionTypes.NewsLastFound
                         Dim mNews As NewsSource = CType(Master.Applications.News.GetByGUID(c.News.ItemGUID), NewsSource)
                         If mNews IsNot Nothing Then
-                            rr.Errors.Add(c.GetConditionStatus(mNews).Errors)
+                            status.Errors.Add(c.GetConditionStatus(mNews).Errors)
                         Else
-                            rr.Errors.Add("News source was removed.")
+                            status.Errors.Add("News source was removed.")
                         End If
                     Case MarketCondition.EnumConditionTypes.RunScript
-                        rr.Errors.Add(c.GetConditionStatus(c.ScriptCode, Master, e).Errors)
+                        status.Errors.Add(c.GetConditionStatus(c.ScriptCode, Master, e).Errors)
                     Case MarketCondition.EnumConditionTypes.IndicatorTDI,
                          MarketCondition.EnumConditionTypes.IndicatorMACD,
                          MarketCondition.EnumConditionTypes.IndicatorRSI,
@@ -347,16 +347,16 @@ Namespace Core
                          MarketCondition.EnumConditionTypes.FXPowerTrend,
                          MarketCondition.EnumConditionTypes.ATRIndicator,
                          MarketCondition.EnumConditionTypes.NumericConditions
-                        rr = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
+                        status = Master.Applications.Strategy.GetConditionResultForTechnical(c, e)
 
                     Case MarketCondition.EnumConditionTypes.FormulaConditionType
-                        rr.Errors.Add(Master.Applications.Formulas.GetConditionResult(c, OrderQuote, e).Errors)
+                        status.Errors.Add(Master.Applications.Formulas.GetConditionResult(c, OrderQuote, e).Errors)
 
 
                     Case MarketCondition.EnumConditionTypes.PercentageOfTotalChildrenToMeet
                         Dim mTotalChildren As Integer = c.RealChildrenCountNoDeep()
                         If mTotalChildren = 0 Then
-                            rr.Errors.Add(New ErrorsItems("Has no sub strategies to process"))
+                            status.Errors.Add(New ErrorsItems("Has no sub strategies to process"))
                         Else
 
                             Dim rf As New MarketConditionStatus
@@ -377,7 +377,7 @@ Namespace Core
                             mratio = (mTotalChildren - rf.Errors.Count) / mTotalChildren
                             mratio = mratio * 100.0
                             If mratio < c.Probability Then
-                                rr.Errors.Add(New ErrorsItems("Did not meet percentage required"))
+                                status.Errors.Add(New ErrorsItems("Did not meet percentage required"))
                             End If
                         End If
 
@@ -392,24 +392,24 @@ Namespace Core
                 End Select
             End If
         Catch ex As Exception
-            rr.Errors.Add("Exception " & ex.Message)
+            status.Errors.Add("Exception " & ex.Message)
         End Try
 
 
         Try
             ' Children are evaluated only when this node passed and CanCheckChildren allows it.
-            ' Their combined status then replaces rr, including its DataResult.
-            If Not rr.Errors.Any() AndAlso c.HasEnabledConditions AndAlso c.CanCheckChildren(rr) Then
-                rr = GetConditionStatus(
+            ' Their combined status then replaces status, including its DataResult.
+            If Not status.Errors.Any() AndAlso c.HasEnabledConditions AndAlso c.CanCheckChildren(status) Then
+                status = GetConditionStatus(
                                     New MarketConditonRequestArgument(
                                                  c.Items, e.Quote, e.ContextRoute, e.Order, c.ItemGUID))
 
             End If
         Catch ex As Exception
-            rr.Errors.Add("Exception Child" & ex.Message)
+            status.Errors.Add("Exception Child" & ex.Message)
 
         End Try
-        Return rr
+        Return status
     End Function
 
     Private Sub SaveConditions()
