@@ -841,8 +841,8 @@ Namespace DataProvider
                             ' ids=101,202 before encoding.
                             Dim ids As Integer() = SymbolSearches.Select(Function(s As KeyValuePair(Of Quote, Integer)) s.Value).ToList.Distinct.ToArray
 
-                            Dim Joi = String.Join(",", ids)
-                            Dim fmt = FormatSymbol(Joi.Replace("$", ""))
+                            Dim joinedIDs = String.Join(",", ids)
+                            Dim fmt = FormatSymbol(joinedIDs.Replace("$", ""))
 
 
                             id = String.Format(cstm, fmt)
@@ -967,8 +967,8 @@ Namespace DataProvider
                         Dim ids As Integer() = SymbolSearches.Where(Function(p As KeyValuePair(Of Quote, Integer)) startIDs.Contains(p.Key.symbol)) _
                                                              .Select(Function(s As KeyValuePair(Of Quote, Integer)) s.Value).ToList.Distinct.ToArray
 
-                        Dim Joi = String.Join(",", ids)
-                        Dim fmt = FormatSymbol(Joi.Replace("$", ""))
+                        Dim joinedIDs = String.Join(",", ids)
+                        Dim fmt = FormatSymbol(joinedIDs.Replace("$", ""))
 
 
                         id = String.Format(cstm, fmt)
@@ -1057,8 +1057,8 @@ Namespace DataProvider
         Private Function GetOrderDataString(o As Order) As String
 
 
-            Dim Jn As Dictionary(Of String, String)
-            Jn = GetOrderFields(o)
+            Dim orderFields As Dictionary(Of String, String)
+            orderFields = GetOrderFields(o)
 
             Dim SB As Text.StringBuilder
             SB = New Text.StringBuilder
@@ -1067,10 +1067,10 @@ Namespace DataProvider
 
             Dim ctr As Integer = 0
 
-            Jn = FilterDictionary(Jn, "class,symbol,duration,type" + If(o.IsMarketPriceType, "", ",price"))
+            orderFields = FilterDictionary(orderFields, "class,symbol,duration,type" + If(o.IsMarketPriceType, "", ",price"))
 
 
-            SB.Append(CodifyDictionary(Jn))
+            SB.Append(CodifyDictionary(orderFields))
 
             For Each child As Order In o.Orders
 
@@ -1318,23 +1318,23 @@ Namespace DataProvider
 
                 Case DataPoolManager.EnumServicesSubTypes.OptionExpiredatesRequest
 
-                    Dim jouv As OptionChainExpirationDate
+                    Dim loadedExpiration As OptionChainExpirationDate
 
-                    jouv = LoadKnownFields(e, dr, New OptionChainExpirationDate)
+                    loadedExpiration = LoadKnownFields(e, dr, New OptionChainExpirationDate)
 
 
                     Try
                         Dim req = CType(o, OptionChainExpirationDateRequest)
 
-                        jouv.symbol = req.symbol
-                        jouv.IsTempData = req.IsTempData
-                        jouv.DataOwnerKey = req.DataOwnerKey
+                        loadedExpiration.symbol = req.symbol
+                        loadedExpiration.IsTempData = req.IsTempData
+                        loadedExpiration.DataOwnerKey = req.DataOwnerKey
                         req = Nothing
                     Catch
                     End Try
 
 
-                    Return jouv
+                    Return loadedExpiration
 
 
                 Case DataPoolManager.EnumServicesSubTypes.ProductLookupRequest
@@ -1353,32 +1353,32 @@ Namespace DataProvider
 
 
                 Case DataPoolManager.EnumServicesSubTypes.AccountPositionsRequest
-                    Dim jouv As AccountPosition
-                    jouv = LoadKnownFields(e, dr, New AccountPosition)
+                    Dim loadedPosition As AccountPosition
+                    loadedPosition = LoadKnownFields(e, dr, New AccountPosition)
 
 
                     Try
-                        jouv.LoadChildren(e.Element("productId"))
+                        loadedPosition.LoadChildren(e.Element("productId"))
 
                     Catch
 
                     End Try
 
 
-                    Return jouv
+                    Return loadedPosition
 
                 Case DataPoolManager.EnumServicesSubTypes.Quote, DataPoolManager.EnumServicesSubTypes.Quote_Pending_Approval
                     'status=400, message="Invalid Symbol" 
 
-                    Dim jouv As Quote
-                    jouv = New Quote
+                    Dim loadedQuote As Quote
+                    loadedQuote = New Quote
 
                     Try
 
                         ' An invalid symbol is detected by searching the serialized element's
                         ' text. A marked quote skips the "all" section.
-                        jouv.MarkedForRemoval = e.ToString.Contains("<errorMessage>Invalid Symbol</errorMessage>")
-                        With jouv
+                        loadedQuote.MarkedForRemoval = e.ToString.Contains("<errorMessage>Invalid Symbol</errorMessage>")
+                        With loadedQuote
                             If Not .MarkedForRemoval Then
 
                                 .LoadChildren(e.Element("all"))
@@ -1393,7 +1393,7 @@ Namespace DataProvider
                     End Try
 
 
-                    Return jouv
+                    Return loadedQuote
             End Select
             Return Nothing
         End Function
@@ -1427,13 +1427,13 @@ Namespace DataProvider
             If _SupportedServicesMapping Is Nothing Then
 
                 _SupportedServicesMapping = MyBase.GetSupportedServicesMapping()
-                Dim pp As ProviderServicesMap
+                Dim servicesMap As ProviderServicesMap
 
 
-                pp = New ProviderServicesMap
+                servicesMap = New ProviderServicesMap
 
 
-                With pp
+                With servicesMap
                     .Services.Add(New CustomProviderServicesMapDetail(CInt(EnumCustomRequestID.SymbolUpdate).ToString, EnumCustomRequestID.SymbolUpdate))
 
                     .Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.AccountServices))
@@ -1447,12 +1447,12 @@ Namespace DataProvider
 
 
                 End With
-                _SupportedServicesMapping.Add(pp)
+                _SupportedServicesMapping.Add(servicesMap)
 
 
-                pp = New ProviderServicesMap
+                servicesMap = New ProviderServicesMap
 
-                With pp
+                With servicesMap
                     .Services.Add(New ProviderServicesMapDetail(ProviderBase.EnumProviderServices.MarketDataQuote))
 
                     .Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
@@ -1466,13 +1466,13 @@ Namespace DataProvider
 
 
                 End With
-                _SupportedServicesMapping.Add(pp)
+                _SupportedServicesMapping.Add(servicesMap)
 
 
-                pp = New ProviderServicesMap
+                servicesMap = New ProviderServicesMap
 
 
-                With pp
+                With servicesMap
                     .Services.Add(New ProviderServicesMapDetail(ProviderBase.EnumProviderServices.Token_Refresh))
 
                     .RateLimit = TimeSpan.FromMilliseconds(MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.Token_Refresh))
@@ -1481,7 +1481,7 @@ Namespace DataProvider
 
 
                 End With
-                _SupportedServicesMapping.Add(pp)
+                _SupportedServicesMapping.Add(servicesMap)
 
             End If
             Return _SupportedServicesMapping
@@ -1895,14 +1895,14 @@ Namespace DataProvider
         Private Function GetOrderDataString2(o As Order) As String
 
 
-            Dim Jn As Dictionary(Of String, String)
-            Jn = GetOrderFields(o)
+            Dim orderFields As Dictionary(Of String, String)
+            orderFields = GetOrderFields(o)
 
 
             Dim RET As String
             RET = Nothing
             Dim s As String
-            For Each child As KeyValuePair(Of String, String) In Jn
+            For Each child As KeyValuePair(Of String, String) In orderFields
 
                 s = String.Format("{0}:{1}", FormatJsonValue(child.Key), FormatJsonValue(child.Value))
 
