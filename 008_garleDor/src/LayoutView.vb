@@ -152,12 +152,12 @@ Public NotInheritable Class LayoutView
             ws = Nothing
             Return True
         End If
-        For Each ww As gsWindow In _aw
-            If (ww Is Nothing) Then Continue For
-            If (ww.WindowContent Is Nothing) Then Continue For
-            If TypeOf (ww.WindowContent) Is IWindowsSetup AndAlso DirectCast(ww.WindowContent, IWindowsSetup).WindowSetup.ItemGUID = ws.ItemGUID AndAlso (ws.ItemGUID <> Nothing) Then
-                ww.SetTopMost()
-                ww.BringIntoView()
+        For Each existingWindow As gsWindow In _aw
+            If (existingWindow Is Nothing) Then Continue For
+            If (existingWindow.WindowContent Is Nothing) Then Continue For
+            If TypeOf (existingWindow.WindowContent) Is IWindowsSetup AndAlso DirectCast(existingWindow.WindowContent, IWindowsSetup).WindowSetup.ItemGUID = ws.ItemGUID AndAlso (ws.ItemGUID <> Nothing) Then
+                existingWindow.SetTopMost()
+                existingWindow.BringIntoView()
                 ws = Nothing
                 Return False
             End If
