@@ -18,7 +18,7 @@ Public NotInheritable Class CommandLineFunctions
             ' The file is written next to the executing assembly.
             Dim fqpath = New System.IO.FileInfo(x.Location).Directory.FullName & "\garleDorVersion_WPF.XML"
             ' The XML declaration goes first, followed on the next line by the saved version info.
-            Dim Foo = $"<?xml version=""1.0"" encoding=""utf-8"" ?>"
+            Dim fileText = $"<?xml version=""1.0"" encoding=""utf-8"" ?>"
             Dim vi As garleDor.Abstracts.VersionInfo = New garleDor.Abstracts.VersionInfo
             ' Only Version comes from the assembly; the other fields are fixed values.
             vi.Version = x.GetName.Version.ToString
@@ -28,9 +28,9 @@ Public NotInheritable Class CommandLineFunctions
             vi.MarkedForRemoval = "False"
             vi.ItemGUID = "6359abd6-a8cf-422a-9776-8b673b852e36"
             vi.IsDirty = "False"
-            Foo &= vbCrLf & vi.Save.ToString
+            fileText &= vbCrLf & vi.Save.ToString
             If System.IO.File.Exists(fqpath) Then System.IO.File.Delete(fqpath)
-            System.IO.File.WriteAllText(fqpath, Foo)
+            System.IO.File.WriteAllText(fqpath, fileText)
         Catch ex As Exception
             ' Path, delete or write failures are returned here instead of being thrown.
             res.Exception = ex
@@ -78,15 +78,15 @@ Public NotInheritable Class CommandLineFunctions
             If f.Description <> Nothing Then sb.Append(" - " & f.Description & vbCrLf)
         End If
         If method.GetParameters.Count <> 0 Then
-            Dim aa As String : Dim bb As Boolean
+            Dim parameterText As String : Dim notFirst As Boolean
             sb.Append("Parameters - ")
             method.GetParameters.ToList.ForEach(
             Sub(p)
-                aa = $"< {p.Name} - {p.ParameterType.Name} >"
-                ' After the first parameter, bb makes every later one start with a space.
-                If bb = True Then aa = " " & aa
-                bb = True
-                sb.Append(aa)
+                parameterText = $"< {p.Name} - {p.ParameterType.Name} >"
+                ' After the first parameter, notFirst makes every later one start with a space.
+                If notFirst = True Then parameterText = " " & parameterText
+                notFirst = True
+                sb.Append(parameterText)
             End Sub)
         End If
         sb.Append(vbCrLf)
