@@ -141,11 +141,11 @@ Partial Public NotInheritable Class ScriptingMainUI
         Dim script As Scripting.ScriptBase = e.Argument(1)
         Dim param As Object = e.Argument(2)
         Try
-            Dim bb As Response.GenericResponse(Of Object) = Scripting.ScriptingHelper.RunScript(script, param)
-            If bb.Errors.Any Then
+            Dim runResult As Response.GenericResponse(Of Object) = Scripting.ScriptingHelper.RunScript(script, param)
+            If runResult.Errors.Any Then
                 e.Cancel = True
             Else
-                e.Result = bb.Data()
+                e.Result = runResult.Data()
             End If
             ' A run with errors, no result or an exception ends as cancelled.
             If e.Result = Nothing Then e.Cancel = True
