@@ -63,12 +63,12 @@ Namespace Core
                 ' Errors are cleared only after validation passes, so the validation errors above
                 ' are added to any earlier ones.
                 e.Errors.Clear()
-                Dim svp = ScriptingHelper.RunScript(e, {srt})
-                If Enumerable.Any(svp.Errors) Then
-                    e.Errors.Add(svp.Errors)
+                Dim runResult = ScriptingHelper.RunScript(e, {srt})
+                If Enumerable.Any(runResult.Errors) Then
+                    e.Errors.Add(runResult.Errors)
                     e.ReturnValue = False
                 Else
-                    e.ReturnValue = svp.Data
+                    e.ReturnValue = runResult.Data
                 End If
             Catch ex As Exception
                 ' An exception leaves ReturnValue False and adds its message as an error entry.
@@ -121,8 +121,8 @@ Namespace Core
             ' Shows every problem in one message box, one per line.
             If r.HasErrors Then
                 Dim msg As String = Nothing
-                For Each ee In r
-                    msg &= ee.Problem & vbNewLine
+                For Each errorItem In r
+                    msg &= errorItem.Problem & vbNewLine
                 Next
                 MessageBox.Show(msg)
             Else
