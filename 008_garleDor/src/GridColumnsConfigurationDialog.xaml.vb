@@ -12,7 +12,7 @@ Partial Public NotInheritable Class GridColumnsConfigurationDialog : Inherits Wi
         LayoutRoot.Children.Add(sp)
     End Sub
 
-    Private WithEvents cc As IColumnConfigure
+    Private WithEvents columnConfigure As IColumnConfigure
     Private WithEvents c As New ItemInOrOutManager
     Private sp As New StackPanel
 
@@ -31,7 +31,7 @@ Partial Public NotInheritable Class GridColumnsConfigurationDialog : Inherits Wi
     ''' SuperSubBaseAbstract or the CType throws.
     ''' </summary>
     Friend Overloads Sub Show(ByVal g As DataGrid, ByVal q As BaseAbstract, ByVal icc As IColumnConfigure)
-        cc = icc
+        columnConfigure = icc
 
         Me.Title = "Column Manager"
         Me.Width = 400
@@ -60,10 +60,10 @@ Partial Public NotInheritable Class GridColumnsConfigurationDialog : Inherits Wi
     End Sub
 
     ''' <summary>
-    ''' cc is set in Show before any commit can be raised.
+    ''' columnConfigure is set in Show before any commit can be raised.
     ''' </summary>
     Private Sub c_OnSourceChangeCommit(ByVal manager As ItemInOrOutManager) Handles c.OnSourceChangeCommit
-        cc.OnColumnConfigureCommit(manager)
+        columnConfigure.OnColumnConfigureCommit(manager)
 
     End Sub
 

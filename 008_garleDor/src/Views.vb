@@ -181,9 +181,9 @@ Public NotInheritable Class GridManager
         Next
     End Sub
 
-    Public Shared Sub ConfigureGridColumns(ByVal g As DataGrid, ByVal q As BaseAbstract, ByVal cc As garleDor.IColumnConfigure)
-        Dim ff As New GridColumnsConfigurationDialog
-        ff.Show(g, q, cc)
+    Public Shared Sub ConfigureGridColumns(ByVal g As DataGrid, ByVal q As BaseAbstract, ByVal columnConfigure As garleDor.IColumnConfigure)
+        Dim dialog As New GridColumnsConfigurationDialog
+        dialog.Show(g, q, columnConfigure)
 
     End Sub
 
