@@ -214,7 +214,7 @@ Public NotInheritable Class GridManager
         Return l
     End Function
 
-    Public Shared Sub LoadSortInfo(ByVal g As DataGrid, ByVal e As XElement, ByVal ss As SortDescriptionCollection)
+    Public Shared Sub LoadSortInfo(ByVal g As DataGrid, ByVal e As XElement, ByVal sorts As SortDescriptionCollection)
         Try
             Dim ce = e.Element(g.Name & "_SortInfo") : If ce Is Nothing Then Exit Sub
             Dim s As New SortDescription
@@ -225,7 +225,7 @@ Public NotInheritable Class GridManager
                 s.Direction = BaseAbstract.LoadAttributeShared(c, "Direction", 0) : s.PropertyName = BaseAbstract.LoadAttributeShared(c, "PropertyName", "symbol")
                 ' Entries are appended to the given collection, which is not cleared first.
                 ' Loading twice without clearing gives duplicate sorts.
-                ss.Add(s)
+                sorts.Add(s)
             Next
             s = Nothing
             ce = Nothing
@@ -284,10 +284,10 @@ Public NotInheritable Class GridManager
             If Not g Is Nothing AndAlso Not g.ItemsSource Is Nothing Then
                 ' Sorts are saved only when ItemsSource is an ICollectionView. Any other source
                 ' makes the cast throw, the catch swallows it, and an empty element is returned.
-                Dim ss = CType(g.ItemsSource, System.ComponentModel.ICollectionView).SortDescriptions
+                Dim sorts = CType(g.ItemsSource, System.ComponentModel.ICollectionView).SortDescriptions
                 Dim c As XElement
-                If Not ss Is Nothing Then
-                    For Each s In ss
+                If Not sorts Is Nothing Then
+                    For Each s In sorts
                         c = BaseAbstract.CreateNewByName("Sort")
                         ' Direction is written as an integer so that LoadSortInfo can read it back
                         ' with an integer default.
@@ -295,7 +295,7 @@ Public NotInheritable Class GridManager
                         ce.Add(c)
                     Next
                 End If
-                ss = Nothing
+                sorts = Nothing
                 c = Nothing
             End If
         Catch ex As Exception
