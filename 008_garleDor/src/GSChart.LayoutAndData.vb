@@ -45,12 +45,12 @@ Partial Public Class GSChart
     Public Sub LoadLayout(ByVal e As String)
         Try
             ' Any parse or load failure is swallowed, and the current layout stays in place.
-            Dim ee As XDocument = XDocument.Load(New StringReader(e))
+            Dim layoutDocument As XDocument = XDocument.Load(New StringReader(e))
 
-            If ee IsNot Nothing Then
+            If layoutDocument IsNot Nothing Then
                 ' Only the first node of the document is passed on, and it has to be the element
                 ' written by Save.
-                LoadLayout(ee.FirstNode)
+                LoadLayout(layoutDocument.FirstNode)
             End If
 
         Catch ex As Exception
