@@ -159,13 +159,13 @@ Public NotInheritable Class MessagingApplication
     Friend Sub SendTextMessageCompleted(sender As Object, e As TradeDeskWS.SendTextMessageCompletedEventArgs)
 
 
-        Dim _RR = CInt(e.UserState.split("_")(0))
-        Select Case CType(_RR, EnumReturnRoute)
+        Dim _returnRoute = CInt(e.UserState.split("_")(0))
+        Select Case CType(_returnRoute, EnumReturnRoute)
             Case EnumReturnRoute.Alerts
                 ' Only the text between the first and second underscore reaches Alerts. A State
                 ' that contains "_" comes back cut short.
-                Dim _rrc As String = e.UserState.split("_")(1)
-                Master.Applications.Alerts.SendTextMessageCompleted(sender, e, _rrc)
+                Dim _alertKey As String = e.UserState.split("_")(1)
+                Master.Applications.Alerts.SendTextMessageCompleted(sender, e, _alertKey)
         End Select
 
     End Sub
