@@ -205,12 +205,12 @@ Public NotInheritable Class OrderFormSelector
             Dim Cancel As Boolean = False
             RaiseEvent OnCanAddFormType(i, Cancel)
             If Cancel = False Then
-                Dim ii As New ComboBoxItem
-                ii.Content = i.ToString.Replace("_", " ")
+                Dim formItem As New ComboBoxItem
+                formItem.Content = i.ToString.Replace("_", " ")
                 ' The Tag holds the enum's integer value, for example 20 for Hedge_Pro, and is
                 ' read back in FormOptionsList_SelectionChanged.
-                ii.Tag = CInt(i)
-                FormOptionsList.Items.Add(ii)
+                formItem.Tag = CInt(i)
+                FormOptionsList.Items.Add(formItem)
             End If
         Next
 
