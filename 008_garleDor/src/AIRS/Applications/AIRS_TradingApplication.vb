@@ -98,11 +98,11 @@ Namespace AIRS.Applications
 
                         ' Rows are sent one at a time, because the input rows are cleared before
                         ' each answer. Each answer is stored under its row's key.
-                        For Each vv In _data.InputRows
+                        For Each inputRow In _data.InputRows
                             _input.InputRows.Clear()
-                            _input.AddInputRow(vv.Value)
+                            _input.AddInputRow(inputRow.Value)
                             Dim _result = Network.GetAnswer(_input)
-                            _brain_answers.AddAnswersRow(vv.Key, _result.Outputs)
+                            _brain_answers.AddAnswersRow(inputRow.Key, _result.Outputs)
                         Next
                     Else
                         _brain_answers.Errors.Add("Network is not ready.")
