@@ -389,8 +389,8 @@ Public NotInheritable Class DataPoolManager
     ''' </summary>
     Public Sub UnSubscribe(ByVal q As IEnumerable(Of Quote), ByVal Key As String)
 
-        For Each qq As Quote In q
-            PoolOfQuotes.UnSubscribe(qq, Key)
+        For Each subscribedQuote As Quote In q
+            PoolOfQuotes.UnSubscribe(subscribedQuote, Key)
         Next
 
         PoolOfQuotes.RemoveAllUnSubscribed()
