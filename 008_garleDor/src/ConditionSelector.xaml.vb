@@ -66,11 +66,11 @@ Public NotInheritable Class ConditionSelector
 
     Sub OpenDialog()
 
-        Dim cnc As Boolean = False
+        Dim cancel As Boolean = False
         ' Any handler can set the flag to stop the dialog from being created.
-        RaiseEvent OnBeforeSetConditions(cnc) : If cnc Then Return
-        Dim ttle As String = ""
-        RaiseEvent OnSetFormSubTitle(ttle)
+        RaiseEvent OnBeforeSetConditions(cancel) : If cancel Then Return
+        Dim subTitle As String = ""
+        RaiseEvent OnSetFormSubTitle(subTitle)
 
         Dim cnd As New ConditionDialog
         ' Stays an empty element when no state is saved or it fails to parse, so LoadLayout always
@@ -87,7 +87,7 @@ Public NotInheritable Class ConditionSelector
         With cnd
             .MinWidth = 500
             .MinHeight = 400
-            .Title = .Title & If(ttle = Nothing, "", " - " & ttle)
+            .Title = .Title & If(subTitle = Nothing, "", " - " & subTitle)
 
             .Master = MasterHolder.GetMaster
             Try
