@@ -138,13 +138,13 @@ Public NotInheritable Class MenuBuilder
     ''' The Text attribute is required; "-" adds a bare MenuItemEx as a separator.
     ''' </summary>
     Friend Sub LoadMenu(ByVal e As XElement, ByVal lb As UIElement)
-        Dim ssaa As String = e.Attribute("Text").Value
-        If ssaa = "-" Then
+        Dim menuText As String = e.Attribute("Text").Value
+        If menuText = "-" Then
             AddToPanel(lb, New MenuItemEx())
             Return
         End If
         Dim mbr As New MenuItemEx
-        mbr.Title = ssaa
+        mbr.Title = menuText
         If e.Attribute("Command") IsNot Nothing Then mbr.Tag = e.Attribute("Command").Value
         mbr.Cursor = Cursors.Hand
         If e.Attribute("Image") IsNot Nothing Then
