@@ -345,9 +345,9 @@ Partial Public NotInheritable Class Packaged_Order_Form
             ' Otherwise the whole strategy is copied as one. Copies keep later selector edits out
             ' of an order that is already built.
             If myCVS_Conditions(xStrategyKey).Strategy.IsRootSystemType Then
-                For Each xms As garleDor.Abstracts.MarketCondition In myCVS_Conditions(xStrategyKey).Strategy.Items
-                    AddStrategyToOrder(xorder, xStrategyKey, xms.Copy())
-                Next xms
+                For Each childCondition As garleDor.Abstracts.MarketCondition In myCVS_Conditions(xStrategyKey).Strategy.Items
+                    AddStrategyToOrder(xorder, xStrategyKey, childCondition.Copy())
+                Next childCondition
             Else
                 AddStrategyToOrder(xorder, xStrategyKey, myCVS_Conditions(xStrategyKey).Strategy.Copy())
             End If
@@ -396,17 +396,17 @@ Partial Public NotInheritable Class Packaged_Order_Form
     End Sub
 
     Private Sub NewOrder()
-        Dim xgd As New GD
-        OrderPairs.Add(xgd)
+        Dim newOrderPair As New GD
+        OrderPairs.Add(newOrderPair)
         ' The new entry has no saved layout, so LoadOrder leaves the form as it is. NewForm then
         ' clears the form, and only after the previous order has been saved.
-        LoadOrder(xgd)
+        LoadOrder(newOrderPair)
         OrderForm.NewForm()
     End Sub
 
-    Private Sub LoadOrderByGUID(ByVal xGD As String)
+    Private Sub LoadOrderByGUID(ByVal orderGUID As String)
 
-        Dim x As GD = OrderPairs.Where(Function(o) o.Key.ItemGUID = xGD).FirstOrDefault
+        Dim x As GD = OrderPairs.Where(Function(o) o.Key.ItemGUID = orderGUID).FirstOrDefault
         If Not x Is Nothing Then
             LoadOrder(x)
         End If
@@ -423,13 +423,13 @@ Partial Public NotInheritable Class Packaged_Order_Form
         Dim x As XElement = Abstracts.SuperSubBaseAbstract.CreateNewByName("Root")
         OrderForm.SaveLayout(x)
 
-        Dim xGD As GD = OrderPairs.Where(Function(y) y.Key.ItemGUID = SelectedOrder.Key.ItemGUID).FirstOrDefault
+        Dim selectedPair As GD = OrderPairs.Where(Function(y) y.Key.ItemGUID = SelectedOrder.Key.ItemGUID).FirstOrDefault
 
-        If Not xGD Is Nothing Then
-            If Not xGD.Key Is Nothing Then
+        If Not selectedPair Is Nothing Then
+            If Not selectedPair.Key Is Nothing Then
 
-                xGD.Key.CopyFrom(ord)
-                xGD.Value = x
+                selectedPair.Key.CopyFrom(ord)
+                selectedPair.Value = x
             End If
         End If
 
