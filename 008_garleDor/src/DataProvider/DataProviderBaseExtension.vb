@@ -79,13 +79,13 @@ Public MustInherit Class DataProviderBaseExtension
 
         NDR_Processing_Services = 9
     End Enum
-    <NonSerialized()> Dim xp As MasterApplication
+    <NonSerialized()> Dim _Master As MasterApplication
     Protected ReadOnly Property Master As MasterApplication
         Get
             ' The field is not serialized, so after deserialization the master is fetched again on
             ' first use.
-            If xp Is Nothing Then xp = A.MasterHolder.GetMaster
-            Return xp
+            If _Master Is Nothing Then _Master = A.MasterHolder.GetMaster
+            Return _Master
         End Get
     End Property
     Overridable Function GetURLBasedOnSubServiceThread(dr As DataRouter) As String
