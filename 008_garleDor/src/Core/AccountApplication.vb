@@ -117,18 +117,18 @@ Public NotInheritable Class AccountApplication
             Master.DataManager.AppPools.Item(appData).Clear()
             If doc IsNot Nothing Then
                 Dim stored = Master.DataManager.AppPools.Item(appData)
-                Dim bbA As BaseAbstract = Nothing
+                Dim loadedItem As BaseAbstract = Nothing
                 ' Each child element of the root becomes one item of the pool's type.
                 For Each a As XElement In doc.Root.Elements
                     Select Case appData
                         Case DataPoolManager.EnumAppDataContainers.App_Account_Groups
-                            bbA = New AccountGroup()
+                            loadedItem = New AccountGroup()
                         Case DataPoolManager.EnumAppDataContainers.App_Live_Accounts
-                            bbA = New Account()
+                            loadedItem = New Account()
                     End Select
 
-                    DirectCast(bbA, SuperSubBaseAbstract).Load(a)
-                    stored.Add(bbA)
+                    DirectCast(loadedItem, SuperSubBaseAbstract).Load(a)
+                    stored.Add(loadedItem)
                 Next
             End If
             mUnreadStores.Remove(u)
