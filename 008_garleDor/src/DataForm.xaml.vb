@@ -942,10 +942,10 @@ Public NotInheritable Class DataForm
         End If
 
 
-        For Each mm As InputPropertyExtender In t
-            Dim xp = New MenuItemExtended
-            BuildMappingSubMenu(t0, mm, xp, prp)
-            menuItem.Add(xp)
+        For Each childExtender As InputPropertyExtender In t
+            Dim childMenuItem = New MenuItemExtended
+            BuildMappingSubMenu(t0, childExtender, childMenuItem, prp)
+            menuItem.Add(childMenuItem)
         Next
     End Sub
     ''' <summary>
