@@ -436,7 +436,7 @@ Namespace DataProvider
                     objr = ProductLookup(p.company, p.Type.ToString)
                     Return res
                 Case DataContainers.DataPoolManager.EnumServicesSubTypes.OptionChainRequest
-                    Dim ocrrr = CType(dr.Data, OptionChainBase)
+                    Dim requestedChain = CType(dr.Data, OptionChainBase)
 
                     Dim ocr = CType(dr.OriginalRequestObject, OptionChainRequest)
 
@@ -670,29 +670,29 @@ Namespace DataProvider
 
                 _SupportedServicesMapping = MyBase.GetSupportedServicesMapping()
 
-                Dim og As New ProviderServicesMap
-                og.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.Quote_Broker_Based, 1))
-                og.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
-                og.RateLimitIsEditable = False
-                _SupportedServicesMapping.Add(og)
+                Dim servicesMap As New ProviderServicesMap
+                servicesMap.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.Quote_Broker_Based, 1))
+                servicesMap.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
+                servicesMap.RateLimitIsEditable = False
+                _SupportedServicesMapping.Add(servicesMap)
 
-                og = New ProviderServicesMap
-                og.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.OptionChainExpirationDateRequest, 1))
-                og.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
-                og.RateLimitIsEditable = False
-                _SupportedServicesMapping.Add(og)
+                servicesMap = New ProviderServicesMap
+                servicesMap.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.OptionChainExpirationDateRequest, 1))
+                servicesMap.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
+                servicesMap.RateLimitIsEditable = False
+                _SupportedServicesMapping.Add(servicesMap)
 
-                og = New ProviderServicesMap
-                og.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.OptionChainRequest, 1))
-                og.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
-                og.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
-                og.RateLimitIsEditable = False
-                _SupportedServicesMapping.Add(og)
+                servicesMap = New ProviderServicesMap
+                servicesMap.Services.Add(New ProviderServicesMapDetail(Provider.ProviderBase.EnumProviderServices.OptionChainRequest, 1))
+                servicesMap.Services.Last.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimit = New TimeSpan(0, 0, 0, 0, MinRequestTime(DataProviderBaseExtension.EnumServicesTypes.MarketDataServices))
+                servicesMap.RateLimitMin = New TimeSpan(0, 0, 0, 0, 1)
+                servicesMap.RateLimitIsEditable = False
+                _SupportedServicesMapping.Add(servicesMap)
 
                 For Each es In _SupportedServicesMapping
                     es.Services.Where(Function(s) s.Service = Provider.ProviderBase.EnumProviderServices.Quote_Delayed).ToList.ForEach(Sub(s) es.Services.Remove(s))
