@@ -656,7 +656,7 @@ Public NotInheritable Class TradierDataProvider
         Return GetURLBasedOnSubService(dr, APIHost)
     End Function
     Public Overloads Function GetURLBasedOnSubService(dr As DataRouter, HostURL As String) As OrderProcessParameters
-        Dim postie As Boolean = False
+        Dim isPost As Boolean = False
         Dim url As String = Nothing
         Dim p As New OrderProcessParameters()
 
@@ -681,7 +681,7 @@ Public NotInheritable Class TradierDataProvider
             Case EnumServicesSubTypes.Order_Que
                 ' For placement the account ID is the first element of the router's data.
                 url = String.Format("/v1/accounts/{0}/orders", dr.Data(0))
-                postie = True
+                isPost = True
             Case EnumServicesSubTypes.AccountList
                 url = "/v1/user/profile"
             Case EnumServicesSubTypes.OrderListRequest
@@ -707,7 +707,7 @@ Public NotInheritable Class TradierDataProvider
         Dim op As OrderProcessParameters
         ' POST requests are always signed against APIHost. Only GET requests use the host passed
         ' in.
-        If postie Then
+        If isPost Then
             op = SignPostURL(url)
         Else
             op = SignURLWithhost(url, HostURL)
@@ -874,7 +874,7 @@ Public NotInheritable Class TradierDataProvider
 
         Try
             Dim m As New Net.WebHeaderCollection
-            Dim httpp As OrderProcessParameters = Nothing
+            Dim signedRequest As OrderProcessParameters = Nothing
 
             Select Case servicesubtypes
 
@@ -890,30 +890,30 @@ Public NotInheritable Class TradierDataProvider
                                 ' signing, but only when the order asks for a current quote.
                                 DirectCast(ord.Quote, SuperSubBaseAbstract).CopyFrom(Master.DataManager.GetQuoteOrAdd(ord.Quote))
                             End If
-                            httpp = PlaceOrder(ord)
+                            signedRequest = PlaceOrder(ord)
                             ord = Nothing
                         Case EnumServicesSubTypes.Order_Que_Cancel
                             Dim ord = CType(dr.Data, OrderBase)
                             'change the quote with updated current one. We need to re-run the request again or we end up requesting the cached quote
                             DirectCast(ord.Quote, SuperSubBaseAbstract).CopyFrom(Master.DataManager.GetQuoteOrAdd(ord.Quote))
-                            httpp = CancelOrder(ord)
+                            signedRequest = CancelOrder(ord)
                             ord = Nothing
                     End Select
 
 
-                    If httpp IsNot Nothing Then
-                        If httpp.URL <> Nothing Then
+                    If signedRequest IsNot Nothing Then
+                        If signedRequest.URL <> Nothing Then
                             Dim reply As DataCompletedEventArgs
                             Dim b As New DataPostArguments
                             With b
                                 ' The URL is split at "?": the left part is the target URI and the
                                 ' right part becomes the form body. For a GET-style URL without
                                 ' "?" the body stays empty.
-                                .URL = If(httpp.URL.Contains("?"), New Uri(httpp.URL.Split("?"c)(0)), New Uri(httpp.URL))
+                                .URL = If(signedRequest.URL.Contains("?"), New Uri(signedRequest.URL.Split("?"c)(0)), New Uri(signedRequest.URL))
                                 'create the Data part as needed
-                                If httpp.URL.Contains("?") Then .Data = httpp.URL.Split("?"c)(1).ToString
-                                .HttpMethod = httpp.Method
-                                .Header = httpp.Headers
+                                If signedRequest.URL.Contains("?") Then .Data = signedRequest.URL.Split("?"c)(1).ToString
+                                .HttpMethod = signedRequest.Method
+                                .Header = signedRequest.Headers
                                 .ContentType = "application/x-www-form-urlencoded"
                                 .UseWebclient = False
 
@@ -923,7 +923,7 @@ Public NotInheritable Class TradierDataProvider
                             b.Header = Nothing
                             ' Headers are cleared once the synchronous upload has returned, so the
                             ' token is not kept on these parameters.
-                            httpp.Headers.Clear()
+                            signedRequest.Headers.Clear()
                             If reply IsNot Nothing Then Fullresponse = reply.Result
                             b = Nothing
                             reply = Nothing
@@ -935,16 +935,16 @@ Public NotInheritable Class TradierDataProvider
                     Try
 
                         dr.DataRouterType = garleDor.Data.DataContainers.DataRouter.EnumDataRouterType.CallBack
-                        httpp = GetURLBasedOnSubService(dr)
-                        If httpp IsNot Nothing Then
-                            If httpp.URL <> Nothing Then
+                        signedRequest = GetURLBasedOnSubService(dr)
+                        If signedRequest IsNot Nothing Then
+                            If signedRequest.URL <> Nothing Then
                                 Select Case servicesubtypes
                                     Case EnumServicesSubTypes.Order_Que_Delete
                                         ' Delete requests are fetched without the signed headers.
-                                        Fullresponse = w.GetStringSync(New Uri(httpp.URL)).Result
+                                        Fullresponse = w.GetStringSync(New Uri(signedRequest.URL)).Result
                                     Case Else
 
-                                        Dim reply As DataCompletedEventArgs = w.GetStringSyncUsingRequest(New Uri(httpp.URL), Nothing, httpp.Headers)
+                                        Dim reply As DataCompletedEventArgs = w.GetStringSyncUsingRequest(New Uri(signedRequest.URL), Nothing, signedRequest.Headers)
                                         If reply IsNot Nothing Then Fullresponse = reply.Result
                                         reply = Nothing
 
@@ -956,7 +956,7 @@ Public NotInheritable Class TradierDataProvider
 
             End Select
 
-            httpp = Nothing
+            signedRequest = Nothing
             w.Dispose()
             Try
                 ' Only non-empty response text is processed. Exceptions from processing are
