@@ -123,12 +123,12 @@ Partial Public NotInheritable Class WorkSpace : Inherits UserControl : Implement
     ''' <summary>
     ''' Every child goes through ToolSet.Dispose before the container is emptied.
     ''' </summary>
-    Private Sub DestroyGridWorkspaceChild(ByVal gwle As Grid)
-        If gwle.Children.Count > 0 Then
-            For Each obj In gwle.Children
+    Private Sub DestroyGridWorkspaceChild(ByVal container As Grid)
+        If container.Children.Count > 0 Then
+            For Each obj In container.Children
                 ToolSet.Dispose(obj)
             Next
-            gwle.Children.Clear()
+            container.Children.Clear()
         End If
     End Sub
 
