@@ -719,9 +719,9 @@ Partial Public NotInheritable Class ConditionForm_Advanced
 
 
     Private Sub mnMoreActions_OnItemClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim mnITX As MenuItemExtended = CType(sender, MenuItemExtended)
+        Dim clickedItem As MenuItemExtended = CType(sender, MenuItemExtended)
         Try
-            Dim m As System.Reflection.MethodInfo = Me.GetType().GetMethod(CStr(mnITX.Tag))
+            Dim m As System.Reflection.MethodInfo = Me.GetType().GetMethod(CStr(clickedItem.Tag))
             If Not m Is Nothing Then m.Invoke(Me, Nothing)
 
         Catch ex As Exception
