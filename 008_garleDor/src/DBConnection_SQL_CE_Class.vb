@@ -160,18 +160,18 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
 
         'The 'Tables' collection has the table name and if it's visible.
         'If the number of rows equals one, then we've found our table name
-        Dim Tesult As Boolean
+        Dim tableFound As Boolean
         ' Any matching row counts as found.
         If dt.Rows.Count = 0 Then
-            Tesult = False
+            tableFound = False
         Else
-            Tesult = True
+            tableFound = True
 
         End If
         dt.Dispose()
         ConSQL15.Close()
         ConSQL15.Dispose()
-        Return Tesult
+        Return tableFound
 
     End Function
 
