@@ -725,13 +725,13 @@ Public NotInheritable Class BackTestApplication
 
         If RealQuotes.Count > 0 Then
             Master.DataManager.PoolOfQuotes.CopyFrom(RealQuotes)
-            Master.DataManager.PoolOfQuotes.Items.ForEach(Sub(qq As Quote)
+            Master.DataManager.PoolOfQuotes.Items.ForEach(Sub(poolQuote As Quote)
                                                               Try
                                                                   ' A quote with no real match throws here and is
                                                                   ' skipped by the Catch, keeping its old MinTick and
                                                                   ' Multiplier.
-                                                                  Dim MasterQuote As Quote = CType(RealQuotes.FirstOrDefault(Function(p) p.IsTheSame(qq)), Quote)
-                                                                  With qq
+                                                                  Dim MasterQuote As Quote = CType(RealQuotes.FirstOrDefault(Function(p) p.IsTheSame(poolQuote)), Quote)
+                                                                  With poolQuote
                                                                       .MinTick = MasterQuote.MinTick
                                                                       .Multiplier = MasterQuote.Multiplier
                                                                   End With
