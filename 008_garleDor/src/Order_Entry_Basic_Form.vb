@@ -649,9 +649,9 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
     Private Sub AddDefaultConditions(setting As Dictionary(Of String, MarketConditionSettingReference)) Handles ConditionSelector1.OnSetConditions
         ' "Order" and "Cancel" always get a slot, with an empty strategy if none was set, so the
         ' selector receives both.
-        Dim sde As String() = "Order,Cancel".Split(","c)
+        Dim conditionKeys As String() = "Order,Cancel".Split(","c)
 
-        For Each m As String In sde
+        For Each m As String In conditionKeys
             If Not _ConditionSettings.Keys.Contains(m) Then
                 _ConditionSettings.Add(m, New MarketConditionSettingReference(m, m, Nothing))
 
@@ -659,7 +659,7 @@ Partial Public NotInheritable Class Order_Entry_Basic_Form
 
         Next
 
-        For Each m As String In sde
+        For Each m As String In conditionKeys
             ' The caller gets copies, so edits in the selector do not change the stored settings.
             ' A dictionary that already holds either key makes Add throw.
             setting.Add(m, If(_ConditionSettings(m) Is Nothing, Nothing, _ConditionSettings(m).Copy))
