@@ -188,7 +188,7 @@ Namespace DataProvider
 
         Private Sub processOptionChain(x As XElement, base As OptionChain)
             processOptionChainSuperBase(x, base)
-            Dim CC As Decimal
+            Dim change As Decimal
             With base
                 .strikePrice = XMLStringValue(x, "strike", 0)
                 ' The comparison is case-sensitive against "Call". A missing field falls back to
@@ -199,10 +199,10 @@ Namespace DataProvider
                 .totalVolume = XMLStringValue(x, "volume", 0)
                 .openInterest = XMLStringValue(x, "openinterest", 0)
                 .lastTrade = XMLStringValue(x, "lastprice", 0)
-                CC = XMLStringValue(x, "change", 0)
+                change = XMLStringValue(x, "change", 0)
                 ' Previous close is derived from the last trade and the change. Example: last 2.50
                 ' and change 0.30 give prevClose 2.20.
-                .prevClose = .lastTrade - CC
+                .prevClose = .lastTrade - change
 
             End With
         End Sub
@@ -1038,10 +1038,10 @@ Namespace DataProvider
         ''' Joins pairs as key=value with "&amp;" and no encoding. Example: a=1 and b=2 give
         ''' "a=1&amp;b=2". An empty dictionary gives Nothing.
         ''' </summary>
-        Private Function CodifyDictionary(DD As Dictionary(Of String, String)) As String
+        Private Function CodifyDictionary(fields As Dictionary(Of String, String)) As String
             Dim RET As String = Nothing
             Dim str As String = Nothing
-            For Each pair As KeyValuePair(Of String, String) In DD
+            For Each pair As KeyValuePair(Of String, String) In fields
 
                 str = pair.Key + "=" + pair.Value
                 If RET = Nothing Then
