@@ -326,9 +326,9 @@ Public NotInheritable Class IOApplication
         Dim FileName As String = String.Format("garleDor_DEBUG_{1}_{0}.xml", c, Title.Replace(" ", "_"))
 
         Dim s As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
-        Dim DD As Addin.AddInSystemInfoApplication.EnumSubDirectory = Addin.AddInSystemInfoApplication.EnumSubDirectory.DEBUG
-        Dim t As String = GetSubDirectory(DD)
-        Dim fname As String = GetSubDirectory(DD) & FileName
+        Dim debugFolder As Addin.AddInSystemInfoApplication.EnumSubDirectory = Addin.AddInSystemInfoApplication.EnumSubDirectory.DEBUG
+        Dim t As String = GetSubDirectory(debugFolder)
+        Dim fname As String = GetSubDirectory(debugFolder) & FileName
         Dim d As New XDocument()
 
         If s.FileExists(fname) Then
@@ -353,7 +353,7 @@ Public NotInheritable Class IOApplication
         Message = Message.Replace(Master.PrimaryProvider.OAuth_Token, "PRIVATE")
         Message = Message.Replace(Master.PrimaryProvider.OAuth_Token_Secret, "PRIVATE")
         Message = Message.Replace(Master.PrimaryProvider.OAuth_Verifier, "PRIVATE")
-        SaveStore(FileName, DD, Message)
+        SaveStore(FileName, debugFolder, Message)
         ' With the default limit of 100, the call made when 100 debug files already exist turns
         ' debug mode off on the master.
         If AutoShutDown Then
