@@ -51,9 +51,9 @@ Public NotInheritable Class PriceTowerPricePoints
         'no need to save other non order price points. should be added as needed.
         Dim root = MyBase.Save
         ' Only fully valid orders are written, so a Save then Load drops every other point.
-        For Each pp In Items
-            If pp.IsFullyValidOrder Then
-                root.Add(pp.Save)
+        For Each pricePoint In Items
+            If pricePoint.IsFullyValidOrder Then
+                root.Add(pricePoint.Save)
             End If
         Next
 
