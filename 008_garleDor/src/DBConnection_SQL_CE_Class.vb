@@ -190,17 +190,17 @@ Public NotInheritable Class DBConnection_SQL_CE_Class
 
         Dim i As Integer = dbTable.Columns.IndexOf(fldName)
 
-        Dim Tesult As Boolean
+        Dim fieldFound As Boolean
         If i = -1 Then
-            Tesult = False
+            fieldFound = False
         Else
-            Tesult = True
+            fieldFound = True
 
         End If
         dbTable.Dispose()
         ConSQL15.Close()
         ConSQL15.Dispose()
-        Return Tesult
+        Return fieldFound
         End Using
 
     End Function
