@@ -163,8 +163,8 @@ Namespace Core
                             If CanRun AndAlso x.Items.Any(Function(a As MarketCondition) a.ConditionType = MarketCondition.EnumConditionTypes.Data_Mining) Then
                                 lLinkStrategyResults = New List(Of BasicResponse)
                                 x.Items.Where(Function(a As MarketCondition) a.ConditionType = MarketCondition.EnumConditionTypes.Data_Mining).ToList.ForEach(
-                                Sub(newsly As MarketCondition)
-                                    lLinkStrategyResults.Add(ApplyActions(c, x, newsly))
+                                Sub(linkedCondition As MarketCondition)
+                                    lLinkStrategyResults.Add(ApplyActions(c, x, linkedCondition))
 
                                 End Sub)
 
