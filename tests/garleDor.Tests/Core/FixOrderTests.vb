@@ -2,8 +2,9 @@ Imports A
 Imports garleDor.Abstracts
 Imports Xunit
 
-' FIX order conversion (A.FixOrderConverter with the FIX messages FixOrder/FixInstrument/FixOrderQuantity): what the program
-' sends a FIXML broker and how it reads the broker's orders back (TradeKING's order list).
+' FIX order conversion (A.FixOrderConverter with the FIX messages FixOrder/FixInstrument/
+' FixOrderQuantity): what the program sends a FIXML broker and how it reads the broker's orders back
+' (TradeKING's order list).
 Public Class FixOrderTests
     <Fact>
     Public Sub ABuyToCloseOptionOrderIsSentAsABuyWithItsAccountTypeAndContract()
