@@ -2292,6 +2292,7 @@ Public NotInheritable Class BackTestApplication
         Dim b As New BackTest
         If Master.Applications.IO.Import(b) = True Then
             b.ReIssueGUID()
+            Master.Applications.Database.SaveObject(Me.DBName, b, Me.DBPassword)
             LoadBackTest(b)
         End If
 
