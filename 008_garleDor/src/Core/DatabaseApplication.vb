@@ -94,6 +94,7 @@ Namespace Core
                 ' values.
                 .DBType = CType(Me._DBType, DBConnection_SQL_CE_Class.EnumDataProviderType)
                 .DBLocation = e.dblocation
+                .DBPwd = e.password
                 .SQL = e.sql
 
                 Return s.ExecuteDB()
