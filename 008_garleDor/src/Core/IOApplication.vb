@@ -346,13 +346,14 @@ Public NotInheritable Class IOApplication
         End If
 
         ' The text saved to disk gets a timestamp header. Each OAuth value of the primary provider
-        ' is replaced with "PRIVATE" before the write, so credentials are masked in the file.
+        ' that is set is replaced with "PRIVATE" before the write, so credentials are masked in the
+        ' file; an unset one (Nothing or empty) has nothing to mask and String.Replace would throw.
         Message = Now.ToString & vbNewLine & vbNewLine & Message
-        Message = Message.Replace(Master.PrimaryProvider.OAuth_Consumer_Secret, "PRIVATE")
-        Message = Message.Replace(Master.PrimaryProvider.OAuth_Consumer_Key, "PRIVATE")
-        Message = Message.Replace(Master.PrimaryProvider.OAuth_Token, "PRIVATE")
-        Message = Message.Replace(Master.PrimaryProvider.OAuth_Token_Secret, "PRIVATE")
-        Message = Message.Replace(Master.PrimaryProvider.OAuth_Verifier, "PRIVATE")
+        If Master.PrimaryProvider.OAuth_Consumer_Secret <> Nothing Then Message = Message.Replace(Master.PrimaryProvider.OAuth_Consumer_Secret, "PRIVATE")
+        If Master.PrimaryProvider.OAuth_Consumer_Key <> Nothing Then Message = Message.Replace(Master.PrimaryProvider.OAuth_Consumer_Key, "PRIVATE")
+        If Master.PrimaryProvider.OAuth_Token <> Nothing Then Message = Message.Replace(Master.PrimaryProvider.OAuth_Token, "PRIVATE")
+        If Master.PrimaryProvider.OAuth_Token_Secret <> Nothing Then Message = Message.Replace(Master.PrimaryProvider.OAuth_Token_Secret, "PRIVATE")
+        If Master.PrimaryProvider.OAuth_Verifier <> Nothing Then Message = Message.Replace(Master.PrimaryProvider.OAuth_Verifier, "PRIVATE")
         SaveStore(FileName, debugFolder, Message)
         ' With the default limit of 100, the call made when 100 debug files already exist turns
         ' debug mode off on the master.
