@@ -92,7 +92,7 @@ Public Class FinScanInput
     <FinScanCriteriaCategory(EnumCriteriaGroupType.Technical), GeneratesCustomListOnDataFormAttribute()> Public Property Pattern As EnumPattern = EnumPattern.enum_tzxqa_f_xx_ta_pattern__tzxo_Any
     <GeneratesCustomListOnDataFormAttribute(), FinScanCriteriaCategory(EnumCriteriaGroupType.Technical)> Public Property Candles As EnumCandles = EnumCandles.enum_tzxqa_f_xx_ta_candlestick__tzxo_Any
     <FinScanCriteriaCategory(EnumCriteriaGroupType.Technical), GeneratesCustomListOnDataFormAttribute()> Public Property Beta As EnumBeta = EnumBeta.enum_tzxqa_f_xx_ta_beta__tzxo_Any
-    <FinScanCriteriaCategory(EnumCriteriaGroupType.Technical), GeneratesCustomListOnDataFormAttribute()> Public Property ATR As EnumATR = EnumATR.enum_tzxqa_f_xx_ta_beta__tzxo_Any
+    <FinScanCriteriaCategory(EnumCriteriaGroupType.Technical), GeneratesCustomListOnDataFormAttribute()> Public Property ATR As EnumATR = EnumATR.enum_tzxqa_f_xx_ta_averagetruerange__tzxo_Any
 
     ''' <summary>
     ''' Members without explicit values run 0, 1, 2, ... in declaration order. The zero member has
@@ -766,31 +766,31 @@ Public Class FinScanInput
 
     End Enum
     Public Enum EnumATR
-        enum_tzxqa_f_xx_ta_beta__tzxo_Any
-        enum_tzxqa_f_xx_ta_beta_o0decimal25_tzxo_Over_0decimal25
-        enum_tzxqa_f_xx_ta_beta_o0decimal5_tzxo_Over_0decimal5
-        enum_tzxqa_f_xx_ta_beta_o0decimal75_tzxo_Over_0decimal75
-        enum_tzxqa_f_xx_ta_beta_o1_tzxo_Over_1
-        enum_tzxqa_f_xx_ta_beta_o1decimal5_tzxo_Over_1decimal5
-        enum_tzxqa_f_xx_ta_beta_o2_tzxo_Over_2
-        enum_tzxqa_f_xx_ta_beta_o2decimal5_tzxo_Over_2decimal5
-        enum_tzxqa_f_xx_ta_beta_o3_tzxo_Over_3
-        enum_tzxqa_f_xx_ta_beta_o3decimal5_tzxo_Over_3decimal5
-        enum_tzxqa_f_xx_ta_beta_o4_tzxo_Over_4
-        enum_tzxqa_f_xx_ta_beta_o4decimal5_tzxo_Over_4decimal5
-        enum_tzxqa_f_xx_ta_beta_o5_tzxo_Over_5
-        enum_tzxqa_f_xx_ta_beta_u0decimal25_tzxo_Under_0decimal25
-        enum_tzxqa_f_xx_ta_beta_u0decimal5_tzxo_Under_0decimal5
-        enum_tzxqa_f_xx_ta_beta_u0decimal75_tzxo_Under_0decimal75
-        enum_tzxqa_f_xx_ta_beta_u1_tzxo_Under_1
-        enum_tzxqa_f_xx_ta_beta_u1decimal5_tzxo_Under_1decimal5
-        enum_tzxqa_f_xx_ta_beta_u2_tzxo_Under_2
-        enum_tzxqa_f_xx_ta_beta_u2decimal5_tzxo_Under_2decimal5
-        enum_tzxqa_f_xx_ta_beta_u3_tzxo_Under_3
-        enum_tzxqa_f_xx_ta_beta_u3decimal5_tzxo_Under_3decimal5
-        enum_tzxqa_f_xx_ta_beta_u4_tzxo_Under_4
-        enum_tzxqa_f_xx_ta_beta_u4decimal5_tzxo_Under_4decimal5
-        enum_tzxqa_f_xx_ta_beta_u5_tzxo_Under_5
+        enum_tzxqa_f_xx_ta_averagetruerange__tzxo_Any
+        enum_tzxqa_f_xx_ta_averagetruerange_o0decimal25_tzxo_Over_0decimal25
+        enum_tzxqa_f_xx_ta_averagetruerange_o0decimal5_tzxo_Over_0decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_o0decimal75_tzxo_Over_0decimal75
+        enum_tzxqa_f_xx_ta_averagetruerange_o1_tzxo_Over_1
+        enum_tzxqa_f_xx_ta_averagetruerange_o1decimal5_tzxo_Over_1decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_o2_tzxo_Over_2
+        enum_tzxqa_f_xx_ta_averagetruerange_o2decimal5_tzxo_Over_2decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_o3_tzxo_Over_3
+        enum_tzxqa_f_xx_ta_averagetruerange_o3decimal5_tzxo_Over_3decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_o4_tzxo_Over_4
+        enum_tzxqa_f_xx_ta_averagetruerange_o4decimal5_tzxo_Over_4decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_o5_tzxo_Over_5
+        enum_tzxqa_f_xx_ta_averagetruerange_u0decimal25_tzxo_Under_0decimal25
+        enum_tzxqa_f_xx_ta_averagetruerange_u0decimal5_tzxo_Under_0decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_u0decimal75_tzxo_Under_0decimal75
+        enum_tzxqa_f_xx_ta_averagetruerange_u1_tzxo_Under_1
+        enum_tzxqa_f_xx_ta_averagetruerange_u1decimal5_tzxo_Under_1decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_u2_tzxo_Under_2
+        enum_tzxqa_f_xx_ta_averagetruerange_u2decimal5_tzxo_Under_2decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_u3_tzxo_Under_3
+        enum_tzxqa_f_xx_ta_averagetruerange_u3decimal5_tzxo_Under_3decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_u4_tzxo_Under_4
+        enum_tzxqa_f_xx_ta_averagetruerange_u4decimal5_tzxo_Under_4decimal5
+        enum_tzxqa_f_xx_ta_averagetruerange_u5_tzxo_Under_5
 
     End Enum
     Public Enum EnumAverageVolume
