@@ -116,7 +116,7 @@ End Class
         End If
 
         Dim DataChain As HistoricalDataPointChain = MyBase.AddinConnection.Data.OHLC(e)
-        Dim TempList As New List(Of Double)
+        Dim TempList As New HistoricalDataPointChain
         Dim Current As HistoricalDataPoint
         Dim Previous As HistoricalDataPoint
 
@@ -133,13 +133,16 @@ End Class
                     Previous = DataChain.Data(I - 1)
                     Current = DataChain.Data(I)
 
-                    TempList.Add(DataHelper.GetMomentumResult(Previous, e.Compare_Type, Current, e.Compare_Type).Momentum)
+                    ' Each momentum value becomes a bar of that value dated at its candle, as in
+                    ' MACD, so the average below is taken over momentum and not over prices.
+                    Dim Momentum = DataHelper.GetMomentumResult(Previous, e.Compare_Type, Current, e.Compare_Type).Momentum
+                    TempList.Add(New HistoricalDataPoint(Momentum, Momentum, Momentum, Momentum, 0, Current.Date))
 
                 Next
 
-                If TempList.Count > 0 Then
+                If TempList.Data.Count > 0 Then
 
-                    Dim MovingAverageLine As TechnicalOutput = DataHelper.GetMovingAverageLine(e, DataChain, e.Moving_Average_Type)
+                    Dim MovingAverageLine As TechnicalOutput = DataHelper.GetMovingAverageLine(e, TempList, e.Moving_Average_Type)
 
                     If Not MovingAverageLine.Data.Any Then
                         Results.Errors.Add("No data")
