@@ -125,7 +125,8 @@ Public NotInheritable Class Occurrences
         End If
         Dim firstItem = filteredData.FirstOrDefault
         Dim matches As List(Of Date) = New List(Of Date)
-        If e.Window_Offset >= firstItem.Count - 1 Then
+        ' An offset reaching back past the whole span of the events leaves no event in any window.
+        If Not firstItem.Any OrElse Abstracts.CommonShared.ToMinutes(e.Window_Units, e.Window_Offset) > (firstItem.Max - firstItem.Min).TotalMinutes Then
             buffer.Errors.Add("No Data to examine")
             Return buffer
         End If
