@@ -86,7 +86,7 @@ Public Class OrderPlacementDistributedInput
 
         Stop_Limit_From_Custom_Price = 30
         Limit_From_Custom_Price = 31
-        Stop_From_Custom_Price = 31
+        Stop_From_Custom_Price = 32
     End Enum
 
     Enum EnumIfMarketPriceAction

@@ -2,7 +2,7 @@ Imports garleDor
 Imports garleDor.Addin
 Imports Xunit
 
-' 007's occurrences data miner, through the add-in pack's own code.
+' 007's occurrences data miner and order distribution input, through the add-in pack's own code.
 Public Class AddinTimeAndRuleMendsTests
 
     ' Five buy signals five minutes apart (10:00 to 10:20) as the one child of a data miner.
@@ -23,6 +23,17 @@ Public Class AddinTimeAndRuleMendsTests
         Dim r = New Occurrences().GetData(FiveSignals())
         Assert.False(r.Errors.HasErrors)
         Assert.Equal({15, 20}, r.Data.Select(Function(d) d.Date.Minute))
+    End Sub
+
+    ' Settings store the style's number; the stop and the limit custom-price styles each load back as themselves.
+    <Fact>
+    Public Sub StopAndLimitCustomPriceStylesLoadBackApart()
+        For Each name In {"Stop_From_Custom_Price", "Limit_From_Custom_Price"}
+            Dim style = CType([Enum].Parse(GetType(OrderPlacementDistributedInput.EnumPriceActionTypeStyle), name), OrderPlacementDistributedInput.EnumPriceActionTypeStyle)
+            Dim loaded As New OrderPlacementDistributedInput
+            loaded.Load(New OrderPlacementDistributedInput With {.Price_Action_Type_Style = style}.Save)
+            Assert.Equal(name, loaded.Price_Action_Type_Style.ToString)
+        Next
     End Sub
 
 End Class
