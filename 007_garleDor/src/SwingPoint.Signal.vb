@@ -53,10 +53,10 @@ Public NotInheritable Class SwingPointSignal
         For k = 0 To _count - 1 Step 1
 
             _current = _data.Data(k)
-            ' CInt(True) is -1 in Visual Basic. The directional rule therefore maps to the
-            ' search-type member with value -1, and False maps to value 0.
+            ' The directional rule maps to the complex pattern search, and False to the simple
+            ' 3-point pattern.
             Dim _pivot_result As SwingPointResult = IsPivot(_data.Data, k, _
-                                                            CType(CInt(e.Enforce_Directional_Rule), SwingPoint.EnumSwingPointSearchType))
+                                                            If(e.Enforce_Directional_Rule, SwingPoint.EnumSwingPointSearchType.Complex_Patterns, SwingPoint.EnumSwingPointSearchType.Simple_3_Point_Pattern))
             ' Converted to Decimal to match the Decimal distance settings and pivot prices.
             Dim _compare_price As Decimal = CDec(_current.Close)
             If _pivot_result.IsPivot Then
