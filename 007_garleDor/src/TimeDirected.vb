@@ -140,9 +140,9 @@ Imports garleDor.Addin.Utility
     End Function
 
     Public Function EndTime(d As DateTime) As DateTime
-        ' The offset is subtracted from 16:00, so positive values end earlier. Example: 30
-        ' gives 15:30, and -60 gives 17:00.
-        Return New DateTime(d.Year, d.Month, d.Day, 16, 0, 0).AddMinutes(Ends_Minutes_From_Close * -1)
+        ' The offset is added to 16:00, so negative values end earlier. Example: -30
+        ' gives 15:30, and -60 gives 15:00.
+        Return New DateTime(d.Year, d.Month, d.Day, 16, 0, 0).AddMinutes(Ends_Minutes_From_Close)
     End Function
 
     Public Overrides Function IsValid() As Boolean
