@@ -76,7 +76,7 @@ Imports garleDor.Addin
                     NewOrder.limitPrice = Quote.ask
                 Case OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Limit_At_MID, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_MID, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_Limit_At_MID
                     NewOrder.limitPrice = Quote.mid
-                Case OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Limit_From_Custom_Price, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_Limit_From_Custom_Price
+                Case OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Limit_From_Custom_Price, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_Limit_From_Custom_Price, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_From_Custom_Price
                     NewOrder.limitPrice = e.Custom_Start_Price
             End Select
 
@@ -91,7 +91,7 @@ Imports garleDor.Addin
                 NewOrder.stopPrice = 0
                 NewOrder.priceType = OrderBase.EnumPriceType.Limit
             Case OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_PRICE, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_BID,
-                OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_ASK, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_MID
+                OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_ASK, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_At_MID, OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_From_Custom_Price
                 NewOrder.stopPrice = NewOrder.limitPrice
                 NewOrder.limitPrice = 0
                 NewOrder.priceType = OrderBase.EnumPriceType.Stop

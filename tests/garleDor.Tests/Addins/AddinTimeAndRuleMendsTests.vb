@@ -25,15 +25,25 @@ Public Class AddinTimeAndRuleMendsTests
         Assert.Equal({15, 20}, r.Data.Select(Function(d) d.Date.Minute))
     End Sub
 
-    ' Settings store the style's number; the stop and the limit custom-price styles each load back as themselves.
+    ' The stop style from a custom price places stop orders from that price, not limit orders.
     <Fact>
-    Public Sub StopAndLimitCustomPriceStylesLoadBackApart()
-        For Each name In {"Stop_From_Custom_Price", "Limit_From_Custom_Price"}
-            Dim style = CType([Enum].Parse(GetType(OrderPlacementDistributedInput.EnumPriceActionTypeStyle), name), OrderPlacementDistributedInput.EnumPriceActionTypeStyle)
-            Dim loaded As New OrderPlacementDistributedInput
-            loaded.Load(New OrderPlacementDistributedInput With {.Price_Action_Type_Style = style}.Save)
-            Assert.Equal(name, loaded.Price_Action_Type_Style.ToString)
-        Next
+    Public Sub AStopFromACustomPricePlacesStopOrders()
+        Dim m = NewMaster()
+        Dim acct = Abstracts.OrderBase.GetPracticeAccountIDShared()
+        Dim root As New Abstracts.Order("MSFT") With {.accountID = acct, .orderType = Abstracts.OrderBase.EnumOrderType.Template, .orderedQuantity = 100}
+        Dim leg As New Abstracts.Order("MSFT") With {.accountID = acct, .orderedQuantity = 100}
+        root.Add(leg)
+        root.SyncIDInfo()
+        m.Applications.Order.AddToQue(root)
+        m.DataManager.GetQuoteOrAdd(New Abstracts.Quote("MSFT")).IsDataReady = True
+        Dim i As New OrderPlacementDistributedInput With {.Apply_Quantity = True, .orderedQuantity = 300, .Custom_Start_Price = 9.5D,
+            .Price_Action_Type_Style = OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_From_Custom_Price,
+            .Order_Directive = OrderPlacementDistributedInput.EnumOrderDirective.Place_Orders_By_Adding_To_Current_leg,
+            .AssociatedOrderInfo = New Abstracts.OrderProxy(leg)}
+        i.garleDor = New AddInConnection(m)
+        Assert.True(New OrderPlacementDistributed().GetData(i).IsValid)
+        Assert.All(leg.Orders, Sub(o) Assert.Equal(Abstracts.OrderBase.EnumPriceType.Stop, o.priceType))
+        Assert.Equal(9.5D, leg.Orders.First.stopPrice)
     End Sub
 
 End Class
