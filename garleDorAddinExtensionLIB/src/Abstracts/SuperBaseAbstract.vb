@@ -564,6 +564,10 @@ Namespace Abstracts
                     Case "Decimal"
                         v = CDec(v)
                     Case "String"
+                    Case Else
+                        ' Text for any other value type (Nullable, Byte, Char, Color, TimeSpan ...) goes
+                        ' through the type's converter, as SaveShallow wrote it.
+                        If TypeOf v Is String AndAlso m.PropertyType.IsValueType Then v = TypeDescriptor.GetConverter(m.PropertyType).ConvertFromString(v)
                 End Select
                 ' PropertyChanged is raised only when SetValue succeeds and notifications are not
                 ' suppressed. Enum values set through ConvertEnum raise no notification.

@@ -38,6 +38,22 @@ Namespace Model
             Assert.Equal(HistQuoteDataBaseRequest.EnumBarTimeSpan.Today, c.Time_Span)
         End Sub
 
+        Private Class WithNullable
+            Inherits SuperBaseAbstract
+            Public Property Limit As Double?
+        End Class
+
+        <Fact>
+        Public Sub ValueTypesWithoutACaseLoadFromTheirText()
+            Dim r As New Arguments.Level1StreamingSnapShotRequest
+            r.LoadFromXMLPart("<r PurgeTimeOut=""00:01:30"" />")
+            Assert.Equal(TimeSpan.FromSeconds(90), r.PurgeTimeOut)
+
+            Dim n As New WithNullable
+            n.LoadFromXMLPart("<r Limit=""4"" />")
+            Assert.Equal(4.0, n.Limit.Value)
+        End Sub
+
         <Fact>
         Public Sub SaveToByKeyIsReadBackByGetLoadByKey()
             Dim root = SuperSubBaseAbstract.CreateNewByName("Layout")
