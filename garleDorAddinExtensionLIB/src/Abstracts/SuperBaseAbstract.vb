@@ -736,6 +736,10 @@ Namespace Abstracts
                         Else
                             m = p.GetValue(o, Nothing)
                         End If
+                        ' A value that is not IConvertible, such as a Color ("#FF0000FF"), TimeSpan or
+                        ' Guid, is written by its type converter; SetProperty reads it back through it.
+                        ' A Pen has no text form, so it still fails below and is not written.
+                        If m IsNot Nothing AndAlso TypeOf m IsNot IConvertible AndAlso TypeDescriptor.GetConverter(m).CanConvertFrom(GetType(String)) Then m = TypeDescriptor.GetConverter(m).ConvertToString(m)
                         ' The value is converted to text as it is passed to the String parameter.
                         ' An exception for one property is swallowed and only that attribute is
                         ' left out.

@@ -44,6 +44,13 @@ Namespace Model
         End Class
 
         <Fact>
+        Public Sub AStructWithoutIConvertibleIsSavedAsText()
+            Dim r As New Arguments.Level1StreamingSnapShotRequest With {.PurgeTimeOut = TimeSpan.FromSeconds(90)}
+            Assert.Equal("00:01:30", r.Save.Attribute("PurgeTimeOut")?.Value)
+            Assert.Equal(TimeSpan.FromSeconds(90), DirectCast(r.Copy, Arguments.Level1StreamingSnapShotRequest).PurgeTimeOut)
+        End Sub
+
+        <Fact>
         Public Sub ValueTypesWithoutACaseLoadFromTheirText()
             Dim r As New Arguments.Level1StreamingSnapShotRequest
             r.LoadFromXMLPart("<r PurgeTimeOut=""00:01:30"" />")
