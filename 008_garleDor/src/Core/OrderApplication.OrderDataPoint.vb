@@ -274,10 +274,10 @@ Partial Public NotInheritable Class OrderApplication
                     Select Case e.Data_Point_Type
 
                         Case EnumOrderDatPointType.GET_LINKED_POSITION_PNL_PERCENT
-                            response.Data = acctPositions.Sum(Function(a) CType(a, AccountPosition).UnrealizedGain)
+                            response.Data = acctPositions.Sum(Function(a) CType(a, AccountPosition).Unrealized_PCT_Gain)
 
                         Case EnumOrderDatPointType.GET_LINKED_POSITION_PNL_DOLLAR
-                            response.Data = acctPositions.Sum(Function(a) CType(a, AccountPosition).Unrealized_PCT_Gain)
+                            response.Data = acctPositions.Sum(Function(a) CType(a, AccountPosition).UnrealizedGain)
 
                         Case EnumOrderDatPointType.GET_LINKED_POSITION_SIZE
                             response.Data = CDec(acctPositions.Sum(Function(a) CType(a, AccountPosition).qty))

@@ -4,7 +4,8 @@ Imports Xunit
 
 ' Orders: the day's profit and loss matches each exit with the entry it closes (the rule of
 ' OrderApplication.CalculateWinLoss); the desk's own price types take their
-' prices from the quote; a root order keeps what the broker reported for its legs.
+' prices from the quote; a root order keeps what the broker reported for its legs; the linked
+' position's PnL data point gives percent or dollars as asked.
 Public Class OrderTests
 
     Private Shared Function Fill(action As OrderBase.enumOrderAction, qty As Decimal, price As Decimal, hour As Integer) As OrderList
@@ -125,6 +126,18 @@ Public Class OrderTests
         Dim linked As New Order
         leg.Add(linked)
         Assert.Same(root.GetHistoricalOrderByOrderID("B-7"), root.GetRelativeOrder(linked))
+    End Sub
+
+    <Fact>
+    Public Sub TheLinkedPositionsPnlComesInPercentOrDollarsAsAsked()
+        ' A robot's or add-in's data point: 100 MSFT that cost 1000, last traded at 12.
+        Dim m = NewMaster()
+        Dim p As New AccountPosition With {.symbol = "MSFT", .qty = 100, .costBasis = 1000D}
+        p.Quote.lastTrade = 12D
+        m.DataManager.PoolOfAccountPositions("12345").AddIfNotExistByGUID(p)
+        Dim ask = Function(t As Addin.AddInOrderApplication.EnumOrderDatPointType) m.Applications.Order.GetOrderDataPoint(New Arguments.OrderDataPointArgument With {.accountID = "12345", .AssociatedOrder = New Order("MSFT"), .Data_Point_Type = t}).Data
+        Assert.Equal(20D, ask(Addin.AddInOrderApplication.EnumOrderDatPointType.GET_LINKED_POSITION_PNL_PERCENT))
+        Assert.Equal(200D, ask(Addin.AddInOrderApplication.EnumOrderDatPointType.GET_LINKED_POSITION_PNL_DOLLAR))
     End Sub
 
 End Class
