@@ -564,6 +564,8 @@ Namespace Abstracts
                     Case "Decimal"
                         v = CDec(v)
                     Case "String"
+                    Case "Pen"
+                        v = PenFromXaml(v)
                     Case Else
                         ' Text for any other value type (Nullable, Byte, Char, Color, TimeSpan ...) goes
                         ' through the type's converter, as SaveShallow wrote it.
@@ -738,8 +740,9 @@ Namespace Abstracts
                         End If
                         ' A value that is not IConvertible, such as a Color ("#FF0000FF"), TimeSpan or
                         ' Guid, is written by its type converter; SetProperty reads it back through it.
-                        ' A Pen has no text form, so it still fails below and is not written.
+                        ' A Pen, which has no converter, is written as XAML.
                         If m IsNot Nothing AndAlso TypeOf m IsNot IConvertible AndAlso TypeDescriptor.GetConverter(m).CanConvertFrom(GetType(String)) Then m = TypeDescriptor.GetConverter(m).ConvertToString(m)
+                        If m IsNot Nothing AndAlso p.PropertyType.FullName = "System.Windows.Media.Pen" Then m = PenToXaml(m)
                         ' The value is converted to text as it is passed to the String parameter.
                         ' An exception for one property is swallowed and only that attribute is
                         ' left out.
@@ -749,6 +752,18 @@ Namespace Abstracts
                 End If
             Next
             m = Nothing
+        End Function
+
+        ' WPF's types are named only inside these two, so the methods that call them also load where
+        ' WPF is missing (the tests under Mono). Only the Brush and Thickness attributes, all the pen
+        ' editor sets, are read back: XamlReader would build any object an imported file names.
+        Private Shared Function PenToXaml(pen As Object) As String
+            Return System.Windows.Markup.XamlWriter.Save(pen)
+        End Function
+
+        Private Shared Function PenFromXaml(xaml As String) As Object
+            Dim e As XElement = XElement.Parse(xaml)
+            Return New System.Windows.Media.Pen(New System.Windows.Media.BrushConverter().ConvertFromInvariantString(e.Attribute("Brush").Value), XmlConvert.ToDouble(e.Attribute("Thickness").Value))
         End Function
 
         <NonSerialized()> Public Event PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
