@@ -4,8 +4,8 @@ Imports garleDor.Data
 Imports Xunit
 
 ' 007's shared add-in rules (DataHelper), its swing point and simplification engines, the Kalman
-' filter and a TA-Lib loader's catalog, through the add-in pack's own code; and order add-ins and a
-' provider input against the program (NewMaster).
+' filter, a TA-Lib loader's catalog, the occurrences data miner and the screener's query, through the
+' add-in pack's own code; and order add-ins and a provider input against the program (NewMaster).
 Public Class AddinRulesTests
 
     Private Class Window : Implements Interfaces.IHistoricalDataWindowSelection, Interfaces.IHistoricalDataWindowSelectionWithAllRequiredOption
@@ -252,9 +252,8 @@ Public Class AddinRulesTests
         Assert.Contains("Account ID is empty", r.Errors.Select(Function(x) x.Problem))
     End Sub
 
-    ' The input's own example: 300 shares over 3 linear levels are 100 at each level.
-    <Fact>
-    Public Sub DistributedPlacementSpreadsTheQuantityItIsGiven()
+    ' Puts the input on a 100-share MSFT leg of a queued practice template, with a 10 / 10.1 quote.
+    Private Shared Function OnAQueuedLeg(i As OrderPlacementDistributedInput) As Abstracts.Order
         Dim m = NewMaster()
         Dim acct = Abstracts.OrderBase.GetPracticeAccountIDShared()
         Dim root As New Abstracts.Order("MSFT") With {.accountID = acct, .orderType = Abstracts.OrderBase.EnumOrderType.Template, .orderedQuantity = 100}
@@ -265,12 +264,59 @@ Public Class AddinRulesTests
         With m.DataManager.GetQuoteOrAdd(New Abstracts.Quote("MSFT"))
             .bid = 10D : .ask = 10.1D : .lastTrade = 10.05D : .IsDataReady = True
         End With
-        Dim i As New OrderPlacementDistributedInput With {.Apply_Quantity = True, .orderedQuantity = 300,
-            .Order_Directive = OrderPlacementDistributedInput.EnumOrderDirective.Place_Orders_By_Adding_To_Current_leg,
-            .AssociatedOrderInfo = New Abstracts.OrderProxy(leg)}
+        i.AssociatedOrderInfo = New Abstracts.OrderProxy(leg)
         i.garleDor = New AddInConnection(m)
+        Return leg
+    End Function
+
+    ' The input's own example: 300 shares over 3 linear levels are 100 at each level.
+    <Fact>
+    Public Sub DistributedPlacementSpreadsTheQuantityItIsGiven()
+        Dim i As New OrderPlacementDistributedInput With {.Apply_Quantity = True, .orderedQuantity = 300,
+            .Order_Directive = OrderPlacementDistributedInput.EnumOrderDirective.Place_Orders_By_Adding_To_Current_leg}
+        Dim leg = OnAQueuedLeg(i)
         Assert.True(New OrderPlacementDistributed().GetData(i).IsValid)
         Assert.Equal({100D, 100D, 100D}, leg.Orders.Select(Function(o) o.orderedQuantity))
+    End Sub
+
+    ' The stop style from a custom price places stop orders from that price, not limit orders.
+    <Fact>
+    Public Sub AStopFromACustomPricePlacesStopOrders()
+        Dim i As New OrderPlacementDistributedInput With {.Apply_Quantity = True, .orderedQuantity = 300, .Custom_Start_Price = 9.5D,
+            .Price_Action_Type_Style = OrderPlacementDistributedInput.EnumPriceActionTypeStyle.Stop_From_Custom_Price,
+            .Order_Directive = OrderPlacementDistributedInput.EnumOrderDirective.Place_Orders_By_Adding_To_Current_leg}
+        Dim leg = OnAQueuedLeg(i)
+        Assert.True(New OrderPlacementDistributed().GetData(i).IsValid)
+        Assert.All(leg.Orders, Sub(o) Assert.Equal(Abstracts.OrderBase.EnumPriceType.Stop, o.priceType))
+        Assert.Equal(9.5D, leg.Orders.First.stopPrice)
+    End Sub
+
+    ' Five buy signals five minutes apart (10:00 to 10:20) as the one child of a data miner.
+    Private Shared Function FiveSignals() As OccurrencesInput
+        Dim s As New SignalOutput
+        For i = 0 To 4
+            s.Add(New SignalOutputItem(1D, New Date(2026, 1, 5, 10, 5 * i, 0), SignalOutputItem.EnumSignalType.Buy))
+        Next
+        Dim e As New OccurrencesInput With {.Window_Size = 10, .Window_Offset = 10, .Min_Occurrences = 2, .Max_Occurrences = 3}
+        e.DataSource.Add(New DataMiningSource With {.DataSource = s, .ConditionStatus = New Abstracts.MarketConditionStatus})
+        Return e
+    End Function
+
+    ' The offset is ten minutes, not ten events: each event's window runs from 20 to 10 minutes
+    ' before it, so the 10:15 event finds two events (10:00, 10:05) and the 10:20 event three.
+    <Fact>
+    Public Sub AnOffsetInMinutesIsNotComparedWithTheEventCount()
+        Dim r = New Occurrences().GetData(FiveSignals())
+        Assert.False(r.Errors.HasErrors)
+        Assert.Equal({15, 20}, r.Data.Select(Function(d) d.Date.Minute))
+    End Sub
+
+    ' An ATR criterion (value 4, Over 1) filters on average true range, not on beta.
+    <Fact>
+    Public Sub TheAtrCriterionIsSentAsAverageTrueRange()
+        Dim i As New FinScanInput With {.ATR = CType(4, FinScanInput.EnumATR)}
+        Dim url = CStr(GetType(FinScanInput).GetMethod("GetURL", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(i, Nothing))
+        Assert.EndsWith("&f=ta_averagetruerange_o1", url)
     End Sub
 
     ' A weekly dataset's symbol reloads as weekly.
