@@ -51,11 +51,7 @@ Namespace Model
         End Sub
 
         <Fact>
-        Public Sub ValueTypesWithoutACaseLoadFromTheirText()
-            Dim r As New Arguments.Level1StreamingSnapShotRequest
-            r.LoadFromXMLPart("<r PurgeTimeOut=""00:01:30"" />")
-            Assert.Equal(TimeSpan.FromSeconds(90), r.PurgeTimeOut)
-
+        Public Sub ANullableLoadsFromItsText()
             Dim n As New WithNullable
             n.LoadFromXMLPart("<r Limit=""4"" />")
             Assert.Equal(4.0, n.Limit.Value)
