@@ -818,7 +818,9 @@ Partial Public NotInheritable Class gsWindow
     End Sub
 
     Private Sub _NativeWindow_Closed(sender As Object, e As System.EventArgs) Handles _NativeWindow.Closed
-        _NativeWindow.Dispatcher.InvokeShutdown()
+        ' The pop-out is made on the panel's thread and shares the application's dispatcher, which
+        ' must keep running; only a dispatcher of the pop-out's own is shut down.
+        If _NativeWindow.Dispatcher IsNot Dispatcher Then _NativeWindow.Dispatcher.InvokeShutdown()
     End Sub
 
     Private Sub _NativeWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles _NativeWindow.Closing
