@@ -552,7 +552,7 @@ Public Class Price_Level_Swing_Point_Solutions_Input
                     Case EnumSignalSelectionStyle.Use_Selection_Window
                         ' The last index passed is the final signal. The flag is true only for
                         ' a non-zero window size, because zero means all signals.
-                        tmp = DataHelper.GetSelectionData(Me, Signals, Signals.Data.Count - 1, .Selection_Window_Size > 0)
+                        tmp = DataHelper.GetSelectionData(Me, New SignalOutput With {.Data = tmp}, tmp.Count - 1, .Selection_Window_Size > 0)
                         prices = tmp.Select(Function(d) d.ToHistoricalDataPoint).ToList
                     Case EnumSignalSelectionStyle.Use_Start_and_End_Targets
                         Dim _dtEndTarget = FindEndDate(tmp, .Price_Level_End_Target, historical)
