@@ -117,6 +117,16 @@ Public NotInheritable Class ProfitWrenchInput
 
             NotifyChange(NameOf(Candle_Index))
             NotifyChange(NameOf(Candle_Price_Source))
+            NotifyChange(NameOf(Range_Unit))
+            NotifyChange(NameOf(ATR_Source_Type))
+            NotifyChange(NameOf(ATR_Average_Type))
+            NotifyChange(NameOf(ATR_Factor))
+            NotifyChange(NameOf(ATR_Minimum))
+            NotifyChange(NameOf(ATR_Maximum))
+            NotifyChange(NameOf(Selection_Window_Size))
+            NotifyChange(NameOf(Selection_Shift))
+            NotifyChange(NameOf(ATR_Interval))
+            NotifyChange(NameOf(ATR_Time_Span))
 
         End Set
     End Property

@@ -350,4 +350,14 @@ Public Class AddinRulesTests
         Assert.Equal(105D, r.TriggerPrice)
     End Sub
 
+    ' Switching the stage makes the form re-read every per-stage field, the ATR and range unit ones too.
+    <Fact>
+    Public Sub SwitchingTheStageNotifiesEveryStageField()
+        Dim i As New ProfitWrenchInput
+        Dim changed As New List(Of String)
+        AddHandler i.PropertyChanged, Sub(o, a) changed.Add(a.PropertyName)
+        i.Stage = ProfitWrenchStageItem.EnumStages.Stage_2
+        Assert.Superset(New HashSet(Of String) From {"Range_Unit", "ATR_Factor", "ATR_Minimum", "Selection_Window_Size", "ATR_Time_Span"}, New HashSet(Of String)(changed))
+    End Sub
+
 End Class
