@@ -73,11 +73,6 @@ Namespace OAuth
         ''' <param name="e"></param>
         ''' <returns></returns>
         Public Overloads Function GenerateSignatureBase(ByRef e As SignatureBaseOptions) As String
-            ' This clears httpMethod on the caller's object, since that object is shared by
-            ' reference. The base string is therefore built with an empty method, whatever the
-            ' caller set.
-            e.httpMethod = ""
-
             Return GenerateSignatureBase(e.url, e.consumerKey,
                                          e.token,
                                          e.tokenSecret, e.httpMethod,

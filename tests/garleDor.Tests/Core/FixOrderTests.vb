@@ -4,7 +4,7 @@ Imports Xunit
 
 ' FIX order conversion (A.FixOrderConverter with the FIX messages FixOrder/FixInstrument/
 ' FixOrderQuantity): what the program sends a FIXML broker and how it reads the broker's orders back
-' (TradeKING's order list).
+' (TradeKING's order list), and the OAuth signature base a broker request is signed over.
 Public Class FixOrderTests
     <Fact>
     Public Sub ABuyToCloseOptionOrderIsSentAsABuyWithItsAccountTypeAndContract()
@@ -66,5 +66,13 @@ Public Class FixOrderTests
         Assert.Equal(FixOrder.EnumOrdStatus.NotSupported, FixOrderConverter.ToFIXOrderStatus(OrderBase.EnumOrderStatus.NoneSet))
         Assert.Equal(OrderBase.EnumOrderStatus.Unknown, FixOrderConverter.FromFIXOrderStatus(FixOrder.EnumOrdStatus.Replaced_5))
         Assert.Null(FixOrderConverter.ConvertEnumToValuePart(FixOrder.EnumSide.NotSupported))
+    End Sub
+
+    <Fact>
+    Public Sub TheETradeSignatureBaseStartsWithTheCallersHttpMethod()
+        Dim o As New garleDor.OAuth.SignatureBaseOptions With {.url = New Uri("https://etws.etrade.com/market/rest/productlookup?company=ibm"),
+            .consumerKey = "k", .token = "t", .httpMethod = "GET", .timeStamp = "1", .nonce = "n", .signatureType = "HMAC-SHA1"}
+        Assert.StartsWith("GET&https%3A%2F%2Fetws.etrade.com%2Fmarket%2Frest%2Fproductlookup&", New garleDor.OAuth.EtradeOAuth().GenerateSignatureBase(o))
+        Assert.Equal("GET", o.httpMethod)
     End Sub
 End Class
