@@ -1272,14 +1272,14 @@ Namespace DataProvider
                         Dim mMonth As Integer = If(ar.Length >= 4 AndAlso Not String.IsNullOrEmpty(ar(3)) AndAlso ar(3).Trim <> "*", CInt(ar(3)), Now.Month)
                         Dim mDay As Integer = If(ar.Length >= 5 AndAlso Not String.IsNullOrEmpty(ar(4)) AndAlso ar(4).Trim <> "*", CInt(ar(4)), Now.Day)
                         Dim mYearOffset As Integer = If(ar.Length >= 6 AndAlso Not String.IsNullOrEmpty(ar(5)), CInt(ar(5)), 0)
-                        ' Offsets are added to the raw year and month before a Date is built, so
-                        ' month plus month offset must stay within 1 to 12. For example, month 11
-                        ' with offset 2 throws, and the helper yields Nothing. The date is built
-                        ' on day 1 first, and the requested day is applied after clamping.
+                        ' Offsets are added to the date built from the year and month, so a month
+                        ' offset may cross a year end. For example, month 11 with offset 2 gives
+                        ' January of the next year. The date is built on day 1 first, and the
+                        ' requested day is applied after clamping.
                         Dim mMonthOffset As Integer = If(ar.Length >= 7 AndAlso Not String.IsNullOrEmpty(ar(6)), CInt(ar(6)), 0)
 
                         'add offset and remodel
-                        Dim mDState As New Date(mYear + mYearOffset, mMonth + mMonthOffset, 1, Now.Hour, Now.Minute, Now.Second)
+                        Dim mDState As Date = New Date(mYear, mMonth, 1, Now.Hour, Now.Minute, Now.Second).AddYears(mYearOffset).AddMonths(mMonthOffset)
                         'maxdays in month
                         Dim mMaxDaysInMonth As Integer = Date.DaysInMonth(mDState.Year, mDState.Month)
                         'limit days
