@@ -208,8 +208,7 @@ Namespace DataProvider
         End Sub
         ''' <summary>
         ''' Despite the name, the payload is JSON. Each service type returns its own list type. Any
-        ''' exception is caught, so a malformed response yields whatever RET held so far: a partly
-        ''' filled list or Nothing.
+        ''' exception is caught, and a malformed response yields Nothing, never a partly filled list.
         ''' </summary>
         Friend Overrides Function ProcessXML(ByVal e As DataPoolManager.EnumServicesSubTypes, ByVal XmlString As String, ByVal dr As DataRouter) As Object
             'Data router is not neceserily supplied
@@ -270,7 +269,7 @@ Namespace DataProvider
                         AccountID = dr.AdditionalParameters.Item("ACCTID")
 
                         ' Only the first combinedBalances entry is used. An empty array throws
-                        ' here, and the outer Catch returns the still-empty list.
+                        ' here, and the outer Catch returns Nothing.
                         Dim combined = CType(obj("combinedBalances"), Object())(0)
                         Dim RC As New A.AccountBalance
                         With AccBalance
@@ -534,10 +533,10 @@ Namespace DataProvider
                             avgPrice = XMLNumericValue(row, "averageEntryPrice", 0)
 
 
-                            ' If the position's symbolId is not cached, stSymbol is Nothing and
-                            ' the With block throws. The outer Catch then returns only the
-                            ' positions added before that row.
+                            ' A position whose symbolId is not cached has no symbol to show, so
+                            ' that row is skipped and the other rows still refresh the account.
                             stSymbol = FindQuote(row("symbolId"))
+                            If stSymbol Is Nothing Then Continue For
 
                             With journal
                                 .BrokerID = ProviderID
@@ -671,7 +670,7 @@ Namespace DataProvider
                         Return Nothing
                 End Select
             Catch ex As Exception
-
+                RET = Nothing
             End Try
 
             Return RET
