@@ -195,8 +195,8 @@ Partial Public NotInheritable Class OrderApplication
                     End If
 
 
-                    ' These are the same name-based price rules as the current-price case above.
-                    ' Later matches win, and if nothing matches the value stays zero.
+                    ' These are the same name-based price rules as the current-price case above,
+                    ' and the latest price is the last trade. Later matches win.
                     If e.Data_Point_Type.ToString().ToUpper().Contains("_ASK_".ToUpper()) Then
                         ask = currentQuote.ask
                     End If
@@ -206,7 +206,7 @@ Partial Public NotInheritable Class OrderApplication
                     End If
 
 
-                    If e.Data_Point_Type.ToString().ToUpper().Contains("_Current_Price_".ToUpper()) Then
+                    If e.Data_Point_Type.ToString().ToUpper().Contains("_Current_Price_".ToUpper()) OrElse e.Data_Point_Type.ToString().ToUpper().Contains("_LASTEST_PRICE_".ToUpper()) Then
                         ask = currentQuote.lastTrade
                     End If
 

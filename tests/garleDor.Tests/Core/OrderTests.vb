@@ -5,7 +5,8 @@ Imports Xunit
 ' Orders: the day's profit and loss matches each exit with the entry it closes (the rule of
 ' OrderApplication.CalculateWinLoss); the desk's own price types take their
 ' prices from the quote; a root order keeps what the broker reported for its legs; the linked
-' position's PnL data point gives percent or dollars as asked.
+' position's PnL data point gives percent or dollars as asked; the latest price is measured against
+' the linked order's limit.
 Public Class OrderTests
 
     Private Shared Function Fill(action As OrderBase.enumOrderAction, qty As Decimal, price As Decimal, hour As Integer) As OrderList
@@ -138,6 +139,20 @@ Public Class OrderTests
         Dim ask = Function(t As Addin.AddInOrderApplication.EnumOrderDatPointType) m.Applications.Order.GetOrderDataPoint(New Arguments.OrderDataPointArgument With {.accountID = "12345", .AssociatedOrder = New Order("MSFT"), .Data_Point_Type = t}).Data
         Assert.Equal(20D, ask(Addin.AddInOrderApplication.EnumOrderDatPointType.GET_LINKED_POSITION_PNL_PERCENT))
         Assert.Equal(200D, ask(Addin.AddInOrderApplication.EnumOrderDatPointType.GET_LINKED_POSITION_PNL_DOLLAR))
+    End Sub
+
+    <Fact>
+    Public Sub TheLatestPriceIsMeasuredAgainstTheLinkedOrdersLimit()
+        ' A run's root order for MSFT, its limit order at 10 and a last trade of 10.2.
+        Dim m = NewMaster()
+        Dim root As New Order("MSFT") With {.accountID = "12345"}
+        m.DataManager.PoolOfOrderQue("12345").AddIfNotExistByGUID(root)
+        m.DataManager.PoolOfOrderList("12345").AddIfNotExistByGUID(New OrderList With {.accountID = "12345", .symbol = "MSFT", .limitPrice = 10D})
+        m.Applications.Data.Quote("MSFT").lastTrade = 10.2D
+        Dim r = m.Applications.Order.GetOrderDataPoint(New Arguments.OrderDataPointArgument With {.accountID = "12345", .AssociatedOrder = New Order("MSFT") With {.accountID = "12345", .RootOrderGUID = root.ItemGUID},
+                                                       .Data_Point_Type = Addin.AddInOrderApplication.EnumOrderDatPointType.LINKED_LASTEST_PRICE_VS_Modify_ENTRY_RISK_DOLLAR})
+        Assert.Empty(r.Errors)
+        Assert.Equal(0.2D, r.Data)
     End Sub
 
 End Class
