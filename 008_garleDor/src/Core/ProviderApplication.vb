@@ -225,7 +225,7 @@ Namespace Core
         ' An empty or Nothing BrokerID is looked up as "0".
         If BrokerID = Nothing Then BrokerID = "0"
 
-        Return GetByGUID(BrokerID).Icon16
+        Return GetByGUID(BrokerID)?.Icon16
 
 
     End Function
