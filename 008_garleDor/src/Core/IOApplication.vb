@@ -1028,8 +1028,9 @@ Public NotInheritable Class IOApplication
                 File.WriteAllText(FileName & t, d)
                 File.Copy(FileName & t, FileName, True)
             End If
-        Catch
-
+        Catch ex As Exception
+            ' The store is not saved: the failure goes to the event log.
+            Master.Applications.Monitor.LogEvent(New LogEvent("Save Store", ex.Message, "IO", FileName, BaseMonitoring.EnumRecordStyle.ERRORRECORD))
         End Try
         Try
             If File.Exists(FileName & t) Then

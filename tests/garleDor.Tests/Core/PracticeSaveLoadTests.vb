@@ -5,7 +5,7 @@ Imports Xunit
 ' At logout the desk saves its practice stores (Order.SaveAllData -> SavePracticeList_ReRoute);
 ' the next start loads them back (Order.Start -> LoadAllData). The stores are written beside the
 ' program (IOApplication.GetApplicationPathFolder, no other folder can be set), so the test removes
-' them when it ends.
+' them when it ends. A store that can't be written goes to the event log.
 Public Class PracticeSaveLoadTests
 
     <Fact>
@@ -26,6 +26,20 @@ Public Class PracticeSaveLoadTests
             For Each s In {IOApplication.EnumDataStore.Prepared_ORders, IOApplication.EnumDataStore.PracticeAccount_OrderList, IOApplication.EnumDataStore.OrderQue, IOApplication.EnumDataStore.PracticeAccount_Positions}
                 m.Applications.IO.DeleteStore(m.Applications.IO.GetStoreFileName(s), Addin.AddInSystemInfoApplication.EnumSubDirectory.Common_Setting)
             Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AStoreThatCannotBeWrittenIsReportedInTheEventLog()
+        ' A file stands where the store's folder would go.
+        Dim m = NewMaster()
+        Dim blocker = m.Applications.IO.GetApplicationPathFolder(Addin.AddInSystemInfoApplication.EnumSubDirectory.Common_Setting) & "Blocked"
+        IO.File.WriteAllText(blocker, "")
+        Try
+            m.Applications.IO.SaveStore("Blocked\Store.xml", Addin.AddInSystemInfoApplication.EnumSubDirectory.Common_Setting, "<Store />")
+            Assert.EndsWith("Store.xml", Assert.Single(m.Applications.Monitor.LogItems.Values).Source)
+        Finally
+            IO.File.Delete(blocker)
         End Try
     End Sub
 End Class
