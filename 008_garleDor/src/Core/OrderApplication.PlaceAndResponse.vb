@@ -322,9 +322,10 @@ Namespace Core
                 End If
 
                 ' Sent for fills, partial fills and silent rejects or cancels alike. If anything
-                ' above throws, the empty Catch means no callback is sent.
+                ' above throws, no callback is sent and the error goes to the event log.
                 ExecuteApplicationEventTracking(Response, LinxClientCallBackEvent.EnumEventType.LinxClientCallBackEventSuccess)
-            Catch
+            Catch ex As Exception
+                Master.Applications.Monitor.LogEvent(New LogEvent("ProcessOrderResponse", ex.Message, "Order", Master.DataSourceContext.Route.ToString, BaseMonitoring.EnumRecordStyle.ERRORRECORD))
             End Try
 
         End Sub
