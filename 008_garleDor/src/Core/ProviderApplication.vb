@@ -177,7 +177,11 @@ Namespace Core
                 ' Only files ending in .isl.dll and only one level below each root are loaded.
                 ' Files directly in a root are not.
                 For Each file As String In Directory.GetFiles(subdir, "*.isl.dll") ' they need this pattern.
-                    LoadProvider1(file)
+                    ' A file that fails to load or to give its types is skipped, so the rest still load.
+                    Try
+                        LoadProvider1(file)
+                    Catch
+                    End Try
                 Next
 
             Next
