@@ -336,14 +336,14 @@ Public NotInheritable Class BackTestApplication
 
                     CurrentBackTest.EntryCostPerShareLot = CDec(CurrentBackTest.Entry_Fee_Per_Share_Lots)
                     CurrentBackTest.ExitCostPerShareLot = CDec(CurrentBackTest.Exit_Fee_Per_Share_Lots)
-                ' Here the entry per-lot cost is Nothing, which is 0 for Decimal.
+                ' Here the per-lot costs are Nothing, which is 0 for Decimal.
                 Case BackTest.EnumBrokerFeesApplied.Do_Not_Apply
                     CurrentBackTest.ActualEntryFee = 0
                     CurrentBackTest.ActualExitFee = 0
 
                     CurrentBackTest.EntryCostPerShareLot = Nothing
 
-                    CurrentBackTest.ActualExitFee = 0
+                    CurrentBackTest.ExitCostPerShareLot = Nothing
 
             End Select
 

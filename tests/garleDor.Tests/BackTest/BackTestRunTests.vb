@@ -39,6 +39,16 @@ Public Class BackTestRunTests
     End Sub
 
     <Fact>
+    Public Sub ARunWithoutFeesAfterOneWithCustomFeesChargesNoExitCostPerLot()
+        bt.CurrentBackTest.Broker_Fees = BackTest.EnumBrokerFeesApplied.Custom_Fees
+        bt.CurrentBackTest.Exit_Fee_Per_Share_Lots = 0.5F
+        RunPrivate("InitializeCurrentBackTest")
+        bt.CurrentBackTest.Broker_Fees = BackTest.EnumBrokerFeesApplied.Do_Not_Apply
+        RunPrivate("InitializeCurrentBackTest")
+        Assert.Equal(0D, bt.CurrentBackTest.ExitCostPerShareLot)
+    End Sub
+
+    <Fact>
     Public Sub ADaysTradesAreStoredAndReadBackByTheRunsSummaries()
         Dim acct = OrderBase.GetPracticeAccountIDShared(), sold = New Date(2024, 3, 14, 10, 15, 0)
         RunPrivate("InitializeDataPools")
