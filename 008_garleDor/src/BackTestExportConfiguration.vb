@@ -149,8 +149,8 @@ Public Class BackTestExportConfiguration
 
             End Select
         Catch ex As Exception
-            'just eat it 
-            'darn win-rar is in the way. 
+            ' Passed on so the export is reported as failed; the temporary folder keeps the files.
+            Throw
         End Try
 
         Try
