@@ -1622,20 +1622,21 @@ Public NotInheritable Class BackTestApplication
 
             Case BackTest.EnumRunMinimalCriteria.Keep_All_With_Positive_Profit
                 ' Runs with exactly zero profit are removed too.
-                qry = "DELETE FROM BackTestRun WHERE (Profit <= 0)"
+                qry = "DELETE FROM BackTestRun WHERE (BackTestGUID = @BackTestGUID) AND (Profit <= 0)"
 
             Case Else
-                ' Any other enum value is used as a count. A value of 10 keeps the ten BackTestRun
-                ' rows with the highest Profit.
+                ' Any other enum value is used as a count. A value of 10 keeps the backtest's ten
+                ' BackTestRun rows with the highest Profit.
                 n = CInt(CurrentBackTest.Minimal_Reqirement)
                 qry = Nothing
                 qry += " DELETE FROM BackTestRun "
-                qry += " WHERE "
+                qry += " WHERE (BackTestGUID = @BackTestGUID) AND "
                 qry += " (NOT "
                 qry += " ( "
                 qry += " ItemGUID IN "
                 qry += String.Format(" (SELECT  TOP ({0})     ItemGUID ", n)
                 qry += " FROM          BackTestRun "
+                qry += " WHERE (BackTestGUID = @BackTestGUID) "
                 qry += " ORDER BY Profit DESC "
                 qry += " ) "
                 qry += " ) "
@@ -1643,12 +1644,31 @@ Public NotInheritable Class BackTestApplication
         End Select
 
 
-        Master.Applications.Database.Execute(Me.DBName, qry, Me.DBPassword)
+        Me.GSExecuteSQL(qry, CurrentBackTest.ItemGUID)
 
     End Sub
 
     Private Function GSExecuteSQL(ByVal SQL As String) As Object
         Return Master.Applications.Database.Execute(Me.DBName, SQL, Me.DBPassword)
+    End Function
+
+    ''' <summary>
+    ''' Runs SQL that names its backtest as @BackTestGUID, passed as a parameter. As with the
+    ''' overload above, a SELECT gives a DataTable and a failure gives Nothing.
+    ''' </summary>
+    Private Function GSExecuteSQL(ByVal SQL As String, ByVal BackTestGUID As String) As Object
+        Try
+            Using con As New SqlServerCe.SqlCeConnection(DBConnection_SQL_CE_Class.GetSQLConnectionString(Master.Applications.Database.GetDatabaseFullPath(Me.DBName), Me.DBPassword)), cmd As New SqlServerCe.SqlCeCommand(SQL, con)
+                cmd.Parameters.AddWithValue("@BackTestGUID", BackTestGUID)
+                con.Open()
+                If Not SQL.Trim.StartsWith("SELECT", StringComparison.InvariantCultureIgnoreCase) Then Return cmd.ExecuteNonQuery()
+                Dim dt As New DataTable
+                dt.Load(cmd.ExecuteReader())
+                Return dt
+            End Using
+        Catch
+            Return Nothing
+        End Try
     End Function
 
     ''' <summary>

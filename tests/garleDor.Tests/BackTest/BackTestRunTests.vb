@@ -73,6 +73,18 @@ Public Class BackTestRunTests
         Assert.Equal(0, bt.Summary_SellTargets(run, OrderBase.EnumOrderPointType.StopLoss))
     End Sub
 
+    <Fact>
+    Public Sub KeepingOnlyProfitableRunsLeavesAnotherBacktestsRuns()
+        Dim other As New BackTest
+        For Each test In {other, bt.CurrentBackTest}
+            bt.Master.Applications.Database.SaveObject("garleDor_BackTest", New BackTestRun With {.BackTestGUID = test.ItemGUID, .Profit = -5D}, Nothing)
+        Next
+        bt.CurrentBackTest.Minimal_Reqirement = BackTest.EnumRunMinimalCriteria.Keep_All_With_Positive_Profit
+        RunPrivate("ClearAssociatedData")
+        Assert.Equal(0, bt.Data_GetDailyBackTestRuns(bt.CurrentBackTest).Rows.Count)
+        Assert.Equal(1, bt.Data_GetDailyBackTestRuns(other).Rows.Count)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         IO.Directory.Delete(folder, True)
     End Sub
