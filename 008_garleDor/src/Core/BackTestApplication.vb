@@ -1989,14 +1989,16 @@ Public NotInheritable Class BackTestApplication
         Dim qry As String = Nothing
         qry = Nothing
         qry = Nothing
-        ' Returns the strategy index with the largest summed profit, taken over BackTestRun.
+        ' Returns the strategy index with the largest summed profit, taken over the backtest's
+        ' BackTestRun rows.
         qry += " SELECT TOP(1) StrategyIndex, Sum(Profit) as Epr"
         qry += " FROM   BackTestRun "
+        qry += " WHERE  (BackTestGUID = @BackTestGUID) "
         qry += " GROUP BY StrategyIndex "
         qry += " ORDER BY Epr DESC"
 
         Dim dx As DataTable
-        dx = CType(Me.GSExecuteSQL(qry), DataTable)
+        dx = CType(Me.GSExecuteSQL(qry, b.BackTestGUID), DataTable)
 
 
         If dx Is Nothing Then Return Nothing

@@ -85,6 +85,15 @@ Public Class BackTestRunTests
         Assert.Equal(1, bt.Data_GetDailyBackTestRuns(other).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub TheBestStrategyIsTheBestOfTheRunsOwnBacktest()
+        Dim other As New BackTest
+        For Each r In {New BackTestRun With {.BackTestGUID = other.ItemGUID, .StrategyIndex = 2, .Profit = 100D}, New BackTestRun With {.BackTestGUID = bt.CurrentBackTest.ItemGUID, .StrategyIndex = 1, .Profit = 10D}, New BackTestRun With {.BackTestGUID = bt.CurrentBackTest.ItemGUID, .StrategyIndex = 3, .Profit = 5D}}
+            bt.Master.Applications.Database.SaveObject("garleDor_BackTest", r, Nothing)
+        Next
+        Assert.Equal(1, bt.Summary_StrategyBest(New BackTestRun With {.BackTestGUID = bt.CurrentBackTest.ItemGUID}))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         IO.Directory.Delete(folder, True)
     End Sub
