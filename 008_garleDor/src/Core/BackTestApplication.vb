@@ -57,6 +57,12 @@ Public NotInheritable Class BackTestApplication
 
     Private WithEvents BacktestThread As New BackgroundWorker
 
+    ''' <summary>
+    ''' A load or new backtest asked for while the worker runs; RunWorkerCompleted does it once the
+    ''' worker has stopped using the current backtest.
+    ''' </summary>
+    Private AfterStop As Action
+
 #End Region
 
 #Region " Public Events "
@@ -276,6 +282,10 @@ Public NotInheritable Class BackTestApplication
     Private Sub BacktestThread_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BacktestThread.RunWorkerCompleted
 
         Me.OnStopTestProceed()
+
+        Dim pending = AfterStop
+        AfterStop = Nothing
+        If pending IsNot Nothing Then pending()
 
     End Sub
 
@@ -1092,6 +1102,10 @@ Public NotInheritable Class BackTestApplication
 
     Public Sub CreateNewBackTest()
         Me.StopTest()
+        If IsRunning() Then
+            AfterStop = AddressOf CreateNewBackTest
+            Exit Sub
+        End If
         ' The current backtest is replaced with a blank one. Initialize then ensures the database
         ' schema and re-initializes.
         Me._CurrentBackTest.CopyFrom(New BackTest)
@@ -1146,8 +1160,12 @@ Public NotInheritable Class BackTestApplication
         ' changes on b are not carried over, and a missing row yields Nothing.
         Dim NewBackTest As BackTest = Me.GetBacktest(b.ItemGUID)
 
-        ' This only requests cancellation; it does not wait for the worker to finish.
+        ' This only requests cancellation; while the worker runs, the load waits for it to finish.
         Me.StopTest()
+        If IsRunning() Then
+            AfterStop = Sub() LoadBackTest(b)
+            Exit Sub
+        End If
 
         Me._CurrentBackTest.CopyFrom(NewBackTest)
 

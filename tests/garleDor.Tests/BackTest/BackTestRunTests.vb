@@ -94,6 +94,30 @@ Public Class BackTestRunTests
         Assert.Equal(1, bt.Summary_StrategyBest(New BackTestRun With {.BackTestGUID = bt.CurrentBackTest.ItemGUID}))
     End Sub
 
+    ' A new backtest takes the path a load takes (a load ends by saving into the broker's folder, and
+    ' no broker runs here).
+    <Fact>
+    Public Sub ANewBacktestAskedForDuringARunReplacesTheCurrentOneOnlyOnceTheRunHasStopped()
+        Dim first = bt.CurrentBackTest.ItemGUID
+        Dim running As New Threading.ManualResetEvent(False), go As New Threading.ManualResetEvent(False), created As New Threading.ManualResetEvent(False)
+        AddHandler bt.OnInitializeCurrentBackTestComplete, Sub()
+                                                               running.Set()
+                                                               go.WaitOne()
+                                                           End Sub
+        AddHandler bt.OnInitializeCurrentBackTest, Sub() created.Set()
+        ' Started as RunTest starts it (RunTest itself shows WPF messages).
+        Dim worker = CType(GetType(BackTestApplication).GetProperty("BacktestThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(bt), ComponentModel.BackgroundWorker)
+        worker.WorkerSupportsCancellation = True : worker.WorkerReportsProgress = True
+        worker.RunWorkerAsync(New BackTestApplication() {bt})
+        running.WaitOne()
+        bt.CreateNewBackTest()
+        Dim duringRun = bt.CurrentBackTest.ItemGUID
+        go.Set()
+        Assert.True(created.WaitOne(10000))
+        Assert.Equal(first, duringRun)
+        Assert.NotEqual(first, bt.CurrentBackTest.ItemGUID)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         IO.Directory.Delete(folder, True)
     End Sub
